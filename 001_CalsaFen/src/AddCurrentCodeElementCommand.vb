@@ -1,0 +1,84 @@
+Option Strict On
+Option Explicit On
+Option Infer Off
+
+''' <summary>
+''' Stores the code element at the caret in FavoriteCodeElementsOptions.
+''' </summary>
+Friend Class AddCurrentCodeElementCommand
+    Inherits CommandBase
+
+    ' Methods
+    Friend Sub New(ByVal application As AddInHost)
+        ' Needs an active text window, a valid document and an active project.
+        MyBase.New(application, "AddCurrentCodeElementToFavorites", 105, AddInSupport.CommandFlags2.RequireActiveTextWindow Or AddInSupport.CommandFlags2.RequireValidDocument Or AddInSupport.CommandFlags2.RequireActiveProject, AddInSupport.CommandFlags2.ActiveDocument, SearchOptions.Option1 Or SearchOptions.Option2, AddInSupport.CommandCategory.Any)
+    End Sub
+
+    Protected Overrides Function CanExecute() As Boolean
+        ' True when the element is now stored, whether it was added and saved here or was
+        ' already present.
+        Dim flag As Boolean = AddCurrentCodeElement(Me.Application)
+        Return flag
+    End Function
+
+    Protected Overrides ReadOnly Property GetCommandName() As String
+        Get
+            Return Me.Application.GetString("TextCommandAddCurrentCodeElementToFavorites")
+        End Get
+    End Property
+
+    Friend Shared Function AddCurrentCodeElement(ByVal application As AddInHost) As Boolean
+        Dim flag As Boolean = False
+        Dim num2 As Integer
+        Dim num3 As Integer
+        Dim point As EnvDTE.EditPoint
+        Dim header As CodeModelItem
+        Dim document As DocumentWrapper = DocumentFactory.GetActiveDocument(application, AddInSupport.ElementSource.ActiveDocument, ExecutionFlags.Option2 Or ExecutionFlags.Option4, AddInSupport.ErrorPolicy.Silent)
+        If (document IsNot Nothing) Then
+            point = EditHelper.GetSelectionStart(application, document)
+            If (point IsNot Nothing) Then
+                ' The wait cursor is set only once a selection start exists and is reset
+                ' before returning.
+                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
+                Dim model As FavoriteItem
+                Dim options As FavoriteCodeElementsOptions
+                Dim item2 As ProjectInfo
+                Dim item As AssistantViewHandler
+                Dim lineText2 As String
+                Dim containerUniqueName As String
+                ' Exact scope: the element that contains the caret position.
+                header = CodeModelItem.FindElementInDocument(application, point, AddInSupport.ErrorPolicy.Silent, AddInSupport.ElementKind.All, AddInSupport.SearchScope.Exact, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.All})
+                If (header IsNot Nothing) Then
+                    item = document.GetProjectItem()
+                    If (item IsNot Nothing) Then
+                        item2 = item.Container
+                        If (item2 IsNot Nothing) Then
+                            containerUniqueName = item.GetName(AddInSupport.NameKind.FileName)
+                            num2 = header.GetStartLine()
+                            num3 = (point.Line - num2)
+                            ' The caret line's text is kept to verify the line when jumping
+                            ' back.
+                            lineText2 = EditHelper.GetLineText(application, document, point.Line)
+                            model = New FavoriteItem(application, item2.UniqueName, containerUniqueName, header.FullName, header.Name(AddInSupport.AttributeNameKind.Short), num3, lineText2, header.GetSignatureText(), header.GetTypeInfo(), header.GetDeclarationText(AddInSupport.DeclarationStyle.Full))
+                            options = application.AddinOptions.GetAddinOptionsByType(Of FavoriteCodeElementsOptions)()
+                            options.EnsureLoaded()
+                            ' A duplicate key adds no second entry and saves nothing, but
+                            ' still counts as success.
+                            If Not options.Elements.ContainsKey(model.GetUniqueKey()) Then
+                                options.Elements.Add(model.GetUniqueKey(), model)
+                                ' The result is whatever Save reports.
+                                flag = options.Save()
+                                application.WriteDebugMessage(model)
+                            Else
+                                flag = True
+                            End If
+                        End If
+                    End If
+                End If
+                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
+            End If
+        End If
+        Return flag
+    End Function
+
+End Class

@@ -1,0 +1,17 @@
+''' <summary>
+''' Class navigation fixed to the Beginning point. All the work is done in ClassNavigationCommand.
+''' </summary>
+Friend Class GoToBeginningOfClassCommand
+    Inherits ClassNavigationCommand
+
+    Friend Sub New(ByVal addIn As AddInHost)
+        MyBase.New(addIn, "GoToBeginningOfClass", 126, AddInSupport.CommandFlags2.BeginGroup, AddInSupport.NavigationPoint.Beginning)
+    End Sub
+
+    Protected Overrides ReadOnly Property CommandTextName() As String
+        Get
+            Return App.GetCommandText("TextCommandGoToBeginningOfClass")
+        End Get
+    End Property
+
+End Class

@@ -1,0 +1,6 @@
+Friend Interface IEntryListProvider
+    ''' <summary>
+    ''' Returns a List, not a read-only collection.
+    ''' </summary>
+    ReadOnly Property Entries As Global.System.Collections.Generic.List(Of LoadedAssembly)
+End Interface

@@ -1,0 +1,16 @@
+Friend Interface IListCursor
+
+    ''' <summary>
+    ''' Read-only view of one position; only Remove changes the list.
+    ''' </summary>
+    ReadOnly Property Index As Integer
+
+    ReadOnly Property Current As IExportable
+
+    ReadOnly Property Parent As AddInSupport.ItemHandle
+
+    ReadOnly Property Value As Object
+
+    Sub Remove()
+
+End Interface

@@ -1,0 +1,109 @@
+#Region "Imports"
+
+Imports System.Windows.Forms
+
+#End Region
+
+''' <summary>Property page for line-splitting commands</summary>
+Friend Class LineSplitAdminOptionsPage
+    Implements IOptionsPage
+
+#Region "Fields"
+
+    ''' <summary>
+    ''' Set only in AssignAddinOptions; Nothing until then.
+    ''' </summary>
+    Private m_optionsManager As AddInHost
+
+#End Region
+
+#Region "Constructor"
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+#Region "Methods"
+
+    Private Sub InitLineSplittingCheckFrame()
+
+        FormLayout.SetLocalizedCaption(m_optionsManager, SplitLinesLabel, "TextMaxNumberOfCharactersPerLine")
+        MaxCharactersUpDown.Left = SplitLinesLabel.Right
+        FormLayout.AlignVerticallyTo(MaxCharactersUpDown, SplitLinesLabel)
+
+    End Sub
+#End Region
+
+#Region "IOptionsPage Interface"
+    Private Sub IOptionsPage_Initialize() Implements IOptionsPage.Initialize
+
+    End Sub
+
+    Private ReadOnly Property IOptionsPage_Category() As String Implements IOptionsPage.Category
+        Get
+            Return "Line_Splitting_Options"
+        End Get
+    End Property
+
+    Private ReadOnly Property IOptionsPage_Help() As String Implements IOptionsPage.Help
+        Get
+            Return m_optionsManager.GetString("TextLineSplittingAdminOptionsExplanation")
+        End Get
+    End Property
+
+    Private ReadOnly Property IOptionsPage_PageSize(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.PageSize
+        Get
+            Return AddInSupport.ConditionTypes.Always
+        End Get
+    End Property
+
+    Private Sub IOptionsPage_AssignAddinOptions(ByVal page As OptionsPageBase) Implements IOptionsPage.AssignAddinOptions
+
+        Dim options = CType(page, LineSplitOptions)
+
+        m_optionsManager = options.Host
+        ' Must run after m_optionsManager is set, because the caption is looked up through it.
+        InitLineSplittingCheckFrame()
+
+        Try
+            ' NumericUpDown rejects a value outside 10 to 999 with an exception, which is
+            ' swallowed here unless fatal, so the designer default of 80 stays shown.
+            MaxCharactersUpDown.Value = options.MaxCharactersPerLine
+        Catch ex As Exception
+            If FilterHelper.IsFatalException(ex) Then Throw
+        End Try
+
+    End Sub
+
+    Private Sub IOptionsPage_DisplayOptions(ByVal readOnlyState As Boolean) Implements IOptionsPage.DisplayOptions
+
+        ' Before AssignAddinOptions has run there is no host, so the controls are left as they
+        ' are.
+        If m_optionsManager IsNot Nothing Then
+            m_optionsManager.UserInterface.EnableControls(Me.Controls, Not readOnlyState)
+        End If
+    End Sub
+
+    Private Sub IOptionsPage_EnsureOptions(ByVal page As OptionsPageBase, ByRef isValid As Boolean, ByRef control As String) Implements IOptionsPage.EnsureOptions
+
+        Dim options = CType(page, LineSplitOptions)
+
+        ' Value is held between Minimum 10 and Maximum 999, so the conversion always fits an
+        ' Integer.
+        options.MaxCharactersPerLine = Convert.ToInt32(MaxCharactersUpDown.Value)
+
+    End Sub
+
+    Private Sub IOptionsPage_RefreshData(ByVal pages As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.RefreshData
+
+    End Sub
+
+    Private Sub IOptionsPage_UpdateSite(ByVal site As Object) Implements IOptionsPage.UpdateSite
+
+    End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,142 @@
+''' <summary>
+''' Options page for the naming rules and the comma-separated list of allowed acronyms.
+''' </summary>
+Friend Class NomenclatureRulesOptionsPage
+    Implements IOptionsPage
+    Implements IEntryListProvider
+
+    Private _host As AddInHost
+    Private _entries As List(Of LoadedAssembly) = New List(Of LoadedAssembly)
+
+#Region "IOptionsPage members"
+
+    ''' <summary>
+    ''' Only the rules editor is applied here; the acronyms text is written back only in
+    ''' SaveOptions.
+    ''' </summary>
+    Private Sub IOptionsPage_ApplyChanges() Implements IOptionsPage.ApplyChanges
+        RulesEditor.ApplyChanges()
+    End Sub
+
+    Private ReadOnly Property Key() As String Implements IOptionsPage.Key
+        Get
+            Return "Nomenclature_Rules_Review_Options"
+        End Get
+    End Property
+
+    Private ReadOnly Property IOptionsPage_Name() As String Implements IOptionsPage.Name
+        Get
+            Return _host.GetString("TextNomenclatureRulesReviewExplanation")
+        End Get
+    End Property
+
+    Private ReadOnly Property IconImage(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.IconImage
+        Get
+            Return AddInSupport.ConditionTypes.eCustomOptions11
+        End Get
+    End Property
+
+    Private Sub IOptionsPage_LoadOptions(ByVal Options As OptionsPageBase) Implements IOptionsPage.LoadOptions
+        Dim opt As PageContext = CType(Options, PageContext)
+        ' The host is set only here, so Enable does nothing until options have been loaded.
+        _host = opt.LanguagePack
+
+        ' Strings
+        NomenclatureGroup.Text = _host.GetCaption("TextNomenclature")
+        TypeTagsButton.ImageList = _host.ImageManager.CommandBarImages(AddInSupport.ImageKind.Large).ImageList
+        TypeTagsButton.ImageIndex = 16
+        FormLayout.SetLocalizedCaption(_host, TypeTagsButton, "TextTypeTags")
+        ComponentTagsButton.ImageList = _host.ImageManager.CommandBarImages(AddInSupport.ImageKind.Large).ImageList
+        ComponentTagsButton.ImageIndex = 17
+        FormLayout.SetLocalizedCaption(_host, ComponentTagsButton, "TextControlTags")
+
+        ' Buttons must have same width
+        If ComponentTagsButton.Width > TypeTagsButton.Width Then
+            TypeTagsButton.Width = ComponentTagsButton.Width
+        Else
+            ComponentTagsButton.Width = TypeTagsButton.Width
+        End If
+        ' With the type button at Left 11 and width 120, its Right is 131, so this button starts
+        ' at 141.
+        ComponentTagsButton.Left = TypeTagsButton.Right + 10
+
+        RulesGroup.Text = _host.GetString("TextNomenclatureRules")
+        AllowedAcronymsLabel.Text = _host.GetString("TextAllowedAcronyms")
+
+        RulesEditor.Initialize(opt.LanguagePack, ExecutionFlags.Option1, CType(Me, IOptionsPage), "FormNomenclatureRule", _
+            _host.GetString("TextNomenclatureRule"), _host.GetString("TextRuleExplanation"), GetType(NomenclatureRule), _
+            "NomenclatureRules", "NomenclatureRules", AddInSupport.EditorStyle.Vertical, CType(opt.NomenclatureRules, IList), AddInSupport.ConditionTypes.eCustomOptions11, _
+            _host.ImageManager.CommandBarImages(AddInSupport.ImageKind.Large).ImageList, GetType(NomenclatureRuleEditor), GetType(RuleEditorType), _
+            GetType(RuleEditorType), New CollectionEditorControl.NodeItemFactory(AddressOf NomenclatureRule.Create))
+
+        FormLayout.SetLocalizedCaption(_host, AllowedAcronymsLabel, "TextAllowedAcronymsCommaSeparatedList")
+        AllowedAcronymsBox.Text = opt.AllowedAcronyms
+    End Sub
+
+    Private Sub IOptionsPage_Enable(ByVal Enable As Boolean) Implements IOptionsPage.Enable
+        If _host Is Nothing Then
+            Return
+        End If
+
+        _host.ImageManager.Disable(NomenclatureGroup, Not Enable)
+
+        RulesEditor.Enable(Not Enable)
+
+        _host.ImageManager.Disable(AllowedAcronymsLabel, Not Enable)
+        _host.ImageManager.Disable(AllowedAcronymsBox, Not Enable)
+    End Sub
+
+    Private Sub IOptionsPage_SaveOptions(ByVal Options As OptionsPageBase, ByRef EndOfEdit As Boolean, ByRef ErrorMessage As String) _
+        Implements IOptionsPage.SaveOptions
+        Dim opt As PageContext = CType(Options, PageContext)
+
+        ' Writes back into the same list that LoadOptions handed to the editor.
+        RulesEditor.SaveValues(CType(opt.NomenclatureRules, IList), AddInSupport.ItemRemoval.eOK)
+        ' Stored as raw text, with no splitting or checking, so an empty box saves an empty
+        ' string.
+        opt.AllowedAcronyms = AllowedAcronymsBox.Text
+    End Sub
+
+    Private Sub IOptionsPage_UpdateValues(ByVal Tokens As Dictionary(Of String, PageHost)) Implements IOptionsPage.UpdateValues
+    End Sub
+
+    Private Sub IOptionsPage_UpdateControls(ByVal Value As Object) Implements IOptionsPage.UpdateControls
+    End Sub
+
+#End Region
+
+#Region "IEntryListProvider members"
+
+    Private ReadOnly Property Entries() As List(Of LoadedAssembly) Implements IEntryListProvider.Entries
+        Get
+            ' Returns the same instance each time, and this class never adds to it.
+            Return _entries
+        End Get
+    End Property
+
+#End Region
+
+#Region "Event handlers"
+
+    Private Sub TypeTagsButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles TypeTagsButton.Click
+        Try
+            ' A failed cast or editor error is logged rather than escaping the click handler.
+            Dim form As HostForm = CType(FindForm(), HostForm)
+            form.ShowEditor(Of TypeTagsEditor)()
+        Catch ex As Exception
+            _host.LogError(ex, "")
+        End Try
+    End Sub
+
+    Private Sub ComponentTagsButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ComponentTagsButton.Click
+        Try
+            Dim form As HostForm = CType(FindForm(), HostForm)
+            form.ShowEditor(Of ComponentTagsEditor)()
+        Catch ex As Exception
+            _host.LogError(ex, "")
+        End Try
+    End Sub
+
+#End Region
+
+End Class

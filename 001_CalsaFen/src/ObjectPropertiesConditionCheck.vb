@@ -1,0 +1,88 @@
+Imports Definitions
+
+''' <summary>
+''' Object Properties condition for Programming Rule
+''' </summary>
+Friend Class ObjectPropertiesConditionCheck
+    Inherits ProgrammingRuleBase
+
+#Region "Private variables"
+    Private Const ConditionNodeName As String = "ObjectPropertiesCondition"
+    Private condition As ConditionRecord
+#End Region
+
+#Region "Properties"
+    ''' <summary>
+    ''' Returns the condition record, not a Boolean. Shadows hides the base member by name, so code
+    ''' holding a ProgrammingRuleBase reference does not reach this property.
+    ''' </summary>
+    Friend Shadows ReadOnly Property IsEnabled() As ConditionRecord
+        Get
+            Return condition
+        End Get
+    End Property
+#End Region
+
+#Region "Constructors"
+    Friend Sub New(ByVal vsHelper As AddInHost)
+        MyBase.New(vsHelper)
+
+        Me.condition = New ConditionRecord(vsHelper)
+    End Sub
+#End Region
+
+#Region "Public methods"
+    ''' <summary>
+    ''' Returns True when the rule does not apply to this target or the condition holds. Only a
+    ''' failed condition reports a result, and then the value from AddResultNode decides whether the
+    ''' caller goes on.
+    ''' </summary>
+    Friend Function Evaluate(ByVal review As ProgrammingRulesReviewCheck, ByVal kind As RuleKind, _
+            ByVal reviewManager As SolutionManager, _
+            ByVal projectName As String, ByVal projectItemFullName As String, ByVal project As ProjectInfo, _
+            ByVal config As EnvDTE.Configuration, ByVal solutionFullName As String, ByVal platform As String, _
+            ByVal selectedProjectItem As ReferenceInfo, ByVal selectedCodeElement As ProjectItemWrapper, ByVal changeSet As ScopeFlags, _
+            ByVal selectedLine As DesignerContext, ByVal selectedFunction As ControlWrapper, ByVal selectedRegion As CodeModelItem) As Boolean
+        Dim result As Boolean = True
+        Dim objectPropertiesConditionDescription As String
+        Dim evaluation As ParseResult
+        If MatchesTarget(kind, selectedFunction, selectedRegion) AndAlso _
+            EvaluateAll(kind, reviewManager, projectName, projectItemFullName, project, solutionFullName, _
+            platform, config, selectedProjectItem, selectedCodeElement, selectedLine, selectedFunction, selectedRegion) Then
+
+            evaluation.IsValid = EvaluateNode(kind, _
+                Me.condition, reviewManager, projectName, _
+                projectItemFullName, project, solutionFullName, platform, config, selectedProjectItem, selectedCodeElement, _
+                selectedLine, selectedFunction, selectedRegion)
+
+            'Checks object properties condition
+            If Not evaluation.IsValid Then
+                ' The rule's own display title becomes the description of the reported violation.
+                objectPropertiesConditionDescription = Me.GetDisplayTitle()
+
+                result = AddResultNode(DirectCast(review, ReviewRunContext), kind, projectName, projectItemFullName, project, solutionFullName, _
+                    platform, selectedProjectItem, selectedCodeElement, _
+                    changeSet, selectedLine, selectedFunction, selectedRegion, evaluation.Text, evaluation.Code, _
+                    objectPropertiesConditionDescription)
+            End If
+        End If
+        Return result
+    End Function
+
+#End Region
+
+#Region "Protected methods"
+    Protected Overrides Sub WriteNode(ByVal node As System.Xml.XmlNode)
+        ' Reads the element that WriteTo writes, so ConditionNodeName must stay the same on both
+        ' sides. If the element is missing, Nothing is passed on.
+        Dim selectedNode As System.Xml.XmlNode = node.SelectSingleNode(ConditionNodeName)
+        Me.IsEnabled.c(selectedNode)
+    End Sub
+
+    Protected Overrides Sub WriteTo(ByVal xml As System.Xml.XmlTextWriter)
+        OptionsPageBase.a(xml, ProgrammingRuleBase.TypeAttributeName, "1")
+        Me.IsEnabled.a(xml, ConditionNodeName)
+    End Sub
+#End Region
+
+End Class

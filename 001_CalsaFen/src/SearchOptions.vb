@@ -1,0 +1,5 @@
+<Flags()>
+Friend Enum SearchOptions As Integer
+    Option1 = 1
+    Option2 = 2
+End Enum

@@ -1,0 +1,161 @@
+''' <summary>
+''' Options page for the spell checker. Initialize loads the controls from a SpellCheckContext, and
+''' Apply1 writes them back to it.
+''' </summary>
+Friend Class SpellCheckerOptionsPage
+    Implements IOptionsPage
+
+    ''' <summary>
+    ''' Combo box entry that pairs an LCID with its display name. ToString supplies the shown text,
+    ''' so with Sorted set the list is ordered by name, not by LCID.
+    ''' </summary>
+    Private Class CultureItem
+
+        ''' <summary>
+        ''' Hidden so that every item is built with both an LCID and a name.
+        ''' </summary>
+        Private Sub New()
+        End Sub
+
+        Friend Sub New(ByVal languageId As Integer, ByVal name As String)
+            m_lcid = languageId
+            m_name = name
+        End Sub
+
+        Friend ReadOnly Property Lcid() As Integer
+            Get
+                Return m_lcid
+            End Get
+        End Property
+
+        Public Overrides Function ToString() As String
+            Return m_name
+        End Function
+
+        Private m_lcid As Integer
+        Private m_name As String
+
+    End Class
+
+    Private m_language As AddInHost
+
+    Private Sub IOptionsPage_Apply() Implements IOptionsPage.a
+    End Sub
+
+    Private ReadOnly Property IOptionsPage_HelpKeyword() As String Implements IOptionsPage.c
+        Get
+            Return "Spell_Checker_Options"
+        End Get
+    End Property
+
+    Private ReadOnly Property IOptionsPage_HelpText() As String Implements IOptionsPage.b
+        Get
+            Return m_language.n("TextSpellCheckerExplanation")
+        End Get
+    End Property
+
+    Private ReadOnly Property IOptionsPage_HelpType(ByVal pageKind As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.a
+        Get
+            Return Definitions.ConditionTypes.SpellChecker
+        End Get
+    End Property
+
+    Private Sub IOptionsPage_Initialize(ByVal options As OptionsPageBase) Implements IOptionsPage.a
+        With CType(options, SpellCheckContext)
+            ' Initialize member variables
+            m_language = .u()
+            Me.HintPictureBox.Image = .u().b4().c(Definitions.ImageKind.Standard).a().Images(5)
+
+            ' Must run after m_language is assigned, because the captions are read through it.
+            FillCombo()
+
+            SelectLanguageInComboBox(.e())
+            ReviewControlTextCheckBox.Checked = .b()
+            ' Reads the checkbox state loaded just above, so it must stay after that assignment.
+            m_language.b4().b(SkipReviewLabel, ReviewControlTextCheckBox.Checked)
+            ReviewMsgBoxCheckBox.Checked = .g()
+            ReviewDescriptionCheckBox.Checked = .d()
+        End With
+    End Sub
+
+    Private Sub IOptionsPage_SetDirty(ByVal isDirty As Boolean) Implements IOptionsPage.a
+        ' SetDirty can arrive before Initialize. m_language is Nothing then, and the call is
+        ' skipped.
+        If m_language IsNot Nothing Then
+            m_language.b4().a(Me.Controls, Not isDirty)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Rebuilds the list on every call. If no installed culture has languageID, the first entry
+    ''' stays selected.
+    ''' </summary>
+    Private Sub SelectLanguageInComboBox(ByVal languageID As Integer)
+        LanguageComboBox.Items.Clear()
+
+        ' Fill the combobox with languages
+        Dim cultures() As Globalization.CultureInfo = Globalization.CultureInfo.GetCultures(Globalization.CultureTypes.InstalledWin32Cultures)
+        For Each culture As Globalization.CultureInfo In cultures
+            Dim item As CultureItem = New CultureItem(culture.LCID, culture.DisplayName)
+            Me.LanguageComboBox.Items.Add(item)
+        Next
+        ' Ensures there is a selection even when no LCID matches. Index 0 is the alphabetically
+        ' first name, because the combo is sorted.
+        Me.LanguageComboBox.SelectedIndex = 0
+
+        ' Select the right language in the combobox
+        For i As Integer = 0 To LanguageComboBox.Items.Count - 1
+            Dim item As CultureItem = DirectCast(LanguageComboBox.Items.Item(i), CultureItem)
+            If item.Lcid = languageID Then
+                LanguageComboBox.SelectedIndex = i
+                Exit For
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Sets captions and positions only. The language items are added by SelectLanguageInComboBox.
+    ''' </summary>
+    Private Sub FillCombo()
+        ' Set captions
+        LanguageGroup.Text = m_language.n("TextLanguage2")
+        ' The caption is set before the combo is placed, because the combo's Left comes from the
+        ' label's Right. With the designer size, 8 + 100 = 108 gives Left 118.
+        FormLayout.SetLocalizedCaption(m_language, LanguageLabel, "TextUseThisLanguage")
+
+        ' Align controls
+        LanguageComboBox.Left = LanguageLabel.Right + 10
+        FormLayout.AlignVerticallyTo(LanguageComboBox, LanguageLabel)
+
+        ItemsGroup.Text = m_language.n("TextItemsToSpellCheck")
+        FormLayout.SetLocalizedCaption(m_language, ReviewControlTextCheckBox, "TextTextPropertyOfControls")
+        ' The literal is the tag name shown to the user. It must match the tag the spell check
+        ' skips.
+        SkipReviewLabel.Text = m_language.a("TextSkipControlsWithSkipReviewInTag", New String() {"SkipCalsaFenSpellChecker"})
+        FormLayout.SetLocalizedCaption(m_language, ReviewMsgBoxCheckBox, "TextTextOfMessageBoxes")
+        FormLayout.SetLocalizedCaption(m_language, ReviewDescriptionCheckBox, "TextTextOfDescriptionAttribute")
+    End Sub
+
+    Private Sub IOptionsPage_Apply1(ByVal options As OptionsPageBase, ByRef pfCancelled As Boolean, ByRef pvarRst As String) Implements IOptionsPage.a
+        Dim item As CultureItem
+        With CType(options, SpellCheckContext)
+            ' Relies on Initialize having selected an item. Without one, SelectedItem is Nothing
+            ' and item.Lcid throws.
+            item = DirectCast(LanguageComboBox.SelectedItem, CultureItem)
+            ' The overload is chosen by argument type: Integer here, Boolean for the next three
+            ' calls.
+            .a(item.Lcid)
+            .a(ReviewControlTextCheckBox.Checked)
+            .b(ReviewMsgBoxCheckBox.Checked)
+            .c(ReviewDescriptionCheckBox.Checked)
+        End With
+    End Sub
+
+    Private Sub IOptionsPage_InitializeActiveCodeReview(ByVal codeReviews As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.a
+        ' Nothing to do
+    End Sub
+
+    Private Sub IOptionsPage_Initialize1(ByVal codeReview As Object) Implements IOptionsPage.a
+        ' Nothing to do
+    End Sub
+End Class

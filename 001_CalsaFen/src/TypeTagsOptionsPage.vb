@@ -1,0 +1,149 @@
+Imports System.IO
+
+Imports EnvDTE
+Imports EnvDTE80
+Imports VB = Microsoft.VisualBasic
+Imports System.Windows.Forms
+
+''' <summary>
+''' Options page for the general type tags (class, enum, struct, interface, delegate) and the list
+''' of type-specific tags. Header uses _addinModel without a check, so it can only be read after
+''' LoadControls has run.
+''' </summary>
+Friend Class TypeTagsOptionsPage
+    Implements IOptionsPage
+
+    Private _addinModel As AddInHost
+
+    Private _assemblies As New List(Of LoadedAssembly)
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+    ''' <summary>
+    ''' This overload only pushes pending edits from the collection editor into its items. The
+    ''' overload that takes options writes the values back to the editor object.
+    ''' </summary>
+    Private Sub ApplyChanges() Implements IOptionsPage.ApplyChanges
+        CollectionEditor.UpdateItems()
+    End Sub
+
+    Private ReadOnly Property HelpKeyword1() As String Implements IOptionsPage.HelpKeyword
+        Get
+            Return "Type_Tags_Options"
+        End Get
+    End Property
+
+    Private ReadOnly Property Header() As String Implements IOptionsPage.Header
+        Get
+            Return _addinModel.GetFormattedString("TextTypeTagsExplanation", _addinModel.GetStringWithoutMnemonic("TextCommandNewMethodAssistant"), _addinModel.GetStringWithoutMnemonic("TextNomenclatureRulesReview"))
+        End Get
+    End Property
+
+    Private ReadOnly Property Status(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.Status
+        Get
+            Return Definitions.ConditionTypes.NotApplicable
+        End Get
+    End Property
+
+    Private Sub LoadControls(ByVal options As OptionsPageBase) Implements IOptionsPage.LoadControls
+        ' Throws InvalidCastException unless options is a TypeTagsEditor. This page works with no
+        ' other options type.
+        Dim editor As TypeTagsEditor = DirectCast(options, TypeTagsEditor)
+        ' Must be assigned before any localized string lookup below. SetState does nothing until
+        ' it is set.
+        _addinModel = editor.AddinModel
+
+        GeneralGroupBox.Text = _addinModel.GetString("TextGeneralTypeTags")
+        FormLayout.SetLocalizedCaption(_addinModel, ClassLabel, "TextClass")
+        FormLayout.SetLocalizedCaption(_addinModel, EnumLabel, "TextEnum")
+        FormLayout.SetLocalizedCaption(_addinModel, StructLabel, "TextStruct")
+        FormLayout.SetLocalizedCaption(_addinModel, InterfaceLabel, "TextInterface")
+        FormLayout.SetLocalizedCaption(_addinModel, DelegateLabel, "TextDelegate")
+
+        SpecificGroupBox.Text = _addinModel.GetString("TextSpecificTypeTags")
+
+        ClassTextBox.Text = editor.ClassTypeTag
+        EnumTextBox.Text = editor.EnumTypeTag
+        StructTextBox.Text = editor.StructTypeTag
+        InterfaceTextBox.Text = editor.InterfaceTypeTag
+        DelegateTextBox.Text = editor.DelegateTypeTag
+
+        CollectionEditor.Init( _
+            editor.AddinModel, _
+            ExecutionFlags.Option1, _
+            Me, _
+            "FormTypeTag", _
+            _addinModel.GetString("TextTypeTag"), _
+            _addinModel.GetString("TextTypeTagExplanation"), _
+            GetType(ItemTypeTag), _
+            "TypeTags", "TypeTags", _
+            Definitions.EditorStyle.None, _
+            editor.TypeTags, _
+            Definitions.ConditionTypes.NotApplicable, _
+            editor.AddinModel.GetUIServices().GetImageList(Definitions.ImageKind.Default).GetImages(), _
+            GetType(ItemTypeTagEditorForm), _
+            GetType(RuleEditorType), _
+            GetType(RuleEditorType), _
+            AddressOf ItemTypeTag.Create)
+
+        ' Both names are lowercased so they read as ordinary words inside the formatted checkbox
+        ' sentence.
+        Dim msg1 As String = _addinModel.GetStringWithoutMnemonic("TextControlTags").ToLower()
+        Dim msg2 As String = _addinModel.GetStringWithoutMnemonic("TextTypeTags").ToLower()
+        FormLayout.SetCaption(ComponentTagsCheckBox, _addinModel.GetFormattedString("TextUseControlTags", msg1, msg2))
+        ComponentTagsCheckBox.Checked = editor.UseComponentsTags
+    End Sub
+
+    Private Sub SetState(ByVal state As Boolean) Implements IOptionsPage.SetState
+        ' SetState can arrive before LoadControls. Without the model there is nothing to switch.
+        If _addinModel Is Nothing Then Return
+        _addinModel.GetUIServices().SetControlsState(Me.Controls, Not state)
+    End Sub
+
+    Private Sub ApplyChanges(ByVal options As OptionsPageBase, ByRef handled As Boolean, ByRef result As String) Implements IOptionsPage.ApplyChanges
+        Dim editor As TypeTagsEditor = DirectCast(options, TypeTagsEditor)
+
+        editor.ClassTypeTag = ClassTextBox.Text
+        editor.EnumTypeTag = EnumTextBox.Text
+        editor.StructTypeTag = StructTextBox.Text
+        editor.InterfaceTypeTag = InterfaceTextBox.Text
+        editor.DelegateTypeTag = DelegateTextBox.Text
+        editor.UseComponentsTags = ComponentTagsCheckBox.Checked
+
+        CollectionEditor.UpdateCollection(editor.TypeTags, Definitions.ItemRemoval.None)
+    End Sub
+
+    ''' <summary>
+    ''' Does nothing, because this page does not use the other pages.
+    ''' </summary>
+    Private Sub SetPages(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPages
+    End Sub
+
+    ''' <summary>
+    ''' Does nothing, because this page has no navigation target.
+    ''' </summary>
+    Private Sub Navigate(ByVal data As Object) Implements IOptionsPage.Navigate
+    End Sub
+
+    Friend ReadOnly Property Assemblies() As List(Of LoadedAssembly)
+        Get
+            Return _assemblies
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Answers a GetValue request with the assembly name of the current ItemTypeTag. For other
+    ''' actions, other senders or other item types, result is left as it was passed in.
+    ''' </summary>
+    Private Sub CollectionEditor_ItemAction(ByVal sender As Object, ByVal action As Definitions.PropertySpecEventArgs, ByRef result As Object) Handles CollectionEditor.ItemAction
+        If action = Definitions.PropertySpecEventArgs.GetValue AndAlso TypeOf sender Is IListCursor Then
+            Dim cursor As IListCursor = DirectCast(sender, IListCursor)
+            If TypeOf cursor.Current Is ItemTypeTag Then
+                Dim tag As ItemTypeTag = DirectCast(cursor.Current, ItemTypeTag)
+                result = tag.AssemblyName
+            End If
+        End If
+    End Sub
+End Class

@@ -1,0 +1,11 @@
+Friend Class VbNetSortOptions
+    Inherits SortOptionsBase
+
+    Private Const Key As String = "VBNETSortCodeElementsAdminOptions"
+
+    Friend Sub New(ByVal Admin As AddInHost, ByVal VsCompletion As Definitions.ResourceProvider)
+        ' Option2 is the flag that makes the base class add a Module rule group.
+        MyBase.New(Admin, VsCompletion, ExecutionFlags.Option2, Key, 67)
+    End Sub
+
+End Class

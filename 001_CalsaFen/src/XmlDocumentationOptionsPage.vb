@@ -1,0 +1,136 @@
+''' <summary>
+''' Settings page for XML export: the program to run afterwards, the encoding, the public-only
+''' filter and the automatic generation options.
+''' </summary>
+Friend Class XmlDocumentationOptionsPage
+    Implements IOptionsPage
+
+    Private host As AddInHost
+    Private originalExePath As String
+
+    Private Sub IOptionsPage_SetObjects(ByVal obj As PageSettings) Implements IOptionsPage.SetObjects
+        Dim o As XmlSettings = obj
+
+        host = o.Host
+        Me.OptionsEditor.Bind(obj.Host, "XMLDocumentationGeneration")
+        SetText()
+        ' The combo box must be filled before the saved encoding is selected below, or the lookup
+        ' finds no items.
+        FillEncodingComboBox(Me.EncodingComboBox)
+        Me.FileTextBox.Text = o.ExecFilePath
+
+        ' originalExePath is set only in automation mode, where the browse dialog opens at once
+        ' with it as the starting file.
+        If host.RunMode = Definitions.CommandDefinition.Automation Then
+            originalExePath = o.ExecFilePath
+            Me.BrowseButton.PerformClick()
+        End If
+
+        Dim encodingName As String = o.Encoding
+        ' When the saved encoding is not one of the listed names, this falls back to the first
+        ' entry, the system default encoding's web name.
+        If Not ComboBoxHelper2.SelectByStringValue(host, Me.EncodingComboBox, StringHelpers.RemoveAccelerators(Me.EncodingLabel.Text), encodingName, Definitions.CommandBarLookupError.NoMessage) Then
+            Me.EncodingComboBox.SelectedIndex = 0
+        End If
+
+        Me.OptionsEditor.LoadSettings(o.GenerateOnBuild, o.Location)
+        Me.GenerateOnlyPublicCheckBox.Checked = o.OnlyPublicDeclarations
+    End Sub
+
+    Private Sub IOptionsPage_SetReadOnly(ByVal value As Boolean) Implements IOptionsPage.SetReadOnly
+        If host IsNot Nothing Then host.EnablingManager.Enable(Me.Controls, Not value)
+    End Sub
+
+    Private Sub SetText()
+        Me.FileGroupBox.Text = host.GetText("TextExecutableAfterXMLDocumentation")
+        Me.ExecutableLabel.Text = host.GetText("TextExecutableAfterXMLDocumentationExplanation")
+
+        FormLayout.AlignVerticallyTo(Me.BrowseButton, Me.FileTextBox)
+
+        Me.OptionsEditor.Refresh()
+
+        Me.OtherGroupBox.Text = host.GetText("TextOtherDocumentationGenerationOptions")
+        FormLayout.SetLocalizedCaption(host, Me.EncodingLabel, "TextDocumentationGenerationEncoding")
+        ' The combo box is placed 10 pixels right of the label after its localized caption is set.
+        ' With the designer label (Left 10, Width 71), Right is 81 and Left becomes 91.
+        Me.EncodingComboBox.Left = Me.EncodingLabel.Right + 10
+
+        FormLayout.SetLocalizedCaption(host, Me.GenerateOnlyPublicCheckBox, "TextGenerateDocumentationOnlyForPublicDeclarations")
+    End Sub
+
+    ''' <summary>
+    ''' error and message are never set, so this page never rejects its input.
+    ''' </summary>
+    Private Sub IOptionsPage_GetObjects(ByVal obj As PageSettings, ByRef [error] As Boolean, ByRef [message] As String) Implements IOptionsPage.GetObjects
+        Dim priv As Boolean
+        Dim o As XmlSettings = obj
+
+        o.ExecFilePath = Me.FileTextBox.Text
+
+        Dim bookmarkPath As String
+        ' When nothing is selected, the stored encoding stays as it was.
+        If Me.EncodingComboBox.SelectedItem IsNot Nothing Then
+            Dim enc As String = Me.EncodingComboBox.SelectedItem.ToString
+            o.Encoding = enc
+        End If
+
+        Me.OptionsEditor.SaveSettings(priv, bookmarkPath)
+        o.GenerateOnBuild = priv
+        o.Location = bookmarkPath
+
+        o.OnlyPublicDeclarations = GenerateOnlyPublicCheckBox.Checked
+    End Sub
+
+    ''' <summary>
+    ''' The items are WebName strings, the same form GetObjects stores and XmlDocumentationGenerator
+    ''' passes to Encoding.GetEncoding.
+    ''' </summary>
+    Private Sub FillEncodingComboBox(ByVal CtlCBO As ComboBox)
+
+        CtlCBO.Items.Clear()
+        CtlCBO.Items.Add(System.Text.Encoding.Default.WebName)
+        CtlCBO.Items.Add(System.Text.Encoding.Unicode.WebName)
+        CtlCBO.Items.Add(System.Text.Encoding.UTF8.WebName)
+
+    End Sub
+
+    Private Sub IOptionsPage_GetDefaultSettings(ByVal defaultSettings As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.GetDefaultSettings
+    End Sub
+
+    Private Sub IOptionsPage_OnApply(ByVal o As Object) Implements IOptionsPage.OnApply
+    End Sub
+
+    Private Sub IOptionsPage_Close() Implements IOptionsPage.Close
+        Me.OptionsEditor.UpdateHelper()
+    End Sub
+
+    Private ReadOnly Property PageType(ByVal modelService As CodeModelService) As Definitions.ConditionTypes Implements IOptionsPage.PageType
+        Get
+            Return Definitions.ConditionTypes.XmlDocumentationGeneration
+        End Get
+    End Property
+
+    Private ReadOnly Property PageOptionKey() As String Implements IOptionsPage.PageOptionKey
+        Get
+            Return "XML_Documentation_Options"
+        End Get
+    End Property
+
+    Private ReadOnly Property Description() As String Implements IOptionsPage.Description
+        Get
+            Return host.GetText("TextXMLDocumentationGenerationExplanation")
+        End Get
+    End Property
+
+    Private Sub BrowseButton_Click(sender As System.Object, e As System.EventArgs) Handles BrowseButton.Click
+        Dim filter, file As String
+
+        ' The localized EXE and all-files entries are joined with "|" into one dialog filter.
+        filter = host.GetText("TextEXEFiles")
+        filter = filter & "|" & host.GetText("TextAllFiles")
+        file = FileHelper.SelectFile(host, Me.Handle, host.GetText("TextSelectFile"), "", filter, originalExePath)
+        If file <> "" Then
+            FileTextBox.Text = file
+        End If
+    End Sub
+End Class

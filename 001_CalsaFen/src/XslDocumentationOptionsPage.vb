@@ -1,0 +1,113 @@
+Friend Class XslDocumentationOptionsPage
+    Implements IOptionsPage
+
+    Private host As AddInHost
+    Private originalOptPath As String
+    Private originalXslFilePath As String
+
+#Region "IOptionsPage interface"
+
+    Private Sub IOptionsPage_SetObjects(ByVal obj As PageSettings) Implements IOptionsPage.SetObjects
+
+        Dim options As HtmlSettings = obj
+        host = options.Host
+        ' The page has no control for DestinationSubfolder, so this value is kept here and
+        ' GetObjects writes it back unchanged.
+        originalOptPath = options.DestinationSubfolder
+
+        Me.OptionsEditor.Bind(obj.Host, "HTMLDocumentationGeneration")
+
+        SetText()
+
+        Me.FileTextBox.Text = options.XslFilePath
+
+        ' originalXslFilePath is set only in automation mode, and the browse dialog is opened at
+        ' once with it as the starting file. In normal use the dialog gets Nothing as its starting
+        ' file.
+        If host.RunMode = Definitions.CommandDefinition.Automation Then
+            originalXslFilePath = options.XslFilePath
+            Me.BrowseButton.PerformClick()
+        End If
+
+        Me.OptionsEditor.LoadSettings(options.GenerateOnBuild, options.Location)
+    End Sub
+
+    Private Sub IOptionsPage_SetReadOnly(ByVal value As Boolean) Implements IOptionsPage.SetReadOnly
+        If host IsNot Nothing Then
+            host.EnablingManager.Enable(Me.Controls, Not value)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' SetText reads host, so it must run after SetObjects has assigned host.
+    ''' </summary>
+    Private Sub SetText()
+        Me.FileGroupBox.Text = host.GetText("TextXSLFile")
+        Me.ExplanationLabel.Text = host.GetText("TextXSLFileExplanation")
+
+        FormLayout.AlignVerticallyTo(Me.BrowseButton, Me.FileTextBox)
+
+        Me.OptionsEditor.Refresh()
+    End Sub
+
+    ''' <summary>
+    ''' error and message are never set here, so this page never rejects its input.
+    ''' </summary>
+    Private Sub IOptionsPage_GetObjects(ByVal obj As PageSettings, ByRef [error] As Boolean, ByRef [message] As String) Implements IOptionsPage.GetObjects
+        Dim priv As Boolean
+        Dim options As HtmlSettings = obj
+
+        options.XslFilePath = Me.FileTextBox.Text
+        options.DestinationSubfolder = originalOptPath
+
+        Dim bookmarkPath As String
+        ' The editor fills priv with the generate-on-build flag and bookmarkPath with the
+        ' location.
+        Me.OptionsEditor.SaveSettings(priv, bookmarkPath)
+        options.GenerateOnBuild = priv
+        options.Location = bookmarkPath
+    End Sub
+
+    Private Sub IOptionsPage_GetDefaultSettings(ByVal defaultSettings As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.GetDefaultSettings
+    End Sub
+
+    Private Sub IOptionsPage_OnApply(ByVal o As Object) Implements IOptionsPage.OnApply
+    End Sub
+
+    Private Sub IOptionsPage_Close() Implements IOptionsPage.Close
+        Me.OptionsEditor.UpdateHelper()
+    End Sub
+
+    Private ReadOnly Property PageType(ByVal modelService As CodeModelService) As Definitions.ConditionTypes Implements IOptionsPage.PageType
+        Get
+            Return Definitions.ConditionTypes.HtmlDocumentationGeneration
+        End Get
+    End Property
+
+    Private ReadOnly Property PageOptionKey() As String Implements IOptionsPage.PageOptionKey
+        Get
+            Return "HTML_Documentation_Options"
+        End Get
+    End Property
+
+    Private ReadOnly Property Description() As String Implements IOptionsPage.Description
+        Get
+            ' Reads host, so this is valid only after SetObjects has run.
+            Return host.GetText("TextHTMLDocumentationGenerationExplanation")
+        End Get
+    End Property
+#End Region
+
+    Private Sub BrowseButton_Click(sender As System.Object, e As System.EventArgs) Handles BrowseButton.Click
+        Dim filter, file As String
+
+        ' The localized XSL and all-files entries are joined with "|" into one dialog filter.
+        filter = host.GetText("TextXSLFiles") & "|" & host.GetText("TextAllFiles")
+        file = FileHelper.SelectFile(host, Me.Handle, host.GetText("TextSelectFile"), "", filter, originalXslFilePath)
+        ' An empty result leaves the current path in the text box.
+        If file <> "" Then
+            FileTextBox.Text = file
+        End If
+    End Sub
+
+End Class
