@@ -8,9 +8,9 @@ namespace OperatingSystemDependencies.Systems.Real
     /// Builds each subsystem once; the properties are get-only, so the same instances last for the
     /// object's lifetime.
     /// </summary>
-    internal class RealOperatingSystem : IOperatingSystem
+    public class RealOperatingSystem : IOperatingSystem
     {
-        internal RealOperatingSystem()
+        public RealOperatingSystem()
         {
             FileSystem = new RealFileSystem();;
             Registry = new RealRegistry();;
