@@ -1,0 +1,416 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.ComponentModel.Design;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using EnvDTE;
+using Microsoft.CodeAnalysis.VisualBasic;
+using Microsoft.CodeAnalysis.VisualBasic.Syntax;
+using Window = EnvDTE.Window;
+using Document = EnvDTE.Document;
+
+namespace VisualStudio
+{
+    /// <summary>An open file: its text buffer and the windows showing it.</summary>
+    [As(typeof(Document))]
+    public sealed class DocumentX
+    {
+        public readonly DteX Dte;
+        public readonly ProjectItemX Item;
+        public readonly TextDocumentX Text;
+        public readonly List<WindowX> WindowList = new List<WindowX>();
+
+        public DocumentX(DteX dte, string path, ProjectItemX item)
+        {
+            Dte = dte; FullName = path; Item = item;
+            Text = new TextDocumentX(this, new TextBuffer(File.Exists(path) ? File.ReadAllText(path) : ""));
+            Text.Buffer.Dirty = false;
+        }
+
+        public string FullName { get; }
+        public string Name => System.IO.Path.GetFileName(FullName);
+        public string Path => System.IO.Path.GetDirectoryName(FullName) + System.IO.Path.DirectorySeparatorChar;
+        public string Kind => EnvDTE.Constants.vsDocumentKindText;
+        public string Language => FullName.EndsWith(".vb", StringComparison.OrdinalIgnoreCase) ? "Basic" : FullName.EndsWith(".cs", StringComparison.OrdinalIgnoreCase) ? "CSharp" : FullName.EndsWith(".xml", StringComparison.OrdinalIgnoreCase) ? "XML" : "Plain Text";
+        public int IndentSize => 4;
+        public bool ReadOnly => false;
+        public bool Saved { get => !Text.Buffer.Dirty; set => Text.Buffer.Dirty = !value; }
+        public DTE DTE => Dte.Face;
+        public ProjectItem ProjectItem => Host.Wrap<ProjectItem>(Item);
+        public object Object(string modelKind = "") => Host.Wrap(Text);
+        public TextSelection Selection => Text.Selection;
+        public Window ActiveWindow => Host.Wrap<Window>(WindowList.FirstOrDefault(w => w == Dte.Active) ?? WindowList.FirstOrDefault());
+        public Windows Windows => Host.Wrap<Windows>(new WindowsX(Dte, WindowList));
+        public void Activate() => (WindowList.FirstOrDefault() ?? Dte.CodeWindow(this)).Activate();
+
+        public vsSaveStatus Save(string fileName = "")
+        {
+            Text.Buffer.Save(string.IsNullOrEmpty(fileName) ? FullName : fileName);
+            Dte.EventsX.Document.RaiseSaved(this);
+            return vsSaveStatus.vsSaveSucceeded;
+        }
+
+        public vsSaveStatus Close(vsSaveChanges save = vsSaveChanges.vsSaveChangesPrompt)
+        {
+            if (!Saved && (save == vsSaveChanges.vsSaveChangesYes || save == vsSaveChanges.vsSaveChangesPrompt && Dte.MainForm.Visible
+                && MessageBox.Show("Save changes to " + Name + "?", "Microsoft Visual Studio", MessageBoxButtons.YesNo) == DialogResult.Yes)) Save();
+            foreach (var w in WindowList.ToList()) w.Dispose();
+            Dte.DocumentList.Remove(this);
+            return vsSaveStatus.vsSaveSucceeded;
+        }
+
+        /// <summary>Brings the code window to the front with the caret at the offset.</summary>
+        public void Show(int offset)
+        {
+            var w = Dte.CodeWindow(this);
+            if (Dte.MainForm.Visible) w.Activate();
+            w.Editor.SelectionStart = Math.Min(Text.Buffer.Out(Text.Buffer.Text.Substring(0, Text.Buffer.Clamp(offset))).Length, w.Editor.TextLength);
+            w.Editor.ScrollToCaret();
+        }
+    }
+
+    /// <summary>A window: code, designer, tool window or the main window, each shown as a form of its own.</summary>
+    [As(typeof(Window))]
+    public sealed class WindowX
+    {
+        readonly DteX dte;
+        public readonly Form Form;
+        public readonly vsWindowType WType;
+        public readonly DocumentX Doc;
+        public TextBox Editor;
+        public object Obj;
+
+        public WindowX(DteX dte, vsWindowType type, string objectKind, string caption, DocumentX doc, Form form = null)
+        {
+            this.dte = dte; WType = type; ObjectKind = objectKind; Doc = doc;
+            // Documents open under the main window, tool windows to their right.
+            Form = form ?? new Form { Text = caption, Owner = dte.MainForm, ShowInTaskbar = false, StartPosition = FormStartPosition.Manual,
+                Bounds = doc != null ? new Rectangle(0, 120, 760, 560) : new Rectangle(765, 120, 255, 560) };
+            if (form == null) Form.FormClosing += (s, e) => { if (e.CloseReason == CloseReason.UserClosing) { e.Cancel = true; Close(); } };
+            Form.Activated += (s, e) => dte.Active = this;
+            Form.KeyPreview = true;
+            Form.KeyDown += (s, e) => e.Handled = e.SuppressKeyPress = dte.Shortcut(e.KeyData);
+            if (doc != null) doc.WindowList.Add(this);
+            if (WType != vsWindowType.vsWindowTypeMainWindow) dte.WindowList.Add(this);
+        }
+
+        /// <summary>Makes this a code window: an editor kept in step with the text buffer and selection.</summary>
+        public void ShowText()
+        {
+            var text = Doc.Text;
+            Editor = new TextBox { Multiline = true, ScrollBars = ScrollBars.Both, WordWrap = false, AcceptsTab = true, Dock = DockStyle.Fill, Font = new Font(FontFamily.GenericMonospace, 10), Text = text.Buffer.Raw };
+            Form.Controls.Add(Editor);
+            bool busy = false;
+            int ToBuffer(int i) => TextBuffer.In(Editor.Text.Substring(0, Math.Min(i, Editor.TextLength))).Length;
+            int ToEditor(int o) => text.Buffer.Out(text.Buffer.Text.Substring(0, text.Buffer.Clamp(o))).Length;
+            void Push() { if (busy) return; busy = true; int a = ToEditor(text.Sel.Anchor.Offset), b = ToEditor(text.Sel.Active.Offset); Editor.Select(Math.Min(a, b), Math.Abs(b - a)); busy = false; }
+            text.Buffer.Changed += () => { if (busy) return; busy = true; Editor.Text = text.Buffer.Raw; busy = false; Push(); };
+            text.Sel.Moved += Push;
+            Editor.TextChanged += (s, e) => { if (busy) return; busy = true; text.Buffer.SetText(Editor.Text); busy = false; };
+            void Pull() { if (busy) return; busy = true; text.Sel.Select(ToBuffer(Editor.SelectionStart), ToBuffer(Editor.SelectionStart + Editor.SelectionLength)); busy = false; }
+            Editor.KeyUp += (s, e) => Pull();
+            Editor.MouseUp += (s, e) => Pull();
+            Obj = new TextWindowX(this);
+            Push();
+        }
+
+        public bool Fits(string viewKind) =>
+            viewKind == EnvDTE.Constants.vsViewKindAny || viewKind == EnvDTE.Constants.vsViewKindPrimary || (viewKind == EnvDTE.Constants.vsViewKindDesigner) == (WType == vsWindowType.vsWindowTypeDesigner);
+
+        public string Kind => Doc != null ? "Document" : "Tool";
+        public string ObjectKind { get; }
+        public vsWindowType Type => Doc != null ? vsWindowType.vsWindowTypeDocument : WType;
+        public object Object => Designer?.DesignerHost ?? Host.Wrap(Obj);
+        public DesignerX Designer;
+        public Document Document => Host.Wrap<Document>(Doc);
+        public ProjectItem ProjectItem => Host.Wrap<ProjectItem>(Doc?.Item);
+        public Project Project => Host.Wrap<Project>(Doc?.Item?.Project);
+        public TextSelection Selection => Doc?.Selection;
+        public DTE DTE => dte.Face;
+        public string Caption { get => Form.Text; set => Form.Text = value; }
+        public bool Visible
+        {
+            get => Form.Visible;
+            set { if (value && !Form.Visible) Form.Show(); else if (!value) Form.Hide(); }
+        }
+        public int Width { get => Form.Width; set => Form.Width = value; }
+        public int Height { get => Form.Height; set => Form.Height = value; }
+        public bool AutoHides { get; set; }
+        public bool IsFloating => WType != vsWindowType.vsWindowTypeMainWindow;
+        public bool Linkable => false;
+        public IntPtr HWnd => Form.Handle;
+
+        public void Activate()
+        {
+            dte.Active = this;
+            if (!dte.MainForm.Visible) return;
+            Visible = true;
+            Form.Activate();
+        }
+
+        public void Close(vsSaveChanges save = vsSaveChanges.vsSaveChangesNo)
+        {
+            if (Doc != null && Doc.WindowList.Count == 1) Doc.Close(save);
+            else if (Doc != null) Dispose();
+            else Visible = false;
+        }
+
+        public void Dispose()
+        {
+            Doc?.WindowList.Remove(this);
+            dte.WindowList.Remove(this);
+            if (dte.Active == this) dte.Active = null;
+            Designer?.Surface.Dispose();
+            Form.Dispose();
+        }
+    }
+
+    [As(typeof(TextWindow))]
+    public sealed class TextWindowX
+    {
+        readonly WindowX window;
+        public TextWindowX(WindowX window) { this.window = window; }
+        public Window Parent => Host.Wrap<Window>(window);
+        public TextSelection Selection => window.Doc.Selection;
+    }
+
+    [As(typeof(Windows), typeof(EnvDTE80.Windows2))]
+    public sealed class WindowsX
+    {
+        readonly DteX dte;
+        readonly List<WindowX> items;
+        public WindowsX(DteX dte, List<WindowX> items) { this.dte = dte; this.items = items; }
+        public int Count => items.Count;
+        public DTE DTE => dte.Face;
+        public IEnumerator GetEnumerator() => items.ToList().GetEnumerator();
+        public Window Item(object index) => Host.Wrap<Window>(index is int i ? items[i - 1]
+            : items.FirstOrDefault(w => string.Equals(w.ObjectKind, (string)index, StringComparison.OrdinalIgnoreCase) || w.Caption == (string)index) ?? throw new ArgumentException("No window " + index));
+
+        /// <summary>A tool window hosting an add-in's control created by its ProgId.</summary>
+        public Window CreateToolWindow(AddIn addInInst, string progID, string caption, string guidPosition, ref object docObj)
+        {
+            docObj = Microsoft.VisualBasic.Interaction.CreateObject(progID);
+            return Host.Wrap<Window>(dte.ToolWindow(caption, guidPosition, docObj as Control));
+        }
+
+        /// <summary>A tool window hosting a UserControl of an assembly.</summary>
+        public Window CreateToolWindow2(AddIn addin, string assembly, string className, string caption, string guidPosition, ref object controlObject)
+        {
+            controlObject = Assembly.LoadFrom(assembly).CreateInstance(className);
+            return Host.Wrap<Window>(dte.ToolWindow(caption, guidPosition, (Control)controlObject));
+        }
+    }
+
+    /// <summary>Solution Explorer's tree as UIHierarchy.</summary>
+    [As(typeof(UIHierarchy))]
+    public sealed class UIHierarchyX
+    {
+        readonly DteX dte;
+        public readonly TreeView Tree = new TreeView { Dock = DockStyle.Fill, HideSelection = false };
+        public UIHierarchyX(DteX dte)
+        {
+            this.dte = dte;
+            Tree.NodeMouseDoubleClick += (s, e) => DoDefaultAction();
+        }
+
+        public void Refresh()
+        {
+            Tree.Nodes.Clear();
+            var s = dte.SolutionX;
+            if (!s.IsOpen) return;
+            var root = Tree.Nodes.Add("Solution '" + System.IO.Path.GetFileNameWithoutExtension(s.FullName) + "'");
+            root.Tag = s;
+            foreach (var p in s.AllProjects.Where(p => p.ParentItem == null)) Add(root.Nodes, p.Name, p, p.Items);
+            root.Expand();
+        }
+
+        static void Add(TreeNodeCollection nodes, string name, object tag, ProjectItemsX items)
+        {
+            var node = nodes.Add(name);
+            node.Tag = tag;
+            foreach (ProjectItemX i in items)
+                if (i.SubProjectX != null) Add(node.Nodes, i.SubProjectX.Name, i.SubProjectX, i.SubProjectX.Items);
+                else Add(node.Nodes, i.Name, i, i.Children);
+        }
+
+        public UIHierarchyItems UIHierarchyItems => Host.Wrap<UIHierarchyItems>(new UIHierarchyItemsX(this, Tree.Nodes, null));
+        public object SelectedItems => Tree.SelectedNode == null ? new object[0] : new object[] { Host.Wrap(new UIHierarchyItemX(this, Tree.SelectedNode)) };
+        public DTE DTE => dte.Face;
+
+        /// <summary>Opens the selected file, as a double click does.</summary>
+        public void DoDefaultAction()
+        {
+            if (Tree.SelectedNode?.Tag is ProjectItemX i && i.Kind == EnvDTE.Constants.vsProjectItemKindPhysicalFile) i.Open();
+            else Tree.SelectedNode?.Toggle();
+        }
+    }
+
+    [As(typeof(UIHierarchyItems))]
+    public sealed class UIHierarchyItemsX
+    {
+        readonly UIHierarchyX tree;
+        readonly TreeNodeCollection nodes;
+        readonly TreeNode owner;
+        public UIHierarchyItemsX(UIHierarchyX tree, TreeNodeCollection nodes, TreeNode owner) { this.tree = tree; this.nodes = nodes; this.owner = owner; }
+        public int Count => nodes.Count;
+        public bool Expanded
+        {
+            get => owner == null || owner.IsExpanded;
+            set { if (owner == null) return; if (value) owner.Expand(); else owner.Collapse(true); }
+        }
+        public object Parent => owner == null ? Host.Wrap(tree) : Host.Wrap(new UIHierarchyItemX(tree, owner));
+        public UIHierarchyItem Item(object index) => Host.Wrap<UIHierarchyItem>(new UIHierarchyItemX(tree, index is int i ? nodes[i - 1] : nodes.Cast<TreeNode>().First(n => n.Text == (string)index)));
+        public IEnumerator GetEnumerator() => nodes.Cast<TreeNode>().Select(n => new UIHierarchyItemX(tree, n)).ToList().GetEnumerator();
+    }
+
+    [As(typeof(UIHierarchyItem))]
+    public sealed class UIHierarchyItemX
+    {
+        readonly UIHierarchyX tree;
+        readonly TreeNode node;
+        public UIHierarchyItemX(UIHierarchyX tree, TreeNode node) { this.tree = tree; this.node = node; }
+        public string Name => node.Text;
+        public object Object => Host.Wrap(node.Tag);
+        public bool IsSelected => tree.Tree.SelectedNode == node;
+        public UIHierarchyItems UIHierarchyItems => Host.Wrap<UIHierarchyItems>(new UIHierarchyItemsX(tree, node.Nodes, node));
+        public UIHierarchyItems Collection => Host.Wrap<UIHierarchyItems>(new UIHierarchyItemsX(tree, node.Parent?.Nodes ?? tree.Tree.Nodes, node.Parent));
+        public void Select(vsUISelectionType how) => tree.Tree.SelectedNode = node;
+        public override bool Equals(object o) => o is UIHierarchyItemX x && x.node == node;
+        public override int GetHashCode() => node.GetHashCode();
+    }
+
+    /// <summary>The Toolbox: one tab of Windows Forms controls; the selected one is the item being dropped.</summary>
+    [As(typeof(ToolBox))]
+    public sealed class ToolBoxX
+    {
+        public readonly ListBox List = new ListBox { Dock = DockStyle.Fill };
+        public ToolBoxX() { List.Items.AddRange(new object[] { "Pointer", "Button", "CheckBox", "ComboBox", "GroupBox", "Label", "ListBox", "Panel", "RadioButton", "TextBox" }); List.SelectedIndex = 0; }
+        public ToolBoxTab ActiveTab => Host.Wrap<ToolBoxTab>(new ToolBoxTabX(this));
+    }
+
+    [As(typeof(ToolBoxTab))]
+    public sealed class ToolBoxTabX
+    {
+        readonly ToolBoxX box;
+        public ToolBoxTabX(ToolBoxX box) { this.box = box; }
+        public string Name => "All Windows Forms";
+        public ToolBoxItems ToolBoxItems => Host.Wrap<ToolBoxItems>(new ToolBoxItemsX(box));
+    }
+
+    [As(typeof(ToolBoxItems))]
+    public sealed class ToolBoxItemsX
+    {
+        readonly ToolBoxX box;
+        public ToolBoxItemsX(ToolBoxX box) { this.box = box; }
+        public int Count => box.List.Items.Count;
+        public ToolBoxItem SelectedItem => box.List.SelectedItem == null ? null : Host.Wrap<ToolBoxItem>(new ToolBoxItemX((string)box.List.SelectedItem));
+        public IEnumerator GetEnumerator() => box.List.Items.Cast<string>().Select(n => new ToolBoxItemX(n)).ToList().GetEnumerator();
+    }
+
+    [As(typeof(ToolBoxItem))]
+    public sealed class ToolBoxItemX
+    {
+        public ToolBoxItemX(string name) { Name = name; }
+        public string Name { get; }
+    }
+
+    /// <summary>The Windows Forms designer of a form: a DesignSurface loaded from the form's InitializeComponent.</summary>
+    public sealed class DesignerX
+    {
+        public readonly DesignSurface Surface;
+        public readonly IDesignerHost DesignerHost;
+        readonly Dictionary<string, object> names = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
+
+        public DesignerX(DocumentX doc)
+        {
+            var services = new ServiceContainer();
+            Surface = new DesignSurface(services);
+            services.AddService(typeof(IEventBindingService), new EventBindingX(Surface, doc));
+            Surface.BeginLoad(typeof(Form));
+            DesignerHost = (IDesignerHost)Surface.GetService(typeof(IDesignerHost));
+            var root = (Form)DesignerHost.RootComponent;
+            root.Site.Name = System.IO.Path.GetFileNameWithoutExtension(doc.FullName);
+            var designerFile = System.IO.Path.ChangeExtension(doc.FullName, ".Designer.vb");
+            if (!File.Exists(designerFile)) return;
+            var tree = VisualBasicSyntaxTree.ParseText(File.ReadAllText(designerFile));
+            var init = tree.GetRoot().DescendantNodes().OfType<MethodBlockSyntax>().FirstOrDefault(m => m.SubOrFunctionStatement.Identifier.Text == "InitializeComponent");
+            foreach (var st in init?.Statements ?? default)
+                try { Run(st, root); } catch (Exception) { }
+        }
+
+        /// <summary>Runs the plain statements of InitializeComponent: Me.x = New T(), Me.x.P = v, Me.x.Controls.Add(Me.y).</summary>
+        void Run(StatementSyntax st, Form root)
+        {
+            if (st is AssignmentStatementSyntax a && a.Left is MemberAccessExpressionSyntax left)
+            {
+                if (a.Right is ObjectCreationExpressionSyntax create && left.Expression is MeExpressionSyntax)
+                {
+                    var type = FindType(create.Type.ToString());
+                    if (typeof(IComponent).IsAssignableFrom(type)) { names[left.Name.ToString()] = DesignerHost.CreateComponent(type, left.Name.ToString()); return; }
+                }
+                var owner = Eval(left.Expression, root);
+                var prop = TypeDescriptor.GetProperties(owner)[left.Name.ToString()];
+                prop?.SetValue(owner, Convert(Eval(a.Right, root), prop.PropertyType));
+            }
+            else if (st is ExpressionStatementSyntax e && e.Expression is InvocationExpressionSyntax call && call.Expression is MemberAccessExpressionSyntax m && m.Name.ToString() == "Add"
+                && m.Expression is MemberAccessExpressionSyntax coll && coll.Name.ToString() == "Controls")
+                ((Control)Eval(coll.Expression, root)).Controls.Add((Control)Eval(call.ArgumentList.Arguments[0].GetExpression(), root));
+        }
+
+        object Eval(ExpressionSyntax e, Form root)
+        {
+            switch (e)
+            {
+                case MeExpressionSyntax _: return root;
+                case LiteralExpressionSyntax l: return l.Token.Value;
+                case UnaryExpressionSyntax u: return -System.Convert.ToDouble(Eval(u.Operand, root));
+                case ObjectCreationExpressionSyntax n:
+                    var args = n.ArgumentList?.Arguments.Select(x => Eval(x.GetExpression(), root)).ToArray() ?? new object[0];
+                    var t = FindType(n.Type.ToString());
+                    var ctor = t.GetConstructors().First(c => c.GetParameters().Length == args.Length);
+                    return ctor.Invoke(ctor.GetParameters().Select((p, i) => Convert(args[i], p.ParameterType)).ToArray());
+                case MemberAccessExpressionSyntax m when m.Expression is MeExpressionSyntax && names.TryGetValue(m.Name.ToString(), out var c): return c;
+                case MemberAccessExpressionSyntax m:
+                    var enumType = FindType(m.Expression.ToString());
+                    if (enumType != null) return Enum.Parse(enumType, m.Name.ToString());
+                    var owner = Eval(m.Expression, root);
+                    return TypeDescriptor.GetProperties(owner)[m.Name.ToString()].GetValue(owner);
+                case BinaryExpressionSyntax b when b.OperatorToken.Text.Equals("Or", StringComparison.OrdinalIgnoreCase):
+                    var x = Eval(b.Left, root);
+                    return Enum.ToObject(x.GetType(), System.Convert.ToInt64(x) | System.Convert.ToInt64(Eval(b.Right, root)));
+            }
+            throw new NotSupportedException(e.ToString());
+        }
+
+        static object Convert(object v, Type t) => v == null || t.IsInstanceOfType(v) ? v : t.IsEnum ? Enum.ToObject(t, v) : System.Convert.ChangeType(v, t);
+
+        static Type FindType(string name)
+        {
+            name = name.Replace("Global.", "");
+            return new[] { typeof(Form), typeof(Point), typeof(object) }.Select(t => t.Assembly.GetType(name)).FirstOrDefault(t => t != null)
+                ?? new[] { "System.Windows.Forms.", "System.Drawing." }.Select(ns => typeof(Form).Assembly.GetType(ns + name) ?? typeof(Point).Assembly.GetType(ns + name)).FirstOrDefault(t => t != null);
+        }
+    }
+
+    /// <summary>Event handlers of the designed form: names made from the component and event, code shown in the form's code window.</summary>
+    public sealed class EventBindingX : EventBindingService
+    {
+        readonly DocumentX doc;
+        public EventBindingX(IServiceProvider provider, DocumentX doc) : base(provider) { this.doc = doc; }
+        protected override string CreateUniqueMethodName(IComponent component, EventDescriptor e) => component.Site.Name + "_" + e.Name;
+        protected override ICollection GetCompatibleMethods(EventDescriptor e) => new string[0];
+        protected override bool ShowCode() { doc.Dte.CodeWindow(doc).Activate(); return true; }
+        protected override bool ShowCode(int lineNumber) { doc.Text.Sel.MoveToLineAndOffset(lineNumber, 1); doc.Show(doc.Text.Sel.Active.Offset); return true; }
+        protected override bool ShowCode(IComponent component, EventDescriptor e, string methodName)
+        {
+            int i = doc.Text.Buffer.Text.IndexOf(" " + methodName + "(", StringComparison.OrdinalIgnoreCase);
+            doc.Show(Math.Max(0, i + 1));
+            return true;
+        }
+    }
+}
