@@ -8,7 +8,7 @@ Partial Friend Class AccessKeysReviewAdminPage
 
 #Region "Implementation of IOptionsPage"
 
-    Private Sub Cancel() Implements IOptionsPage.Cancel
+    Private Sub Cancel() Implements IOptionsPage.DisposePage
     End Sub
 
     Private ReadOnly Property HelpKeyword() As String Implements IOptionsPage.HelpKeyword
@@ -17,7 +17,7 @@ Partial Friend Class AccessKeysReviewAdminPage
         End Get
     End Property
 
-    Private ReadOnly Property PageTitle() As String Implements IOptionsPage.Title
+    Private ReadOnly Property PageTitle() As String Implements IOptionsPage.Description
         Get
             Return mHost.GetString("TextAccessKeysReviewExplanation")
         End Get
@@ -26,9 +26,11 @@ Partial Friend Class AccessKeysReviewAdminPage
     ''' <summary>
     ''' These settings are kept at application level.
     ''' </summary>
-    Private Function GetConditionType(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.GetConditionType
-        Return AddInSupport.ConditionTypes.Application
-    End Function
+    Private ReadOnly Property GetConditionType(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
+        Get
+            Return Definitions.ConditionTypes.Application
+        End Get
+    End Property
 
     ''' <summary>
     ''' Sets mHost, so it must run before Title is read. SetEditable does nothing until then.
@@ -36,38 +38,38 @@ Partial Friend Class AccessKeysReviewAdminPage
     Private Sub LoadOptions(ByVal options As OptionsPageBase) Implements IOptionsPage.LoadOptions
         Dim accessKeysOptions As AccessKeysReviewContext = CType(options, AccessKeysReviewContext)
         mHost = accessKeysOptions.Host
-        Me.HintPictureBox.Image = accessKeysOptions.Host.Resources.GetImages(AddInSupport.ImageKind.Standard).ImageList.Images(5)
+        Me.HintPictureBox.Image = accessKeysOptions.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList.Images(5)
 
         FormLayout.SetLocalizedCaption(mHost, Me.MissingKeysCheckBox, "TextReviewMissingAccessKeys")
         FormLayout.SetLocalizedCaption(mHost, Me.DuplicateKeysCheckBox, "TextReviewDuplicatedAccessKeys")
         ' The explanation names the exact tag text that makes AccessKeysReviewRule skip a control.
-        Me.ExplanationText.Text = mHost.FormatString("TextSkipControlsWithSkipReviewInTag", New String() {AccessKeysReviewRule.SkipTagName})
+        Me.ExplanationText.Text = mHost.GetString("TextSkipControlsWithSkipReviewInTag", New String() {AccessKeysReviewRule.SkipTagName})
 
         Me.MissingKeysCheckBox.Checked = accessKeysOptions.ReviewMissingAccessKeys
         Me.DuplicateKeysCheckBox.Checked = accessKeysOptions.CheckDuplicatedAccessKeys
 
     End Sub
 
-    Private Sub SetEditable(ByVal editable As Boolean) Implements IOptionsPage.SetEditable
+    Private Sub SetEditable(ByVal editable As Boolean) Implements IOptionsPage.SetReadOnly
         If mHost IsNot Nothing Then
-            mHost.Resources.SetReadOnly(Me.Controls, Not editable)
+            mHost.ThemeManager.SetControlsEnabled(Me.Controls, Not editable)
         End If
     End Sub
 
     ''' <summary>
     ''' Writes both check boxes back into the same options type that LoadOptions reads from.
     ''' </summary>
-    Private Sub Apply(ByVal options As OptionsPageBase, ByRef applied As Boolean, ByRef errorMessage As String) Implements IOptionsPage.Apply
+    Private Sub Apply(ByVal options As OptionsPageBase, ByRef applied As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
         Dim accessKeysOptions As AccessKeysReviewContext = CType(options, AccessKeysReviewContext)
 
         accessKeysOptions.ReviewMissingAccessKeys = Me.MissingKeysCheckBox.Checked
         accessKeysOptions.CheckDuplicatedAccessKeys = Me.DuplicateKeysCheckBox.Checked
     End Sub
 
-    Private Sub AddPages(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.AddPages
+    Private Sub AddPages(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub SetContext(ByVal context As Object) Implements IOptionsPage.SetContext
+    Private Sub SetContext(ByVal context As Object) Implements IOptionsPage.Navigate
     End Sub
 
 #End Region

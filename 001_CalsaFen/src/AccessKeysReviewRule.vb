@@ -22,17 +22,17 @@ Friend Class AccessKeysReviewRule
     End Sub
 
     Protected Overrides Sub ConfigureRule(ByVal ruleInfo As RuleBuilder)
-        ruleInfo.SetId(mAccessKeysReview)
-        ruleInfo.SetTitle("TextAccessKeysReview")
+        ruleInfo.SetName(mAccessKeysReview)
+        ruleInfo.SetTitleKey("TextAccessKeysReview")
         ruleInfo.SetScope(ScopeFlags.Scope2)
-        ruleInfo.SetOrder(44)
+        ruleInfo.SetImageIndex(44)
     End Sub
 
-    Protected Overrides Function CreateChecker() As SymbolNodeBase
+    Protected Overrides Function CreateContext() As SymbolNodeBase
         Return New AccessKeysReviewContext(Me)
     End Function
 
-    Protected Overrides Sub BeginCheck(ByVal options As OptionsPageBase, ByRef cancel As Boolean)
+    Protected Overrides Sub BeginSession(ByVal options As OptionsPageBase, ByRef cancel As Boolean)
         ' Initialize the list of controls with access keys, used when several controls have the same access key
         Me.mControlsWithAccessKeys = New List(Of ControlWrapper)
     End Sub
@@ -46,7 +46,7 @@ Friend Class AccessKeysReviewRule
     End Sub
 
     Protected Overrides Sub CheckControl(ByVal options As OptionsPageBase, _
-                                         ByVal item As AssistantViewHandler, _
+                                         ByVal item As ProjectItemWrapper, _
                                          ByVal designer As DesignerContext, _
                                          ByVal control As ControlWrapper, ByRef cancel As Boolean)
         ' The designer root itself is never reviewed. If any argument is null, the control is
@@ -83,10 +83,10 @@ Friend Class AccessKeysReviewRule
                         If accessKey = "" Then
                             If context.ReviewMissingAccessKeys Then
                                 If IsControlWhichCanReceiveFocus(rootControl, control) Then
-                                    description = Me.Host.FormatString("MsgControlWithoutAccessKey", New String() {controlText})
+                                    description = Me.Host.GetString("MsgControlWithoutAccessKey", New String() {controlText})
                                     ' When AddIssue returns False, cancel is set and the whole
                                     ' review stops.
-                                    cancel = Not Me.Operation.Results.AddIssue(Me.Definition, item, control, description, Nothing)
+                                    cancel = Not Me.Operation.GetState.AddControlResult(Me.Name, item, control, description, Nothing)
                                 End If
                             End If
                         ElseIf context.CheckDuplicatedAccessKeys Then
@@ -97,8 +97,8 @@ Friend Class AccessKeysReviewRule
                             ' control of a clashing pair is reported.
                             If controlWithSameAccessKey IsNot Nothing Then
                                 controlWithSameAccessKeyName = controlWithSameAccessKey.Name
-                                description = Me.Host.FormatString("MsgControlWithAccessKeyDuplicated", New String() {accessKey, controlWithSameAccessKeyName})
-                                cancel = Not Me.Operation.Results.AddIssue(Me.Definition, item, control, description, Nothing)
+                                description = Me.Host.GetString("MsgControlWithAccessKeyDuplicated", New String() {accessKey, controlWithSameAccessKeyName})
+                                cancel = Not Me.Operation.GetState.AddControlResult(Me.Name, item, control, description, Nothing)
                             End If
                         End If
                     End If

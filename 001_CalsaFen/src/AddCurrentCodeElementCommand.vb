@@ -14,16 +14,16 @@ Friend Class AddCurrentCodeElementCommand
         MyBase.New(application, "AddCurrentCodeElementToFavorites", 105, AddInSupport.CommandFlags2.RequireActiveTextWindow Or AddInSupport.CommandFlags2.RequireValidDocument Or AddInSupport.CommandFlags2.RequireActiveProject, AddInSupport.CommandFlags2.ActiveDocument, SearchOptions.Option1 Or SearchOptions.Option2, AddInSupport.CommandCategory.Any)
     End Sub
 
-    Protected Overrides Function CanExecute() As Boolean
+    Protected Overrides Function Execute() As Boolean
         ' True when the element is now stored, whether it was added and saved here or was
         ' already present.
-        Dim flag As Boolean = AddCurrentCodeElement(Me.Application)
+        Dim flag As Boolean = AddCurrentCodeElement(Me.Host)
         Return flag
     End Function
 
-    Protected Overrides ReadOnly Property GetCommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Me.Application.GetString("TextCommandAddCurrentCodeElementToFavorites")
+            Return Me.Host.GetString("TextCommandAddCurrentCodeElementToFavorites")
         End Get
     End Property
 
@@ -33,7 +33,7 @@ Friend Class AddCurrentCodeElementCommand
         Dim num3 As Integer
         Dim point As EnvDTE.EditPoint
         Dim header As CodeModelItem
-        Dim document As DocumentWrapper = DocumentFactory.GetActiveDocument(application, AddInSupport.ElementSource.ActiveDocument, ExecutionFlags.Option2 Or ExecutionFlags.Option4, AddInSupport.ErrorPolicy.Silent)
+        Dim document As DocumentWrapper = DocumentFactory.GetDocument(application, Definitions.ElementSource.ActiveDocument, ExecutionFlags.Option2 Or ExecutionFlags.Option4, Definitions.ErrorPolicy.Silent)
         If (document IsNot Nothing) Then
             point = EditHelper.GetSelectionStart(application, document)
             If (point IsNot Nothing) Then
@@ -43,24 +43,24 @@ Friend Class AddCurrentCodeElementCommand
                 Dim model As FavoriteItem
                 Dim options As FavoriteCodeElementsOptions
                 Dim item2 As ProjectInfo
-                Dim item As AssistantViewHandler
+                Dim item As ProjectItemWrapper
                 Dim lineText2 As String
                 Dim containerUniqueName As String
                 ' Exact scope: the element that contains the caret position.
-                header = CodeModelItem.FindElementInDocument(application, point, AddInSupport.ErrorPolicy.Silent, AddInSupport.ElementKind.All, AddInSupport.SearchScope.Exact, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.All})
+                header = CodeModelItem.FindElementInDocument(application, point, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.All, AddInSupport.SearchScope.Exact, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.All})
                 If (header IsNot Nothing) Then
                     item = document.GetProjectItem()
                     If (item IsNot Nothing) Then
-                        item2 = item.Container
+                        item2 = item.Project
                         If (item2 IsNot Nothing) Then
-                            containerUniqueName = item.GetName(AddInSupport.NameKind.FileName)
+                            containerUniqueName = item.GetPath(Definitions.NameKind.FileName)
                             num2 = header.GetStartLine()
                             num3 = (point.Line - num2)
                             ' The caret line's text is kept to verify the line when jumping
                             ' back.
                             lineText2 = EditHelper.GetLineText(application, document, point.Line)
-                            model = New FavoriteItem(application, item2.UniqueName, containerUniqueName, header.FullName, header.Name(AddInSupport.AttributeNameKind.Short), num3, lineText2, header.GetSignatureText(), header.GetTypeInfo(), header.GetDeclarationText(AddInSupport.DeclarationStyle.Full))
-                            options = application.AddinOptions.GetAddinOptionsByType(Of FavoriteCodeElementsOptions)()
+                            model = New FavoriteItem(application, item2.UniqueName, containerUniqueName, header.FullName, header.Name(AddInSupport.AttributeNameKind.ShortName), num3, lineText2, header.GetSignatureText(), header.GetTypeInfo(), header.GetDeclarationText(AddInSupport.DeclarationKind.Complete))
+                            options = application.OptionsManager.GetPage(Of FavoriteCodeElementsOptions)()
                             options.EnsureLoaded()
                             ' A duplicate key adds no second entry and saves nothing, but
                             ' still counts as success.
@@ -68,7 +68,7 @@ Friend Class AddCurrentCodeElementCommand
                                 options.Elements.Add(model.GetUniqueKey(), model)
                                 ' The result is whatever Save reports.
                                 flag = options.Save()
-                                application.WriteDebugMessage(model)
+                                application.RaiseFavoriteCodeElementAdded(model)
                             Else
                                 flag = True
                             End If

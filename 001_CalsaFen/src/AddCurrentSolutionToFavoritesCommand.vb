@@ -6,12 +6,12 @@ Friend Class AddCurrentSolutionToFavoritesCommand
     End Sub
 
     Protected Overrides Function Execute() As Boolean
-        Execute = AddCurrentSolution(App)
+        Execute = AddCurrentSolution(Host)
     End Function
 
-    Protected Overrides ReadOnly Property CommandTextName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return App.GetCommandText("TextCommandAddCurrentSolutionToFavorites")
+            Return Host.GetString("TextCommandAddCurrentSolutionToFavorites")
         End Get
     End Property
 
@@ -28,7 +28,7 @@ Friend Class AddCurrentSolutionToFavoritesCommand
         Dim dte As SolutionManager
         dte = addIn.SolutionManager
         If Not dte Is Nothing Then
-            solutionFileName = dte.GetSolutionPath(AddInSupport.NameKind.FullName, AddInSupport.FileOptions.ReportMissing)
+            solutionFileName = dte.GetSolutionPath(Definitions.NameKind.FullName, Definitions.FileOptions.ShowMessage)
             ' An empty path means no solution is open, so nothing is stored.
             If solutionFileName <> "" Then
                 ' Add current solution to favorites
@@ -44,7 +44,7 @@ Friend Class AddCurrentSolutionToFavoritesCommand
                                                   ByVal solutionFileName As String) As Boolean
         ' Store solutions
         Dim ret As Boolean = False
-        Dim solutionsOptions As FavoriteSolutionsAdminOptions = addIn.OptionsManager.GetOptions(Of FavoriteSolutionsAdminOptions)()
+        Dim solutionsOptions As FavoriteSolutionsAdminOptions = addIn.OptionsManager.GetPage(Of FavoriteSolutionsAdminOptions)()
         ' The function name holds the IsGlobal flag here and only picks the event scope. The value
         ' returned is ret.
         AddSolutionToFavorites = solutionsOptions.IsGlobal

@@ -19,7 +19,7 @@ Friend Class AnchorLayout
     ''' </summary>
     Friend Shared Sub AnchorContainerChildren(ByVal host As AddInHost, ByVal control As ControlWrapper, ByVal recurseMode As Definitions.RecurseMode)
         ' Nothing is reapplied when anchoring is turned off in the options.
-        Dim metrics As LayoutMetrics = host.GetOptions().GetPage(Of LayoutMetrics)()
+        Dim metrics As LayoutMetrics = host.OptionsManager.GetPage(Of LayoutMetrics)()
         If metrics.IsAnchoringEnabled() Then
             ReapplyChildAnchors(control, recurseMode, Definitions.UpdateMode.Immediate)
         End If
@@ -43,7 +43,7 @@ Friend Class AnchorLayout
                     ' control's Top becomes 56.
                     If selectedParent IsNot Nothing AndAlso parent.IsSameComponent(selectedParent) Then
                         control.Left = selected.Left
-                        control.Top = selected.Bottom + metrics.ControlSpacing()
+                        control.Top = selected.Bottom + metrics.SeparationFromSiblingControl()
                     End If
                 End If
             End If
@@ -192,7 +192,7 @@ Friend Class AnchorLayout
                     ' A check box or radio button with nothing to its left in a group box gets
                     ' the group box option margin instead of the container margin.
                     If left = -1 AndAlso parent.IsGroupBox() AndAlso (control.IsRadioButton() Or control.IsCheckBox()) Then
-                        leftMargin = metrics.GroupBoxOptionMargin()
+                        leftMargin = metrics.SeparationFromGroupBoxLeftBorder()
                     End If
                 End If
             End If
@@ -327,7 +327,7 @@ Friend Class AnchorLayout
         Dim child As ControlWrapper
         If control IsNot Nothing Then
             children = New NamedItemList()
-            control.ArrangeChildren(Nothing, Nothing, Definitions.ChildScope.AllChildren, Definitions.ArrangeFlags.CollectOnly, Definitions.SortMode.ByTabIndex, recurseMode, "", 0, children)
+            control.ArrangeChildren(Nothing, Nothing, Definitions.ChildScope.All, Definitions.ArrangeFlags.CollectOnly, Definitions.SortMode.ByTabIndex, recurseMode, "", 0, children)
             For Each child In children
                 If child.IsWebOrReportControl() AndAlso child.CanWriteTabIndex() Then
                     child.SetTabIndex(child.SortKey, updateMode)
@@ -363,9 +363,9 @@ Friend Class AnchorLayout
     ''' </summary>
     Private Shared Function GetMargin(ByVal control As ControlWrapper, ByVal bound As Integer, ByVal metrics As LayoutMetrics) As Integer
         Dim result, containerMargin As Integer
-        Dim formMargin As Integer = metrics.FormMargin()
-        containerMargin = metrics.ContainerMargin()
-        Dim spacing As Integer = metrics.ControlSpacing()
+        Dim formMargin As Integer = metrics.SeparationFromFormBorder()
+        containerMargin = metrics.SeparationFromContainerBorder()
+        Dim spacing As Integer = metrics.SeparationFromSiblingControl()
         If control IsNot Nothing Then
             If bound = -1 Then
                 result = containerMargin
@@ -471,7 +471,7 @@ Friend Class AnchorLayout
             Select Case axis
                 Case AnchorAxis.Vertical
                     If nearBound = 0 Then
-                        result = metrics.GroupBoxTopMargin()
+                        result = metrics.SeparationFromGroupBoxTopBorder()
                     End If
             End Select
         End If
@@ -862,7 +862,7 @@ Friend Class AnchorLayout
                     isAligned = False
                 End If
                 If Not isAligned Then
-                    buttonAreaSize = GetButtonAreaHeight(host, metrics, options) + metrics.ControlSpacing()
+                    buttonAreaSize = GetButtonAreaHeight(host, metrics, options) + metrics.SeparationFromSiblingControl()
                     ' The near end is also used when, on the vertical axis, nothing lies on
                     ' the opposite side and the span equals exactly the button strip plus
                     ' spacing. And is not short-circuited, so oppositeNeighbors must not be
@@ -1112,7 +1112,7 @@ Friend Class AnchorLayout
     ''' </summary>
     Private Shared Function GetButtonAreaHeight(ByVal host As AddInHost, ByVal metrics As LayoutMetrics, ByVal options As ComponentDefaultPropertiesOptions) As Integer
         Dim buttonHeight, result As Integer
-        Dim formMargin As Integer = metrics.FormMargin()
+        Dim formMargin As Integer = metrics.SeparationFromFormBorder()
         Dim buttonWrapper As New ControlWrapper(host, New Button(), Nothing)
         buttonHeight = GetDefaultSize(buttonWrapper, AnchorAxis.Vertical, options, True)
         result = formMargin + buttonHeight
@@ -1134,7 +1134,7 @@ Friend Class AnchorLayout
                 If axis = AnchorAxis.Vertical AndAlso parent.IsForm() AndAlso Not control.IsButton() Then
                     buttonArea = GetButtonAreaHeight(host, metrics, options)
                     farBound = farBound - buttonArea
-                    farMargin = metrics.ControlSpacing()
+                    farMargin = metrics.SeparationFromSiblingControl()
                 End If
             End If
         End If

@@ -13,7 +13,7 @@ Friend Class ApplyDefaultPropertiesCommand
     End Sub
 
     Friend Shared Function BuildConfirmationText(ByVal addInHost As AddInHost, ByVal selectionCount As Integer) As String
-        Return addInHost.GetPlainText("TextCommandApplyDefaultProperties") & " " & selectionCount & " " & addInHost.GetString("TextControls")
+        Return StringHelpers.RemoveAccelerators(addInHost.GetString("TextCommandApplyDefaultProperties")) & " " & selectionCount & " " & addInHost.GetString("TextControls")
     End Function
 
     ''' <summary>
@@ -25,7 +25,7 @@ Friend Class ApplyDefaultPropertiesCommand
         Dim success As Boolean = False
         Dim selectedComponents As NamedItemList
         Dim context As DesignerContext
-        Dim window As WindowWrapper = DocumentFactory.GetActiveWindow(Host, AddInSupport.ElementSource.ActiveDesigner, ExecutionFlags.Option1, AddInSupport.ErrorPolicy.ShowError)
+        Dim window As WindowWrapper = DocumentFactory.GetWindow(Host, Definitions.ElementSource.ActiveDesigner, ExecutionFlags.Option1, Definitions.ErrorPolicy.ShowMessage)
 
         If window IsNot Nothing Then
             context = window.Context
@@ -76,7 +76,7 @@ Friend Class ApplyDefaultPropertiesCommand
         Return success
     End Function
 
-    Protected Overrides ReadOnly Property DisplayName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
             Return Host.GetString("TextCommandApplyDefaultProperties")
         End Get
@@ -97,11 +97,11 @@ Friend Class ApplyDefaultPropertiesCommand
             Dim tagsEditor As ComponentTagsEditor
 
             If component.IsForm Then
-                Dim formOptions As FormDefaultPropertiesOptions = addInHost.OptionsStore.GetOptions(Of FormDefaultPropertiesOptions)()
+                Dim formOptions As FormDefaultPropertiesOptions = addInHost.OptionsManager.GetPage(Of FormDefaultPropertiesOptions)()
                 success = ApplyFormDefaults(addInHost, context, component, formOptions)
             Else
-                options = addInHost.OptionsStore.GetOptions(Of ComponentDefaultPropertiesOptions)()
-                tagsEditor = addInHost.OptionsStore.GetOptions(Of ComponentTagsEditor)()
+                options = addInHost.OptionsManager.GetPage(Of ComponentDefaultPropertiesOptions)()
+                tagsEditor = addInHost.OptionsManager.GetPage(Of ComponentTagsEditor)()
                 ' The height and width results are not used by this caller.
                 success = ApplyToProperties(addInHost, AddInSupport.YesNoValue.Yes, context, component, target, options, tagsEditor, heightApplied, widthApplied)
             End If
@@ -117,7 +117,7 @@ Friend Class ApplyDefaultPropertiesCommand
     Private Shared Function GetApplyOption(ByVal addInHost As AddInHost, ByVal applyOption As AddInSupport.YesNoValue, ByVal text As String) As AddInSupport.YesNoValue
         Dim result As AddInSupport.YesNoValue = applyOption
         If result = AddInSupport.YesNoValue.Ask Then
-            If addInHost.ShowMessage(addInHost.FormatString("MsgConfirmApplyDefaultProperties", text), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = System.Windows.Forms.DialogResult.Yes Then
+            If addInHost.ShowMessage(addInHost.GetString("MsgConfirmApplyDefaultProperties", text), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = System.Windows.Forms.DialogResult.Yes Then
                 result = AddInSupport.YesNoValue.Yes
             Else
                 result = AddInSupport.YesNoValue.No
@@ -148,7 +148,7 @@ Friend Class ApplyDefaultPropertiesCommand
         widthApplied = False
 
         If component IsNot Nothing Then
-            Dim access As AddInSupport.ContainerKind
+            Dim access As AddInSupport.AccessLevel
             Dim item As DefaultPropertyItem
             Dim assemblyName As String
             Dim typeFullName As String
@@ -157,7 +157,7 @@ Friend Class ApplyDefaultPropertiesCommand
                 access = options.DefaultAccess
                 ' None leaves the modifier untouched and defers any prompt to the first
                 ' matching property.
-                If access <> AddInSupport.ContainerKind.None Then
+                If access <> AddInSupport.AccessLevel.NotSet Then
                     ' One answer covers both the modifier and the properties, so answering No
                     ' here also skips every property default for this control.
                     applyOption = GetApplyOption(addInHost, applyOption, component.Name)
@@ -218,7 +218,7 @@ Friend Class ApplyDefaultPropertiesCommand
                 ' Failures are logged and reported as False instead of propagating; stop
                 ' requests are still rethrown.
                 success = False
-                addInHost.LogException(ex, "")
+                addInHost.ShowException(ex, "")
             End Try
         End If
 
@@ -235,7 +235,7 @@ Friend Class ApplyDefaultPropertiesCommand
                 ' Form defaults are applied without a prompt and without type matching. Each
                 ' listed property is set until one fails.
                 For Each item As FormDefaultPropertyItem In formOptions.Properties
-                    If Not component.SetPropertyValue(item.Name, item.Value, AddInSupport.UpdateMode.Immediate) Then
+                    If Not component.SetPropertyValue(item.Name, item.Value, Definitions.UpdateMode.Immediate) Then
                         success = False
                         Exit For
                     End If
@@ -245,7 +245,7 @@ Friend Class ApplyDefaultPropertiesCommand
                 If FilterHelper.IsFatalException(ex) Then Throw
                 ' In testing run mode every exception propagates; otherwise only fatal ones
                 ' do.
-                If addInHost.RunMode = AddInSupport.CommandDefinition.Testing Then
+                If addInHost.RunMode = Definitions.CommandDefinition.Testing Then
                     Throw
                 End If
             End Try
@@ -268,7 +268,7 @@ Friend Class ApplyDefaultPropertiesCommand
                                           ByVal tagsEditor As ComponentTagsEditor) As Boolean
         Dim success As Boolean = False
         If component IsNot Nothing Then
-            success = component.SetPropertyValue(item.ItemName, item.ItemValue, AddInSupport.UpdateMode.Immediate)
+            success = component.SetPropertyValue(item.ItemName, item.ItemValue, Definitions.UpdateMode.Immediate)
         End If
         Return success
     End Function

@@ -149,7 +149,7 @@ Friend Class AssemblyScanner
                             ' BadImageFormatException is skipped silently above. Every other
                             ' per-file error is reported to the host, and the scan moves on to the
                             ' next file.
-                            vApplication.HandleException(ex, "")
+                            vApplication.ShowException(ex, "")
                         End Try
                     Next
                 End If
@@ -182,21 +182,21 @@ Friend Class AssemblyScanner
         ElseIf vFolder.IndexOf("FRAMEWORK\V3.0") <> -1 Then
             ' Only the listed host versions drop this folder. Every other version falls through
             ' with mqSuccess still True.
-            Select Case vApplication.HostInfo.Version
-                Case CodeModelService.VS2005
+            Select Case vApplication.Ide.Version
+                Case PageKindRequest.VS2005
                     mqSuccess = False
             End Select
         ElseIf vFolder.IndexOf("FRAMEWORK\V3.5") <> -1 Then
-            Select Case vApplication.HostInfo.Version
-                Case CodeModelService.VS2005
+            Select Case vApplication.Ide.Version
+                Case PageKindRequest.VS2005
                     mqSuccess = False
             End Select
 
             ' Skip .NET 4.0 or 4.5 specific assemblies
         ElseIf vFolder.IndexOf("FRAMEWORK\V4.0") <> -1 Then
             ' The 4.0 folder is dropped for VS2005 and VS2008 and kept for later hosts.
-            Select Case vApplication.HostInfo.Version
-                Case CodeModelService.VS2005, CodeModelService.VS2008
+            Select Case vApplication.Ide.Version
+                Case PageKindRequest.VS2005, PageKindRequest.VS2008
                     mqSuccess = False
             End Select
 
@@ -784,17 +784,17 @@ Friend Class AssemblyScanner
             AddRegistryFolders(vApplication, "SOFTWARE\Microsoft\.NETFramework\AssemblyFolders", mmList)
             ' A host version not listed here gets no AssemblyFoldersEx folders, only the runtime
             ' directory, AssemblyFolders and the project outputs.
-            Select Case vApplication.HostInfo.Version
-                Case CodeModelService.VS2005
+            Select Case vApplication.Ide.Version
+                Case PageKindRequest.VS2005
                     AddRegistryFolders(vApplication, "SOFTWARE\Microsoft\.NETFramework\v2.0.50727\AssemblyFoldersEx", mmList)
-                Case CodeModelService.VS2008
+                Case PageKindRequest.VS2008
                     AddRegistryFolders(vApplication, "SOFTWARE\Microsoft\.NETFramework\v2.0.50727\AssemblyFoldersEx", mmList)
                     AddRegistryFolders(vApplication, "SOFTWARE\Microsoft\.NETFramework\v3.5\AssemblyFoldersEx", mmList)
-                Case CodeModelService.VS2010
+                Case PageKindRequest.VS2010
                     AddRegistryFolders(vApplication, "SOFTWARE\Microsoft\.NETFramework\v2.0.50727\AssemblyFoldersEx", mmList)
                     AddRegistryFolders(vApplication, "SOFTWARE\Microsoft\.NETFramework\v3.5\AssemblyFoldersEx", mmList)
                     AddRegistryFolders(vApplication, "SOFTWARE\Microsoft\.NETFramework\v4.0.30319\AssemblyFoldersEx", mmList)
-                Case CodeModelService.VS2012
+                Case PageKindRequest.VS2012
                     AddRegistryFolders(vApplication, "SOFTWARE\Microsoft\.NETFramework\v2.0.50727\AssemblyFoldersEx", mmList)
                     AddRegistryFolders(vApplication, "SOFTWARE\Microsoft\.NETFramework\v3.5\AssemblyFoldersEx", mmList)
                     AddRegistryFolders(vApplication, "SOFTWARE\Microsoft\.NETFramework\v4.0.30319\AssemblyFoldersEx", mmList)
@@ -802,7 +802,7 @@ Friend Class AssemblyScanner
             End Select
 
             ' Add output folders of the projects
-            Dim maProjects As List(Of ProjectInfo) = vApplication.SolutionInfo.GetProjects(ExecutionFlags.Option1)
+            Dim maProjects As List(Of ProjectInfo) = vApplication.SolutionManager.GetProjects(ExecutionFlags.Option1)
             If Not maProjects Is Nothing Then
                 For Each maProject As ProjectInfo In maProjects
                     Dim mwSubPath As String = maProject.GetOutputDirectory()
@@ -977,7 +977,7 @@ Friend Class AssemblyScanner
             ' FindStringExact matches case-insensitively against each item's display text. Because
             ' the list is walked in order, the first assembly with a given ShortName wins, and
             ' later ones, such as the same DLL found in a second folder, are dropped.
-            If vCombo.FindStringExact(maAssembly.ShortName) = -1 Then
+            If vCombo.FindStringExact(maAssembly.ToString()) = -1 Then
                 vCombo.Items.Add(maAssembly)
             End If
         Next

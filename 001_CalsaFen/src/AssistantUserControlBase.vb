@@ -24,7 +24,7 @@ Friend MustInherit Class AssistantUserControlBase
     Private m_ID As Boolean
     Private m_Behavior As DesignerContext
     Private m_aActiveSourceModule As WindowWrapper
-    Private m_Project As AssistantViewHandler
+    Private m_Project As ProjectItemWrapper
     Private m_WarningText As String = ""
     ''' <summary>
     ''' True between DebuggingStarted and DebuggingEnded; UpdateWarning does nothing meanwhile.
@@ -167,7 +167,7 @@ Friend MustInherit Class AssistantUserControlBase
         End Get
     End Property
 
-    Protected ReadOnly Property ViewHandler() As AssistantViewHandler
+    Protected ReadOnly Property ViewHandler() As ProjectItemWrapper
         Get
             Return Me.m_Project
         End Get
@@ -234,7 +234,7 @@ Friend MustInherit Class AssistantUserControlBase
                 Me.OnDisplayed()
             End If
         Catch ex As System.Exception
-            VBE.DisplayErrorMessage(ex, "")
+            VBE.ShowException(ex, "")
         End Try
     End Sub
 
@@ -279,7 +279,7 @@ Friend MustInherit Class AssistantUserControlBase
     ''' </summary>
     ''' <param name="aVBE">Host instance</param>
     ''' <param name="aModule">Window of the control</param>
-    Private Sub BeginPlugIn(ByVal aVBE As AddInHost, ByVal aModule As WindowWrapper) Implements IAssistantHost.BeginPlugIn
+    Private Sub BeginPlugIn(ByVal aVBE As AddInHost, ByVal aModule As WindowWrapper) Implements IAssistantHost.Initialize
         ' The window is stored before VBE is assigned because the event handlers attached by
         ' that assignment read m_TCodeModule.
         Me.m_TCodeModule = aModule
@@ -294,16 +294,16 @@ Friend MustInherit Class AssistantUserControlBase
         aVBE.UpdateUI()
     End Sub
 
-    Private Sub Display() Implements IAssistantHost.Display
+    Private Sub Display() Implements IAssistantHost.Activate
         ' Styles are applied before the rows are built so new rows get them.
-        Me.VBE.GetUIManager().ApplyStyle(Me)
+        Me.VBE.ThemeManager.ThemeUserControl(Me)
 
         DirtyAndBuildList()
 
         RefreshImages()
     End Sub
 
-    Private Sub Quit() Implements IAssistantHost.Quit
+    Private Sub Quit() Implements IAssistantHost.UnInitialize
         ' After VBE is cleared no host events arrive; DirtyAndBuildList and error display need
         ' a new BeginPlugIn.
         Me.OnDeactivate()
@@ -333,7 +333,7 @@ Friend MustInherit Class AssistantUserControlBase
                 ' The rows are fresh, so a pending idle rebuild is dropped.
                 HookIdle(False)
             Catch ex As System.Exception
-                VBE.DisplayErrorMessage(ex, "")
+                VBE.ShowException(ex, "")
             Finally
                 System.Windows.Forms.Cursor.Current = Cursors.Default
             End Try
@@ -375,12 +375,12 @@ Friend MustInherit Class AssistantUserControlBase
                 If Me.m_TCodeModule.Visible Then
                     ' Stays as the no-document message unless the window is a designer; an
                     ' empty text only when ComponentScope is WindowsForms.
-                    m_WarningText = VBE.GetLocalizedString("MsgNoActiveDocumentWindow")
+                    m_WarningText = VBE.GetString("MsgNoActiveDocumentWindow")
 
                     'Test the kind of the active window
                     If aTCodeModule IsNot Nothing AndAlso aTCodeModule.Kind = Definitions.WindowKind.Designer Then
                         'Current document is not supported by the active control
-                        m_WarningText = VBE.GetLocalizedString("MsgDocumentKindNotSupportedForAssistant")
+                        m_WarningText = VBE.GetString("MsgDocumentKindNotSupportedForAssistant")
                         m_WarningText &= vbCrLf & vbCrLf
                         m_WarningText &= "Windows Forms" & vbCrLf
                         m_WarningText &= "Smart Device Forms" & vbCrLf
@@ -421,7 +421,7 @@ Friend MustInherit Class AssistantUserControlBase
                 End If
             End If
         Catch ex As System.Exception
-            VBE.DisplayErrorMessage(ex, "")
+            VBE.ShowException(ex, "")
         End Try
     End Sub
 
@@ -489,7 +489,7 @@ Friend MustInherit Class AssistantUserControlBase
     ''' </summary>
     Private Sub DirtyAndBuildList()
         ' May return Nothing; SetFactory then shows the no-document warning.
-        Dim aModule As WindowWrapper = DocumentFactory.FindActiveWindow(VBE, Definitions.ElementSource.Active, ExecutionFlags.Option1, Definitions.ErrorPolicy.Ignore)
+        Dim aModule As WindowWrapper = DocumentFactory.GetWindow(VBE, Definitions.ElementSource.Active, ExecutionFlags.Option1, Definitions.ErrorPolicy.Silent)
         SetFactory(aModule)
     End Sub
 
@@ -530,7 +530,7 @@ Friend MustInherit Class AssistantUserControlBase
                 Me.SelectRow(aLst)
 
             Catch ex As System.Exception
-                If FilterHelper.IsFatalException(ex) Then VBE.DisplayErrorMessage(ex, "")
+                If FilterHelper.IsFatalException(ex) Then VBE.ShowException(ex, "")
             Finally
                 Me.SetBusy(False)
             End Try

@@ -21,8 +21,8 @@ Friend MustInherit Class CodeOperationBase
     Private _targetSetting As AvailabilityKind
     Private _elementFullName As String
     Private _maxAttempts As Integer
-    Private _requiredFlags As CommandFlags2
-    Private _targetFlags As CommandFlags2
+    Private _requiredFlags As AddInSupport.CommandFlags2
+    Private _targetFlags As AddInSupport.CommandFlags2
     Private _settings As SearchOptions
     ' Timing
     Private _maxExpectedMilliseconds As Double = Double.MaxValue
@@ -179,7 +179,7 @@ Friend MustInherit Class CodeOperationBase
                 Catch ex As System.Exception
                     ' A failure on one add-in is shown, and the loop continues with the next
                     ' name.
-                    _host.ShowError(ex, addinName)
+                    _host.ShowException(ex, addinName)
                 End Try
             End If
         Next
@@ -194,7 +194,7 @@ Friend MustInherit Class CodeOperationBase
                     Try
                         addin.Connected = True
                     Catch ex As System.Exception
-                        _host.ShowError(ex, addinName)
+                        _host.ShowException(ex, addinName)
                     End Try
                 End If
             Next
@@ -217,7 +217,7 @@ Friend MustInherit Class CodeOperationBase
                 End If
             Next
         Catch ex As System.Exception
-            _host.LogError(ex, "")
+            _host.ShowException(ex, "")
         End Try
         Return addin
     End Function
@@ -387,23 +387,23 @@ Friend MustInherit Class CodeOperationBase
             If command.Declaration = "" Then
                 element = item.FindCodeElement(command.FullName)
                 If element Is Nothing Then
-                    _host.ShowMessage(_host.FormatString("MsgCodeElementWithFullNameNotFound", New String() {command.FullName}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    _host.ShowMessage(_host.GetString("MsgCodeElementWithFullNameNotFound", New String() {command.FullName}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
             Else
                 element = item.FindCodeElement(command.FullName, command.Declaration)
                 If element Is Nothing Then
-                    _host.ShowMessage(_host.FormatString("MsgCodeElementWithFullNameAndDeclarationNotFound", New String() {command.FullName, command.Declaration}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    _host.ShowMessage(_host.GetString("MsgCodeElementWithFullNameAndDeclarationNotFound", New String() {command.FullName, command.Declaration}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
             End If
             If element IsNot Nothing Then
                 abort = False
                 ' Either boundary may be missing. InspectRange is still called, with Nothing
                 ' for that edit point.
-                startTextPoint = element.GetEditPoint(BoundaryKind.Start, ElementPart.Whole)
+                startTextPoint = element.GetEditPoint(BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
                 If startTextPoint IsNot Nothing Then
                     startPoint = EditHelper.CreateEditPoint(_host, startTextPoint)
                 End If
-                endTextPoint = element.GetEditPoint(BoundaryKind.End, ElementPart.Whole)
+                endTextPoint = element.GetEditPoint(BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
                 If endTextPoint IsNot Nothing Then
                     endPoint = EditHelper.CreateEditPoint(_host, endTextPoint)
                 End If
@@ -435,7 +435,7 @@ Friend MustInherit Class CodeOperationBase
 
     ''' <summary>Show the standard "Operation cancelled" message</summary>
     Private Sub ShowCancelledMessage()
-        _host.ShowMessage(_host.FormatString("MsgOperationCancelled", New String() {StringHelpers.RemoveAccelerators(_toolName)}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        _host.ShowMessage(_host.GetString("MsgOperationCancelled", New String() {StringHelpers.RemoveAccelerators(_toolName)}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     End Sub
 
     Private Sub ShowCancelledToolMessage(ByVal item As ProjectItemWrapper)
@@ -448,9 +448,9 @@ Friend MustInherit Class CodeOperationBase
         If showMessage Then
             Dim member As String = Nothing
             If item IsNot Nothing Then
-                member = item.GetName(NameKind.Full)
+                member = item.GetPath(NameKind.Full)
             End If
-            Dim s As String = _host.FormatString("MsgOperationCancelledOrUnexpectedError", New String() {StringHelpers.RemoveAccelerators(_toolName), member})
+            Dim s As String = _host.GetString("MsgOperationCancelledOrUnexpectedError", New String() {StringHelpers.RemoveAccelerators(_toolName), member})
             _host.ShowMessage(s, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
     End Sub
@@ -507,7 +507,7 @@ Friend MustInherit Class CodeOperationBase
                             EndProgress()
                             Throw
                         End If
-                        _host.ShowError(ex, "")
+                        _host.ShowException(ex, "")
                     End Try
                     ' Discard sends a finished run down the abort path: CompleteCommand runs
                     ' instead of PrepareCommand, and the caller gets False even though every
@@ -611,7 +611,7 @@ Friend MustInherit Class CodeOperationBase
         If item IsNot Nothing Then
             ' An item that cannot be edited aborts the whole run, not just this item, because
             ' abort is passed back to every enclosing loop.
-            If Not item.CanProcess(FileOptions.Editable) Then
+            If Not item.IsIncluded(FileOptions.Editable) Then
                 abort = True
             Else
                 ShowElementProgress(item)
@@ -698,7 +698,7 @@ Friend MustInherit Class CodeOperationBase
         ' Whether the window was open is read before GetWindow, which uses LookupMode.Open.
         ' CloseWindowIfOpened relies on this flag to close only the windows this run opened
         ' and to leave windows the user had open.
-        wasOpen = item.IsWindowOpen(flags)
+        wasOpen = item.IsOpen(flags)
         itemWindow = item.GetWindow(flags, ErrorPolicy.Silent, LookupMode.Open)
         If itemWindow IsNot Nothing Then
             document = itemWindow.Document
@@ -709,7 +709,7 @@ Friend MustInherit Class CodeOperationBase
 
     Private Function TryGetDesignerWindow(ByVal item As ProjectItemWrapper, ByVal flags As ScopeFlags, ByRef wasOpen As Boolean, ByRef itemWindow As WindowWrapper, ByRef designerHost As IDesignerHost) As Boolean
         Dim success As Boolean = False
-        wasOpen = item.IsWindowOpen(flags)
+        wasOpen = item.IsOpen(flags)
         itemWindow = item.GetWindow(flags, ErrorPolicy.Silent, LookupMode.Open)
         If itemWindow IsNot Nothing Then
             ' A non-fatal error while reading the designer context counts as failure. A window
@@ -734,7 +734,7 @@ Friend MustInherit Class CodeOperationBase
         ' A window that was already open, or that was never obtained, counts as a successful
         ' close.
         If Not wasOpen AndAlso itemWindow IsNot Nothing Then
-            success = itemWindow.HandleClose(item, wasOpen, command.CloseMode)
+            success = itemWindow.HandleClose(item, wasOpen, command.ModifiedDocumentAction)
         End If
         Return success
     End Function
@@ -779,7 +779,7 @@ Friend MustInherit Class CodeOperationBase
         ' that was found.
         Dim context As ContextualOperation = _host.OperationContexts.GetByName(_elementFullName)
         If context IsNot Nothing Then
-            context.Load()
+            context.EnsureLoaded()
         End If
         Return context
     End Function
@@ -797,9 +797,9 @@ Friend MustInherit Class CodeOperationBase
 
 #Region " Friend members "
 
-    Friend ReadOnly Property ModelService As CodeModelService
+    Friend ReadOnly Property ModelService As PageKindRequest
         Get
-            Return _host.Ide.CodeModel
+            Return _host.Ide.ActiveDocumentKind
         End Get
     End Property
 
@@ -842,7 +842,7 @@ Friend MustInherit Class CodeOperationBase
 
     ''' <summary>Show an error message occurred running the tool</summary>
     Friend Sub LogException(ByVal ex As System.Exception)
-        _host.ShowError(ex, Me.GetType())
+        _host.ShowException(ex, Me.GetType())
     End Sub
 
     ''' <summary>Process current pending UI events and return True in abort to stop the operation</summary>
@@ -956,7 +956,7 @@ Friend MustInherit Class CodeOperationBase
 
     Friend Sub SetStatusText(ByVal text As String)
         If _progress IsNot Nothing Then
-            _progress.Caption = text
+            _progress.Caption(text)
         End If
     End Sub
 
@@ -974,7 +974,7 @@ Friend MustInherit Class CodeOperationBase
 
     Friend Sub ShowProgressText(ByVal text As String)
         If _progress IsNot Nothing Then
-            _progress.Title = text
+            _progress.Title(text)
         End If
     End Sub
 
@@ -1097,13 +1097,13 @@ Friend MustInherit Class CodeOperationBase
         End Get
     End Property
 
-    Friend ReadOnly Property RequiredFlags As CommandFlags2
+    Friend ReadOnly Property RequiredFlags As AddInSupport.CommandFlags2
         Get
             Return _requiredFlags
         End Get
     End Property
 
-    Friend ReadOnly Property TargetFlags As CommandFlags2
+    Friend ReadOnly Property TargetFlags As AddInSupport.CommandFlags2
         Get
             Return _targetFlags
         End Get

@@ -125,6 +125,7 @@ Public NotInheritable Class CalsaFen7 : Implements Extensibility.IDTExtensibilit
             ' If building the environment throws, vsEnvironment stays Nothing and StartUp returns
             ' without creating a host.
             addInInstance = instance
+            startupMode = mode
             vsEnvironment = New VisualStudioEnvironment(CType(application, DTE))
         Catch ex As Exception
             Feedback(Nothing, vsEnvironment, ex, "")
@@ -287,7 +288,7 @@ Public NotInheritable Class CalsaFen7 : Implements Extensibility.IDTExtensibilit
 
                     Dim l_asm As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
                     If l_asm IsNot Nothing Then
-                        l_sb.Append("Assembly File Version: " & AssemblyInfo.GetFileVersion(l_asm) & vbCrLf)
+                        l_sb.Append("Assembly File Version: " & FileHelper.GetFileVersion(l_asm) & vbCrLf)
                         l_sb.Append("Assembly Location: " & l_asm.Location & vbCrLf)
                     End If
 
@@ -313,7 +314,7 @@ Public NotInheritable Class CalsaFen7 : Implements Extensibility.IDTExtensibilit
         Catch exc As Exception
             ' Try doing the simple stuff.
 
-            MessageBox.Show(ex.ToString(), "CalsaFen 7.0", MessageBoxButtons.OK, MessageBoxIcon.[Error])
+            MessageBox.Show(exc.ToString(), "CalsaFen 7.0", MessageBoxButtons.OK, MessageBoxIcon.[Error])
         End Try
     End Sub
 

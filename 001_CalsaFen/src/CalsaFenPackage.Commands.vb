@@ -7,9 +7,9 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         MyBase.New(host, "SortCodeElements", 133, AddInSupport.CommandFlags2.CodeWindowMenu Or AddInSupport.CommandFlags2.CodeWindowToolbar Or AddInSupport.CommandFlags2.KeyboardShortcut, AddInSupport.CommandFlags2.None, SearchOptions.Option1, AddInSupport.CommandCategory.Editing)
     End Sub
 
-    Protected Overrides ReadOnly Property CommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Me.Host().GetCaption("TextCommandSortCodeElements")
+            Return Me.Host().GetString("TextCommandSortCodeElements")
         End Get
     End Property
 
@@ -17,14 +17,14 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         Dim Success As Boolean = False
 
         ' Get the selected code definition
-        Dim codeDef As DocumentWrapper = DocumentFactory.GetActiveDocument(Me.Host(), AddInSupport.ElementSource.ActiveCodeDocument, ExecutionFlags.Option2 Or ExecutionFlags.Option4, AddInSupport.ErrorPolicy.ShowMessages)
+        Dim codeDef As DocumentWrapper = DocumentFactory.GetDocument(Me.Host(), Definitions.ElementSource.ActiveCodeDocument, ExecutionFlags.Option2 Or ExecutionFlags.Option4, Definitions.ErrorPolicy.ShowMessage)
 
         If codeDef Is Nothing Then
             Return Success
         End If
 
         ' Perform some additional validations
-        If RemoveIfDirectives(Me.Host(), codeDef, AddInSupport.ErrorPolicy.ShowMessages) Then
+        If RemoveIfDirectives(Me.Host(), codeDef, Definitions.ErrorPolicy.ShowMessage) Then
             ' A preprocessor If outside a method stops the command. The function still returns
             ' False here.
             Exit Function
@@ -36,7 +36,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         End If
 
         ' Get codeElement settings
-        Dim cesi As SortCodeElementsAdminOptionsPage = Me.Host().Options().GetItem(Of SortCodeElementsAdminOptionsPage)()
+        Dim cesi As SortCodeElementsAdminOptionsPage = Me.Host().OptionsManager.GetPage(Of SortCodeElementsAdminOptionsPage)()
         Dim ces As SortOptionsBase = cesi.GetPage(codeDef.GetProjectKind())
 
         Dim ccCompare As New SortItemComparer(ces)
@@ -59,7 +59,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                 If ce.GetKind() = AddInSupport.DeclarationKind.ImportStatement Then
                     If names.Contains(ce.FullName()) Then
                         Success = False
-                        Me.Host().ShowMessage(Me.Host().GetFormattedText("MsgDuplicatedCodeElement", ce.FullName()), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Me.Host().ShowMessage(Me.Host().GetString("MsgDuplicatedCodeElement", ce.FullName()), MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit For
                     Else
                         names.Add(ce.FullName())
@@ -76,11 +76,11 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         Dim previous As Boolean
 
         Try
-            EditHelper.OpenDocumentIfNeeded(Me.Host(), Me.Host().GetText("TextCommandSortCodeElements"), previous)
+            EditHelper.OpenDocumentIfNeeded(Me.Host(), Me.Host().GetString("TextCommandSortCodeElements"), previous)
             ' Get info from codeDef
-            Dim modInfo As AssistantViewHandler = codeDef.GetProjectItem()
+            Dim modInfo As ProjectItemWrapper = codeDef.GetProjectItem()
             If modInfo IsNot Nothing Then
-                Dim members As List(Of CodeModelItem) = modInfo.GetCodeElements()
+                Dim members As List(Of CodeModelItem) = modInfo.CodeElements()
                 ' The duplicate check runs before any text is changed.
                 Success = CheckDuplicatedElements(members)
                 If Success Then
@@ -101,7 +101,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                     ' The file size is only an initial capacity for the builder. CInt throws
                     ' OverflowException above Integer.MaxValue, which the Catch turns into a
                     ' failed run.
-                    Dim capacity As Integer = CInt(AssemblyInfo.GetFileSize(Me.Host(), modInfo.GetFileName(AddInSupport.NameKind.FullPath)))
+                    Dim capacity As Integer = CInt(FileHelper.GetFileSize(Me.Host(), modInfo.GetPath(Definitions.NameKind.FullPath)))
                     Dim newCode As New System.Text.StringBuilder(capacity)
 
                     ' Delete old code
@@ -119,7 +119,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
             End If
         Catch ex As Exception
             Success = False
-            Me.Host().HandleException(ex, "")
+            Me.Host().ShowException(ex, "")
         Finally
             ' Runs in Finally, so the state recorded in previous is restored even after an
             ' exception.
@@ -128,7 +128,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
             ' document already deleted gets its text back. A False outcome can come from an
             ' exception, a failed check or a failed edit.
             If (Not Success) AndAlso CommandBarHelper.IsCommandAvailableByName(Me.Host(), "Edit.Undo") Then
-                CommandBarHelper.ExecuteCommandByName(Me.Host(), "Edit.Undo", AddInSupport.ErrorPolicy.ShowMessages)
+                CommandBarHelper.ExecuteCommandByName(Me.Host(), "Edit.Undo", Definitions.ErrorPolicy.ShowMessage)
             End If
         End Try
 
@@ -168,7 +168,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                     ' Consecutive fields, constants, events, delegates, external declarations
                     ' and enum members stay together. A blank line appears only where the kind
                     ' changes or where the item's leading text starts with a line comment.
-                    Case AddInSupport.DeclarationKind.FieldDeclaration, AddInSupport.DeclarationKind.ConstantDeclaration, AddInSupport.DeclarationKind.EventDeclaration, AddInSupport.DeclarationKind.DelegateDeclaration, AddInSupport.DeclarationKind.ExternalDeclaration, AddInSupport.DeclarationKind.EnumMemberDeclaration
+                    Case AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.Event, AddInSupport.DeclarationKind.Delegate, AddInSupport.DeclarationKind.ExternalDeclaration, AddInSupport.DeclarationKind.EnumMember
                         If (TypeOf (previous.Source()) Is CodeModelItem) AndAlso _
                             (CType(previous.Source(), CodeModelItem).GetKind() <> t) Then
                             x = True
@@ -185,7 +185,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                         If (parent IsNot Nothing) AndAlso (TypeOf (parent.Source()) Is CodeModelItem) Then
                             Dim p As AddInSupport.DeclarationKind = CType(parent.Source(), CodeModelItem).GetKind()
                             Select Case p
-                                Case AddInSupport.DeclarationKind.EnumBlock
+                                Case AddInSupport.DeclarationKind.Enum
                                     x = False
                             End Select
                         End If
@@ -207,14 +207,14 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
 
         If (builder.Length > 0) AndAlso (item IsNot Nothing) AndAlso (item.Children().Count > 0) Then
 
-            If (TypeOf (item.Source()) Is AssistantViewHandler) Then
+            If (TypeOf (item.Source()) Is ProjectItemWrapper) Then
                 x = True
             ElseIf TypeOf (item.Source()) Is CodeModelItem Then
                 Dim CodeElement As CodeModelItem = CType(item.Source(), CodeModelItem)
                 Dim cet As AddInSupport.DeclarationKind = CodeElement.GetKind()
 
                 Select Case cet
-                    Case AddInSupport.DeclarationKind.EnumBlock
+                    Case AddInSupport.DeclarationKind.Enum
                         x = False
                     Case Else
                         Select Case language
@@ -243,7 +243,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
             Dim cet As AddInSupport.DeclarationKind = CodeElement.GetKind()
 
             Select Case cet
-                Case AddInSupport.DeclarationKind.EnumBlock
+                Case AddInSupport.DeclarationKind.Enum
                     x = False
                 Case Else
                     Select Case language
@@ -353,7 +353,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
 
             ' The search goes backwards from ep, so deleting a line never shifts the lines
             ' still to be searched.
-            If Not EditHelper.FindPatternInRange(host, Nothing, ep, pattern, AddInSupport.ParseFlags.LineStart Or AddInSupport.ParseFlags.Backwards, AddInSupport.ScanStep.SkipComments, AddInSupport.ScanMode.OutsideStrings, codeDef.GetProjectKind(), epNameStart, epParentEnd, Nothing, Found) Then
+            If Not EditHelper.FindPatternInRange(host, Nothing, ep, pattern, AddInSupport.FindOption.LineStart Or AddInSupport.FindOption.Backwards, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, codeDef.GetProjectKind(), epNameStart, epParentEnd, Nothing, Found) Then
                 x = False
                 Exit Do
             End If
@@ -363,7 +363,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
             End If
 
             ' Matches that the code model holds as RegionBlock elements are kept.
-            If CodeModelItem.FindElementInList(members, epNameStart, AddInSupport.ElementKind.Default, AddInSupport.SearchScope.Members, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.RegionBlock}) IsNot Nothing Then
+            If CodeModelItem.FindElementInList(members, epNameStart, Definitions.ElementKind.Default, AddInSupport.SearchScope.Members, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Region}) IsNot Nothing Then
             Else
                 Dim strOutsideLine As String = EditHelper.GetLines(epNameStart, 1)
                 strOutsideLine = strOutsideLine.TrimStart(ChrW(9), " "c)
@@ -430,9 +430,9 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                 Dim ct As AddInSupport.DeclarationKind = ce.GetKind()
 
                 Select Case ct
-                    Case AddInSupport.DeclarationKind.EnumBlock, AddInSupport.DeclarationKind.InterfaceBlock, AddInSupport.DeclarationKind.ModuleBlock, AddInSupport.DeclarationKind.NamespaceBlock, AddInSupport.DeclarationKind.UnionBlock
+                    Case AddInSupport.DeclarationKind.Enum, AddInSupport.DeclarationKind.Interface, AddInSupport.DeclarationKind.Module, AddInSupport.DeclarationKind.Namespace, AddInSupport.DeclarationKind.UnionBlock
                         x = True
-                    Case AddInSupport.DeclarationKind.ClassBlock, AddInSupport.DeclarationKind.StructureBlock
+                    Case AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Structure
                         Dim oChildItems As List(Of CodeModelItem) = ce.GetAttributes()
                         If oChildItems Is Nothing Then
                             Return x
@@ -468,10 +468,10 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         Dim x As Boolean = False
 
         If previous IsNot Nothing Then
-            Dim p As EditPoint = previous.FindDeclarationStart(AddInSupport.ElementKind.Default)
+            Dim p As EditPoint = previous.FindDeclarationStart(Definitions.ElementKind.Default)
 
             If p IsNot Nothing Then
-                Dim p1 As EditPoint = element.FindDeclarationStart(AddInSupport.ElementKind.Default)
+                Dim p1 As EditPoint = element.FindDeclarationStart(Definitions.ElementKind.Default)
 
                 If (p1 IsNot Nothing) AndAlso (p.Line = p1.Line) Then
                     x = True
@@ -488,7 +488,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
     ''' False when there is none, when the language has no such directive, or when the document
     ''' or its end point is Nothing.
     ''' </summary>
-    Friend Shared Function RemoveIfDirectives(ByVal host As AddInHost, ByVal codeDef As DocumentWrapper, ByVal errorPolicy As AddInSupport.ErrorPolicy) As Boolean
+    Friend Shared Function RemoveIfDirectives(ByVal host As AddInHost, ByVal codeDef As DocumentWrapper, ByVal errorPolicy As Definitions.ErrorPolicy) As Boolean
         Dim Found As Boolean
         Dim Success As Boolean = False
 
@@ -515,7 +515,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
 
         While parentBegin IsNot Nothing
 
-            If Not EditHelper.FindPatternInRange(host, parentBegin, parentEnd, lang, AddInSupport.ParseFlags.LineStart Or AddInSupport.ParseFlags.WholeWord, AddInSupport.ScanStep.SkipComments, AddInSupport.ScanMode.OutsideStrings, cet, epNameStart, epNameEnd, Nothing, Found) Then
+            If Not EditHelper.FindPatternInRange(host, parentBegin, parentEnd, lang, AddInSupport.FindOption.LineStart Or AddInSupport.FindOption.MatchWholeWord, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, cet, epNameStart, epNameEnd, Nothing, Found) Then
                 Exit While
             End If
 
@@ -523,14 +523,14 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                 Exit While
             End If
 
-            Dim method As CodeModelItem = EditHelper.FindMethodAtPoint(host, epNameStart, AddInSupport.ErrorPolicy.Silent, AddInSupport.ElementKind.Default, AddInSupport.LookupMode3.Default)
+            Dim method As CodeModelItem = EditHelper.FindMethodAtPoint(host, epNameStart, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Default, Definitions.LookupMode3.Default)
             ' A directive outside a method is selected so it is visible, and the message gives
             ' its line number.
             If method Is Nothing Then
                 Success = True
-                EditHelper.SelectRange(host, codeDef, epNameStart.Line, epNameStart.LineCharOffset, epNameEnd.Line, epNameEnd.LineCharOffset, AddInSupport.FieldState.Selected)
-                If errorPolicy = AddInSupport.ErrorPolicy.ShowMessages Then
-                    host.ShowMessage(host.GetFormattedText("MsgConditionalIfNotAllowedOutsideMethod", epNameStart.Line.ToString()), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                EditHelper.SelectRange(host, codeDef, epNameStart.Line, epNameStart.LineCharOffset, epNameEnd.Line, epNameEnd.LineCharOffset, Definitions.FieldState.Selected)
+                If errorPolicy = Definitions.ErrorPolicy.ShowMessage Then
+                    host.ShowMessage(host.GetString("MsgConditionalIfNotAllowedOutsideMethod", epNameStart.Line.ToString()), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
                 Exit While
             End If
@@ -623,7 +623,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
             Return result
         End If
 
-        Dim members As AssistantViewHandler = codeDef.GetProjectItem()
+        Dim members As ProjectItemWrapper = codeDef.GetProjectItem()
         If members Is Nothing Then
             Return result
         End If
@@ -631,7 +631,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         result = New SortItem(members)
 
         AddChildItems(host, members, result, codeDef.GetTextDocument(), mode)
-        If regions = AddInSupport.RegionMode.Include AndAlso CollectRegions(host, codeDef, members.GetCodeElements(), L) Then
+        If regions = AddInSupport.RegionMode.Include AndAlso CollectRegions(host, codeDef, members.CodeElements(), L) Then
             For Each tc As CodeElementRange In L
                 InsertRegion(tc, result)
             Next
@@ -690,18 +690,18 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
     ''' Adds a SortItem for each member of node, recursing into them, and fills in each item's
     ''' leading and trailing text. Only items CanSortChildren accepts get children.
     ''' </summary>
-    Private Shared Sub AddChildItems(ByVal host As AddInHost, ByVal projectItem As AssistantViewHandler, ByVal node As SortItem, ByVal document As TextDocument, ByVal mode As AddInSupport.TreeBuildMode)
+    Private Shared Sub AddChildItems(ByVal host As AddInHost, ByVal projectItem As ProjectItemWrapper, ByVal node As SortItem, ByVal document As TextDocument, ByVal mode As AddInSupport.TreeBuildMode)
 
         If CanSortChildren(node) Then
 
             Dim colMembers As List(Of CodeModelItem) = Nothing
 
-            If TypeOf (node.Source()) Is AssistantViewHandler Then
+            If TypeOf (node.Source()) Is ProjectItemWrapper Then
                 ' Top level
-                colMembers = projectItem.GetCodeElements()
+                colMembers = projectItem.CodeElements()
             ElseIf TypeOf (node.Source()) Is CodeModelItem Then
                 Dim ce As CodeModelItem = CType(node.Source(), CodeModelItem)
-                colMembers = ce.GetChildren(AddInSupport.SearchScope.Members, AddInSupport.ChildQuery.All)
+                colMembers = ce.GetChildren(AddInSupport.SearchScope.Members, Definitions.ChildQuery.All)
             End If
 
             If colMembers IsNot Nothing Then
@@ -716,7 +716,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                         Dim position As AddInSupport.ItemPosition
                         ' Only the first item added directly under the document root is marked
                         ' First.
-                        If TypeOf (node.Source()) Is AssistantViewHandler AndAlso node.Children().Count = 0 Then
+                        If TypeOf (node.Source()) Is ProjectItemWrapper AndAlso node.Children().Count = 0 Then
                             position = AddInSupport.ItemPosition.First
                         Else
                             position = AddInSupport.ItemPosition.Normal
@@ -727,7 +727,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                         If (mode = AddInSupport.TreeBuildMode.Full) AndAlso (node.Children().Count > 0) Then
                             Dim ciPrev As SortItem = node.Children()(node.Children().Count - 1)
                             If toAdd.StartLine() <> (ciPrev.EndLine() + 1) Then
-                                Throw New ApplicationException("In file " & projectItem.GetName() & " the start line (" & CStr(toAdd.StartLine()) & ") of code item " & toAdd.Name() & " is not contiguous to end line (" & CStr(ciPrev.EndLine()) & ") of last code item " & ciPrev.Name())
+                                Throw New ApplicationException("In file " & projectItem.Name & " the start line (" & CStr(toAdd.StartLine()) & ") of code item " & toAdd.Name() & " is not contiguous to end line (" & CStr(ciPrev.EndLine()) & ") of last code item " & ciPrev.Name())
                             End If
                         End If
 
@@ -808,7 +808,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
 
             Do
 
-                If Not EditHelper.FindPatternInRange(host, adf, Nothing, Pattern, AddInSupport.ParseFlags.LineStart, AddInSupport.ScanStep.SkipComments, AddInSupport.ScanMode.OutsideStrings, codeDef.GetProjectKind(), epNameEnd, epNameStart, Nothing, Found) Then
+                If Not EditHelper.FindPatternInRange(host, adf, Nothing, Pattern, AddInSupport.FindOption.LineStart, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, codeDef.GetProjectKind(), epNameEnd, epNameStart, Nothing, Found) Then
                     Success = False
                     Exit Do
                 End If
@@ -817,7 +817,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                     Exit Do
                 End If
 
-                If CodeModelItem.FindElementInList(members, epNameEnd, AddInSupport.ElementKind.Default, AddInSupport.SearchScope.Members, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.RegionBlock}) IsNot Nothing Then
+                If CodeModelItem.FindElementInList(members, epNameEnd, Definitions.ElementKind.Default, AddInSupport.SearchScope.Members, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Region}) IsNot Nothing Then
                 Else
                     Dim strOutsideLine As String = EditHelper.GetLines(epNameEnd, 1)
                     Dim rematch As String = strOutsideLine.Trim(ChrW(9), " "c)
@@ -873,7 +873,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
 
             Do
 
-                If Not EditHelper.FindPatternInRange(host, adf, Nothing, Pattern, AddInSupport.ParseFlags.LineStart, AddInSupport.ScanStep.SkipComments, AddInSupport.ScanMode.OutsideStrings, codeDef.GetProjectKind(), epNameStart, epNameEnd, Nothing, Found) Then
+                If Not EditHelper.FindPatternInRange(host, adf, Nothing, Pattern, AddInSupport.FindOption.LineStart, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, codeDef.GetProjectKind(), epNameStart, epNameEnd, Nothing, Found) Then
                     Success = False
                     Exit Do
                 End If
@@ -882,7 +882,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                     Exit Do
                 End If
 
-                If CodeModelItem.FindElementInList(members, epNameStart, AddInSupport.ElementKind.Default, AddInSupport.SearchScope.Members, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.RegionBlock}) IsNot Nothing Then
+                If CodeModelItem.FindElementInList(members, epNameStart, Definitions.ElementKind.Default, AddInSupport.SearchScope.Members, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Region}) IsNot Nothing Then
                 Else
                     endLines.Add(epNameStart.Line)
                 End If
@@ -1012,7 +1012,7 @@ Friend Class SortSelectedLinesCommand : Inherits CommandBase
     Protected Overrides Function Execute() As Boolean
 
         Dim Success As Boolean = False
-        Dim d As DocumentWrapper = DocumentFactory.GetActiveDocument(Me.Host(), AddInSupport.ElementSource.ActiveTextDocument, ExecutionFlags.Option1, AddInSupport.ErrorPolicy.ShowMessages)
+        Dim d As DocumentWrapper = DocumentFactory.GetDocument(Me.Host(), Definitions.ElementSource.ActiveTextDocument, ExecutionFlags.Option1, Definitions.ErrorPolicy.ShowMessage)
         If d IsNot Nothing Then
             Success = SelectedLinesHelper.ProcessSelectedLines(Me.Host(), d, AddressOf SortLines)
         End If
@@ -1024,14 +1024,14 @@ Friend Class SortSelectedLinesCommand : Inherits CommandBase
         ' List.Sort is not stable, so lines the comparer treats as equal may change their
         ' relative order. undoText labels this edit.
         lines.Sort(New CaseInsensitiveComparer)
-        undoText = Me.Host().GetText("TextCommandSortSelectedLines")
+        undoText = Me.Host().GetString("TextCommandSortSelectedLines")
 
     End Sub
 
 
-    Protected Overrides ReadOnly Property CommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Me.Host().GetCaption("TextCommandSortSelectedLines")
+            Return Me.Host().GetString("TextCommandSortSelectedLines")
         End Get
     End Property
 
@@ -1045,7 +1045,7 @@ Friend Class SwitchAssignmentCommand : Inherits CommandBase
 
     Protected Overrides Function Execute() As Boolean
         Dim Success As Boolean = False
-        Dim doc As DocumentWrapper = DocumentFactory.GetActiveDocument(Me.Host(), AddInSupport.ElementSource.ActiveCodeDocument, ExecutionFlags.Option2 Or ExecutionFlags.Option4, AddInSupport.ErrorPolicy.ShowMessages)
+        Dim doc As DocumentWrapper = DocumentFactory.GetDocument(Me.Host(), Definitions.ElementSource.ActiveCodeDocument, ExecutionFlags.Option2 Or ExecutionFlags.Option4, Definitions.ErrorPolicy.ShowMessage)
         If doc IsNot Nothing Then
             Success = SelectedLinesHelper.ProcessSelectedLines(Me.Host(), doc, AddressOf SwitchLines)
         End If
@@ -1054,7 +1054,7 @@ Friend Class SwitchAssignmentCommand : Inherits CommandBase
     End Function
 
     Private Sub SwitchLines(ByVal document As DocumentWrapper, ByVal lines As List(Of String), ByRef undoText As String)
-        undoText = Me.Host().GetText("TextCommandSwitchAssignment")
+        undoText = Me.Host().GetString("TextCommandSwitchAssignment")
 
         If (document IsNot Nothing) AndAlso (lines IsNot Nothing) Then
             Dim cet As ExecutionFlags = document.GetProjectKind()
@@ -1162,9 +1162,9 @@ Friend Class SwitchAssignmentCommand : Inherits CommandBase
         Return result
     End Function
 
-    Protected Overrides ReadOnly Property CommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Me.Host().GetCaption("TextCommandSwitchAssignment")
+            Return Me.Host().GetString("TextCommandSwitchAssignment")
         End Get
     End Property
 End Class

@@ -32,7 +32,7 @@ Friend Class CheckForUpdatesOptions
 #End Region
 
     Friend Sub New(ByVal vbe As AddInHost, ByVal aType As Definitions.ResourceProvider)
-        MyBase.New(vbe, mc_key_ExecOptions, aType, "", "TextCommandCheckForUpdates", 30, Definitions.OptionsCategory.[Global])
+        MyBase.New(vbe, mc_key_ExecOptions, aType, "", "TextCommandCheckForUpdates", 30, AddInSupport.OptionsCategory.[Global])
     End Sub
 
     Protected Overrides Function CreateOptionsControl() As System.Windows.Forms.UserControl
@@ -45,11 +45,11 @@ Friend Class CheckForUpdatesOptions
     ''' <param name="aXmlNode">Node with the settings</param>
     Protected Overrides Sub LoadSettings(ByVal aXmlNode As XmlNode)
         ' The current field value is passed as the fallback for each key.
-        m_CheckForUpdatesOnStartup = MyBase.LoadSetting(aXmlNode, mc_key_CheckOnStartup, m_CheckForUpdatesOnStartup)
-        m_Server = MyBase.LoadSetting(aXmlNode, mc_key_S, m_Server)
-        m_Port = MyBase.LoadSetting(aXmlNode, mc_key_Port, m_Port)
-        m_User = MyBase.LoadSetting(aXmlNode, mc_key_User, m_User)
-        Dim strTemp As String = MyBase.LoadSetting(aXmlNode, mc_key_Password, m_Password)
+        m_CheckForUpdatesOnStartup = MyBase.ReadValue(aXmlNode, mc_key_CheckOnStartup, m_CheckForUpdatesOnStartup)
+        m_Server = MyBase.ReadValue(aXmlNode, mc_key_S, m_Server)
+        m_Port = MyBase.ReadValue(aXmlNode, mc_key_Port, m_Port)
+        m_User = MyBase.ReadValue(aXmlNode, mc_key_User, m_User)
+        Dim strTemp As String = MyBase.ReadValue(aXmlNode, mc_key_Password, m_Password)
 
         'Don't decode the empty String
         If strTemp = "" Then
@@ -64,15 +64,15 @@ Friend Class CheckForUpdatesOptions
     ''' </summary>
     ''' <param name="aXmlTextWriter">Writer of the settings</param>
     Protected Overrides Sub SaveSettings(ByVal aXmlTextWriter As XmlTextWriter)
-        MyBase.SaveSetting(aXmlTextWriter, mc_key_CheckOnStartup, m_CheckForUpdatesOnStartup)
-        MyBase.SaveSetting(aXmlTextWriter, mc_key_S, m_Server)
-        MyBase.SaveSetting(aXmlTextWriter, mc_key_Port, m_Port)
-        MyBase.SaveSetting(aXmlTextWriter, mc_key_User, m_User)
+        MyBase.WriteValue(aXmlTextWriter, mc_key_CheckOnStartup, m_CheckForUpdatesOnStartup)
+        MyBase.WriteValue(aXmlTextWriter, mc_key_S, m_Server)
+        MyBase.WriteValue(aXmlTextWriter, mc_key_Port, m_Port)
+        MyBase.WriteValue(aXmlTextWriter, mc_key_User, m_User)
 
         ' Only the encrypted form reaches the XML; ProxyPassword returns the plain text held
         ' in memory.
         Dim strTemp As String = FilterHelper.Encrypt(m_Password, SECRETKEY, SECRETVECTOR)
-        MyBase.SaveSetting(aXmlTextWriter, mc_key_Password, strTemp)
+        MyBase.WriteValue(aXmlTextWriter, mc_key_Password, strTemp)
     End Sub
 
 #Region "Properties"

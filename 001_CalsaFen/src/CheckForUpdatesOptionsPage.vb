@@ -29,35 +29,35 @@ Friend Class CheckForUpdatesOptionsPage
         InitializeComponent()
     End Sub
 
-    Private Sub IOptionsPropertyPage_Apply() Implements IOptionsPage.Apply
+    Private Sub IOptionsPropertyPage_Apply() Implements IOptionsPage.DisposePage
     End Sub
 
-    Private ReadOnly Property IOptionsPropertyPage_Category() As String Implements IOptionsPage.Category
+    Private ReadOnly Property IOptionsPropertyPage_Category() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Check_for_Updates_Options"
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPropertyPage_Comment() As String Implements IOptionsPage.Comment
+    Private ReadOnly Property IOptionsPropertyPage_Comment() As String Implements IOptionsPage.Description
         Get
             Return _connect.GetString("TextCheckForUpdatesOptionsExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPropertyPage_pageType(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.pageType
+    Private ReadOnly Property IOptionsPropertyPage_pageType(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.enumGeneral
         End Get
     End Property
 
-    Private Sub IOptionsPropertyPage_LoadSettings(parent As OptionsPageBase) Implements IOptionsPage.LoadSettings
+    Private Sub IOptionsPropertyPage_LoadSettings(parent As OptionsPageBase) Implements IOptionsPage.LoadOptions
         ' Narrowing cast: an InvalidCastException is thrown if the parent is not a
         ' CheckForUpdatesOptions. This sets _connect, which every other member here relies on.
         Dim generalForm As CheckForUpdatesOptions = parent
 
         _connect = generalForm.Host
 
-        Me.PictureBoxRSSFeed.Image = _connect.ControlManager.GetImageResources(Definitions.ImageKind.General).ImageList.Images(6)
+        Me.PictureBoxRSSFeed.Image = _connect.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList.Images(6)
 
         SetCaptions()
 
@@ -92,10 +92,10 @@ Friend Class CheckForUpdatesOptionsPage
         End If
     End Sub
 
-    Private Sub IOptionsPropertyPage_ApplyLanguage(ByVal enable As Boolean) Implements IOptionsPage.ApplyLanguage
+    Private Sub IOptionsPropertyPage_ApplyLanguage(ByVal enable As Boolean) Implements IOptionsPage.SetReadOnly
         ' This may be called before LoadSettings has set _connect.
         If _connect IsNot Nothing Then
-            _connect.ControlManager.LanguageControls(Controls, Not enable)
+            _connect.ThemeManager.SetControlsEnabled(Controls, Not enable)
         End If
     End Sub
 
@@ -122,13 +122,13 @@ Friend Class CheckForUpdatesOptionsPage
         FormLayout.SetLocalizedCaption(_connect, LabelProxyPassword, "TextPassword")
     End Sub
 
-    Private Sub IOptionsPropertyPage_LoadResources(resources As Dictionary(Of String, PageHost)) Implements IOptionsPage.LoadResources
+    Private Sub IOptionsPropertyPage_LoadResources(resources As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub IOptionsPropertyPage_Dispose(parent As Object) Implements IOptionsPage.Dispose
+    Private Sub IOptionsPropertyPage_Dispose(parent As Object) Implements IOptionsPage.Navigate
     End Sub
 
-    Private Sub IOptionsPropertyPage_SaveSettings(ByVal item As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveSettings
+    Private Sub IOptionsPropertyPage_SaveSettings(ByVal item As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
 
         Dim options As CheckForUpdatesOptions = item
 
@@ -183,7 +183,7 @@ Friend Class CheckForUpdatesOptionsPage
         Try
             Cursor.Current = Cursors.WaitCursor
 
-            _connect.ControlManager.EnableControl(ButtonCheckForUpdatesNow, False)
+            _connect.ThemeManager.SetControlEnabled(ButtonCheckForUpdatesNow, False)
 
             If RadioButtonCustomProxy.Checked Then
                 proxy = TextBoxProxyServer.Text
@@ -195,10 +195,10 @@ Friend Class CheckForUpdatesOptionsPage
                 password = TextBoxProxyPassword.Text
             End If
 
-            _connect.SoftwareUpdater.CheckSoftwareUpdates(Definitions.VersionFeed.CalsaFenVersion, Me.FindForm(), Definitions.ReportMode.CheckedManually, proxy, port, user, password)
+            _connect.SoftwareUpdater.CheckSoftwareUpdates(Definitions.VersionFeed.CalsaFenVersion, Me.FindForm(), AddInSupport.ReportMode.CheckedManually, proxy, port, user, password)
         Finally
             Cursor.Current = Cursors.Default
-            _connect.ControlManager.EnableControl(ButtonCheckForUpdatesNow, True)
+            _connect.ThemeManager.SetControlEnabled(ButtonCheckForUpdatesNow, True)
         End Try
 
     End Sub
@@ -219,17 +219,17 @@ Friend Class CheckForUpdatesOptionsPage
     End Sub
 
     Private Sub CustomProxyRadioButtonChanged(enabled As Boolean)
-        _connect.ControlManager.EnableControl(LabelProxyServer, enabled)
+        _connect.ThemeManager.SetControlEnabled(LabelProxyServer, enabled)
         ' Switching proxy mode always discards the server and port the user typed.
         TextBoxProxyServer.Text = ""
-        _connect.ControlManager.EnableControl(TextBoxProxyServer, enabled)
-        _connect.ControlManager.EnableControl(LabelProxyPort, enabled)
+        _connect.ThemeManager.SetControlEnabled(TextBoxProxyServer, enabled)
+        _connect.ThemeManager.SetControlEnabled(LabelProxyPort, enabled)
         TextBoxProxyPort.Text = ""
-        _connect.ControlManager.EnableControl(TextBoxProxyPort, enabled)
+        _connect.ThemeManager.SetControlEnabled(TextBoxProxyPort, enabled)
         ' If the box was checked, unchecking it also clears and disables the credential fields
         ' through its handler.
         CheckBoxProxyAuthentication.Checked = False
-        _connect.ControlManager.EnableControl(CheckBoxProxyAuthentication, enabled)
+        _connect.ThemeManager.SetControlEnabled(CheckBoxProxyAuthentication, enabled)
     End Sub
 
     Private Sub CheckBoxProxyAuthentication_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBoxProxyAuthentication.CheckedChanged
@@ -237,10 +237,10 @@ Friend Class CheckForUpdatesOptionsPage
     End Sub
 
     Private Sub AuthenticationUserControlChanged(enabled As Boolean)
-        _connect.ControlManager.EnableControl(LabelProxyUser, enabled)
-        _connect.ControlManager.EnableControl(LabelProxyPassword, enabled)
-        _connect.ControlManager.EnableControl(TextBoxProxyUser, enabled)
-        _connect.ControlManager.EnableControl(TextBoxProxyPassword, enabled)
+        _connect.ThemeManager.SetControlEnabled(LabelProxyUser, enabled)
+        _connect.ThemeManager.SetControlEnabled(LabelProxyPassword, enabled)
+        _connect.ThemeManager.SetControlEnabled(TextBoxProxyUser, enabled)
+        _connect.ThemeManager.SetControlEnabled(TextBoxProxyPassword, enabled)
         ' Credentials are cleared whether the fields are being enabled or disabled.
         TextBoxProxyUser.Text = ""
         TextBoxProxyPassword.Text = ""

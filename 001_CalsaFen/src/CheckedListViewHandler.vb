@@ -30,9 +30,9 @@ Friend Class CheckedListViewHandler
         _commandBar = New CommandBarManager(_host, _menuName, Nothing)
         ' These IDs must match the Select Case in CommandBar_ButtonClick and the lookup in
         ' ListView_MouseUp.
-        _commandBar.GetButtons().a(_host.n("TextCheckOnlyThisItem"), "ID_CHECK_ONLY_THIS_ITEM", Definitions.CommandGroup.b, -1)
-        _commandBar.GetButtons().a(_host.n("TextCheckAll"), "ID_CHECK_ALL", Definitions.CommandGroup.b, -1)
-        _commandBar.GetButtons().a(_host.n("TextUncheckAll"), "ID_UNCHECK_ALL", Definitions.CommandGroup.a, -1)
+        _commandBar.Buttons.CreateEntry(_host.GetString("TextCheckOnlyThisItem"), "ID_CHECK_ONLY_THIS_ITEM", Definitions.CommandGroup.BeginGroup, -1)
+        _commandBar.Buttons.CreateEntry(_host.GetString("TextCheckAll"), "ID_CHECK_ALL", Definitions.CommandGroup.BeginGroup, -1)
+        _commandBar.Buttons.CreateEntry(_host.GetString("TextUncheckAll"), "ID_UNCHECK_ALL", Definitions.CommandGroup.None, -1)
     End Sub
 
     Private Sub ReleaseContextMenu()
@@ -46,7 +46,7 @@ Friend Class CheckedListViewHandler
         ReleaseContextMenu()
     End Sub
 
-    Private Sub CommandBar_ButtonClick(ByVal commandId As String) Handles _commandBar.ButtonClick
+    Private Sub CommandBar_ButtonClick(ByVal commandId As String) Handles _commandBar.ButtonInvoked
         Select Case commandId
             Case "ID_CHECK_ALL"
                 CheckAll()
@@ -120,9 +120,9 @@ Friend Class CheckedListViewHandler
                     ' "Check only this item" needs a selection, so it is disabled when nothing is
                     ' selected.
                     If ListViewHelper.GetFirstSelectedItem(_listView) Is Nothing Then
-                        _commandBar.GetButtons()("ID_CHECK_ONLY_THIS_ITEM").SetEnabled(False)
+                        _commandBar.Buttons("ID_CHECK_ONLY_THIS_ITEM").Enabled = False
                     Else
-                        _commandBar.GetButtons()("ID_CHECK_ONLY_THIS_ITEM").SetEnabled(True)
+                        _commandBar.Buttons("ID_CHECK_ONLY_THIS_ITEM").Enabled = True
                     End If
 
                     ' Mouse coordinates are relative to the list view, so they are converted to
@@ -132,7 +132,7 @@ Friend Class CheckedListViewHandler
             End If
         Catch ex As Exception
             ' Errors go to the host here instead of escaping the event handler.
-            _host.a(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 

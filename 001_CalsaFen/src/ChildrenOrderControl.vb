@@ -35,29 +35,29 @@ Friend Class ChildrenOrderControl
 
 #Region "IOptionsPage interface"
 
-    Private Sub ApplyToLanguageRelativeEditors() Implements IOptionsPage.ApplyToLanguageRelativeEditors
-        ChildrenEditor.Detach()
+    Private Sub ApplyToLanguageRelativeEditors() Implements IOptionsPage.DisposePage
+        ChildrenEditor.ClearCollection()
         ' Nothing when Initialize never ran.
         If mLanguageRelativeEditor IsNot Nothing Then
             mLanguageRelativeEditor.Detach()
         End If
     End Sub
 
-    Private Sub Initialize(ByVal options As OptionsPageBase) Implements IOptionsPage.Initialize
+    Private Sub Initialize(ByVal options As OptionsPageBase) Implements IOptionsPage.LoadOptions
         Dim optionsForm As SortOptionsBase = DirectCast(options, SortOptionsBase)
-        mApplication = optionsForm.Application
+        mApplication = optionsForm.Host
         mCodeElementKind = optionsForm.Kind
 
         ' Editors
-        ChildrenEditor.Initialize(mApplication, optionsForm.Kind, Me, "FormChildCodeElement" & optionsForm.Kind.ToString, mApplication.GetString("TextChildCodeElement"), mApplication.GetString("TextChildCodeElementExplanation"), _
-             GetType(TextChildCodeElement), "ChildrenCodeElements", "ChildrenCodeElementsCommandBar" & optionsForm.Kind.ToString, AddInSupport.EditorStyle.ListWithToolbar, Nothing, _
-             AddInSupport.ConditionTypes.Wrench, mApplication.Language.GetImages(AddInSupport.ImageKind.Toolbar).GetImageList(), GetType(CodeElementContextMenu), Nothing, Nothing, New CollectionEditorControl.NodeItemFactory(AddressOf TextChildCodeElement.CreateChild))
+        ChildrenEditor.DisplayCollection(mApplication, optionsForm.Kind, Me, "FormChildCodeElement" & optionsForm.Kind.ToString, mApplication.GetString("TextChildCodeElement"), mApplication.GetString("TextChildCodeElementExplanation"), _
+             GetType(TextChildCodeElement), "ChildrenCodeElements", "ChildrenCodeElementsCommandBar" & optionsForm.Kind.ToString, Definitions.EditorStyle.List, Nothing, _
+             Definitions.ConditionTypes.Wrench, mApplication.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList, GetType(CodeElementContextMenu), Nothing, Nothing, New CollectionEditorControl.NodeItemFactory(AddressOf TextChildCodeElement.CreateChild))
 
         ' Throws InvalidCastException if the toolbar control is not a ListView.
-        Dim itemsListView As ListView = DirectCast(ChildrenEditor.Toolbar.Control, ListView)
+        Dim itemsListView As ListView = DirectCast(ChildrenEditor.CollectionEditor.TreeView, ListView)
         ' Language Relative Editor
         mLanguageRelativeEditor = New ItemMover(mApplication)
-        mLanguageRelativeEditor.Initialize(itemsListView, Me.ToolTip, MoveUpButton, MoveDownButton, optionsForm.Application.Language.GetImages(AddInSupport.ImageKind.Arrows).GetImageList(), AddInSupport.MoveMode.UpDown)
+        mLanguageRelativeEditor.Initialize(itemsListView, Me.ToolTip, MoveUpButton, MoveDownButton, optionsForm.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.MoveableItemsListView).ImageList, AddInSupport.MoveMode.UpDown)
 
         Translate()
 
@@ -87,7 +87,7 @@ Friend Class ChildrenOrderControl
         ParentKindComboBox.SelectedIndex = 0
         ' Walking through every kind runs the change handler for each, which saves the previous
         ' list and shows the next; the page ends on the last kind.
-        If mApplication.UILanguage = AddInSupport.CommandDefinition.French Then
+        If mApplication.UILanguage = Definitions.CommandDefinition.French Then
             For i As Integer = 0 To ParentKindComboBox.Items.Count - 1
                 ParentKindComboBox.SelectedIndex = i
             Next
@@ -100,17 +100,17 @@ Friend Class ChildrenOrderControl
             Return
         End If
 
-        mApplication.Language.SetControlsContainerReadOnly(Me.Controls, Not readOnlyValue)
+        mApplication.ThemeManager.SetControlsEnabled(Me.Controls, Not readOnlyValue)
 
-        mApplication.Language.SetControlReadOnly(ParentKindLabel, True)
-        mApplication.Language.SetControlReadOnly(ParentKindComboBox, True)
+        mApplication.ThemeManager.SetControlEnabled(ParentKindLabel, True)
+        mApplication.ThemeManager.SetControlEnabled(ParentKindComboBox, True)
         If Not readOnlyValue Then
             ' The move buttons are refreshed only when the page turns editable.
             mLanguageRelativeEditor.RefreshButtons()
         End If
     End Sub
 
-    Private ReadOnly Property HelpFile() As String Implements IOptionsPage.HelpFile
+    Private ReadOnly Property HelpFile() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Code_Elements_Order_Options"
         End Get
@@ -122,13 +122,13 @@ Friend Class ChildrenOrderControl
         End Get
     End Property
 
-    Private ReadOnly Property Icon(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.Icon
+    Private ReadOnly Property Icon(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
-            Return AddInSupport.ConditionTypes.Wrench
+            Return Definitions.ConditionTypes.Wrench
         End Get
     End Property
 
-    Private Sub [Return](ByVal options As OptionsPageBase, ByRef pCancel As Boolean, ByRef pErrorMessage As String) Implements IOptionsPage.Return
+    Private Sub [Return](ByVal options As OptionsPageBase, ByRef pCancel As Boolean, ByRef pErrorMessage As String) Implements IOptionsPage.SaveOptions
         ' The shown list is only written back when the kind changes, so it must be saved here or
         ' the edits to the current kind are lost.
         SetCurrentCodeElementOrderProperties(ParentKindComboBox.SelectedIndex)
@@ -141,11 +141,11 @@ Friend Class ChildrenOrderControl
         Next
     End Sub
 
-    Private Sub SetErrors(ByVal errors As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetErrors
+    Private Sub SetErrors(ByVal errors As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
 
     End Sub
 
-    Private Sub ShowToolTip(ByVal tooltip As Object) Implements IOptionsPage.ShowToolTip
+    Private Sub ShowToolTip(ByVal tooltip As Object) Implements IOptionsPage.Navigate
 
     End Sub
 
@@ -159,7 +159,7 @@ Friend Class ChildrenOrderControl
         Dim cib As NameValuePair = CType(ParentKindComboBox.Items(index), NameValuePair)
         Dim parentCodeElementKind As AddInSupport.DeclarationKind
         parentCodeElementKind = CType(cib.Value, AddInSupport.DeclarationKind)
-        ChildrenEditor.SaveList(mEncounteredCodeElements(parentCodeElementKind), AddInSupport.ItemRemoval.None)
+        ChildrenEditor.FilterCollectionItems(mEncounteredCodeElements(parentCodeElementKind), Definitions.ItemRemoval.None)
     End Sub
 #End Region
 
@@ -177,9 +177,9 @@ Friend Class ChildrenOrderControl
             cib = DirectCast(ParentKindComboBox.Items(e.Index), NameValuePair)
             itemText = cib.Name
             codeElementKind = CType(cib.Value, AddInSupport.DeclarationKind)
-            image = CInt(LanguageSyntax.ResolveModifier(mApplication, ExecutionFlags.Option4, codeElementKind, AddInSupport.ContainerKind.PublicAccess, AddInSupport.MemberRole.Method))
+            image = CInt(LanguageSyntax.ResolveModifier(mApplication, ExecutionFlags.Option4, codeElementKind, AddInSupport.AccessLevel.PublicAccess, AddInSupport.MemberRole.Method))
         End If
-        mApplication.Language.DrawComboItem(e, itemText, image)
+        mApplication.ThemeManager.DrawListItem(e, itemText, image)
     End Sub
 
     Private Sub ParentKindComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ParentKindComboBox.SelectedIndexChanged
@@ -191,7 +191,7 @@ Friend Class ChildrenOrderControl
         Dim cib As NameValuePair = DirectCast(ParentKindComboBox.Items(ParentKindComboBox.SelectedIndex), NameValuePair)
         Dim parentCodeElementKind As AddInSupport.DeclarationKind = CType(cib.Value, AddInSupport.DeclarationKind)
         ' Display ordered children code elements according to certain code element kind
-        ChildrenEditor.SetList(mEncounteredCodeElements(parentCodeElementKind))
+        ChildrenEditor.FillCollectionTreeview(mEncounteredCodeElements(parentCodeElementKind))
         ' Remember this index so the next change saves back into this kind.
         mOldSelectedParentCodeElementIndex = ParentKindComboBox.SelectedIndex
     End Sub
@@ -200,7 +200,7 @@ Friend Class ChildrenOrderControl
 
 #Region "Collection editor with toolbar for children code elements"
 
-    Private Sub ChildrenEditor_BeforeAdd(ByVal sender As System.Object, ByVal e As AddInSupport.PropertySpecEventArgs, ByRef obj As Object) Handles ChildrenEditor.BeforeAdd
+    Private Sub ChildrenEditor_BeforeAdd(ByVal sender As System.Object, ByVal e As Definitions.PropertySpecEventArgs, ByRef obj As Object) Handles ChildrenEditor.ItemAction
         Dim cib As NameValuePair = DirectCast(ParentKindComboBox.Items(ParentKindComboBox.SelectedIndex), NameValuePair)
         Dim parentCodeElementKind As AddInSupport.DeclarationKind = CType(cib.Value, AddInSupport.DeclarationKind)
         ' New children are given the currently selected parent kind through obj.

@@ -28,18 +28,18 @@ Friend MustInherit Class ClassNavigationCommand
         ' tp starts as Nothing, so a mode other than Beginning or Ending returns False without
         ' moving.
         tp = Nothing
-        If EditHelper.TryLocateMethod(App, ExecutionFlags.Option2 Or ExecutionFlags.Option4, AddInSupport.ErrorPolicy.ShowErrors, txt, item) Then
+        If EditHelper.TryLocateMethod(Host, ExecutionFlags.Option2 Or ExecutionFlags.Option4, Definitions.ErrorPolicy.ShowMessage, txt, item) Then
             If Not txt Is Nothing Then
                 Select Case mode
                     Case AddInSupport.NavigationPoint.Beginning
                         ' Both modes read the element's body part; only the start or end boundary
                         ' differs.
-                        tp = item.GetEditPoint(AddInSupport.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
+                        tp = item.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
                     Case AddInSupport.NavigationPoint.Ending
-                        tp = item.GetEditPoint(AddInSupport.BoundaryKind.EndPoint, AddInSupport.ElementPart.Body)
+                        tp = item.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Body)
                 End Select
                 If Not tp Is Nothing Then
-                    EditHelper.SelectLines(App, txt, tp.Line, tp.LineCharOffset)
+                    EditHelper.SelectLines(Host, txt, tp.Line, tp.LineCharOffset)
                     GoToBeginningOrEndOfClass = True
                 End If
             End If

@@ -16,7 +16,7 @@ Partial Friend Class CodeElementHeadersReviewPage
         End If
     End Sub
 
-    Private ReadOnly Property Id() As String Implements IOptionsPage.Id
+    Private ReadOnly Property Id() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Code_Element_Headers_Review_Options"
         End Get
@@ -31,20 +31,20 @@ Partial Friend Class CodeElementHeadersReviewPage
         End Get
     End Property
 
-    Private ReadOnly Property Image(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.Image
+    Private ReadOnly Property Image(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.CodeElementHeaders
         End Get
     End Property
 
-    Private Sub InitPropertyPage(ByVal o As OptionsPageBase) Implements IOptionsPage.InitPropertyPage
+    Private Sub InitPropertyPage(ByVal o As OptionsPageBase) Implements IOptionsPage.LoadOptions
         Dim op As CodeElementHeadersReviewAdminOptions = CType(o, CodeElementHeadersReviewAdminOptions)
 
-        m_lang = op.Lang
+        m_lang = op.Host
         m_helper = New CheckedListViewHandler(m_lang, CodeElementsList, "CheckedListViewCodeElementHeadersAdminOptions", Nothing, Nothing)
 
         ' List the code element kinds
-        ListViewHelper.ListLanguageElements(m_lang, CodeElementsList)
+        ListViewHelper.AddHeaderKinds(m_lang, CodeElementsList)
         For Each item As ListViewHelper.ElementListItem In CodeElementsList.Items
             ' An item is checked when any of its bits is set in the stored mask; for example,
             ' Values 0101 and an element of 0100 give 0100, so that item is checked.
@@ -54,7 +54,7 @@ Partial Friend Class CodeElementHeadersReviewPage
         ' Translations
         HeaderGroupBox.Text = m_lang.GetString("TextCodeElementHeaders")
         FormLayout.SetLocalizedCaption(m_lang, ExplanationLabel, "TextCodeElementHeadersExplanation")
-        ActionButton.ImageList = m_lang.MsoImageList.Get(Definitions.ImageKind.Small).ImageList
+        ActionButton.ImageList = m_lang.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
         ActionButton.ImageIndex = 18
         FormLayout.SetLocalizedCaption(m_lang, ActionButton, "TextCodeElementHeaders2")
         FormLayout.AlignVerticallyTo(ActionButton, ExplanationLabel)
@@ -62,25 +62,25 @@ Partial Friend Class CodeElementHeadersReviewPage
         ' label at 14 and width 416 this gives 440.
         ActionButton.Left = ExplanationLabel.Right + 10
 
-        ReviewGroupBox.Text = m_lang.GetString2("TextCodeElementHeadersToReview")
+        ReviewGroupBox.Text = m_lang.GetString("TextCodeElementHeadersToReview")
 
     End Sub
 
-    Private Sub ApplyEnabled(ByVal enabled As Boolean) Implements IOptionsPage.ApplyEnabled
+    Private Sub ApplyEnabled(ByVal enabled As Boolean) Implements IOptionsPage.SetReadOnly
         If m_helper IsNot Nothing Then
             m_helper.SetCheckModeEnabled(enabled)
         End If
         If m_lang IsNot Nothing Then
-            m_lang.MsoImageList.EnableControls(Controls, Not enabled)
+            m_lang.ThemeManager.SetControlsEnabled(Controls, Not enabled)
         End If
     End Sub
 
-    Private Sub GetPropertyPage(ByVal o As OptionsPageBase, ByRef dirty As Boolean, ByRef errorMessage As String) Implements IOptionsPage.GetPropertyPage
+    Private Sub GetPropertyPage(ByVal o As OptionsPageBase, ByRef dirty As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
         Dim op As CodeElementHeadersReviewAdminOptions = CType(o, CodeElementHeadersReviewAdminOptions)
 
         ' The mask is rebuilt from scratch, so unchecking an item clears its bit, and with nothing
         ' checked None is stored. dirty and errorMessage are left untouched.
-        Dim values As Definitions.HeaderKinds = Definitions.HeaderKinds.None
+        Dim values As AddInSupport.HeaderKinds = AddInSupport.HeaderKinds.None
         For Each item As ListViewHelper.ElementListItem In CodeElementsList.Items
             If item.Checked Then
                 values = values Or item.LanguageElement
@@ -89,10 +89,10 @@ Partial Friend Class CodeElementHeadersReviewPage
         op.Values = values
     End Sub
 
-    Private Sub TranslateProperties(ByVal properties As Dictionary(Of String, PageHost)) Implements IOptionsPage.TranslateProperties
+    Private Sub TranslateProperties(ByVal properties As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub HelpRequested(ByVal objet As Object) Implements IOptionsPage.HelpRequested
+    Private Sub HelpRequested(ByVal objet As Object) Implements IOptionsPage.Navigate
     End Sub
 #End Region
 
@@ -103,7 +103,7 @@ Partial Friend Class CodeElementHeadersReviewPage
             Dim form As HostForm = CType(Me.FindForm(), HostForm)
             form.SelectPage(Of ConfigReader)()
         Catch ex As Exception
-            m_lang.ErrorHandler(ex, "")
+            m_lang.ShowException(ex, "")
         End Try
     End Sub
 

@@ -8,7 +8,7 @@ Partial Friend Class CodeElementsOrderPage
     Private Sub DisposePage() Implements IOptionsPage.DisposePage
     End Sub
 
-    Private ReadOnly Property Id() As String Implements IOptionsPage.Id
+    Private ReadOnly Property Id() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Code_Elements_Order_Review_Options"
         End Get
@@ -18,34 +18,34 @@ Partial Friend Class CodeElementsOrderPage
         Get
             ' m_lang is set only in InitPropertyPage, so reading this before then throws
             ' NullReferenceException.
-            Return m_lang.GetString2("TextCodeElementsOrderReviewExplanation")
+            Return m_lang.GetString("TextCodeElementsOrderReviewExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property Image(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.Image
+    Private ReadOnly Property Image(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.CodeElementsOrder
         End Get
     End Property
 
-    Private Sub InitPropertyPage(ByVal o As OptionsPageBase) Implements IOptionsPage.InitPropertyPage
+    Private Sub InitPropertyPage(ByVal o As OptionsPageBase) Implements IOptionsPage.LoadOptions
         Dim op As CodeElementsOrderReviewAdminOptions = CType(o, CodeElementsOrderReviewAdminOptions)
 
-        m_lang = op.Lang
+        m_lang = op.Host
 
         ' Translations
         FormLayout.SetLocalizedCaption(m_lang, OrderLabel, "TextCodeElementsOrderExplanation")
-        OrderButton.ImageList = m_lang.MsoImageList.Get(Definitions.ImageKind.Small).ImageList
+        OrderButton.ImageList = m_lang.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
         OrderButton.ImageIndex = 24
         FormLayout.SetLocalizedCaption(m_lang, OrderButton, "TextCodeElementsOrder")
         ' Moves the button to the label's left edge, 3 instead of the designer's 6.
         OrderButton.Left = OrderLabel.Left
     End Sub
 
-    Private Sub ApplyEnabled(ByVal enabled As Boolean) Implements IOptionsPage.ApplyEnabled
+    Private Sub ApplyEnabled(ByVal enabled As Boolean) Implements IOptionsPage.SetReadOnly
         ' The guard lets this run before InitPropertyPage has set m_lang.
         If m_lang IsNot Nothing Then
-            m_lang.MsoImageList.EnableControls(Controls, Not enabled)
+            m_lang.ThemeManager.SetControlsEnabled(Controls, Not enabled)
         End If
     End Sub
 
@@ -53,13 +53,13 @@ Partial Friend Class CodeElementsOrderPage
     ''' There is nothing to read back, because the page holds only a label and a button that opens
     ''' the sort options page.
     ''' </summary>
-    Private Sub GetPropertyPage(ByVal o As OptionsPageBase, ByRef dirty As Boolean, ByRef errorMessage As String) Implements IOptionsPage.GetPropertyPage
+    Private Sub GetPropertyPage(ByVal o As OptionsPageBase, ByRef dirty As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
     End Sub
 
-    Private Sub TranslateProperties(ByVal properties As Dictionary(Of String, PageHost)) Implements IOptionsPage.TranslateProperties
+    Private Sub TranslateProperties(ByVal properties As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub HelpRequested(ByVal objet As Object) Implements IOptionsPage.HelpRequested
+    Private Sub HelpRequested(ByVal objet As Object) Implements IOptionsPage.Navigate
     End Sub
 #End Region
 
@@ -70,7 +70,7 @@ Partial Friend Class CodeElementsOrderPage
             ' ErrorHandler.
             form.SelectPage(Of SortCodeElementsAdminOptionsPage)()
         Catch ex As Exception
-            m_lang.ErrorHandler(ex, "")
+            m_lang.ShowException(ex, "")
         End Try
     End Sub
 

@@ -6,19 +6,19 @@ Friend Class CodeElementsOrderRule
     Sub New()
     End Sub
 
-    Protected Overrides Sub ConfigurePage(ByVal ruleInfo As RuleBuilder)
+    Protected Overrides Sub ConfigureRule(ByVal ruleInfo As RuleBuilder)
         ' rule info
-        ruleInfo.Name = CEOR
-        ruleInfo.Description = "TextCodeElementsOrderReview"
-        ruleInfo.TargetScope = ScopeFlags.Scope4
-        ruleInfo.Category = 48
+        ruleInfo.SetName(CEOR)
+        ruleInfo.SetTitleKey("TextCodeElementsOrderReview")
+        ruleInfo.SetScope(ScopeFlags.Scope4)
+        ruleInfo.SetImageIndex(48)
     End Sub
 
-    Protected Overrides Function CreateController() As SymbolNodeBase
+    Protected Overrides Function CreateContext() As SymbolNodeBase
         Return New CodeElementsOrderReviewAdminOptions(Me)
     End Function
 
-    Protected Overrides Sub CheckElementOrder(ByVal page As OptionsPageBase, ByVal item As AssistantViewHandler, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckItemPath(ByVal page As OptionsPageBase, ByVal item As ProjectItemWrapper, ByRef cancel As Boolean)
         If item IsNot Nothing Then
             Dim currentTree As SortItem
             Dim comparer As SortItemComparer
@@ -28,7 +28,7 @@ Friend Class CodeElementsOrderRule
             If document IsNot Nothing AndAlso Not SortCodeElementsCommand.RemoveIfDirectives(Me.Host, document, Definitions.ErrorPolicy.Silent) Then
                 Dim expectedTree As SortItem
                 Dim sortOptions As SortOptionsBase
-                Dim adminPage As SortCodeElementsAdminOptionsPage = Me.Host.AdminOptions.GetOptions(Of SortCodeElementsAdminOptionsPage)()
+                Dim adminPage As SortCodeElementsAdminOptionsPage = Me.Host.OptionsManager.GetPage(Of SortCodeElementsAdminOptionsPage)()
                 ' The expected order follows the sort options for this document's project kind.
                 sortOptions = adminPage.GetPage(document.GetProjectKind())
 
@@ -46,7 +46,7 @@ Friend Class CodeElementsOrderRule
         End If
     End Sub
 
-    Private Function ReportUnexpectedElement(ByVal item As AssistantViewHandler, ByVal found As SortItem, ByVal expected As SortItem) As Boolean
+    Private Function ReportUnexpectedElement(ByVal item As ProjectItemWrapper, ByVal found As SortItem, ByVal expected As SortItem) As Boolean
         Dim result As Boolean = True
         Dim element As CodeModelItem
         Dim region As CodeElementRange
@@ -54,7 +54,7 @@ Friend Class CodeElementsOrderRule
 
         If TypeOf found.Source Is CodeModelItem Then
             element = CType(found.Source, CodeModelItem)
-            message = Me.Host.GetString2("MsgUnexpectedCodeElement")
+            message = Me.Host.GetString("MsgUnexpectedCodeElement")
             ' With no expected item, the message names only the unexpected element.
             If expected Is Nothing Then
             ElseIf TypeOf expected.Source Is CodeModelItem Then
@@ -62,7 +62,7 @@ Friend Class CodeElementsOrderRule
             ElseIf TypeOf expected.Source Is CodeElementRange Then
                 message = message & " " & Me.Host.GetString("MsgCodeRegionExpected", expected.SortName)
             End If
-            result = Me.Context.Results.AddResult(Me.Rule, item, element, message, Nothing)
+            result = Me.Operation.GetState.AddCodeElementResult(Me.Name, item, element, message, Nothing)
         ElseIf TypeOf found.Source Is CodeElementRange Then
             region = CType(found.Source, CodeElementRange)
             message = Me.Host.GetString("MsgUnexpectedCodeRegion", region.Name)
@@ -74,12 +74,12 @@ Friend Class CodeElementsOrderRule
             End If
             ' Highlights the region's start line from column 1 to 1 plus the length of
             ' region.Text; for example, 20 characters end at column 21.
-            result = Me.Context.Results.AddResult(Me.Rule, item, Nothing, message, Definitions.CommandVisibility.Visible, region.Text, region.StartLine, 1, region.StartLine, 1 + region.Text.Length, Nothing, Nothing)
+            result = Me.Operation.GetState.AddTextResult(Me.Name, item, Nothing, message, Definitions.CommandVisibility.Visible, region.Text, region.StartLine, 1, region.StartLine, 1 + region.Text.Length, Nothing, Nothing)
         End If
         Return result
     End Function
 
-    Private Function CompareChildren(ByVal item As AssistantViewHandler, ByVal current As SortItem, ByVal expected As SortItem, ByRef cancel As Boolean) As Boolean
+    Private Function CompareChildren(ByVal item As ProjectItemWrapper, ByVal current As SortItem, ByVal expected As SortItem, ByRef cancel As Boolean) As Boolean
         Dim result As Boolean = True
         Dim currentChild As SortItem, expectedChild As SortItem = Nothing
 

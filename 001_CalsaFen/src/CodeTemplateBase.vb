@@ -54,7 +54,7 @@ Friend MustInherit Class CodeTemplateBase
         ElseIf doc IsNot Nothing Then
             ' The check is silent, so the only message shown is the one built here, filled with
             ' description, name and language display name in that order.
-            result = EditHelper.IsLanguageAllowed(Host, language, template.Language(), doc.GetName(), AddInSupport.ErrorPolicy.Silent)
+            result = EditHelper.IsLanguageAllowed(Host, language, template.Language(), doc.GetName(), Definitions.ErrorPolicy.Silent)
             If Not result Then
                 Dim languageName As String = LanguageNameMap.GetDisplayName(Host, doc.GetProjectKind(), AddInSupport.DisplayScope.FullName)
                 Dim addIn As AddInHost = Host
@@ -65,7 +65,7 @@ Friend MustInherit Class CodeTemplateBase
                 args(0) = template.Description()
                 args(1) = template.Name()
                 args(2) = languageName
-                message = addIn.GetMessage(messageKey, args)
+                message = addIn.GetString(messageKey, args)
                 Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         End If
@@ -83,7 +83,7 @@ Friend MustInherit Class CodeTemplateBase
     Private Sub SkipReturnStatement(ByVal role As AddInSupport.MemberRole, ByVal doc As DocumentWrapper, ByRef point As EditPoint)
         If doc IsNot Nothing Then
             Select Case role
-                Case AddInSupport.MemberRole.FunctionMember, AddInSupport.MemberRole.PropertyGetter, AddInSupport.MemberRole.OperatorMember
+                Case AddInSupport.MemberRole.Function, AddInSupport.MemberRole.PropertyGet, AddInSupport.MemberRole.Operator
                     Dim isEndLine As Boolean
                     Dim closeBrace, functionEnd, operatorEnd, propertyGetEnd, lineText As String
                     Dim returnKeyword As String = LanguageSyntax.GetReturnKeyword(doc.GetProjectKind()).ToLower()
@@ -122,7 +122,7 @@ Friend MustInherit Class CodeTemplateBase
                             If Not trimmedText.StartsWith(returnKeyword) Then
                                 Exit Do
                             End If
-                            EditHelper.MoveCursor(Host, point, AddInSupport.TextPart.LineStart)
+                            EditHelper.MoveCursor(Host, point, AddInSupport.TextPart.StartOfLine)
                             lineText = EditHelper.GetLineText(Host, doc, point.Line - 1)
                             ' When the line above the return is blank, the end moves to the end of
                             ' that blank line.
@@ -169,8 +169,8 @@ Friend MustInherit Class CodeTemplateBase
         startPoint = Nothing
         endPoint = Nothing
         If element IsNot Nothing Then
-            startPoint = element.GetEditPoint(AddInSupport.BoundaryKind.Start, AddInSupport.ElementPart.Body)
-            endPoint = element.GetEditPoint(AddInSupport.BoundaryKind.End, AddInSupport.ElementPart.Body)
+            startPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
+            endPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Body)
             If startPoint IsNot Nothing And endPoint IsNot Nothing Then
                 Dim role As AddInSupport.MemberRole = element.GetMemberKind()
                 ' Only constructors in Option2 projects skip the base constructor call, which
@@ -185,7 +185,7 @@ Friend MustInherit Class CodeTemplateBase
                 ' The end moves to its line start and then above the closing line and any return
                 ' statement, so for functions, property getters and operators the return stays
                 ' after the wrapped code.
-                EditHelper.MoveCursor(Host, endPoint, AddInSupport.TextPart.LineStart)
+                EditHelper.MoveCursor(Host, endPoint, AddInSupport.TextPart.StartOfLine)
                 SkipReturnStatement(role, doc, endPoint)
             End If
         End If
@@ -200,22 +200,22 @@ Friend MustInherit Class CodeTemplateBase
         If doc IsNot Nothing Then
             ' The method-body marker selects the mode. With it, the template wraps the existing
             ' body and replaces it. Without it, the text goes in at the insert point unchanged.
-            If text.IndexOf(Host.ExpressionItems()(AddInSupport.ExpressionItemId.MethodBody).Marker()) >= 0 Then
+            If text.IndexOf(Host.Placeholders()(Definitions.ExpressionItemId.MethodBody).Name) >= 0 Then
                 ' Wrapping needs a method element. ApplyToCode sets element only when its
                 ' HasUnsavedDocuments check returns True, so otherwise a template with the marker
                 ' ends at this message.
                 If element Is Nothing OrElse element.GetKind() <> AddInSupport.DeclarationKind.Method Then
-                    Host.ShowMessage(Host.GetText("MsgLineDoesNotBelongToMethod"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    Host.ShowMessage(Host.GetString("MsgLineDoesNotBelongToMethod"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Else
                     GetMethodBodyBounds(doc, element, startPoint, endPoint)
                     If startPoint IsNot Nothing And endPoint IsNot Nothing Then
                         ' The old body is read before the selection below replaces it, so the
                         ' template receives that code in place of its marker.
                         Dim bodyText As String = EditHelper.GetTextRange(Host, startPoint, endPoint)
-                        text = Host.ReplaceExpression(text, AddInSupport.ExpressionItemId.MethodBody, bodyText, AddInSupport.EscapeMode.None)
+                        text = Host.ReplacePlaceholder(text, Definitions.ExpressionItemId.MethodBody, bodyText, Definitions.ExpansionMode.None)
                         ' Selecting the body range first makes the insertion replace the body
                         ' instead of adding text beside it.
-                        EditHelper.SelectRange(Host, doc, startPoint.Line, startPoint.LineCharOffset, endPoint.Line, endPoint.LineCharOffset, AddInSupport.FieldState.Normal)
+                        EditHelper.SelectRange(Host, doc, startPoint.Line, startPoint.LineCharOffset, endPoint.Line, endPoint.LineCharOffset, Definitions.FieldState.Normal)
                         result = EditHelper.InsertCodeAtSelection(Host, doc, startPoint, text, placement, undoName)
                     End If
                 End If
@@ -244,15 +244,15 @@ Friend MustInherit Class CodeTemplateBase
                     ' throws.
                     previousCursor = Cursor.Current
                     Cursor.Current = Cursors.WaitCursor
-                    Dim item As AssistantViewHandler = doc.GetProjectItem()
+                    Dim item As ProjectItemWrapper = doc.GetProjectItem()
                     Dim text As String = template.Text()
                     ' Without this check, element stays Nothing both for the expansion and for
                     ' InsertCode.
                     found = EditHelper.HasUnsavedDocuments(Host, text)
                     If found Then
-                        element = method.GetCodeElement()
+                        element = method.FindActiveCodeElement()
                     End If
-                    text = EditHelper.ExpandTemplate(Host, AddInSupport.TemplateSource.CodeTemplate, template.Name(), text, item, element)
+                    text = EditHelper.ExpandTemplate(Host, Definitions.TemplateSource.CodeTemplate, template.Name(), text, item, element)
                     ' An empty expansion counts as failure, and Exit Try still runs the Finally.
                     If text = "" Then
                         result = False
@@ -281,7 +281,7 @@ Friend MustInherit Class CodeTemplateBase
         Dim result As CodeMethod = Nothing
         Dim point As EditPoint
         ' When there is no active document, a message is shown and Nothing is returned.
-        Dim doc As DocumentWrapper = DocumentFactory.GetActiveDocument(Host, AddInSupport.ElementSource.ActiveDocument, ExecutionFlags.Option1, AddInSupport.ErrorPolicy.ShowMessage)
+        Dim doc As DocumentWrapper = DocumentFactory.GetDocument(Host, Definitions.ElementSource.ActiveDocument, ExecutionFlags.Option1, Definitions.ErrorPolicy.ShowMessage)
         If doc IsNot Nothing Then
             Dim selection As TextSelection = doc.GetTextSelection()
             If selection IsNot Nothing Then

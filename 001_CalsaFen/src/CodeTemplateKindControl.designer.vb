@@ -27,7 +27,7 @@ Partial Class CodeTemplateKindControl
         Me.KindGroupBox = New System.Windows.Forms.GroupBox()
         Me.VisualStudioRadioButton = New System.Windows.Forms.RadioButton()
         Me.CalsaFenRadioButton = New System.Windows.Forms.RadioButton()
-        Me.FileFilter = New RuleEditorType()
+        Me.FileFilter = New FileFilterControl()
         Me.KindGroupBox.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -83,5 +83,5 @@ Partial Class CodeTemplateKindControl
     Friend WithEvents KindGroupBox As GroupBox
     Friend WithEvents VisualStudioRadioButton As RadioButton
     Friend WithEvents CalsaFenRadioButton As RadioButton
-    Friend WithEvents FileFilter As RuleEditorType
+    Friend WithEvents FileFilter As FileFilterControl
 End Class

@@ -38,7 +38,7 @@ Partial Friend Class CodeTemplateKindControl
     ''' </summary>
     Private Sub Run(ByVal host As AddInHost, ByVal flags As ExecutionFlags, ByVal context As CommandContext, ByVal scope As AddInSupport.CommandScope, ByVal text As String, ByVal factory As CollectionEditorControl.NodeItemFactory) Implements ICommandRunner.Run
         Me.applicationObject = host
-        FileFilter.a(host, flags, context, scope, text, factory)
+        FileFilter.Run(host, flags, context, scope, text, factory)
         optionsForm = context
         commandScope = scope
         parameterText = text
@@ -53,20 +53,20 @@ Partial Friend Class CodeTemplateKindControl
     Private Sub CalsaFenRadioButton_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CalsaFenRadioButton.CheckedChanged
         Try
             If CalsaFenRadioButton.Checked AndAlso optionsForm IsNot Nothing Then
-                applicationObject.b4().a(FileFilter.Controls, True)
-                optionsForm.d()
+                applicationObject.ThemeManager.SetControlsEnabled(FileFilter.Controls, True)
+                optionsForm.ClearItems()
             End If
         Catch ex As Exception
-            applicationObject.a(ex, "")
+            applicationObject.ShowException(ex, "")
         End Try
     End Sub
 
 
     Private Sub LoadData()
-        KindGroupBox.Text = applicationObject.n("TextCodeTemplateKindToImport")
-        FileFilter.e()
-        FormLayout.SetCaption(CalsaFenRadioButton, applicationObject.n("TextCodeTemplateKindCalsaFen"))
-        FormLayout.SetCaption(VisualStudioRadioButton, applicationObject.n("TextCodeTemplateKindVisualStudio"))
+        KindGroupBox.Text = applicationObject.GetString("TextCodeTemplateKindToImport")
+        FileFilter.SetCaptions()
+        FormLayout.SetCaption(CalsaFenRadioButton, applicationObject.GetString("TextCodeTemplateKindCalsaFen"))
+        FormLayout.SetCaption(VisualStudioRadioButton, applicationObject.GetString("TextCodeTemplateKindVisualStudio"))
     End Sub
 
 
@@ -74,9 +74,9 @@ Partial Friend Class CodeTemplateKindControl
         Try
             ' The list is read from disk again each time this button becomes checked.
             If VisualStudioRadioButton.Checked AndAlso optionsForm IsNot Nothing Then
-                applicationObject.b4().a(FileFilter.Controls, False)
-                FileFilter.f()
-                optionsForm.d()
+                applicationObject.ThemeManager.SetControlsEnabled(FileFilter.Controls, False)
+                FileFilter.ClearFileName()
+                optionsForm.ClearItems()
                 Try
                     ' The Finally restores the default cursor even if loading throws. The outer
                     ' Catch then reports the error.
@@ -87,22 +87,22 @@ Partial Friend Class CodeTemplateKindControl
                 End Try
             End If
         Catch ex As Exception
-            applicationObject.a(ex, "")
+            applicationObject.ShowException(ex, "")
         End Try
     End Sub
 
 
     Private Sub LoadVisualStudioCodeTemplates()
-        Dim installRoot As String = applicationObject.au().c()
-        ' With no install root, nothing is loaded and optionsForm.e() is not called.
+        Dim installRoot As String = applicationObject.Ide.ProductDirectory()
+        ' With no install root, nothing is loaded and optionsForm.EndLoading() is not called.
         If installRoot = "" Then
             Exit Sub
         Else
-            installRoot = AssemblyInfo.b(installRoot)
+            installRoot = FileHelper.AddDirectorySeparator(installRoot)
         End If
         ' LCID becomes a folder name. For example, 1033 gives "VB\Snippets\1033\SnippetIndex.xml"
         ' under the install root.
-        Dim LCID As String = applicationObject.au().y().ToString
+        Dim LCID As String = applicationObject.Ide.LocaleId().ToString
 
         ' Visual basic snippets
         LoadVisualStudioCodeTemplates(installRoot, LCID, ExecutionFlags.Option2, Path.Combine(installRoot, "VB\Snippets\" & LCID & "\SnippetIndex.xml"), "d:CodeSnippets/d:CodeSnippet")
@@ -114,7 +114,7 @@ Partial Friend Class CodeTemplateKindControl
         LoadVisualStudioCodeTemplates(installRoot, LCID, ExecutionFlags.Option1024, Path.Combine(installRoot, "Xml\SnippetsIndex.xml"), "d:CodeSnippet")
 
         ' This runs once, after all three languages have been loaded.
-        optionsForm.e()
+        optionsForm.EndLoading()
 
     End Sub
 
@@ -125,9 +125,9 @@ Partial Friend Class CodeTemplateKindControl
     Private Sub LoadVisualStudioCodeTemplates(ByVal installRoot As String, ByVal LCID As String, ByVal fileFilterKind As ExecutionFlags, ByVal filePath As String, ByVal CodeSnippetNodeName As String)
 
         Try
-            If AssemblyInfo.b(applicationObject, filePath, AddInSupport.fw.b) Then
+            If FileHelper.FileExists(applicationObject, filePath, Definitions.FileOptions.b) Then
 
-                Dim installPath As String = SnippetFolderResolver.a(applicationObject, fileFilterKind)
+                Dim installPath As String = SnippetFolderResolver.GetDefaultFolder(applicationObject, fileFilterKind)
 
                 Dim indexFile As New XmlDocument
                 ' Without a resolver, external entities and DTDs referenced by the file are not
@@ -143,7 +143,7 @@ Partial Friend Class CodeTemplateKindControl
                 End If
             End If
         Catch ex As Exception
-            applicationObject.b(ex, filePath)
+            applicationObject.ShowException(ex, filePath)
         End Try
 
     End Sub
@@ -162,7 +162,7 @@ Partial Friend Class CodeTemplateKindControl
 
         ' This is read on every call, including each recursion level. When the value is missing,
         ' %MyDocs% is replaced with "".
-        Dim myDocuments As String = RegistryHelper.ReadStringValue(applicationObject, RegistryHive.CurrentUser, applicationObject.au().f(), "VisualStudioLocation", "")
+        Dim myDocuments As String = RegistryHelper.ReadStringValue(applicationObject, RegistryHive.CurrentUser, applicationObject.Ide.RegistryRoot(), "VisualStudioLocation", "")
 
         For Each Node As XmlNode In nodes
 
@@ -178,7 +178,7 @@ Partial Friend Class CodeTemplateKindControl
             subDirectory = subDirectory.Replace("%MyDocs%", myDocuments)
 
             ' When this check fails, the directory and all its listed subdirectories are skipped.
-            If AssemblyInfo.a(applicationObject, subDirectory, AddInSupport.fw.a) Then
+            If FileHelper.FolderExists(applicationObject, subDirectory, Definitions.FileOptions.a) Then
 
                 ' GetFiles is not recursive. Subfolders are visited only when the index lists them
                 ' as SnippetSubDir.
@@ -222,28 +222,28 @@ Partial Friend Class CodeTemplateKindControl
 
             Dim codeTemplate As New SnippetItem(applicationObject)
             If nodeTitle IsNot Nothing Then
-                codeTemplate.e(nodeTitle.InnerText)
+                codeTemplate.Description = nodeTitle.InnerText
             End If
-            DirectCast(codeTemplate, TemplateBase).b(fileFilterKind)
-            DirectCast(codeTemplate, IDataItem).SetValue(installPath)
+            DirectCast(codeTemplate, TemplateBase).Language = fileFilterKind
+            DirectCast(codeTemplate, IDataItem).SetValue = installPath
             If nodeCode IsNot Nothing Then
                 Dim code As String = nodeCode.InnerText
                 ' Replace. snippets may have $MyDollarLiteral$ keywords and regex metacharacters would fail
                 code = Regex.Replace(code, "\$(?<match>.+?)\$", "$U[${match}]")
-                codeTemplate.c(code)
+                codeTemplate.Text = code
             End If
             If nodeShortcut IsNot Nothing Then
-                DirectCast(codeTemplate, ItemBase).a(nodeShortcut.InnerText)
+                DirectCast(codeTemplate, ItemBase).ExpansionKeyword = nodeShortcut.InnerText
             End If
             If nodeAuthor IsNot Nothing Then
-                codeTemplate.d(nodeAuthor.InnerText)
+                codeTemplate.Notes = nodeAuthor.InnerText
             End If
             ' Each snippet file adds one item, even when title, code, shortcut or author were
             ' missing.
-            optionsForm.a(codeTemplate, Nothing, -1, AddInSupport.ItemHandle.b, AddInSupport.c7.a, AddInSupport.a4.a)
+            optionsForm.AddItem(codeTemplate, Nothing, -1, AddInSupport.ItemHandle.b, Definitions.ItemOrigin.Added, Definitions.ItemSelection.Select)
 
         Catch ex As Exception
-            applicationObject.b(ex, fullName)
+            applicationObject.ShowException(ex, fullName)
         End Try
 
     End Sub

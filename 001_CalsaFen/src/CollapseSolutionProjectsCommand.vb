@@ -6,15 +6,15 @@ Friend Class CollapseSolutionProjectsCommand
 
     Friend Sub New(ByVal host As AddInHost)
         MyBase.New(host, "CollapseSolutionProjects", 109, _
-                   Definitions.CommandFlags2.Button Or Definitions.CommandFlags2.ShortcutText Or Definitions.CommandFlags2.Done, _
-                   Definitions.CommandFlags2.SolutionNode, _
+                   AddInSupport.CommandFlags2.Button Or AddInSupport.CommandFlags2.KeyboardShortcut Or AddInSupport.CommandFlags2.Done, _
+                   AddInSupport.CommandFlags2.Solution, _
                    SearchOptions.Option1 Or SearchOptions.Option2, _
-                   Definitions.CommandCategory.Solution)
+                   AddInSupport.CommandCategory.Solution)
     End Sub
 
-    Protected Overrides ReadOnly Property GetCommandText() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Host().GetResourceString("TextCommandCollapseSolutionProjects")
+            Return Host().GetString("TextCommandCollapseSolutionProjects")
         End Get
     End Property
 
@@ -34,7 +34,7 @@ Friend Class CollapseSolutionProjectsCommand
             If FilterHelper.IsFatalException(exc) Then
                 Throw
             End If
-            Host().LogError(exc, "")
+            Host().ShowException(exc, "")
         Finally
             hook.DetachHook()
         End Try
@@ -99,7 +99,7 @@ Friend Class CollapseSolutionProjectsCommand
             count = uihItems.Count
         Catch exc As AccessViolationException
         Catch exc As Exception
-            Host().LogError(exc, "HierarchyItem parent name: " & name)
+            Host().ShowException(exc, "HierarchyItem parent name: " & name)
         End Try
         Return count
     End Function
@@ -116,7 +116,7 @@ Friend Class CollapseSolutionProjectsCommand
                 If TypeOf uihParent.Object Is ProjectItem Then
                     prjItem = DirectCast(uihParent.Object, ProjectItem)
                     oProject = New ProjectItemWrapper(Host(), prjItem, Nothing, Nothing, Nothing)
-                    If oProject.CodeProject() IsNot Nothing Then
+                    If oProject.SubProject() IsNot Nothing Then
                         ' If current hierarchy level corresponds to a project, collapse hierarchy level
                         CollapseHierarchyItem(uihParent, hierarchy)
                     End If

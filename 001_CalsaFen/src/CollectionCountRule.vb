@@ -41,7 +41,7 @@ Friend Class CollectionCountRule
         ' collection.
         _condition.PropertyName = "Count"
         _condition.DisplayName = "Count"
-        _condition.PropertyKind = Definitions.PropertyKind.Number
+        _condition.PropertyKind = AddInSupport.PropertyKind.Number
     End Sub
 
 #End Region
@@ -49,14 +49,14 @@ Friend Class CollectionCountRule
 #Region "Methods"
 
     Protected Overrides Function EvaluateItems(ByVal check As ProgrammingRulesReviewCheck, ByVal kind As Definitions.RuleKind, ByVal items As IEnumerable, _
-                                               ByVal solution As SolutionManager, ByVal project As ProjectInfo, ByVal projectItem As AssistantViewHandler, _
+                                               ByVal solution As SolutionManager, ByVal project As ProjectInfo, ByVal projectItem As ProjectItemWrapper, _
                                                ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
         Dim success As Boolean = True
 
         If MatchesTarget(kind, control, codeItem) Then
             If EvaluateAll(kind, solution, "", "", project, "", "", Nothing, Nothing, projectItem, designer, control, codeItem) Then
                 ' An operator of None switches the check off.
-                If _condition.ComparisonOperator <> Definitions.CountOperatorKind.None Then
+                If _condition.ComparisonOperator <> AddInSupport.CountOperatorKind.OperatorNone Then
                     Dim collectionCount As Object = GetPropertyValue(items, "Count")
                     ' A Count that is not an Integer, such as one missing from the collection,
                     ' is skipped without a report.
@@ -65,7 +65,7 @@ Friend Class CollectionCountRule
 
                         ' For example, with operator "greater than" and value 0, an empty
                         ' collection fails and is reported.
-                        If Not FilterHelper.EvaluateCondition(actualCount, _condition).Success Then
+                        If Not FilterHelper.EvaluateCondition(actualCount, _condition).IsValid Then
                             success = AddResultNode(check, kind, "", "", project, "", "", Nothing, projectItem, scope, designer, control, codeItem, "", 0, GetDisplayTitle())
                         End If
                     End If
@@ -82,11 +82,11 @@ Friend Class CollectionCountRule
     Protected Overrides Sub ApplyItems(ByVal check As ProgrammingRulesReviewCheck, ByVal kind As Definitions.RuleKind, ByVal itemKind As Definitions.RuleKind, _
                                        ByVal solution As SolutionManager, ByVal expression As String, ByVal item As String, ByVal project As ProjectInfo, _
                                        ByVal condition As String, ByVal subCondition As String, ByVal config As Configuration, ByVal reference As ReferenceInfo, _
-                                       ByVal projectItem As AssistantViewHandler, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem)
+                                       ByVal projectItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem)
     End Sub
 
     Protected Overrides Function CanApplyItems(ByVal check As ProgrammingRulesReviewCheck, ByVal kind As Definitions.RuleKind, ByVal solution As SolutionManager, _
-                                               ByVal project As ProjectInfo, ByVal projectItem As AssistantViewHandler, ByVal scope As ScopeFlags, _
+                                               ByVal project As ProjectInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, _
                                                ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
         Return True
     End Function
@@ -96,13 +96,13 @@ Friend Class CollectionCountRule
     ''' </summary>
     Protected Overrides Sub WriteNode(ByVal node As XmlNode)
         Dim subNode As XmlNode = node.SelectSingleNode(XmlNodeName)
-        IsEnabled.ReadNode(subNode)
+        IsEnabled.LoadFromXml(subNode)
     End Sub
 
     Protected Overrides Sub WriteTo(ByVal writer As XmlTextWriter)
         ' "2" is the value CreateFromXml maps to this class.
         OptionsPageBase.WriteValue(writer, TypeAttributeName, KindTwoValue)
-        IsEnabled.WriteNode(writer, XmlNodeName)
+        IsEnabled.SaveToXml(writer, XmlNodeName)
     End Sub
 
 #End Region

@@ -67,7 +67,7 @@ Friend Class CollectionEditorControl
 
             ' Instantiate the concrete editor
             m_EditorControl = CType(Activator.CreateInstance(Me.m_EditorType), UserControl)
-            m_Host.Misc.SetControlTheme(Me, m_EditorControl)
+            m_Host.ThemeManager.AddThemedControl(Me, m_EditorControl)
 
             ' Place the editor below the toolbar
             m_EditorControl.Top = Me.ToolStripButtons.Bottom
@@ -84,7 +84,7 @@ Friend Class CollectionEditorControl
             Else
                 Me.m_EditKind = Definitions.EditKind.Standard
             End If
-            Me.m_Toolbar = New ToolbarManager(m_Host, Me.m_ContextName, Me.ToolStripButtons, Definitions.ImageKind.Toolbar, Definitions.ToolbarMode.Standard)
+            Me.m_Toolbar = New ToolbarManager(m_Host, Me.m_ContextName, Me.ToolStripButtons, Definitions.ImageKind.ExplanationPanel, Definitions.ToolbarMode.Standard)
             ' Initialize the editor
             Me.m_Grid = CType(m_EditorControl, GridView)
             ' m_Toolbar must exist before this call, which receives it. The grid must be
@@ -99,7 +99,7 @@ Friend Class CollectionEditorControl
 
             Me.m_Grid.ShowNewSimpleItemDialog(True)
         Catch ex As Exception
-            m_Host.ManageException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -194,7 +194,7 @@ Friend Class CollectionEditorControl
                 Me.EditItem(AddNewItem)
             End If
         Catch ex As Exception
-            m_Host.ManageException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Friend Class CollectionEditorControl
 
             Me.EditedItem(itemReference, argumentToSend, mode)
         Catch ex As Exception
-            m_Host.ManageException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -316,7 +316,7 @@ Friend Class CollectionEditorControl
                 End If
             End Using
         Catch ex As Exception
-            m_Host.ManageException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Function
 
@@ -326,10 +326,10 @@ Friend Class CollectionEditorControl
         ' Each button is added only when its type is set. Export starts a new group; 4 and 5 are
         ' image indexes.
         If Me.m_ExportType IsNot Nothing Then
-            Me.m_Toolbar.GetItems().Add(CommandTextExport, "TextExport", 4, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.BeginGroup, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, Definitions.CommandCategory.Toolbar)
+            Me.m_Toolbar.GetItems().AddItem(CommandTextExport, "TextExport", 4, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.BeginGroup, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.Toolbar)
         End If
         If Me.m_ImportType IsNot Nothing Then
-            Me.m_Toolbar.GetItems().Add(CommandTextImport, "TextImport", 5, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, Definitions.CommandCategory.Toolbar)
+            Me.m_Toolbar.GetItems().AddItem(CommandTextImport, "TextImport", 5, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.Toolbar)
         End If
         ' Done before EndToolbarSetup so the toolbar is complete when the grid finishes setup.
         Me.m_Toolbar.DetachMenus()
@@ -353,7 +353,7 @@ Friend Class CollectionEditorControl
                 runner.Run(m_Host, m_ExecutionFlags, Me, exportImportType, Me.m_EditorType, Me.m_ItemType, Me.m_ImageList, items, Me.m_ExportFileType, Me.m_EditorStyle, Me.m_ItemFactory, source)
             End Using
         Catch ex As Exception
-            m_Host.ManageException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -387,7 +387,7 @@ Friend Class CollectionEditorControl
                 End If
             End If
         Catch ex As Exception
-            m_Host.ManageException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -402,7 +402,7 @@ Friend Class CollectionEditorControl
                     enabled = Me.m_ShowNewSimpleItemDialog
             End Select
         Catch ex As Exception
-            m_Host.ManageException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -419,7 +419,7 @@ Friend Class CollectionEditorControl
                     Me.RunExportImport(Definitions.TemplateSource2.Import, Nothing)
             End Select
         Catch ex As Exception
-            m_Host.ManageException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Sub
 

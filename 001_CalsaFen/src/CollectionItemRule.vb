@@ -10,7 +10,7 @@ Friend Class CollectionItemRule
     Private Const XmlElementOperator As String = "CollectionItemConditionsOperator"
     Private Const XmlElementConditions As String = "CollectionItemConditions"
 
-    Private _operator As Definitions.ConditionsOperator
+    Private _operator As AddInSupport.ConditionsOperator
     Private _conditions As List(Of ItemCondition)
     ''' <summary>
     ''' True when some item met the conditions. It starts True, so nothing is reported until
@@ -23,7 +23,7 @@ Friend Class CollectionItemRule
     ''' <summary>
     ''' Gets the operator that joins the item conditions.
     ''' </summary>
-    Friend Shadows ReadOnly Property IsEnabled() As Definitions.ConditionsOperator
+    Friend Shadows ReadOnly Property IsEnabled() As AddInSupport.ConditionsOperator
         Get
             Return _operator
         End Get
@@ -32,8 +32,8 @@ Friend Class CollectionItemRule
     ''' <summary>
     ''' Sets the operator that joins the item conditions.
     ''' </summary>
-    Friend WriteOnly Property ItemsOperator() As Definitions.ConditionsOperator
-        Set(ByVal value As Definitions.ConditionsOperator)
+    Friend WriteOnly Property ItemsOperator() As AddInSupport.ConditionsOperator
+        Set(ByVal value As AddInSupport.ConditionsOperator)
             _operator = value
         End Set
     End Property
@@ -55,7 +55,7 @@ Friend Class CollectionItemRule
     Friend Sub New(ByVal host As AddInHost)
         MyBase.New(host)
         ' New rules join their conditions with And and start with no conditions.
-        _operator = Definitions.ConditionsOperator.And
+        _operator = AddInSupport.ConditionsOperator.All
         _conditions = New List(Of ItemCondition)
         _valid = True
     End Sub
@@ -65,7 +65,7 @@ Friend Class CollectionItemRule
 #Region "Methods"
 
     Protected Overrides Function EvaluateItems(ByVal check As ProgrammingRulesReviewCheck, ByVal kind As Definitions.RuleKind, ByVal items As IEnumerable, _
-                                               ByVal solution As SolutionManager, ByVal project As ProjectInfo, ByVal projectItem As AssistantViewHandler, _
+                                               ByVal solution As SolutionManager, ByVal project As ProjectInfo, ByVal projectItem As ProjectItemWrapper, _
                                                ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
         Dim success As Boolean = True
 
@@ -81,7 +81,7 @@ Friend Class CollectionItemRule
     Protected Overrides Sub ApplyItems(ByVal check As ProgrammingRulesReviewCheck, ByVal kind As Definitions.RuleKind, ByVal itemKind As Definitions.RuleKind, _
                                        ByVal solution As SolutionManager, ByVal expression As String, ByVal item As String, ByVal project As ProjectInfo, _
                                        ByVal condition As String, ByVal subCondition As String, ByVal config As Configuration, ByVal reference As ReferenceInfo, _
-                                       ByVal projectItem As AssistantViewHandler, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem)
+                                       ByVal projectItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem)
         If MatchesTarget(kind, control, codeItem) AndAlso _
                 EvaluateAll(kind, solution, expression, item, project, condition, subCondition, config, reference, projectItem, designer, control, codeItem) Then
             ' One passing item is enough. With three items where only the second passes,
@@ -93,7 +93,7 @@ Friend Class CollectionItemRule
     End Sub
 
     Protected Overrides Function CanApplyItems(ByVal check As ProgrammingRulesReviewCheck, ByVal kind As Definitions.RuleKind, ByVal solution As SolutionManager, _
-                                               ByVal project As ProjectInfo, ByVal projectItem As AssistantViewHandler, ByVal scope As ScopeFlags, _
+                                               ByVal project As ProjectInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, _
                                                ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
         Dim success As Boolean = True
 

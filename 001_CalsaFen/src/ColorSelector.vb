@@ -19,7 +19,7 @@ Friend Class ColorSelector
 
     Friend Sub SetImageManager(ByVal host As AddInHost)
         m_host = host
-        Me.ColorButton.ImageList = host.ImageManager.GetImageSet(Definitions.ImageKind.DropDown).GetImageList()
+        Me.ColorButton.ImageList = host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ColorSelector).ImageList
     End Sub
 
 #Region "Properties"
@@ -318,7 +318,7 @@ Friend Class ColorSelector
 
     Private Sub TabControl_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles TabControl.DrawItem
         ' SetImageManager must have been called before any tab is drawn.
-        m_host.ImageManager.DrawTab(Me.TabControl, e)
+        m_host.ThemeManager.DrawTabItem(Me.TabControl, e)
     End Sub
 
 #End Region

@@ -39,7 +39,7 @@ Friend Class ComboBoxHelper
 
         Catch ex As System.Exception
             If FilterHelper.IsFatalException(ex) Then Throw
-            VBE.DisplayErrorMessage(ex, "")
+            VBE.ShowException(ex, "")
         Finally
             ' Restores the cursor found on entry; the other helpers reset to the default
             ' cursor.
@@ -68,7 +68,7 @@ Friend Class ComboBoxHelper
             End If
         Catch ex As System.Exception
             If FilterHelper.IsFatalException(ex) Then Throw
-            VBE.DisplayErrorMessage(ex, "")
+            VBE.ShowException(ex, "")
         Finally
             Cursor.Current = Cursors.Default
         End Try
@@ -94,7 +94,7 @@ Friend Class ComboBoxHelper
             End If
         Catch ex As System.Exception
             If FilterHelper.IsFatalException(ex) Then Throw
-            vbe.DisplayErrorMessage(ex, "")
+            vbe.ShowException(ex, "")
         Finally
             Cursor.Current = Cursors.Default
         End Try
@@ -108,7 +108,7 @@ Friend Class ComboBoxHelper
         cmbTypesOrNamespace.Items.Clear()
 
         'Load members
-        Dim aDic As Dictionary(Of String, PropertyDescriptorItem) = FrameworkType.CreateChildrenItems(mode, Definitions.FilterClassElements.TypesAndMember, Definitions.SortOrder.Ascending, filterType, filterNamespace)
+        Dim aDic As Dictionary(Of String, PropertyDescriptorItem) = FrameworkType.GetProperties(mode, Definitions.FilterClassElements.TypesAndMember, Definitions.SortOrder.Ascending, filterType, filterNamespace)
 
         If Not aDic Is Nothing Then
             For Each aItem As PropertyDescriptorItem In aDic.Values

@@ -24,9 +24,9 @@ Friend Class ComboBoxHelper2
         ByVal caseStyle As Definitions.CaseStyle2)
 
         combo.Items.Clear()
-        combo.Items.Add(New NameValuePair(StringHelpers.ChangeFirstLetterCase(application.GetString("TextFemaleAll"), caseStyle), Definitions.ConditionsOperator.All))
-        combo.Items.Add(New NameValuePair(StringHelpers.ChangeFirstLetterCase(application.GetString("TextFemaleAny"), caseStyle), Definitions.ConditionsOperator.Any))
-        combo.Items.Add(New NameValuePair(StringHelpers.ChangeFirstLetterCase(application.GetString("TextFemaleNone"), caseStyle), Definitions.ConditionsOperator.None))
+        combo.Items.Add(New NameValuePair(StringHelpers.ChangeFirstLetterCase(application.GetString("TextFemaleAll"), caseStyle), AddInSupport.ConditionsOperator.All))
+        combo.Items.Add(New NameValuePair(StringHelpers.ChangeFirstLetterCase(application.GetString("TextFemaleAny"), caseStyle), AddInSupport.ConditionsOperator.Any))
+        combo.Items.Add(New NameValuePair(StringHelpers.ChangeFirstLetterCase(application.GetString("TextFemaleNone"), caseStyle), AddInSupport.ConditionsOperator.None))
         combo.SelectedIndex = 0
     End Sub
 
@@ -34,9 +34,9 @@ Friend Class ComboBoxHelper2
     ''' The items appear in argument order, the drop-down shows all of them and the first one is
     ''' preselected.
     ''' </summary>
-    Friend Shared Sub FillFromOptionValues(ByVal application As AddInHost, ByVal combo As ComboBox, ByVal ParamArray l() As Definitions.CountOperatorKind)
+    Friend Shared Sub FillFromOptionValues(ByVal application As AddInHost, ByVal combo As ComboBox, ByVal ParamArray l() As AddInSupport.CountOperatorKind)
         combo.Items.Clear()
-        For Each i As Definitions.CountOperatorKind In l
+        For Each i As AddInSupport.CountOperatorKind In l
             Dim text As String = FilterHelper.GetOperatorLabel(application, i)
             Dim data As New NameValuePair(text, i)
             combo.Items.Add(data)
@@ -47,52 +47,52 @@ Friend Class ComboBoxHelper2
         End If
     End Sub
 
-    Friend Shared Sub FillByCategory(ByVal application As AddInHost, ByVal combo As ComboBox, ByVal l As Definitions.PropertyKind)
+    Friend Shared Sub FillByCategory(ByVal application As AddInHost, ByVal combo As ComboBox, ByVal l As AddInSupport.PropertyKind)
         combo.Items.Clear()
         ' PropertyKind.None and any kind not listed leave the combo empty, which also turns off
         ' the autocomplete colour below.
         Select Case l
-            Case Definitions.PropertyKind.Name
-                FillFromOptionValues(application, combo, Definitions.CountOperatorKind.Equal, Definitions.CountOperatorKind.NotEqual, _
-                    Definitions.CountOperatorKind.StartsWith, Definitions.CountOperatorKind.NotStartsWith, _
-                    Definitions.CountOperatorKind.EndsWith, Definitions.CountOperatorKind.NotEndsWith, _
-                    Definitions.CountOperatorKind.Contains, Definitions.CountOperatorKind.NotContains, _
-                    Definitions.CountOperatorKind.Matches, Definitions.CountOperatorKind.NotMatches)
-            Case Definitions.PropertyKind.LineCount, Definitions.PropertyKind.CodeLineCount, Definitions.PropertyKind.CommentLineCount, _
-                Definitions.PropertyKind.BlankLineCount, Definitions.PropertyKind.ParameterCount, Definitions.PropertyKind.MemberCount, _
-                Definitions.PropertyKind.MethodCount, Definitions.PropertyKind.PropertyCount, Definitions.PropertyKind.FieldCount, _
-                Definitions.PropertyKind.EventCount, Definitions.PropertyKind.NestingLevel, Definitions.PropertyKind.Complexity
-                FillFromOptionValues(application, combo, Definitions.CountOperatorKind.Equal, Definitions.CountOperatorKind.NotEqual, _
-                    Definitions.CountOperatorKind.GreaterThan, Definitions.CountOperatorKind.LessThan, _
-                    Definitions.CountOperatorKind.GreaterOrEqual, Definitions.CountOperatorKind.LessOrEqual)
-            Case Definitions.PropertyKind.Visibility
-                FillFromOptionValues(application, combo, Definitions.CountOperatorKind.Equal, Definitions.CountOperatorKind.NotEqual)
-            Case Definitions.PropertyKind.Flag
-                FillFromOptionValues(application, combo, Definitions.CountOperatorKind.IsTrue, Definitions.CountOperatorKind.IsFalse)
-            Case Definitions.PropertyKind.Scope
-                FillFromOptionValues(application, combo, Definitions.CountOperatorKind.AnyOf, Definitions.CountOperatorKind.AllOf, Definitions.CountOperatorKind.NoneOf)
-            Case Definitions.PropertyKind.TypeName
-                FillFromOptionValues(application, combo, Definitions.CountOperatorKind.Equal, Definitions.CountOperatorKind.NotEqual)
-            Case Definitions.PropertyKind.None
+            Case AddInSupport.PropertyKind.Name
+                FillFromOptionValues(application, combo, AddInSupport.CountOperatorKind.OperatorEqual, AddInSupport.CountOperatorKind.OperatorNotEqual, _
+                    AddInSupport.CountOperatorKind.OperatorStartingWith, AddInSupport.CountOperatorKind.OperatorNotStartingWith, _
+                    AddInSupport.CountOperatorKind.OperatorEndingWith, AddInSupport.CountOperatorKind.OperatorNotEndingWith, _
+                    AddInSupport.CountOperatorKind.OperatorContaining, AddInSupport.CountOperatorKind.OperatorNotContaining, _
+                    AddInSupport.CountOperatorKind.OperatorMatching, AddInSupport.CountOperatorKind.OperatorNotMatching)
+            Case AddInSupport.PropertyKind.LineCount, AddInSupport.PropertyKind.CodeLineCount, AddInSupport.PropertyKind.CommentLineCount, _
+                AddInSupport.PropertyKind.BlankLineCount, AddInSupport.PropertyKind.ParameterCount, AddInSupport.PropertyKind.MemberCount, _
+                AddInSupport.PropertyKind.MethodCount, AddInSupport.PropertyKind.PropertyCount, AddInSupport.PropertyKind.FieldCount, _
+                AddInSupport.PropertyKind.EventCount, AddInSupport.PropertyKind.NestingLevel, AddInSupport.PropertyKind.Complexity
+                FillFromOptionValues(application, combo, AddInSupport.CountOperatorKind.OperatorEqual, AddInSupport.CountOperatorKind.OperatorNotEqual, _
+                    AddInSupport.CountOperatorKind.OperatorGreaterThan, AddInSupport.CountOperatorKind.OperatorLessThan, _
+                    AddInSupport.CountOperatorKind.OperatorGreaterOrEqualThan, AddInSupport.CountOperatorKind.OperatorLessOrEqualThan)
+            Case AddInSupport.PropertyKind.Visibility
+                FillFromOptionValues(application, combo, AddInSupport.CountOperatorKind.OperatorEqual, AddInSupport.CountOperatorKind.OperatorNotEqual)
+            Case AddInSupport.PropertyKind.Flag
+                FillFromOptionValues(application, combo, AddInSupport.CountOperatorKind.IsTrue, AddInSupport.CountOperatorKind.IsFalse)
+            Case AddInSupport.PropertyKind.Scope
+                FillFromOptionValues(application, combo, AddInSupport.CountOperatorKind.OperatorOneOrMoreOfSelectedValues, AddInSupport.CountOperatorKind.OperatorAllSelectedValues, AddInSupport.CountOperatorKind.OperatorNoneOfSelectedValues)
+            Case AddInSupport.PropertyKind.TypeName
+                FillFromOptionValues(application, combo, AddInSupport.CountOperatorKind.OperatorEqual, AddInSupport.CountOperatorKind.OperatorNotEqual)
+            Case AddInSupport.PropertyKind.None
         End Select
 
         If combo.Items.Count > 0 Then
-            application.FormLayout.SetColorOnAutocompleteCombo(combo, True)
+            application.ThemeManager.SetComboBoxEnabled(combo, True)
         Else
-            application.FormLayout.SetColorOnAutocompleteCombo(combo, False)
+            application.ThemeManager.SetComboBoxEnabled(combo, False)
         End If
     End Sub
 
     ''' <summary>
     ''' No is selected when value matches no entry, for example Ask when the Ask entry is not shown.
     ''' </summary>
-    Friend Shared Sub FillYesNoOptions(ByVal application As AddInHost, ByVal combo As ComboBox, ByVal display As Definitions.YesNoAskMode, ByVal value As Definitions.YesNoValue)
+    Friend Shared Sub FillYesNoOptions(ByVal application As AddInHost, ByVal combo As ComboBox, ByVal display As Definitions.YesNoAskMode, ByVal value As AddInSupport.YesNoValue)
         combo.Width = 80
         combo.Items.Clear()
-        combo.Items.Add(New TypedNameEntry(application.GetString("TextNo"), Definitions.YesNoValue.No))
-        combo.Items.Add(New TypedNameEntry(application.GetString("TextYes"), Definitions.YesNoValue.Yes))
+        combo.Items.Add(New TypedNameEntry(application.GetString("TextNo"), AddInSupport.YesNoValue.No))
+        combo.Items.Add(New TypedNameEntry(application.GetString("TextYes"), AddInSupport.YesNoValue.Yes))
         If display = Definitions.YesNoAskMode.IncludeAsk Then
-            combo.Items.Add(New TypedNameEntry(application.GetString("TextAsk"), Definitions.YesNoValue.Ask))
+            combo.Items.Add(New TypedNameEntry(application.GetString("TextAsk"), AddInSupport.YesNoValue.Ask))
         End If
         combo.SelectedIndex = 0
 

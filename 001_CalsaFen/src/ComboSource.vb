@@ -92,6 +92,22 @@ Friend Class ComboSource
     End Get
   End Property
 
+  ''' <summary>
+  ''' A concrete class with a public constructor that takes no arguments.
+  ''' </summary>
+  Friend ReadOnly Property IsCreatable() As Boolean
+    Get
+      Return _type.IsClass AndAlso Not _type.IsAbstract AndAlso _type.GetConstructor(Type.EmptyTypes) IsNot Nothing
+    End Get
+  End Property
+
+  Friend ReadOnly Property BaseTypeFullName() As String
+    Get
+      If _type.BaseType Is Nothing Then Return ""
+      Return _type.BaseType.FullName
+    End Get
+  End Property
+
   Friend ReadOnly Property AssemblyName() As String
     Get
       Return _assemblyName

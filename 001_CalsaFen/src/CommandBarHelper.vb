@@ -76,7 +76,7 @@ Friend Class CommandBarHelper
                     If .Style <> style Then .Style = style
                     ' The tooltip is set only for VS2005. It is the caption passed through
                     ' RemoveAccelerators.
-                    If context.au.g = CodeModelService.VS2005 Then
+                    If context.Ide.Version = PageKindRequest.VS2005 Then
                         Dim tooltip As String = StringHelpers.RemoveAccelerators(caption)
                         If .TooltipText <> tooltip Then .TooltipText = tooltip
                     End If
@@ -84,17 +84,17 @@ Friend Class CommandBarHelper
 
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                context.a(ex, "")
+                context.ShowException(ex, "")
             End Try
         End If
 
     End Sub
 
     Friend Shared Sub SetButtonPicture(ByVal context As AddInHost, ByVal button As Microsoft.VisualStudio.CommandBars.CommandBarButton, ByVal bitmap As System.Drawing.Bitmap, ByVal maskColor As System.Drawing.Color)
-        Select Case context.au.g
+        Select Case context.Ide.Version
             ' VS2005 and VS2008 get an explicit mask built from the bitmap with fully transparent
             ' black as the mask colour. Other versions get only Picture.
-            Case CodeModelService.VS2005, CodeModelService.VS2008
+            Case PageKindRequest.VS2005, PageKindRequest.VS2008
                 Dim mask As System.Drawing.Bitmap = ImageUtilities.ToMonochromeMask(bitmap, System.Drawing.Color.FromArgb(0, 0, 0, 0))
 
                 ' Set both the Picture and Mask properties
@@ -112,29 +112,29 @@ Friend Class CommandBarHelper
         If owner IsNot Nothing AndAlso command IsNot Nothing Then
 
             ' Add a control to the parent
-            button = command.a(owner, owner.Controls.Count + 1)
+            button = command.AddControl(owner, owner.Controls.Count + 1)
             If button IsNot Nothing Then
 
                 Dim style As Microsoft.VisualStudio.CommandBars.MsoButtonStyle
 
                 ' Style
                 If owner.Type = Microsoft.VisualStudio.CommandBars.MsoBarType.msoBarTypeNormal Then
-                    Select Case command.r
-                        Case Definitions.CommandCategory.IconAndCaption
+                    Select Case command.Category
+                        Case AddInSupport.CommandCategory.IconAndCaption
                             style = Microsoft.VisualStudio.CommandBars.MsoButtonStyle.msoButtonIconAndCaption
-                        Case Definitions.CommandCategory.CaptionOnly
+                        Case AddInSupport.CommandCategory.CaptionOnly
                             style = Microsoft.VisualStudio.CommandBars.MsoButtonStyle.msoButtonCaption
-                        Case Definitions.CommandCategory.IconOnly
+                        Case AddInSupport.CommandCategory.IconOnly
                             style = Microsoft.VisualStudio.CommandBars.MsoButtonStyle.msoButtonIcon
                     End Select
                 Else
                     style = Microsoft.VisualStudio.CommandBars.MsoButtonStyle.msoButtonIconAndCaption
                 End If
 
-                Dim caption As String = command.i
+                Dim caption As String = command.Caption
 
-                ' Uses the command's own context (command.q) rather than an outside one.
-                SetButtonProperties(command.q, button, beginGroup, caption, style)
+                ' Uses the command's own context (command.Host) rather than an outside one.
+                SetButtonProperties(command.Host, button, beginGroup, caption, style)
             End If
         End If
 
@@ -151,10 +151,10 @@ Friend Class CommandBarHelper
         If context IsNot Nothing Then
             Try
                 ' Returns Nothing when context is Nothing or reading the commandbars throws.
-                cmdbars = context.au.ad
+                cmdbars = context.Ide.CommandBars
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                context.a(ex, "")
+                context.ShowException(ex, "")
             End Try
         End If
         Return cmdbars
@@ -178,7 +178,7 @@ Friend Class CommandBarHelper
             End If
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
-            context.a(ex, "CommandBar name: " & name)
+            context.ShowException(ex, "CommandBar name: " & name)
         End Try
         Return cmdbar
     End Function
@@ -213,7 +213,7 @@ Friend Class CommandBarHelper
                 popup = CType(popupAsControl, Microsoft.VisualStudio.CommandBars.CommandBarPopup)
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                context.a(New ApplicationException("Error adding commandbar popup with name '" & name & _
+                context.ShowException(New ApplicationException("Error adding commandbar popup with name '" & name & _
                                                        "' to parent '" & parentCommandbar.Name & "' before position " & newPosition.ToString & _
                                                        " due to the following cause: " & ex.Message), "")
             End Try
@@ -290,7 +290,7 @@ Friend Class CommandBarHelper
                     cmdbar.Delete()
                 Catch ex As Exception
                     If FilterHelper.IsFatalException(ex) Then Throw
-                    context.a(New ApplicationException("Error deleting commandbar with name '" & name & _
+                    context.ShowException(New ApplicationException("Error deleting commandbar with name '" & name & _
                                                               "' due to the following cause: " & ex.Message), "")
                 End Try
             End If
@@ -318,7 +318,7 @@ Friend Class CommandBarHelper
                     popup.Delete()
                 Catch ex As Exception
                     If FilterHelper.IsFatalException(ex) Then Throw
-                    context.a(New ApplicationException("Error deleting commandbar popup with commandbar name '" & name & _
+                    context.ShowException(New ApplicationException("Error deleting commandbar popup with commandbar name '" & name & _
                                                               "' due to the following cause: " & ex.Message), "")
                 End Try
             End If
@@ -361,7 +361,7 @@ Friend Class CommandBarHelper
                     cmdbar = cmdbars.Add(name, Microsoft.VisualStudio.CommandBars.MsoBarPosition.msoBarTop, , True)
                 Catch ex As Exception
                     If FilterHelper.IsFatalException(ex) Then Throw
-                    context.a(ex, "")
+                    context.ShowException(ex, "")
                 End Try
             End If
         End If
@@ -404,7 +404,7 @@ Friend Class CommandBarHelper
                 Next
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                context.a(ex, "")
+                context.ShowException(ex, "")
             End Try
         End If
 
@@ -446,7 +446,7 @@ Friend Class CommandBarHelper
                 Next
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                context.a(ex, "")
+                context.ShowException(ex, "")
             End Try
         End If
 
@@ -468,7 +468,7 @@ Friend Class CommandBarHelper
                 cmdBar = p.CommandBar
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                context.a(ex, "")
+                context.ShowException(ex, "")
             End Try
         End If
 
@@ -511,11 +511,11 @@ Friend Class CommandBarHelper
             End Try
 
             ' Get coordinates & size of floating toolbar
-            Select Case context.au.g
+            Select Case context.Ide.Version
                 ' Left, top, width and height are read only for VS2005 and VS2008. For any other
                 ' version they are saved as 0, and restore treats 0 as a real value because only
                 ' -1 means missing.
-                Case CodeModelService.VS2005, CodeModelService.VS2008
+                Case PageKindRequest.VS2005, PageKindRequest.VS2008
                     ' The four reads share one Try. If one throws, the values after it stay 0. For
                     ' example, if Width throws, Left and Top are kept and Width and Height are
                     ' saved as 0.
@@ -672,7 +672,7 @@ Friend Class CommandBarHelper
                 RestoreVisibleProperty(context, cmdbar, key, section)
             End If
         Catch ex As Exception
-            context.a(ex, "")
+            context.ShowException(ex, "")
         End Try
     End Sub
 
@@ -698,18 +698,18 @@ Friend Class CommandBarHelper
     Friend Shared Function GetCommandShortName(ByVal name As String) As String
         Dim clean As String = ""
 
-        ' Text after the last ".". For example, "CalsaFen7.Edit.Copy" gives "Copy". An empty name
+        ' Text after the last ".". For example, "TalsaLin.Edit.Copy" gives "Copy". An empty name
         ' gives "".
-        If name <> "" Then clean = StringHelpers.TextAfterLast(name, ".", Definitions.SplitOptions.ReturnEmpty, StringComparison.InvariantCulture)
+        If name <> "" Then clean = StringHelpers.TextAfterLast(name, ".", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
 
         Return clean
     End Function
 
     Friend Shared Function GetFullCommandName(ByVal name As String) As String
-        ' "Copy" becomes "CalsaFen7.Copy". An empty name stays "", so the prefix alone is never
-        ' returned.
+        ' "Copy" becomes "TalsaLin.Copy", the name the IDE gives a command the add-in registers.
+        ' An empty name stays "", so the prefix alone is never returned.
         If name <> "" Then
-            Return "CalsaFen7." & name
+            Return AppConstants.AddInProgId & "." & name
         Else
             Return ""
         End If
@@ -740,9 +740,9 @@ Friend Class CommandBarHelper
             If FilterHelper.IsFatalException(ex) Then Throw
             Select Case cmt
                 Case Definitions.CommandBarLookupError.ShowError
-                    context.a(ex, "CommandBar Guid: '" & commandGuid & "', Id: '" & commandId.ToString & "'")
+                    context.ShowException(ex, "CommandBar Guid: '" & commandGuid & "', Id: '" & commandId.ToString & "'")
                 Case Definitions.CommandBarLookupError.LogError
-                    context.b(ex, "CommandBar Guid: '" & commandGuid & "', Id: '" & commandId.ToString & "'")
+                    context.ShowException(ex, "CommandBar Guid: '" & commandGuid & "', Id: '" & commandId.ToString & "'")
             End Select
         End Try
 
@@ -811,9 +811,9 @@ Friend Class CommandBarHelper
                 success = True
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                If displayError = Definitions.ErrorPolicy.ShowError Then
-                    Dim s As String = context.a("MsgErrorExecuting", command.Name, ex.GetBaseException.Message)
-                    context.a(s, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+                If displayError = Definitions.ErrorPolicy.ShowMessage Then
+                    Dim s As String = context.GetString("MsgErrorExecuting", command.Name, ex.GetBaseException.Message)
+                    context.ShowMessage(s, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
                 End If
             End Try
         End If
@@ -870,7 +870,7 @@ Friend Class CommandBarHelper
     Private Shared Function ToEnglishKeyNames(ByVal context As AddInHost, ByVal tab As String) As String
         ' Loads each localized key name from shell package strings and replaces it with its
         ' English name, so bindings read back from one command can be written to the new one.
-        Dim shell As Microsoft.VisualStudio.Shell.Interop.IVsShell = CType(context.a(context.au.ab, GetType(Microsoft.VisualStudio.Shell.Interop.IVsShell)), Microsoft.VisualStudio.Shell.Interop.IVsShell)
+        Dim shell As Microsoft.VisualStudio.Shell.Interop.IVsShell = CType(context.GetService(context.Ide.ServiceProvider, GetType(Microsoft.VisualStudio.Shell.Interop.IVsShell)), Microsoft.VisualStudio.Shell.Interop.IVsShell)
         Dim result As Integer
         Dim CtrlText As String
         Dim AltText As String
@@ -917,8 +917,8 @@ Friend Class CommandBarHelper
         result = shell.LoadPackageString(VsShell5Pkg, 13393, EscText)
 
         ' The Clear key name is loaded, and later replaced, only when the version is not VS2005.
-        Select Case context.au.g
-            Case CodeModelService.VS2005
+        Select Case context.Ide.Version
+            Case PageKindRequest.VS2005
 
             Case Else
                 result = shell.LoadPackageString(VsShell5Pkg, 13394, ClearText)
@@ -947,8 +947,8 @@ Friend Class CommandBarHelper
         value = value.Replace(EnterText, "Enter")
         value = value.Replace(EscText, "Esc")
 
-        Select Case context.au.g
-            Case CodeModelService.VS2005
+        Select Case context.Ide.Version
+            Case PageKindRequest.VS2005
 
             Case Else
                 value = value.Replace(ClearText, "Clear")
@@ -967,9 +967,9 @@ Friend Class CommandBarHelper
         Dim l As New List(Of Object)
 
         result = tabs
-        ' When context.au.y equals &H409, or tabs is not an Object array, the bindings pass
+        ' When context.Ide.LocaleId equals &H409, or tabs is not an Object array, the bindings pass
         ' through unchanged.
-        If context.au.y <> &H409 AndAlso tabs IsNot Nothing AndAlso TypeOf (tabs) Is Object() Then
+        If context.Ide.LocaleId <> &H409 AndAlso tabs IsNot Nothing AndAlso TypeOf (tabs) Is Object() Then
             Dim bindings As Object() = CType(tabs, Object())
 
             For Each t As Object In bindings
@@ -977,8 +977,8 @@ Friend Class CommandBarHelper
                 ' Each binding is split at the first "::". For example, "Global::Ctrl+S" gives
                 ' scope "Global" and keys "Ctrl+S", which are then rebuilt as scope & "::" &
                 ' translated keys.
-                Dim scope As String = StringHelpers.TextBeforeFirst(s, "::", Definitions.SplitOptions.ReturnEmpty, StringComparison.InvariantCulture)
-                Dim tab As String = StringHelpers.TextAfterFirst(s, "::", Definitions.SplitOptions.ReturnEmpty, StringComparison.InvariantCulture)
+                Dim scope As String = StringHelpers.TextBeforeFirst(s, "::", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
+                Dim tab As String = StringHelpers.TextAfterFirst(s, "::", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
                 Dim convertedTab As String = ToEnglishKeyNames(context, tab)
                 l.Add(scope & "::" & convertedTab)
             Next
@@ -1022,11 +1022,11 @@ Friend Class CommandBarHelper
         Dim tooltip As String = StringHelpers.RemoveAccelerators(caption)
 
         Try
-            commands2 = CType(context.au.w, EnvDTE80.Commands2)
+            commands2 = CType(context.Ide.Commands, EnvDTE80.Commands2)
             ' status goes into the Bitmap parameter of AddNamedCommand2, read as a bitmap ID from
             ' the add-in's resources because MSOButton is False. The new command is marked
             ' supported and enabled.
-            command = commands2.AddNamedCommand2(context.aw, name, caption, tooltip, False, status, Nothing, _
+            command = commands2.AddNamedCommand2(context.AddInInstance, name, caption, tooltip, False, status, Nothing, _
                                          EnvDTE.vsCommandStatus.vsCommandStatusSupported Or EnvDTE.vsCommandStatus.vsCommandStatusEnabled, _
                                          EnvDTE80.vsCommandStyle.vsCommandStylePict, _
                                          EnvDTE80.vsCommandControlType.vsCommandControlTypeButton)
@@ -1035,8 +1035,8 @@ Friend Class CommandBarHelper
             If command IsNot Nothing Then SetBindings(context, command, bindings)
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
-            If displayError = Definitions.ErrorPolicy.ShowError Then
-                context.a(New ApplicationException("Error adding the DTE command with name '" & name & _
+            If displayError = Definitions.ErrorPolicy.ShowMessage Then
+                context.ShowException(New ApplicationException("Error adding the DTE command with name '" & name & _
                                                       "' due to the following cause: " & ex.Message), "")
             End If
         End Try
@@ -1059,7 +1059,7 @@ Friend Class CommandBarHelper
             Catch ex As Exception
                 success = False
                 If FilterHelper.IsFatalException(ex) Then Throw
-                If displayError = Definitions.ErrorPolicy.ShowError Then context.a(ex, "Command name: " & name)
+                If displayError = Definitions.ErrorPolicy.ShowMessage Then context.ShowException(ex, "Command name: " & name)
             End Try
         End If
 
@@ -1067,7 +1067,7 @@ Friend Class CommandBarHelper
     End Function
 
     ''' <summary>
-    ''' Every command whose name starts with "CalsaFen7" is deleted. If dic is not Nothing, its
+    ''' Every command whose name starts with the add-in's ProgId is deleted. If dic is not Nothing, its
     ''' bindings are first stored under the full command name.
     ''' </summary>
     Friend Shared Sub BackupAndRemoveCommands(ByVal context As AddInHost, ByVal dic As Dictionary(Of String, Object))
@@ -1077,8 +1077,8 @@ Friend Class CommandBarHelper
 
         If context IsNot Nothing Then
 
-            ' List DTE commands (beginning with CalsaFen7) and save them
-            For Each command In context.au.w
+            ' List DTE commands (beginning with the ProgId) and save them
+            For Each command In context.Ide.Commands
                 ' Get command name
                 Try
                     name = command.Name
@@ -1086,8 +1086,8 @@ Friend Class CommandBarHelper
                     If FilterHelper.IsFatalException(ex) Then Throw
                 End Try
 
-                ' Save command with name beginning with CalsaFen7
-                If name <> "" AndAlso name.StartsWith("CalsaFen7") Then
+                ' Save command with name beginning with the ProgId
+                If name <> "" AndAlso name.StartsWith(AppConstants.AddInProgId & ".") Then
 
                     ' Save bindings
                     If dic IsNot Nothing Then
@@ -1113,9 +1113,8 @@ Friend Class CommandBarHelper
     Friend Shared Function IsCalsaFenCommand(ByVal name As String) As Boolean
         Dim belongs As Boolean = False
 
-        ' The prefix has no trailing dot, so a name such as "CalsaFen7X" also matches. StartsWith
-        ' without a comparison argument uses the current culture.
-        If name <> "" AndAlso name.StartsWith("CalsaFen7") Then belongs = True
+        ' StartsWith without a comparison argument uses the current culture.
+        If name <> "" AndAlso name.StartsWith(AppConstants.AddInProgId & ".") Then belongs = True
 
         Return belongs
     End Function
@@ -1149,7 +1148,7 @@ Friend Class CommandBarHelper
 
         Try
             ' Get DTE commands
-            commands = context.au.w
+            commands = context.Ide.Commands
             If commands IsNot Nothing Then
                 ' Commands.Item throws for an unknown name. A command that is not found therefore
                 ' ends up in the catch and returns Nothing, which is why existence checks pass
@@ -1158,7 +1157,7 @@ Friend Class CommandBarHelper
             End If
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
-            If displayError = Definitions.ErrorPolicy.ShowError Then context.a(ex, "CommandFullName: '" & CommandFullName & "'")
+            If displayError = Definitions.ErrorPolicy.ShowMessage Then context.ShowException(ex, "CommandFullName: '" & CommandFullName & "'")
         End Try
 
         Return command

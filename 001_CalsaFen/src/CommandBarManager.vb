@@ -80,7 +80,7 @@ Friend Class CommandBarManager
                 End Select
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                mHost.HandleException(ex, "")
+                mHost.ShowException(ex, "")
             End Try
         End If
         Return button

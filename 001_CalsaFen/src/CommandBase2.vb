@@ -7,7 +7,7 @@ Friend Class CommandBase2
 
     Private _documentInfo As AddInSupport.ActivationState
 
-    Friend Sub New(ByVal operation As CodeOperationBase, ByVal state As AddInSupport.ActivationState, ByVal kind As AddInSupport.CommandKind)
+    Friend Sub New(ByVal operation As CodeOperationBase, ByVal state As AddInSupport.ActivationState, ByVal kind As Definitions.CommandKind)
         ' This overload gives the base an empty text and no projects, items or element.
         MyBase.New(operation, kind, "", Nothing, Nothing, Nothing)
         _documentInfo = state
@@ -18,7 +18,7 @@ Friend Class CommandBase2
         _documentInfo = state
     End Sub
 
-    Friend Sub New(ByVal operation As CodeOperationBase, ByVal state As AddInSupport.ActivationState, ByVal kind As AddInSupport.CommandKind, ByVal text As String, ByVal projects As List(Of ProjectInfo), ByVal items As List(Of AssistantViewHandler), ByVal element As CodeModelItem)
+    Friend Sub New(ByVal operation As CodeOperationBase, ByVal state As AddInSupport.ActivationState, ByVal kind As Definitions.CommandKind, ByVal text As String, ByVal projects As List(Of ProjectInfo), ByVal items As List(Of ProjectItemWrapper), ByVal element As CodeModelItem)
         MyBase.New(operation, kind, text, projects, items, element)
         _documentInfo = state
     End Sub

@@ -19,13 +19,13 @@ Friend Class ComponentDefaultPropertiesOptions
     ''' <summary>
     ''' Private holds only until settings load, because LoadSettings resets it to None.
     ''' </summary>
-    Private m_typeAccess As AddInSupport.ContainerKind = AddInSupport.ContainerKind.Private
+    Private m_typeAccess As AddInSupport.AccessLevel = AddInSupport.AccessLevel.PrivateAccess
 
-    Friend Sub New(ByVal addInHost As AddInHost, ByVal provider As AddInSupport.ResourceProvider)
+    Friend Sub New(ByVal addInHost As AddInHost, ByVal provider As Definitions.ResourceProvider)
         MyBase.New(addInHost, "ComponentDefaultPropertiesAdminOptions", provider, "", "TextControlDefaultProperties", 14, AddInSupport.OptionsCategory.Forms)
     End Sub
 
-    Protected Overrides Function CreatePage() As System.Windows.Forms.UserControl
+    Protected Overrides Function CreateOptionsControl() As System.Windows.Forms.UserControl
         Return New ComponentDefaultPropertiesPropertyPage
     End Function
 
@@ -33,20 +33,20 @@ Friend Class ComponentDefaultPropertiesOptions
         m_applyOption = LoadBoolean(node, "ApplyComponentDefaultProperties")
         ' The reset comes before parsing so an unrecognized value leaves the modifier at None,
         ' meaning it is not applied. A missing attribute also reads as None.
-        m_typeAccess = AddInSupport.ContainerKind.None
-        Dim defaultAccess As String = GetStringAttribute(node, strXmlAccess, strXmlAccessNone)
+        m_typeAccess = AddInSupport.AccessLevel.NotSet
+        Dim defaultAccess As String = ReadValue(node, strXmlAccess, strXmlAccessNone)
 
         ' Values are matched exactly against the constants, including the space in "Protected
         ' Friend". SaveSettings must write the same strings for settings to round-trip.
         Select Case defaultAccess
-            Case strXmlAccessUnknown : m_typeAccess = AddInSupport.ContainerKind.Unknown
-            Case strXmlAccessAny : m_typeAccess = AddInSupport.ContainerKind.Any
-            Case strXmlAccessNone : m_typeAccess = AddInSupport.ContainerKind.None
-            Case strXmlAccessPrivate : m_typeAccess = AddInSupport.ContainerKind.Private
-            Case strXmlAccessFriend : m_typeAccess = AddInSupport.ContainerKind.Friend
-            Case strXmlAccessProtected : m_typeAccess = AddInSupport.ContainerKind.Protected
-            Case strXmlProtectedFriend : m_typeAccess = AddInSupport.ContainerKind.ProtectedFriend
-            Case strXmlAccessPublic : m_typeAccess = AddInSupport.ContainerKind.Public
+            Case strXmlAccessUnknown : m_typeAccess = AddInSupport.AccessLevel.Unknown
+            Case strXmlAccessAny : m_typeAccess = AddInSupport.AccessLevel.NoModifier
+            Case strXmlAccessNone : m_typeAccess = AddInSupport.AccessLevel.NotSet
+            Case strXmlAccessPrivate : m_typeAccess = AddInSupport.AccessLevel.PrivateAccess
+            Case strXmlAccessFriend : m_typeAccess = AddInSupport.AccessLevel.FriendAccess
+            Case strXmlAccessProtected : m_typeAccess = AddInSupport.AccessLevel.ProtectedAccess
+            Case strXmlProtectedFriend : m_typeAccess = AddInSupport.AccessLevel.ProtectedFriendAccess
+            Case strXmlAccessPublic : m_typeAccess = AddInSupport.AccessLevel.PublicAccess
         End Select
 
         FilterHelper.LoadChildItems(Host, ExecutionFlags.Option1, node, m_properties, strXmlProperties, AddressOf DefaultPropertyItem.CreateItem)
@@ -58,16 +58,16 @@ Friend Class ComponentDefaultPropertiesOptions
         Dim access As String = strXmlAccessNone
         ' This mirrors the LoadSettings mapping, and any value not listed is saved as None.
         Select Case m_typeAccess
-            Case AddInSupport.ContainerKind.Any : access = strXmlAccessAny
-            Case AddInSupport.ContainerKind.Unknown : access = strXmlAccessUnknown
-            Case AddInSupport.ContainerKind.None : access = strXmlAccessNone
-            Case AddInSupport.ContainerKind.Private : access = strXmlAccessPrivate
-            Case AddInSupport.ContainerKind.Friend : access = strXmlAccessFriend
-            Case AddInSupport.ContainerKind.Protected : access = strXmlAccessProtected
-            Case AddInSupport.ContainerKind.ProtectedFriend : access = strXmlProtectedFriend
-            Case AddInSupport.ContainerKind.Public : access = strXmlAccessPublic
+            Case AddInSupport.AccessLevel.NoModifier : access = strXmlAccessAny
+            Case AddInSupport.AccessLevel.Unknown : access = strXmlAccessUnknown
+            Case AddInSupport.AccessLevel.NotSet : access = strXmlAccessNone
+            Case AddInSupport.AccessLevel.PrivateAccess : access = strXmlAccessPrivate
+            Case AddInSupport.AccessLevel.FriendAccess : access = strXmlAccessFriend
+            Case AddInSupport.AccessLevel.ProtectedAccess : access = strXmlAccessProtected
+            Case AddInSupport.AccessLevel.ProtectedFriendAccess : access = strXmlProtectedFriend
+            Case AddInSupport.AccessLevel.PublicAccess : access = strXmlAccessPublic
         End Select
-        SetStringAttribute(writer, strXmlAccess, access)
+        WriteValue(writer, strXmlAccess, access)
         FilterHelper.WriteItems(writer, m_properties, strXmlProperties)
     End Sub
 
@@ -77,7 +77,7 @@ Friend Class ComponentDefaultPropertiesOptions
     ''' </summary>
     Friend ReadOnly Property PropertyList() As List(Of DefaultPropertyItem)
         Get
-            Load()
+            EnsureLoaded()
             Return m_properties
         End Get
     End Property
@@ -87,7 +87,7 @@ Friend Class ComponentDefaultPropertiesOptions
     ''' </summary>
     Friend Property ApplyOption() As AddInSupport.YesNoValue
         Get
-            Load()
+            EnsureLoaded()
             Return m_applyOption
         End Get
         Set(ByVal value As AddInSupport.YesNoValue)
@@ -95,17 +95,17 @@ Friend Class ComponentDefaultPropertiesOptions
         End Set
     End Property
 
-    Friend Property DefaultAccess() As AddInSupport.ContainerKind
+    Friend Property DefaultAccess() As AddInSupport.AccessLevel
         Get
-            Load()
+            EnsureLoaded()
             Return m_typeAccess
         End Get
-        Set(ByVal value As AddInSupport.ContainerKind)
+        Set(ByVal value As AddInSupport.AccessLevel)
             m_typeAccess = value
         End Set
     End Property
 
-    Protected Overrides ReadOnly Property IsHidden() As Boolean
+    Protected Overrides ReadOnly Property IsEnabled() As Boolean
         Get
             Return False
         End Get

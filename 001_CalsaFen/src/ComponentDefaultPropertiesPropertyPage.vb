@@ -17,13 +17,13 @@ Friend Class ComponentDefaultPropertiesPropertyPage
 
     End Sub
 
-    Private Sub IOptionsPage_ClearOptions() Implements IOptionsPage.ClearOptions
-        Me.PropertyEditor.Clear()
+    Private Sub IOptionsPage_ClearOptions() Implements IOptionsPage.DisposePage
+        Me.PropertyEditor.ClearCollection()
     End Sub
 
     Private ReadOnly Property IOptionsPage_Description() As String Implements IOptionsPage.Description
         Get
-            Return m_host.FormatString("TextApplyControlDefaultPropertiesExplanation", m_host.GetString("TextCommandApplyDefaultProperties"))
+            Return m_host.GetString("TextApplyControlDefaultPropertiesExplanation", m_host.GetString("TextCommandApplyDefaultProperties"))
         End Get
     End Property
 
@@ -33,9 +33,9 @@ Friend Class ComponentDefaultPropertiesPropertyPage
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_ConditionType(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.ConditionType
+    Private ReadOnly Property IOptionsPage_ConditionType(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
-            Return AddInSupport.ConditionTypes.Standard
+            Return Definitions.ConditionTypes.Standard
         End Get
     End Property
 
@@ -47,22 +47,22 @@ Friend Class ComponentDefaultPropertiesPropertyPage
         ' The combo box is placed 10 pixels after the label's right edge once the caption is set.
         ' With the designer bounds the label ends at 352, so the combo box starts at 362.
         Me.ApplyComboBox.Left = Me.ExplanationLabel.Right + 10
-        ComboBoxHelper2.FillYesNoOptions(Me.m_host, Me.ApplyComboBox, AddInSupport.YesNoAskMode.YesNoAsk, options.ApplyOption)
+        ComboBoxHelper2.FillYesNoOptions(Me.m_host, Me.ApplyComboBox, Definitions.YesNoAskMode.YesNoAsk, options.ApplyOption)
 
         Me.PropertyGroup.Text = Me.m_host.GetString("TextControlDefaultProperties")
-        Me.PropertyEditor.Initialize(options.Host, ExecutionFlags.Option1, Me, "ComponentDefaultPropertiesAdminOptionsPropertyPage", Me.m_host.GetString("TextControlDefaultProperty"), Me.m_host.GetString("TextControlDefaultPropertyExplanation"), GetType(DefaultPropertyItem), "ComponentDefaultProperties", "ComponentDefaultProperties", AddInSupport.EditorStyle.Images, options.PropertyList, AddInSupport.ConditionTypes.Standard, options.Host.Appearance.GetFont(AddInSupport.ImageKind.Default).FontName, GetType(StringTypeEditor), GetType(RuleEditorType), GetType(RuleEditorType), AddressOf DefaultPropertyItem.CreateItem)
+        Me.PropertyEditor.DisplayCollection(options.Host, ExecutionFlags.Option1, Me, "ComponentDefaultPropertiesAdminOptionsPropertyPage", Me.m_host.GetString("TextControlDefaultProperty"), Me.m_host.GetString("TextControlDefaultPropertyExplanation"), GetType(DefaultPropertyItem), "ComponentDefaultProperties", "ComponentDefaultProperties", Definitions.EditorStyle.NodeTree, options.PropertyList, Definitions.ConditionTypes.Standard, options.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList, GetType(StringTypeEditor), GetType(FileFilterControl), GetType(FileFilterControl), AddressOf DefaultPropertyItem.CreateItem)
         LoadModifiers(options)
     End Sub
 
-    Private Sub IOptionsPage_EnableControls(ByVal locked As Boolean) Implements IOptionsPage.EnableControls
+    Private Sub IOptionsPage_EnableControls(ByVal locked As Boolean) Implements IOptionsPage.SetReadOnly
         ' Does nothing until LoadOptions has set m_host.
         If m_host IsNot Nothing Then
-            m_host.Appearance.EnableControl(Me.ExplanationLabel, Not locked)
-            m_host.Appearance.EnableControl(Me.ApplyComboBox, Not locked)
-            Me.PropertyEditor.Enable(Not locked)
+            m_host.ThemeManager.SetControlEnabled(Me.ExplanationLabel, Not locked)
+            m_host.ThemeManager.SetControlEnabled(Me.ApplyComboBox, Not locked)
+            Me.PropertyEditor.ShowNewSimpleItemDialog(Not locked)
 
-            m_host.Appearance.EnableControl(Me.ApplyCheckBox, Not locked)
-            m_host.Appearance.EnableControl(Me.ModifierComboBox, Not locked)
+            m_host.ThemeManager.SetControlEnabled(Me.ApplyCheckBox, Not locked)
+            m_host.ThemeManager.SetControlEnabled(Me.ModifierComboBox, Not locked)
         End If
     End Sub
 
@@ -72,23 +72,23 @@ Friend Class ComponentDefaultPropertiesPropertyPage
         ' box starts at 179.
         Me.ModifierComboBox.Left = Me.ApplyCheckBox.Right + 10
         ' Only these five modifiers can be chosen, and None is shown as an unchecked box.
-        Me.ModifierComboBox.Items.Add(New AccessItem("private", AddInSupport.ContainerKind.Private))
-        Me.ModifierComboBox.Items.Add(New AccessItem("internal (C#), Friend (VB.NET)", AddInSupport.ContainerKind.Friend))
-        Me.ModifierComboBox.Items.Add(New AccessItem("public", AddInSupport.ContainerKind.Public))
-        Me.ModifierComboBox.Items.Add(New AccessItem("protected", AddInSupport.ContainerKind.Protected))
-        Me.ModifierComboBox.Items.Add(New AccessItem("protected internal (C#), Protected Friend (VB.NET)", AddInSupport.ContainerKind.ProtectedFriend))
+        Me.ModifierComboBox.Items.Add(New NameValuePair("private", AddInSupport.AccessLevel.PrivateAccess))
+        Me.ModifierComboBox.Items.Add(New NameValuePair("internal (C#), Friend (VB.NET)", AddInSupport.AccessLevel.FriendAccess))
+        Me.ModifierComboBox.Items.Add(New NameValuePair("public", AddInSupport.AccessLevel.PublicAccess))
+        Me.ModifierComboBox.Items.Add(New NameValuePair("protected", AddInSupport.AccessLevel.ProtectedAccess))
+        Me.ModifierComboBox.Items.Add(New NameValuePair("protected internal (C#), Protected Friend (VB.NET)", AddInSupport.AccessLevel.ProtectedFriendAccess))
 
-        If options.DefaultAccess = AddInSupport.ContainerKind.None Then
+        If options.DefaultAccess = AddInSupport.AccessLevel.NotSet Then
             ' The box starts unchecked, so no CheckedChanged fires here and the combo box is
             ' disabled directly.
             Me.ApplyCheckBox.Checked = False
-            Me.m_host.Appearance.EnableControl(Me.ModifierComboBox, False)
+            Me.m_host.ThemeManager.SetControlEnabled(Me.ModifierComboBox, False)
         Else
             ' Setting Checked raises CheckedChanged, which preselects the first entry. The loop
             ' replaces that entry only when a listed modifier matches, so a stored Unknown or Any
             ' is shown, and then saved, as private.
             Me.ApplyCheckBox.Checked = True
-            For Each item As AccessItem In Me.ModifierComboBox.Items
+            For Each item As NameValuePair In Me.ModifierComboBox.Items
                 If item.Value = options.DefaultAccess Then
                     Me.ModifierComboBox.SelectedItem = item
                     Exit For
@@ -97,19 +97,19 @@ Friend Class ComponentDefaultPropertiesPropertyPage
         End If
     End Sub
 
-    Private Sub Save(ByVal page As OptionsPageBase, ByRef modified As Boolean, ByRef info As String) Implements IOptionsPage.Save
+    Private Sub Save(ByVal page As OptionsPageBase, ByRef modified As Boolean, ByRef info As String) Implements IOptionsPage.SaveOptions
         Dim options As ComponentDefaultPropertiesOptions = DirectCast(page, ComponentDefaultPropertiesOptions)
         options.ApplyOption = DirectCast(Me.ApplyComboBox.SelectedItem, TypedNameEntry).Kind
-        Me.PropertyEditor.Save(options.PropertyList, AddInSupport.ItemRemoval.Replace)
+        Me.PropertyEditor.FilterCollectionItems(options.PropertyList, Definitions.ItemRemoval.Replace)
         ' The modifier stays None unless the box is checked and a modifier is selected.
-        options.DefaultAccess = AddInSupport.ContainerKind.None
+        options.DefaultAccess = AddInSupport.AccessLevel.NotSet
         If Me.ApplyCheckBox.Checked AndAlso Me.ModifierComboBox.SelectedItem IsNot Nothing Then
-            options.DefaultAccess = DirectCast(Me.ModifierComboBox.SelectedItem, AccessItem).Value
+            options.DefaultAccess = DirectCast(Me.ModifierComboBox.SelectedItem, NameValuePair).Value
         End If
     End Sub
 
     Private Sub ApplyControlDefaultPropertiesCheckedChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles ApplyCheckBox.CheckedChanged
-        Me.m_host.Appearance.EnableControl(Me.ModifierComboBox, Me.ApplyCheckBox.Checked)
+        Me.m_host.ThemeManager.SetControlEnabled(Me.ModifierComboBox, Me.ApplyCheckBox.Checked)
         If Me.ApplyCheckBox.Checked Then
             ' Checking the box with nothing selected picks the first entry, private.
             If Me.ModifierComboBox.SelectedIndex = -1 Then
@@ -121,10 +121,10 @@ Friend Class ComponentDefaultPropertiesPropertyPage
         End If
     End Sub
 
-    Private Sub IOptionsPage_InitializeControls(ByVal controls As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.InitializeControls
+    Private Sub IOptionsPage_InitializeControls(ByVal controls As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub IOptionsPage_SetContainer(ByVal container As Object) Implements IOptionsPage.SetContainer
+    Private Sub IOptionsPage_SetContainer(ByVal container As Object) Implements IOptionsPage.Navigate
     End Sub
 
     Friend ReadOnly Property PageItems() As System.Collections.Generic.List(Of LoadedAssembly)
@@ -140,10 +140,10 @@ Friend Class ComponentDefaultPropertiesPropertyPage
     ''' <param name="action"></param>
     ''' <param name="arg"></param>
     ''' <remarks></remarks>
-    Private Sub PropertyEditor_ItemAction(ByVal sender As Object, ByVal action As AddInSupport.PropertySpecEventArgs, ByRef arg As Object) Handles PropertyEditor.ItemAction
+    Private Sub PropertyEditor_ItemAction(ByVal sender As Object, ByVal action As Definitions.PropertySpecEventArgs, ByRef arg As Object) Handles PropertyEditor.ItemAction
         ' For an edit, a child node is resolved to its parent. The parent's tag must be a
         ' ComponentEditorArgs, and it is handed back through arg.
-        If action = AddInSupport.PropertySpecEventArgs.Edit Then
+        If action = Definitions.PropertySpecEventArgs.Edit Then
             If TypeOf sender Is IReviewChild Then
                 sender = DirectCast(sender, IReviewChild).Parent
             End If

@@ -5,9 +5,9 @@ Friend Class ConditionEditorControl
 
     Private m_addin As AddInHost
     ' The property kind of the condition
-    Private m_propertyKind As Definitions.PropertyKind = Definitions.PropertyKind.kPTUnknown
+    Private m_propertyKind As AddInSupport.PropertyKind = AddInSupport.PropertyKind.Unknown
     ' The currently selected operator
-    Private m_operator As Definitions.CountOperatorKind = Definitions.CountOperatorKind.Undefined
+    Private m_operator As AddInSupport.CountOperatorKind = AddInSupport.CountOperatorKind.OperatorNone
     Private m_editFlags As Definitions.EditFlags
     Private m_listViewHandler As CheckedListViewHandler
 
@@ -64,7 +64,7 @@ Friend Class ConditionEditorControl
         End If
 
         ' This uses m_addin without a check, so LoadProperty must have run first.
-        m_addin.ListViewUtil().RemoveLVKeyDownHandler(Me.ListViewValues)
+        m_addin.ThemeManager.ReleaseListView(Me.ListViewValues)
 
     End Sub
 
@@ -113,11 +113,11 @@ Friend Class ConditionEditorControl
             result = SelectComboByItemData(Me.ComboBoxPropertyName, Me.LabelPropertyName.Text, condition.PropertyName)
             If result Then
                 ' Look for the operator in combo
-                result = ComboBoxHelper2.SelectByObjectValue(Me.m_addin, ComboBoxOperator, Me.LabelOperator.Text, condition.Operator, Definitions.CommandBarLookupError.ExactMatch)
+                result = ComboBoxHelper2.SelectByObjectValue(Me.m_addin, ComboBoxOperator, Me.LabelOperator.Text, condition.ComparisonOperator, Definitions.CommandBarLookupError.ExactMatch)
                 If result Then
 
                     ' Sets the value in control
-                    result = SetValueInControl(condition.Value)
+                    result = SetValueInControl(condition.Values)
 
                 Else
                     ' Operator not in combo anymore, reset the value control
@@ -132,7 +132,7 @@ Friend Class ConditionEditorControl
         ' ApplyCondition.
         m_listViewHandler.SetCheckModeEnabled(setFocus)
         If setFocus Then
-            m_addin.ListViewUtil().SetMenuCustomPropertiesNavigationCommands(Me.Controls, False)
+            m_addin.ThemeManager.SetControlsEnabled(Me.Controls, False)
         End If
 
         Return result
@@ -156,11 +156,11 @@ Friend Class ConditionEditorControl
             If Not selectedProperty Is Nothing Then
                 ' Populate property attributes
                 condition.PropertyName = selectedProperty.Name
-                condition.PropertyKey = selectedProperty.Key
+                condition.PropertyPath = selectedProperty.Key
                 condition.PropertyKind = selectedProperty.PropertyKind
 
                 ' Populate operator
-                condition.Operator = GetSelectedOperator()
+                condition.ComparisonOperator = GetSelectedOperator()
 
                 ' Set the value from the current UI value control
                 SetConditionValue(condition)
@@ -185,7 +185,7 @@ Friend Class ConditionEditorControl
         ResetValueControl()
 
         ' Init property kind
-        m_propertyKind = Definitions.PropertyKind.kPTUnknown
+        m_propertyKind = AddInSupport.PropertyKind.Unknown
 
         ' Populate properties names combo box
         If propertyItems IsNot Nothing Then
@@ -211,10 +211,10 @@ Friend Class ConditionEditorControl
 
     End Sub
 
-    Private Sub SetProperty(ByVal kind As Definitions.PropertyKind)
+    Private Sub SetProperty(ByVal kind As AddInSupport.PropertyKind)
 
         ' Reset the operator
-        m_operator = Definitions.CountOperatorKind.Undefined
+        m_operator = AddInSupport.CountOperatorKind.OperatorNone
 
         ' Populate operator list
         ComboBoxHelper2.FillByCategory(m_addin, ComboBoxOperator, kind)
@@ -246,10 +246,10 @@ Friend Class ConditionEditorControl
 
         Select Case item.PropertyKind
 
-            Case Definitions.PropertyKind.kPTString
+            Case AddInSupport.PropertyKind.String
                 MultiValueEditor.Visible = True
 
-            Case Definitions.PropertyKind.kPTByte
+            Case AddInSupport.PropertyKind.Byte
                 ' Minimum and Maximum are set before Value because NumericUpDown throws when Value
                 ' falls outside its range. The value 1 lies inside every integer range used here.
                 NumericUpDownValue.Minimum = Decimal.Zero
@@ -257,55 +257,55 @@ Friend Class ConditionEditorControl
                 NumericUpDownValue.Value = Decimal.One
                 NumericUpDownValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTSByte
+            Case AddInSupport.PropertyKind.SByte
                 NumericUpDownValue.Minimum = SByte.MinValue
                 NumericUpDownValue.Maximum = SByte.MaxValue
                 NumericUpDownValue.Value = Decimal.One
                 NumericUpDownValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTShort
+            Case AddInSupport.PropertyKind.Int16
                 NumericUpDownValue.Minimum = Int16.MinValue
                 NumericUpDownValue.Maximum = Int16.MaxValue
                 NumericUpDownValue.Value = Decimal.One
                 NumericUpDownValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTUShort
+            Case AddInSupport.PropertyKind.UInt16
                 NumericUpDownValue.Minimum = UInt16.MinValue
                 NumericUpDownValue.Maximum = UInt16.MaxValue
                 NumericUpDownValue.Value = Decimal.One
                 NumericUpDownValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTInteger
+            Case AddInSupport.PropertyKind.Int32
                 NumericUpDownValue.Minimum = Int32.MinValue
                 NumericUpDownValue.Maximum = Int32.MaxValue
                 NumericUpDownValue.Value = Decimal.One
                 NumericUpDownValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTUInteger
+            Case AddInSupport.PropertyKind.UInt32
                 NumericUpDownValue.Minimum = UInt32.MinValue
                 NumericUpDownValue.Maximum = UInt32.MaxValue
                 NumericUpDownValue.Value = Decimal.One
                 NumericUpDownValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTLong
+            Case AddInSupport.PropertyKind.Int64
                 NumericUpDownValue.Minimum = Int64.MinValue
                 NumericUpDownValue.Maximum = Int64.MaxValue
                 NumericUpDownValue.Value = Decimal.One
                 NumericUpDownValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTULong
+            Case AddInSupport.PropertyKind.UInt64
                 NumericUpDownValue.Minimum = UInt64.MinValue
                 NumericUpDownValue.Maximum = UInt64.MaxValue
                 NumericUpDownValue.Value = Decimal.One
                 NumericUpDownValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTSingle, _
-                 Definitions.PropertyKind.kPTDouble, _
-                 Definitions.PropertyKind.kPTDecimal
+            Case AddInSupport.PropertyKind.Single, _
+                 AddInSupport.PropertyKind.Double, _
+                 AddInSupport.PropertyKind.Decimal
                 TextBoxValue.Text = ""
                 TextBoxValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTEnum
+            Case AddInSupport.PropertyKind.Enum
                 ' Fill combo box with enum values
                 ComboBoxValue.Items.Clear()
                 If item.PropertyValueCollection IsNot Nothing Then
@@ -320,11 +320,11 @@ Friend Class ConditionEditorControl
                 End If
                 ComboBoxValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTDate
+            Case AddInSupport.PropertyKind.DateTime
                 DateTimePickerValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTColumnWindowSizingColumnList, _
-                 Definitions.PropertyKind.kPTColumnList
+            Case AddInSupport.PropertyKind.kPTColumnWindowSizingColumnList, _
+                 AddInSupport.PropertyKind.kPTColumnList
 
                 ' Both the combo and the list view are filled for list kinds, though only the list
                 ' view is shown.
@@ -350,14 +350,14 @@ Friend Class ConditionEditorControl
                 End If
                 ListViewValues.Visible = True
 
-            Case Definitions.PropertyKind.kPTColor
+            Case AddInSupport.PropertyKind.Color
                 ' colorValue is never assigned in this method, so the selector is set to the
                 ' default Color, Color.Empty. Committing it unchanged stores Color.Empty with an
                 ' empty text.
                 ColorSelectorValue.SelectedColor = colorValue
                 ColorSelectorValue.Visible = True
 
-            Case Definitions.PropertyKind.kPTUnknown
+            Case AddInSupport.PropertyKind.Unknown
                 ' Empty value
                 TextBoxValue.Text = ""
                 TextBoxValue.Visible = True
@@ -403,11 +403,11 @@ Friend Class ConditionEditorControl
         ' applied, or the wrong branch runs.
         Select Case Me.m_propertyKind
 
-            Case Definitions.PropertyKind.kPTString
+            Case AddInSupport.PropertyKind.String
                 MultiValueEditor.ApplyItem(value, Definitions.EditMode.AllowPartialOnly)
                 result = True
 
-            Case Definitions.PropertyKind.kPTByte
+            Case AddInSupport.PropertyKind.Byte
                 If objectValue IsNot Nothing Then
                     ' CByte throws OverflowException for values outside 0 to 255 before the
                     ' control's range is checked. The other integer branches convert the same way
@@ -417,56 +417,56 @@ Friend Class ConditionEditorControl
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTSByte
+            Case AddInSupport.PropertyKind.SByte
                 If objectValue IsNot Nothing Then
                     Dim sbytevalue As SByte = CSByte(objectValue)
                     NumericUpDownValue.Value = sbytevalue
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTShort
+            Case AddInSupport.PropertyKind.Int16
                 If objectValue IsNot Nothing Then
                     Dim shortValue As Short = CShort(objectValue)
                     NumericUpDownValue.Value = shortValue
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTUShort
+            Case AddInSupport.PropertyKind.UInt16
                 If objectValue IsNot Nothing Then
                     Dim ushortValue As UShort = CUShort(objectValue)
                     NumericUpDownValue.Value = ushortValue
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTInteger
+            Case AddInSupport.PropertyKind.Int32
                 If objectValue IsNot Nothing Then
                     intValue = CInt(objectValue)
                     NumericUpDownValue.Value = intValue
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTUInteger
+            Case AddInSupport.PropertyKind.UInt32
                 If objectValue IsNot Nothing Then
                     Dim uintValue As UInt32 = CUInt(objectValue)
                     NumericUpDownValue.Value = uintValue
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTLong
+            Case AddInSupport.PropertyKind.Int64
                 If objectValue IsNot Nothing Then
                     longValue = CLng(objectValue)
                     NumericUpDownValue.Value = longValue
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTULong
+            Case AddInSupport.PropertyKind.UInt64
                 If objectValue IsNot Nothing Then
                     Dim ulongValue As UInt64 = CULng(objectValue)
                     NumericUpDownValue.Value = ulongValue
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTSingle
+            Case AddInSupport.PropertyKind.Single
                 If objectValue IsNot Nothing Then
                     ' ToString uses the current culture, the same one the Parse calls use on
                     ' commit, so the text round-trips while the culture is unchanged.
@@ -474,24 +474,24 @@ Friend Class ConditionEditorControl
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTDouble
+            Case AddInSupport.PropertyKind.Double
                 If objectValue IsNot Nothing Then
                     TextBoxValue.Text = objectValue.ToString
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTDecimal
+            Case AddInSupport.PropertyKind.Decimal
                 If objectValue IsNot Nothing Then
                     TextBoxValue.Text = objectValue.ToString
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTEnum
+            Case AddInSupport.PropertyKind.Enum
                 If objectValue IsNot Nothing Then
                     result = ComboBoxHelper2.SelectByObjectValue(Me.m_addin, Me.ComboBoxValue, Me.LabelValue.Text, objectValue, Definitions.CommandBarLookupError.ExactMatch)
                 End If
 
-            Case Definitions.PropertyKind.kPTDate
+            Case AddInSupport.PropertyKind.DateTime
                 If objectValue IsNot Nothing Then
                     dateValue = CDate(objectValue)
                     ' Setting a date outside the picker's MinDate and MaxDate throws
@@ -500,8 +500,8 @@ Friend Class ConditionEditorControl
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTColumnWindowSizingColumnList, _
-                 Definitions.PropertyKind.kPTColumnList
+            Case AddInSupport.PropertyKind.kPTColumnWindowSizingColumnList, _
+                 AddInSupport.PropertyKind.kPTColumnList
 
                 ' Every item must be a NameValueListItem; SetControlFromPropertyKind adds only
                 ' that type.
@@ -512,20 +512,20 @@ Friend Class ConditionEditorControl
                 ' In Local mode each stored value must check exactly one list item. Example: three
                 ' stored values, one of them missing from the list, check two items, and 3 <> 2
                 ' throws. Two equal stored values also check only one item and throw.
-                If m_addin.GetCommandDefinition() = Definitions.CommandDefinition.Local AndAlso _
+                If m_addin.RunMode = Definitions.CommandDefinition.Local AndAlso _
                     value.MultipleValues.Count <> Me.ListViewValues.CheckedItems.Count Then
                     Throw New ApplicationException("objPropertyValue.MultipleValues.Count <> Me.ListViewValues.CheckedItems.Count")
                 End If
                 result = True
 
-            Case Definitions.PropertyKind.kPTColor
+            Case AddInSupport.PropertyKind.Color
                 If TypeOf objectValue Is Color Then
                     colorValue = CType(objectValue, Color)
                     ColorSelectorValue.SelectedColor = colorValue
                     result = True
                 End If
 
-            Case Definitions.PropertyKind.kPTUnknown
+            Case AddInSupport.PropertyKind.Unknown
                 ' Nothing to do
 
         End Select
@@ -577,108 +577,108 @@ Friend Class ConditionEditorControl
         Dim valueText As String
 
         ' Clear the single value
-        condition.Value.SingleValue.Value = Nothing
-        condition.Value.SingleValue.Text = ""
+        condition.Values.SingleValue.Value = Nothing
+        condition.Values.SingleValue.Text = ""
 
         ' Set value depending of the property kind
         Select Case Me.m_propertyKind
 
-            Case Definitions.PropertyKind.kPTString
-                MultiValueEditor.CommitItem(condition.Value)
+            Case AddInSupport.PropertyKind.String
+                MultiValueEditor.CommitItem(condition.Values)
 
-            Case Definitions.PropertyKind.kPTByte
+            Case AddInSupport.PropertyKind.Byte
                 Dim byteValue As Byte = CByte(Me.NumericUpDownValue.Value)
                 valueText = byteValue.ToString
-                condition.Value.SingleValue.Value = byteValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = byteValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTSByte
+            Case AddInSupport.PropertyKind.SByte
                 Dim sbyteValue As SByte = CSByte(Me.NumericUpDownValue.Value)
                 valueText = sbyteValue.ToString
-                condition.Value.SingleValue.Value = sbyteValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = sbyteValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTShort
+            Case AddInSupport.PropertyKind.Int16
                 Dim shortValue As Int16 = CShort(Me.NumericUpDownValue.Value)
                 valueText = shortValue.ToString
-                condition.Value.SingleValue.Value = shortValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = shortValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTUShort
+            Case AddInSupport.PropertyKind.UInt16
                 Dim ushortValue As UInt16 = CUShort(Me.NumericUpDownValue.Value)
                 valueText = ushortValue.ToString
-                condition.Value.SingleValue.Value = ushortValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = ushortValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTInteger
+            Case AddInSupport.PropertyKind.Int32
                 Dim integerValue As Int32 = CInt(Me.NumericUpDownValue.Value)
                 valueText = integerValue.ToString
-                condition.Value.SingleValue.Value = integerValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = integerValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTUInteger
+            Case AddInSupport.PropertyKind.UInt32
                 Dim uintegerValue As UInt32 = CUInt(Me.NumericUpDownValue.Value)
                 valueText = uintegerValue.ToString
-                condition.Value.SingleValue.Value = uintegerValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = uintegerValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTLong
+            Case AddInSupport.PropertyKind.Int64
                 Dim longValue As Int64 = CLng(Me.NumericUpDownValue.Value)
                 valueText = longValue.ToString
-                condition.Value.SingleValue.Value = longValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = longValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTULong
+            Case AddInSupport.PropertyKind.UInt64
                 Dim ulongValue As UInt64 = CULng(Me.NumericUpDownValue.Value)
                 valueText = ulongValue.ToString
-                condition.Value.SingleValue.Value = ulongValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = ulongValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTSingle
+            Case AddInSupport.PropertyKind.Single
                 ' Single.Parse uses the current culture. IsValueControlValid parsed this same text
                 ' first, so this does not throw when called from CommitCondition. The text is
                 ' stored as typed: "1,5" in a comma-decimal culture stores text "1,5" and value
                 ' 1.5.
                 Dim singleValue As System.Single = Single.Parse(Me.TextBoxValue.Text)
                 valueText = Me.TextBoxValue.Text
-                condition.Value.SingleValue.Value = singleValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = singleValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTDouble
+            Case AddInSupport.PropertyKind.Double
                 Dim doubleValue As System.Double = Double.Parse(Me.TextBoxValue.Text)
                 valueText = Me.TextBoxValue.Text
-                condition.Value.SingleValue.Value = doubleValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = doubleValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTDecimal
+            Case AddInSupport.PropertyKind.Decimal
                 Dim decimalValue As System.Decimal = Decimal.Parse(Me.TextBoxValue.Text)
                 valueText = Me.TextBoxValue.Text
-                condition.Value.SingleValue.Value = decimalValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = decimalValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTEnum
+            Case AddInSupport.PropertyKind.Enum
                 If Me.ComboBoxValue.SelectedItem IsNot Nothing Then
                     nameValue = CType(Me.ComboBoxValue.SelectedItem, NameValuePair)
                     Dim value As Object = nameValue.Value
                     valueText = nameValue.Name
-                    condition.Value.SingleValue.Value = value
-                    condition.Value.SingleValue.Text = valueText
+                    condition.Values.SingleValue.Value = value
+                    condition.Values.SingleValue.Text = valueText
                 End If
 
-            Case Definitions.PropertyKind.kPTDate
+            Case AddInSupport.PropertyKind.DateTime
                 ' The picker's Value keeps its time of day, while the text holds only the short
                 ' date in the current culture.
                 Dim dateValue As Date = DateTimePickerValue.Value
                 valueText = Me.DateTimePickerValue.Value.ToShortDateString
-                condition.Value.SingleValue.Value = dateValue
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = dateValue
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTColumnWindowSizingColumnList, _
-                 Definitions.PropertyKind.kPTColumnList
+            Case AddInSupport.PropertyKind.kPTColumnWindowSizingColumnList, _
+                 AddInSupport.PropertyKind.kPTColumnList
 
                 ' Only the list kinds clear MultipleValues. For other kinds any earlier list on
                 ' the condition is left as it was.
-                condition.Value.MultipleValues.Clear()
+                condition.Values.MultipleValues.Clear()
 
                 For Each listItem In ListViewValues.Items
                     If listItem.Checked Then
@@ -687,11 +687,11 @@ Friend Class ConditionEditorControl
                         multipleValueItem = New PropertyValue(m_addin)
                         multipleValueItem.Text = nameValue.Name
                         multipleValueItem.Value = nameValue.Value
-                        condition.Value.MultipleValues.Add(multipleValueItem)
+                        condition.Values.MultipleValues.Add(multipleValueItem)
                     End If
                 Next
 
-            Case Definitions.PropertyKind.kPTColor
+            Case AddInSupport.PropertyKind.Color
                 Dim colorValue As System.Drawing.Color = ColorSelectorValue.SelectedColor
                 Dim value As Object = colorValue
                 ' An empty colour is still stored as the Value; only the text is blank.
@@ -703,10 +703,10 @@ Friend Class ConditionEditorControl
                         valueText = colorValue.ToString
                     End If
                 End If
-                condition.Value.SingleValue.Value = value
-                condition.Value.SingleValue.Text = valueText
+                condition.Values.SingleValue.Value = value
+                condition.Values.SingleValue.Text = valueText
 
-            Case Definitions.PropertyKind.kPTUnknown
+            Case AddInSupport.PropertyKind.Unknown
                 ' Nothing to do
         End Select
 
@@ -726,36 +726,36 @@ Friend Class ConditionEditorControl
             Select Case Me.m_propertyKind
 
                 ' Colour always passes, including an empty colour.
-                Case Definitions.PropertyKind.kPTColor
+                Case AddInSupport.PropertyKind.Color
                     result = True
 
                 ' This is the same current-culture parse that SetConditionValue uses, so a value
                 ' that passes here also parses on commit. On failure a message is shown and focus
                 ' returns to the text box.
-                Case Definitions.PropertyKind.kPTSingle
+                Case AddInSupport.PropertyKind.Single
                     Try
                         Dim value As Single = Single.Parse(TextBoxValue.Text)
                         result = True
                     Catch ex As Exception
-                        m_addin.ShowMessage(m_addin.GetFormattedMessage("MsgInvalidFieldValue", StringHelpers.RemoveAccelerators(LabelValue.Text)), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        m_addin.ShowMessage(m_addin.GetString("MsgInvalidFieldValue", StringHelpers.RemoveAccelerators(LabelValue.Text)), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         TextBoxValue.Focus()
                     End Try
 
-                Case Definitions.PropertyKind.kPTDouble
+                Case AddInSupport.PropertyKind.Double
                     Try
                         Dim value As Double = Double.Parse(TextBoxValue.Text)
                         result = True
                     Catch ex As Exception
-                        m_addin.ShowMessage(m_addin.GetFormattedMessage("MsgInvalidFieldValue", StringHelpers.RemoveAccelerators(LabelValue.Text)), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        m_addin.ShowMessage(m_addin.GetString("MsgInvalidFieldValue", StringHelpers.RemoveAccelerators(LabelValue.Text)), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         TextBoxValue.Focus()
                     End Try
 
-                Case Definitions.PropertyKind.kPTDecimal
+                Case AddInSupport.PropertyKind.Decimal
                     Try
                         Dim value As Decimal = Decimal.Parse(TextBoxValue.Text)
                         result = True
                     Catch ex As Exception
-                        m_addin.ShowMessage(m_addin.GetFormattedMessage("MsgInvalidFieldValue", StringHelpers.RemoveAccelerators(LabelValue.Text)), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        m_addin.ShowMessage(m_addin.GetString("MsgInvalidFieldValue", StringHelpers.RemoveAccelerators(LabelValue.Text)), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         TextBoxValue.Focus()
                     End Try
 
@@ -784,10 +784,10 @@ Friend Class ConditionEditorControl
             ' When no property is selected, the operator list is refilled for kPTUnknown, but the
             ' value control is left as it was.
             If Me.ComboBoxPropertyName.SelectedItem Is Nothing Then
-                m_propertyKind = Definitions.PropertyKind.kPTUnknown
+                m_propertyKind = AddInSupport.PropertyKind.Unknown
                 Me.LabelPropertyKindDescription.Text = ""
                 Me.LabelPropertyDescription.Text = ""
-                SetProperty(Definitions.PropertyKind.kPTUnknown)
+                SetProperty(AddInSupport.PropertyKind.Unknown)
                 Return
             End If
 
@@ -817,10 +817,10 @@ Friend Class ConditionEditorControl
             Me.ListViewValues.Columns.Clear()
             If selectedProperty.Flags <> "TextNone" Then
                 Me.ListViewValues.HeaderStyle = ColumnHeaderStyle.Nonclickable
-                Me.ListViewValues.Columns.Add(Me.m_addin.GetLocalizedString("TextDescription"))
-                Me.ListViewValues.Columns.Add(Me.m_addin.GetLocalizedString(selectedProperty.Flags))
+                Me.ListViewValues.Columns.Add(Me.m_addin.GetString("TextDescription"))
+                Me.ListViewValues.Columns.Add(Me.m_addin.GetString(selectedProperty.Flags))
 
-                Me.m_addin.ListViewUtil().SetColumnHeaderImage(Me.ListViewValues)
+                Me.m_addin.ThemeManager.ApplyNativeListViewTheme(Me.ListViewValues)
             Else
                 Me.ListViewValues.Columns.Add("")
                 Me.ListViewValues.HeaderStyle = ColumnHeaderStyle.None
@@ -834,7 +834,7 @@ Friend Class ConditionEditorControl
             Me.SetOperatorControlValue()
 
         Catch ex As Exception
-            m_addin.HandleException(ex, "")
+            m_addin.ShowException(ex, "")
         End Try
 
     End Sub
@@ -849,7 +849,7 @@ Friend Class ConditionEditorControl
             Me.m_operator = GetSelectedOperator()
             Me.SetOperatorControlValue()
         Catch ex As Exception
-            m_addin.HandleException(ex, "")
+            m_addin.ShowException(ex, "")
         End Try
 
     End Sub
@@ -860,14 +860,14 @@ Friend Class ConditionEditorControl
     Private Sub SetOperatorControlValue()
 
         Dim flags As Definitions.EditFlags = m_editFlags
-        Dim kind As Definitions.PropertyKind = m_propertyKind
+        Dim kind As AddInSupport.PropertyKind = m_propertyKind
 
         ' Only string properties with InList or NotInList get MultipleValues. The Restricted flag
         ' from LoadProperty is carried in every case.
-        If kind = Definitions.PropertyKind.kPTString Then
+        If kind = AddInSupport.PropertyKind.String Then
             Select Case m_operator
-                Case Definitions.CountOperatorKind.InList, _
-                     Definitions.CountOperatorKind.NotInList
+                Case AddInSupport.CountOperatorKind.OperatorOneOfSelectedValues, _
+                     AddInSupport.CountOperatorKind.OperatorNotInSelectedValues
                     flags = m_editFlags Or Definitions.EditFlags.MultipleValues
             End Select
         End If
@@ -879,16 +879,16 @@ Friend Class ConditionEditorControl
     ''' <summary>
     ''' Retrieve the currently selected operator in the operator list
     ''' </summary>
-    Private Function GetSelectedOperator() As Definitions.CountOperatorKind
+    Private Function GetSelectedOperator() As AddInSupport.CountOperatorKind
 
-        Dim operatorKind As Definitions.CountOperatorKind
+        Dim operatorKind As AddInSupport.CountOperatorKind
 
         If ComboBoxOperator.SelectedItem Is Nothing Then
-            operatorKind = Definitions.CountOperatorKind.Undefined
+            operatorKind = AddInSupport.CountOperatorKind.OperatorNone
         Else
             Dim operatorItem As NameValuePair = DirectCast(Me.ComboBoxOperator.SelectedItem, NameValuePair)
             ' The operator item's Value must convert to Integer; CInt throws otherwise.
-            operatorKind = CType(CInt(operatorItem.Value), Definitions.CountOperatorKind)
+            operatorKind = CType(CInt(operatorItem.Value), AddInSupport.CountOperatorKind)
         End If
 
         Return operatorKind
@@ -900,9 +900,9 @@ Friend Class ConditionEditorControl
     ''' </summary>
     Private Sub SetLabels()
 
-        FormLayout.SetCaption(Me.LabelPropertyName, m_addin.GetLocalizedCaption("TextPropertyName"))
-        FormLayout.SetCaption(Me.LabelOperator, m_addin.GetLocalizedCaption("TextOperator"))
-        FormLayout.SetCaption(Me.LabelValue, m_addin.GetLocalizedCaption("TextValue"))
+        FormLayout.SetCaption(Me.LabelPropertyName, m_addin.GetString("TextPropertyName"))
+        FormLayout.SetCaption(Me.LabelOperator, m_addin.GetString("TextOperator"))
+        FormLayout.SetCaption(Me.LabelValue, m_addin.GetString("TextValue"))
         Me.MultiValueEditor.RefreshLabels()
 
     End Sub

@@ -13,7 +13,7 @@ Friend MustInherit Class ConfigurableCommandBase
         MyBase.New(operation, state, result, flags)
     End Sub
 
-    Friend Sub New(ByVal operation As CommandBase3, ByVal state As AddInSupport.ActivationState, ByVal kind As AddInSupport.CommandKind, ByVal text As String, ByVal projects As List(Of ProjectInfo), ByVal items As List(Of AssistantViewHandler), ByVal element As CodeModelItem)
+    Friend Sub New(ByVal operation As CommandBase3, ByVal state As AddInSupport.ActivationState, ByVal kind As Definitions.CommandKind, ByVal text As String, ByVal projects As List(Of ProjectInfo), ByVal items As List(Of ProjectItemWrapper), ByVal element As CodeModelItem)
         MyBase.New(operation, state, kind, text, projects, items, element)
     End Sub
 

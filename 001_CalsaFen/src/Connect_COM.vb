@@ -10,7 +10,7 @@ Friend Class SolutionManager
 
     Friend Sub New(ByVal addIn As AddInHost)
         host = addIn
-        solutionObject = addIn.IdeInfo.DteObject.Solution
+        solutionObject = addIn.Ide.Dte.Solution
     End Sub
 
     Friend ReadOnly Property CurrentSolution() As Solution
@@ -65,15 +65,15 @@ Friend Class SolutionManager
     ''' <summary>
     ''' Any host kind other than the three listed maps to Solution.
     ''' </summary>
-    Friend Shared Function DetermineSolutionKind(ByVal addIn As AddInHost) As Definitions.GlyphKind
-        Dim result As Definitions.GlyphKind
-        Select Case addIn.IdeInfo.HostKind
+    Friend Shared Function DetermineSolutionKind(ByVal addIn As AddInHost) As AddInSupport.GlyphKind
+        Dim result As AddInSupport.GlyphKind
+        Select Case addIn.Ide.Version
             Case PageKindRequest.Legacy, PageKindRequest.Embedded
-                result = Definitions.GlyphKind.ProjectGroup
+                result = AddInSupport.GlyphKind.ProjectGroup
             Case PageKindRequest.Standalone
-                result = Definitions.GlyphKind.Workspace
+                result = AddInSupport.GlyphKind.Workspace
             Case Else
-                result = Definitions.GlyphKind.Solution
+                result = AddInSupport.GlyphKind.Solution
         End Select
         Return result
     End Function
@@ -143,7 +143,7 @@ Friend Class SolutionManager
                         items = dteProject.ProjectItems
                         If items IsNot Nothing Then
                             For Each item As ProjectItem In items
-                                Dim subProject As Project = AssistantViewHandler.GetSubProject(item)
+                                Dim subProject As Project = ProjectItemWrapper.GetSubProject(item)
                                 If subProject IsNot Nothing Then
                                     VisitProject(subProject, info, flags, visitor, callback, cancel)
                                     If cancel Then
@@ -275,7 +275,7 @@ Friend Class SolutionManager
         VisitProjects(ExecutionFlags.Option1, New ProjectVisitor(AddressOf finder.MatchProject), Nothing)
         result = finder.MatchedProject
         If result Is Nothing AndAlso options = Definitions.FileOptions.ShowMessage Then
-            host.ShowMessage(host.FormatString("MsgProjectNotFound", New String() {Path.GetFileName(name)}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            host.ShowMessage(host.GetString("MsgProjectNotFound", New String() {Path.GetFileName(name)}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
         Return result
     End Function
@@ -327,7 +327,7 @@ Friend Class SolutionManager
             If options = Definitions.FileOptions.ShowMessage Then
                 If EnsureSolutionOpen(Definitions.ErrorPolicy.Silent) Then
                     solutionName = GetSolutionName()
-                    host.ShowMessage(host.FormatString("MsgFileOfItemNotFound", New String() {solutionName}), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                    host.ShowMessage(host.GetString("MsgFileOfItemNotFound", New String() {solutionName}), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 End If
             End If
         ElseIf kind = Definitions.NameKind.FileName Then
@@ -490,7 +490,7 @@ Friend Class SolutionExplorerHook
         If Not treeHandle.Equals(IntPtr.Zero) Then
             ' Redraw is suspended before AssignHandle for the same reason. Once the tree is
             ' subclassed, message 11 no longer gets through.
-            KeyRouter.SetRedraw(treeHandle, Definitions.PaintState.Suspended)
+            ColumnSorting.SetRedraw(treeHandle, Definitions.PaintState.Suspended)
             AssignHandle(treeHandle)
         End If
     End Sub
@@ -500,7 +500,7 @@ Friend Class SolutionExplorerHook
             ' The handle is released before redraw is resumed. If SetRedraw sends message 11 to
             ' the tree, this order lets it get through instead of being swallowed by WndProc.
             ReleaseHandle()
-            KeyRouter.SetRedraw(treeHandle, Definitions.PaintState.Resumed)
+            ColumnSorting.SetRedraw(treeHandle, Definitions.PaintState.Resumed)
         End If
     End Sub
 

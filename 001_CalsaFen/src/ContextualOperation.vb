@@ -7,7 +7,7 @@ Friend MustInherit Class ContextualOperation
 
     Private mOperation As CodeOperationBase
 
-    Friend Sub New(ByVal operation As CodeOperationBase, ByVal name As String, ByVal resources As AddInSupport.ResourceProvider, ByVal caption As String, ByVal description As String, ByVal order As Integer, ByVal category As AddInSupport.OptionsCategory)
+    Friend Sub New(ByVal operation As CodeOperationBase, ByVal name As String, ByVal resources As Definitions.ResourceProvider, ByVal caption As String, ByVal description As String, ByVal order As Integer, ByVal category As AddInSupport.OptionsCategory)
         MyBase.New(operation.Host(), name, resources, caption, description, order, category)
         mOperation = operation
     End Sub

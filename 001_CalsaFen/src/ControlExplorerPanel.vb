@@ -86,8 +86,8 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
                     ' The entries are read from the selection service on every call, so changes to
                     ' that list take effect at the next refresh without rebuilding the tab.
-                    Dim v_0 As SelectionService = m_host.bn().c(Of SelectionService)()
-                    Dim v_6 As List(Of aee) = v_0.b()
+                    Dim v_0 As SelectionService = m_host.OptionsManager.GetPage(Of SelectionService)()
+                    Dim v_6 As List(Of FavoriteProperty) = v_0.FavoriteProperties
 
                     Dim v_1 As PropertyDescriptorCollection = MyBase.GetProperties(A_0, A_1, A_2)
                     If IsRootEntry(A_0) Then
@@ -112,7 +112,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                     End If
 
                 Catch v_4 As Exception
-                    m_host.a(v_4, "")
+                    m_host.ShowException(v_4, "")
                 End Try
 
                 ' Reached only after an exception has been reported, so the caller gets Nothing
@@ -142,7 +142,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             ''' and Control do not count. For a Button, entries for Button and for Control apply,
             ''' but entries for ButtonBase do not.
             ''' </summary>
-            Private Function IsPropertyVisible(ByVal A_0 As Object, ByVal A_1 As PropertyDescriptor, ByVal A_2 As List(Of aee)) As Boolean
+            Private Function IsPropertyVisible(ByVal A_0 As Object, ByVal A_1 As PropertyDescriptor, ByVal A_2 As List(Of FavoriteProperty)) As Boolean
 
                 Dim v_6 As New Dictionary(Of String, PropertyDescriptor)
                 Dim v_8 As Boolean
@@ -170,15 +170,15 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                     Dim v_4 As String = GetType(Control).Assembly.GetName().Name
                     Dim v_5 As String = GetType(Control).FullName
 
-                    For Each v_10 As aee In A_2
+                    For Each v_10 As FavoriteProperty In A_2
                         v_8 = False
-                        If v_10.c = v_7 AndAlso v_10.g = v_1 Then
+                        If v_10.AssemblyName = v_7 AndAlso v_10.ComponentTypeFullName = v_1 Then
                             v_8 = True
-                        ElseIf TypeOf A_0 Is Control AndAlso v_10.c = v_4 AndAlso v_10.g = v_5 Then
+                        ElseIf TypeOf A_0 Is Control AndAlso v_10.AssemblyName = v_4 AndAlso v_10.ComponentTypeFullName = v_5 Then
                             v_8 = True
                         End If
                         If v_8 Then
-                            If A_1.Name = v_10.b Then
+                            If A_1.Name = v_10.Name Then
                                 Return True
                             End If
                         End If
@@ -273,25 +273,25 @@ Partial Friend NotInheritable Class ControlExplorerPanel
     Private Sub createToolbarButtons()
 
         ' * Create theToolbarButtons which show up in the ToolbarButtons control
-        Me.CommandToolbar = New ToolbarManager(Me.HostProperty, "ControlExplorer", Me.ButtonStrip, Definitions.ImageKind.e, Definitions.ToolbarMode.a)
+        Me.CommandToolbar = New ToolbarManager(Me.HostProperty, "ControlExplorer", Me.ButtonStrip, Definitions.ImageKind.ControlExplorer, Definitions.ToolbarMode.a)
 
         ' These literal IDs must stay equal to the constants above. ItemStateQuery and ItemClicked
         ' select on the constants, so a mismatch leaves the button unhandled.
-        Me.CommandToolbar.GetItems().a("ID_EXPAND_NODE", "TextExpandNode", -1, Definitions.CheckState3.a, Definitions.CommandGroup.a, Definitions.CommandFlags.c, Definitions.CommandCategory.a)
-        Me.CommandToolbar.GetItems().a("ID_EXPAND_ALL_NODES", "TextExpandAllNodes", -1, Definitions.CheckState3.a, Definitions.CommandGroup.a, Definitions.CommandFlags.c, Definitions.CommandCategory.a)
-        Me.CommandToolbar.GetItems().a("ID_COLLAPSE_NODE", "TextCollapseNode", -1, Definitions.CheckState3.a, Definitions.CommandGroup.a, Definitions.CommandFlags.c, Definitions.CommandCategory.a)
-        Me.CommandToolbar.GetItems().a("ID_VIEW_CODE", "TextViewCode", 0, Definitions.CheckState3.a, Definitions.CommandGroup.a, Definitions.CommandFlags.b, Definitions.CommandCategory.a)
+        Me.CommandToolbar.GetItems().AddItem("ID_EXPAND_NODE", "TextExpandNode", -1, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
+        Me.CommandToolbar.GetItems().AddItem("ID_EXPAND_ALL_NODES", "TextExpandAllNodes", -1, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
+        Me.CommandToolbar.GetItems().AddItem("ID_COLLAPSE_NODE", "TextCollapseNode", -1, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
+        Me.CommandToolbar.GetItems().AddItem("ID_VIEW_CODE", "TextViewCode", 0, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled, AddInSupport.CommandCategory.General)
 
-        Me.CommandToolbar.GetItems().a("ID_BRING_TO_FRONT", "TextBringToFront", 1, Definitions.CheckState3.a, Definitions.CommandGroup.b, Definitions.CommandFlags.b Or Definitions.CommandFlags.c, Definitions.CommandCategory.a)
-        Me.CommandToolbar.GetItems().a("ID_SEND_TO_BACK", "TextSendToBack", 2, Definitions.CheckState3.a, Definitions.CommandGroup.a, Definitions.CommandFlags.b Or Definitions.CommandFlags.c, Definitions.CommandCategory.a)
-        Me.CommandToolbar.GetItems().a("ID_CUT", "TextCut", 3, Definitions.CheckState3.a, Definitions.CommandGroup.b, Definitions.CommandFlags.b Or Definitions.CommandFlags.c, Definitions.CommandCategory.a)
-        Me.CommandToolbar.GetItems().a("ID_COPY", "TextCopy", 4, Definitions.CheckState3.a, Definitions.CommandGroup.a, Definitions.CommandFlags.b Or Definitions.CommandFlags.c, Definitions.CommandCategory.a)
-        Me.CommandToolbar.GetItems().a("ID_COPY_WITH_CODE", "TextCopyWithCode", 5, Definitions.CheckState3.a, Definitions.CommandGroup.a, Definitions.CommandFlags.b Or Definitions.CommandFlags.c, Definitions.CommandCategory.a)
-        Me.CommandToolbar.GetItems().a("ID_PASTE", "TextPaste", 6, Definitions.CheckState3.a, Definitions.CommandGroup.a, Definitions.CommandFlags.b Or Definitions.CommandFlags.c, Definitions.CommandCategory.a)
-        Me.CommandToolbar.GetItems().a("ID_PASTE_WITH_CODE", "TextPasteWithCode", 7, Definitions.CheckState3.a, Definitions.CommandGroup.a, Definitions.CommandFlags.b Or Definitions.CommandFlags.c, Definitions.CommandCategory.a)
-        Me.CommandToolbar.GetItems().a("ID_DELETE", "TextDelete", 8, Definitions.CheckState3.a, Definitions.CommandGroup.a, Definitions.CommandFlags.b Or Definitions.CommandFlags.c, Definitions.CommandCategory.a)
+        Me.CommandToolbar.GetItems().AddItem("ID_BRING_TO_FRONT", "TextBringToFront", 1, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.BeginGroup, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
+        Me.CommandToolbar.GetItems().AddItem("ID_SEND_TO_BACK", "TextSendToBack", 2, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
+        Me.CommandToolbar.GetItems().AddItem("ID_CUT", "TextCut", 3, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.BeginGroup, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
+        Me.CommandToolbar.GetItems().AddItem("ID_COPY", "TextCopy", 4, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
+        Me.CommandToolbar.GetItems().AddItem("ID_COPY_WITH_CODE", "TextCopyWithCode", 5, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
+        Me.CommandToolbar.GetItems().AddItem("ID_PASTE", "TextPaste", 6, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
+        Me.CommandToolbar.GetItems().AddItem("ID_PASTE_WITH_CODE", "TextPasteWithCode", 7, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
+        Me.CommandToolbar.GetItems().AddItem("ID_DELETE", "TextDelete", 8, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
 
-        Me.CommandToolbar.GetItems().a("ID_APPLY_DEFAULT_PROPERTIES", "TextCommandApplyDefaultProperties", 9, Definitions.CheckState3.a, Definitions.CommandGroup.b, Definitions.CommandFlags.b Or Definitions.CommandFlags.c, Definitions.CommandCategory.a)
+        Me.CommandToolbar.GetItems().AddItem("ID_APPLY_DEFAULT_PROPERTIES", "TextCommandApplyDefaultProperties", 9, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.BeginGroup, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.General)
 
         Me.CommandToolbar.QueryItemStates()
 
@@ -329,7 +329,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             Else
                 Dim v_1 As New ComponentTreeNode(A_1)
                 v_1.Text = v_0
-                v_1.ImageIndex = Me.HostProperty.b4().c(Definitions.ImageKind.a).a(A_1)
+                v_1.ImageIndex = Me.HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).GetImageIndex(A_1)
                 v_1.SelectedImageIndex = v_1.ImageIndex
                 A_0.Add(v_1)
                 Return v_1
@@ -440,9 +440,9 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Private Sub ViewCode()
 
-        Dim v_0 As AssistantViewHandler = Me.ViewHandler
+        Dim v_0 As ProjectItemWrapper = Me.ViewHandler
         If v_0 IsNot Nothing Then
-            Dim v_1 As WindowWrapper = v_0.a(ScopeFlags.Scope4, Definitions.ErrorPolicy.b, Definitions.LookupMode.a)
+            Dim v_1 As WindowWrapper = v_0.GetWindow(ScopeFlags.Scope4, Definitions.ErrorPolicy.b, Definitions.LookupMode.a)
             If v_1 IsNot Nothing Then
                 v_1.Activate()
             End If
@@ -503,7 +503,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
         Dim v_0 As NamedItemList = Me.GetSelectedComponents()
         If v_0 IsNot Nothing AndAlso v_0.Count > 0 Then
             Me.DocumentWindowProperty.Activate()
-            CodeViewService.a(Me.HostProperty)
+            CodeViewService.CopyWithCode(Me.HostProperty)
             Me.ReleaseDocument()
         End If
 
@@ -520,7 +520,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
     Private Sub PasteSelectionWithCode()
 
         Me.DocumentWindowProperty.Activate()
-        PasteService.a(Me.HostProperty)
+        PasteService.PasteWithCode(Me.HostProperty)
 
     End Sub
 
@@ -535,7 +535,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
         If v_1 IsNot Nothing AndAlso v_1.Count > 0 Then
             Try
                 System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
-                v_4 = Me.HostProperty.k("TextDelete") & " " & v_1.Count.ToString() & " " & Me.HostProperty.n("TextControls")
+                v_4 = Me.HostProperty.GetString("TextDelete") & " " & v_1.Count.ToString() & " " & Me.HostProperty.GetString("TextControls")
                 ' All deletions share one designer transaction, so they undo as a single step. Its
                 ' description includes the number of items.
                 v_3 = Me.Session.CreateTransaction(v_4)
@@ -580,7 +580,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                 Dim v_4 As String = ApplyDefaultPropertiesCommand.BuildConfirmationText(Me.HostProperty, v_2.Count)
                 v_0 = Me.Session.CreateTransaction(v_4)
                 For Each v_3 In v_2
-                    v_1 = ApplyDefaultPropertiesCommand.ApplyToComponent(Me.HostProperty, Me.Session, v_3, Definitions.f5.a)
+                    v_1 = ApplyDefaultPropertiesCommand.ApplyToComponent(Me.HostProperty, Me.Session, v_3, AddInSupport.ApplyTarget.a)
                     If Not v_1 Then
                         Exit For
                     End If
@@ -606,7 +606,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Protected Overrides Sub RefreshImages()
         Me.CommandToolbar.RefreshImageList()
-        Me.ControlTree.ImageList = Me.HostProperty.b4().c(Definitions.ImageKind.a).a()
+        Me.ControlTree.ImageList = Me.HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
     End Sub
 
     Protected Overrides Sub OnDeactivate()
@@ -626,9 +626,9 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Protected Overrides Sub LoadOptions()
 
-        Dim v_0 As SelectionService = Me.HostProperty.bn().c(Of SelectionService)()
-        If Not v_0.s() Then
-            v_0.l()
+        Dim v_0 As SelectionService = Me.HostProperty.OptionsManager.GetPage(Of SelectionService)()
+        If Not v_0.IsLoaded Then
+            v_0.EnsureLoaded()
         End If
 
         ' The tree and the grid are created here, not in InitializeComponent, so both are Nothing
@@ -677,7 +677,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             If v_1 Is Nothing Then
             Else
                 ' * Create root nodes
-                v_0 = v_1.CollectComponents(Definitions.ChildScope.b, CType(3, Definitions.d9), Definitions.ArrangeFlags.a, Definitions.SortMode.a)
+                v_0 = v_1.CollectComponents(Definitions.ChildScope.b, CType(3, Definitions.SelectionSource), Definitions.ArrangeFlags.a, Definitions.SortMode.a)
 
                 Me.AddNodes(Me.ControlTree.Nodes, v_0)
 
@@ -685,7 +685,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             ' Button states are queried again because the rebuild cleared the selection.
             Me.CommandToolbar.QueryItemStates()
         Catch v_2 As Exception
-            Me.HostProperty.a(v_2, "")
+            Me.HostProperty.ShowException(v_2, "")
         Finally
             Me.ControlTree.EndUpdate()
         End Try
@@ -726,7 +726,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                     End If
                 Next v_3
             End If
-            Me.ControlTree.SetSelectionList(v_0)
+            Me.ControlTree.SelectionList = v_0
             Me.CommandToolbar.QueryItemStates()
         End If
 
@@ -769,7 +769,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
             Catch v_3 As Exception
                 If FilterHelper.IsFatalException(v_3) Then
-                    Me.HostProperty.a(v_3, "")
+                    Me.HostProperty.ShowException(v_3, "")
                 End If
             End Try
         End If
@@ -918,12 +918,12 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                 Me.CommandToolbar.ShowWithSelectionMenu(Me.ControlTree.PointToScreen(v_0))
             End If
         Catch v_1 As Exception
-            Me.HostProperty.a(v_1, "")
+            Me.HostProperty.ShowException(v_1, "")
         End Try
 
     End Sub
 
-    Private Sub ControlTree_SelectionChanged(ByVal A_0 As Object, ByVal A_1 As Definitions.p) Handles ControlTree.SelectionChanged
+    Private Sub ControlTree_SelectionChanged(ByVal A_0 As Object, ByVal A_1 As AddInSupport.SelectionChangeKind) Handles ControlTree.SelectionChanged
         Try
             If Not ControlExplorerPanel.UpdatesEnabled Then
                 Exit Sub
@@ -933,7 +933,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             ' refreshes toolbar states and the grid.
             Select Case A_1
 
-                Case Definitions.p.b, Definitions.p.c, Definitions.p.d
+                Case AddInSupport.SelectionChangeKind.Full, AddInSupport.SelectionChangeKind.Keyboard, AddInSupport.SelectionChangeKind.Mouse
                     Me.SelectComponentsInDesigner()
 
             End Select
@@ -942,7 +942,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             Me.CommandToolbar.QueryItemStates()
             Me.UpdatePropertyGridSelection()
         Catch v_0 As Exception
-            Me.HostProperty.a(v_0, "")
+            Me.HostProperty.ShowException(v_0, "")
         End Try
     End Sub
 
@@ -958,9 +958,9 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                 v_1 = v_0.ItemAt(0)
                 v_3 = New ComponentEditorArgs(v_1.AssemblyName, v_1.TypeFullName)
             End If
-            Me.HostProperty.a(CType(Me.HostProperty, IWin32Window), GetType(SelectionService), v_3, Definitions.ReportMode.a, Nothing, Nothing)
+            Me.HostProperty.ShowOptions(CType(Me.HostProperty, IWin32Window), GetType(SelectionService), v_3, AddInSupport.ReportMode.a, Nothing, Nothing)
         Catch v_2 As Exception
-            Me.HostProperty.a(v_2, "")
+            Me.HostProperty.ShowException(v_2, "")
         End Try
     End Sub
 #End Region

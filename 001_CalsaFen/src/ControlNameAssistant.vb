@@ -65,7 +65,7 @@ Friend NotInheritable Class ControlNameAssistantForm
     ''' </summary>
     Private Sub GenerateNameCheckBox_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles GenerateNameCheckBox.CheckedChanged
         If Me.HostProperty IsNot Nothing Then
-            Me.HostProperty.a(Definitions.e2.a, Me.GenerateNameCheckBox.Checked)
+            Me.HostProperty.SetUserChoice(Definitions.e2.a, Me.GenerateNameCheckBox.Checked)
         End If
     End Sub
 
@@ -89,7 +89,7 @@ Friend NotInheritable Class ControlNameAssistantForm
         End If
 
         ' Generated name
-        Dim aName As String = item.GetNameOrDefault(Me.Session.Context, moduleType, Me.HostProperty.bn().c(Of DictionaryContext)())
+        Dim aName As String = item.GetNameOrDefault(Me.Session.Context, moduleType, Me.HostProperty.OptionsManager.GetPage(Of ComponentTagsEditor)())
 
         ' Draw control text
         Dim textbox1 As NavigationTextBox = Me._DrawTextBox(Me.ContentSplitter.Panel1, positionY)
@@ -137,7 +137,7 @@ Friend NotInheritable Class ControlNameAssistantForm
                 box.ReadOnly = True
             End If
 
-            Me.HostProperty.b4().a(container, box)
+            Me.HostProperty.ThemeManager.AddThemedControl(container, box)
 
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then
@@ -191,7 +191,7 @@ Friend NotInheritable Class ControlNameAssistantForm
                 Next
             End With
         Catch ex As Exception
-            Me.HostProperty.a(ex, "")
+            Me.HostProperty.ShowException(ex, "")
         End Try
         container.Visible = True
         container.Refresh()
@@ -247,7 +247,7 @@ Friend NotInheritable Class ControlNameAssistantForm
         ' The splitter stays collapsed until PopulateRows sets its height from the drawn rows.
         Me.ContentSplitter.Height = 0
         Me._Centerlabel()
-        Me.GenerateNameCheckBox.Checked = Me.HostProperty.b(Definitions.e2.a, True)
+        Me.GenerateNameCheckBox.Checked = Me.HostProperty.GetUserChoice(Definitions.e2.a, True)
     End Sub
 
     ''' <summary>
@@ -256,8 +256,8 @@ Friend NotInheritable Class ControlNameAssistantForm
     ''' <remarks></remarks>
     Protected Overrides Sub ApplyCaptions()
         FormLayout.SetLocalizedCaption(Me.HostProperty, Me.GenerateNameCheckBox, "TextGenerateControlNameFromControlText")
-        Me.TextLabel.Text = Me.HostProperty.n("TextControlText")
-        Me.NameLabel.Text = Me.HostProperty.n("TextControlName")
+        Me.TextLabel.Text = Me.HostProperty.GetString("TextControlText")
+        Me.NameLabel.Text = Me.HostProperty.GetString("TextControlName")
     End Sub
 
     ''' <summary>
@@ -283,7 +283,7 @@ Friend NotInheritable Class ControlNameAssistantForm
             Dim theControl As DesignerContext = Me.Session
 
             If theControl IsNot Nothing Then
-                Me.HostProperty.b4().b(Me.GenerateNameCheckBox, True)
+                Me.HostProperty.ThemeManager.SetControlEnabled(Me.GenerateNameCheckBox, True)
 
                 Dim culture As System.Globalization.CultureInfo = theControl.GetCulture()
 
@@ -291,10 +291,10 @@ Friend NotInheritable Class ControlNameAssistantForm
                 ' CheckedChanged stores every change, this False is stored as an option too.
                 If culture IsNot Nothing AndAlso culture.Name <> "" Then
                     GenerateNameCheckBox.Checked = False
-                    Me.HostProperty.b4().b(Me.GenerateNameCheckBox, False)
+                    Me.HostProperty.ThemeManager.SetControlEnabled(Me.GenerateNameCheckBox, False)
                 End If
 
-                Dim controlList As NamedItemList = theControl.CollectComponents(Definitions.ChildScope.a, CType(3, Definitions.d9), Definitions.ArrangeFlags.a, Definitions.SortMode.c)
+                Dim controlList As NamedItemList = theControl.CollectComponents(Definitions.ChildScope.a, CType(3, Definitions.SelectionSource), Definitions.ArrangeFlags.a, Definitions.SortMode.c)
 
                 If controlList IsNot Nothing Then
                     Dim positionY As Integer = 0
@@ -315,7 +315,7 @@ Friend NotInheritable Class ControlNameAssistantForm
             Me.ContentSplitter.Refresh()
 
         Catch ex As Exception
-            Me.HostProperty.a(ex, "")
+            Me.HostProperty.ShowException(ex, "")
         Finally
             Me._AttachEvents()
         End Try
@@ -428,7 +428,7 @@ Friend Class ControlNameAssistantCommand
 
 #Region "Constructor"
     Friend Sub New(ByVal addin As AddInHost)
-        MyBase.New(addin, "ControlNameAssistant", 132, Definitions.CommandFlags2.b Or Definitions.CommandFlags2.d, Definitions.CommandFlags2.a, SearchOptions.Option1, Definitions.CommandCategory.a)
+        MyBase.New(addin, "ControlNameAssistant", 132, AddInSupport.CommandFlags2.b Or AddInSupport.CommandFlags2.d, AddInSupport.CommandFlags2.a, SearchOptions.Option1, AddInSupport.CommandCategory.General)
     End Sub
 #End Region
 
@@ -443,13 +443,13 @@ Friend Class ControlNameAssistantCommand
 
         Cursor.Current = Cursors.WaitCursor
 
-        Dim activeWindow As WindowWrapper = ElementLocator.b(Me.q(), Definitions.ElementSource.a, ExecutionFlags.Option1, Definitions.ErrorPolicy.a)
+        Dim activeWindow As WindowWrapper = DocumentFactory.GetWindow(Me.Host, Definitions.ElementSource.a, ExecutionFlags.Option1, Definitions.ErrorPolicy.a)
 
         ' Initialise the control the first time we call it only
         If _controlNameAssistant Is Nothing Then
             _controlNameAssistant = New ControlNameAssistantForm
-            Dim sCommand As String = Me.q().k("TextCommandControlNameAssistant")
-            Me.q().a(_controlNameAssistant, Me.t(), sCommand, Me.p(), Definitions.d1.b)
+            Dim sCommand As String = Me.Host.GetString("TextCommandControlNameAssistant")
+            Me.Host.CreateToolWindow(_controlNameAssistant, Me.Name, sCommand, Me.ImageId, Definitions.ToolWindowKind.b)
         End If
 
         If _controlNameAssistant IsNot Nothing Then
@@ -468,9 +468,9 @@ Friend Class ControlNameAssistantCommand
     ''' <summary>
     ''' Display name
     ''' </summary>
-    Protected Overrides ReadOnly Property CommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Me.q().n("TextCommandControlNameAssistant")
+            Return Me.Host.GetString("TextCommandControlNameAssistant")
         End Get
     End Property
 
@@ -555,7 +555,7 @@ Friend Class ControlNameRow
 
 #Region "private methods"
     Private Sub _Select(ByVal selectionMade As Definitions.ThemeChangeKind)
-        Me._parent.HostProperty.b4().a(selectionMade, _textbox, _textbox2)
+        Me._parent.HostProperty.ThemeManager.ApplyTextBoxColors(selectionMade, _textbox, _textbox2)
     End Sub
 
     ''' <summary>
@@ -808,9 +808,9 @@ Friend Class ControlNameRow
     ''' applies at once.
     ''' </summary>
     Private Sub _TextBoxControlText_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim settings As DictionaryContext = Me._parent.HostProperty.bn().c(Of DictionaryContext)()
+        Dim settings As ComponentTagsEditor = Me._parent.HostProperty.OptionsManager.GetPage(Of ComponentTagsEditor)()
 
-        Dim autoNumeric As Boolean = settings.b()
+        Dim autoNumeric As Boolean = settings.PrefixAfterName
         FormLayout.CopyCheckedMnemonic(Me._checkBox, Me._textbox2, Me._textbox, Me._textAdd, autoNumeric)
     End Sub
 

@@ -1194,8 +1194,8 @@ Friend Class ControlWrapper
         End Get
     End Property
 
-    Friend Function GetAccessModifier() As Definitions.AccessLevel
-        Dim eAccess As Definitions.AccessLevel = Definitions.AccessLevel.NotSet
+    Friend Function GetAccessModifier() As AddInSupport.AccessLevel
+        Dim eAccess As AddInSupport.AccessLevel = AddInSupport.AccessLevel.NotSet
         Dim eModifiers As MemberAttributes
         Dim oModifiers As Object = GetPropertyValueByName("Modifiers")
         ' Only a MemberAttributes value is mapped. Otherwise NotSet is returned.
@@ -1206,10 +1206,10 @@ Friend Class ControlWrapper
         Return eAccess
     End Function
 
-    Friend Function SetAccessModifier(ByVal access As Definitions.AccessLevel) As Boolean
+    Friend Function SetAccessModifier(ByVal access As AddInSupport.AccessLevel) As Boolean
         Dim bResult As Boolean
         ' NotSet changes nothing and returns False.
-        If access <> Definitions.AccessLevel.NotSet Then
+        If access <> AddInSupport.AccessLevel.NotSet Then
             Dim eModifiers As MemberAttributes = FilterHelper.ToMemberAttributes(access)
             bResult = SetPropertyValue("Modifiers", eModifiers, Definitions.UpdateMode.ShowErrors)
         End If
@@ -1524,7 +1524,7 @@ Friend Class ControlWrapper
                 Select Case eDesignerKind
                     ' Web designers rename through the ID property. Its errors are reported by
                     ' SetPropertyValue.
-                    Case Definitions.DesignerKind.WebForm, Definitions.DesignerKind.WebUserControl
+                    Case Definitions.DesignerKind.WebForms, Definitions.DesignerKind.WebUserControl
                         SetPropertyValue("ID", newName, Definitions.UpdateMode.ShowErrors)
 
                     Case Definitions.DesignerKind.Workflow
@@ -1629,7 +1629,7 @@ Friend Class ControlWrapper
     ''' <param name="context"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Function ApplyGeneratedName(ByVal context As DictionaryContext) As Boolean
+    Friend Function ApplyGeneratedName(ByVal context As ComponentTagsEditor) As Boolean
         Dim bUseSuffix As Boolean
         Dim bFound As Boolean
         Dim bResult As Boolean = False
@@ -1659,7 +1659,7 @@ Friend Class ControlWrapper
                         sRest = sName.Substring(0, sName.Length - sTypeName.Length)
                     End If
                     If bFound Then
-                        bUseSuffix = context.UseSuffix
+                        bUseSuffix = context.PrefixAfterName
                         ' The configured prefix, or the type name when none is configured, is
                         ' combined with the remainder of the old name.
                         sPrefix = GetNameOrDefault(eLanguage, Definitions.AccessKind.Default, context)
@@ -1694,7 +1694,7 @@ Friend Class ControlWrapper
 
         If Not _component Is Nothing Then
             ' The toolbox window must exist and be visible, otherwise no item counts as selected.
-            toolBoxWindow = ElementLocator.FindWindow(_addInHost, "{B1E99781-AB81-11D0-B683-00AA00A3EE26}")
+            toolBoxWindow = DocumentFactory.FindToolWindow(_addInHost, "{B1E99781-AB81-11D0-B683-00AA00A3EE26}")
             If Not toolBoxWindow Is Nothing AndAlso toolBoxWindow.Visible Then
                 Try
                     oToolBox = CType(toolBoxWindow.WindowObject, EnvDTE.ToolBox)
@@ -1942,8 +1942,8 @@ Friend Class ControlWrapper
             sTypeName = ReflectionHelper.GetObjectTypeName(_component)
             If sTypeName <> "" Then
                 For Each item In options.PropertyList
-                    ' The first entry whose type name and Level both match wins.
-                    If item.ComponentType = sTypeName AndAlso item.Level = itemName Then
+                    ' The first entry whose type name and property name both match wins.
+                    If item.ComponentType = sTypeName AndAlso item.ItemName = itemName Then
                         sValue = item.ItemValue
                         Exit For
                     End If
@@ -1966,10 +1966,10 @@ Friend Class ControlWrapper
         Return sPropertyName
     End Function
 
-    Friend Function GetNameOrDefault(ByVal language As ExecutionFlags, ByVal access As Definitions.AccessKind, ByVal context As DictionaryContext) As String
+    Friend Function GetNameOrDefault(ByVal language As ExecutionFlags, ByVal access As Definitions.AccessKind, ByVal context As ComponentTagsEditor) As String
         Dim sName As String = ""
         ' A prefix configured for the full type name takes precedence over the type name.
-        sName = context.GetPrefix(_typeFullName)
+        sName = context.GetTag(_typeFullName)
         ' The type name is used when no prefix is configured.
         If sName = "" Then
             sName = GetTypeName(language, access)

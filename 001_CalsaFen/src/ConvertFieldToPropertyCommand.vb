@@ -13,7 +13,7 @@ Friend Class ConvertFieldToPropertyCommand
     Private _accessTypeArg As Definitions.BodyStyle
 
     Friend Sub New(ByVal app As AddInHost)
-        MyBase.New(app, "ConvertFieldToProperty", 123, Definitions.CommandFlags2.None, "TextCommandConvertFieldToProperty")
+        MyBase.New(app, "ConvertFieldToProperty", 123, AddInSupport.CommandFlags2.None, "TextCommandConvertFieldToProperty")
     End Sub
 
     ''' <summary>
@@ -28,7 +28,7 @@ Friend Class ConvertFieldToPropertyCommand
     ''' </summary>
     Protected Overrides Function Execute() As Boolean
         ' Conversion type
-        If Host.GetConvertFieldToProperty() = Definitions.CommandDefinition.Always Then
+        If Host.RunMode = Definitions.CommandDefinition.Always Then
             ' This assignment persists, so the value stored by SetTargetScope is lost for later
             ' runs as well.
             _accessTypeArg = Definitions.BodyStyle.Default
@@ -54,7 +54,7 @@ Friend Class ConvertFieldToPropertyCommand
             ' An empty list shows a message, restores the point and returns False without opening
             ' any dialog.
             If listOfFields.Count = 0 Then
-                Host.DisplayMessage(Host.GetString("MsgFieldAsTypePatternNotFound"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Host.ShowMessage(Host.GetString("MsgFieldAsTypePatternNotFound"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 EditHelper.ShowPoint(prework._startPoint, Definitions.FieldState.Restore)
             Else
                 ' First, set the initial selection back to the start of the field declaration
@@ -69,7 +69,7 @@ Friend Class ConvertFieldToPropertyCommand
                     InitializeSettings(prework, field, _accessTypeArg, "")
 
                     ' Initialize user modifiable parameters
-                    Dim text As String = Host.GetTitleString("TextCommandConvertFieldToProperty")
+                    Dim text As String = Host.GetString("TextCommandConvertFieldToProperty")
                     ' The counter is added only when several fields are converted.
                     If listOfFields.Count > 1 Then text = text & " (" & ix.ToString & "/" & listOfFields.Count.ToString & ")"
 
@@ -106,9 +106,9 @@ Friend Class ConvertFieldToPropertyCommand
                     ' Starting at column one lets the lookup find the declaration containing the
                     ' line, wherever the selection began.
                     EditHelper.MoveCursor(Host, point, Definitions.EditAction.StartOfLine)
-                    field = CodeModelItem.FindElementInDocument(Host, point, Definitions.ErrorPolicy.None, Definitions.ElementKind.Any, Definitions.SearchScope.Containing, _
-                        New Definitions.ElementKind2() {Definitions.ElementKind2.Variable, Definitions.ElementKind2.Constant, Definitions.ElementKind2.Event, _
-                                                        Definitions.ElementKind2.WithEventsVariable, Definitions.ElementKind2.SharedVariable, Definitions.ElementKind2.ArrayVariable})
+                    field = CodeModelItem.FindElementInDocument(Host, point, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Any, AddInSupport.SearchScope.Containing, _
+                        New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Variable, AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.Event, _
+                                                        AddInSupport.DeclarationKind.WithEventsVariable, AddInSupport.DeclarationKind.SharedVariable, AddInSupport.DeclarationKind.ArrayVariable})
                     ' The scan stops at the first line without a field, so only the unbroken run
                     ' of field lines from the selection start is collected.
                     If field Is Nothing Then
@@ -121,7 +121,7 @@ Friend Class ConvertFieldToPropertyCommand
                     End If
                     res.Add(field)
                     ' MoveCursor returns False when there is no next line, which ends the scan.
-                    If Not EditHelper.MoveCursor(Host, point, Definitions.EditAction.NextLine) Then
+                    If Not EditHelper.MoveCursor(Host, point, Definitions.EditAction.LineDown) Then
                         Exit Do
                     End If
                 Loop While EditHelper.ComparePoints(point, endPoint) < 0
@@ -135,13 +135,13 @@ Friend Class ConvertFieldToPropertyCommand
     ''' Initialize the settings of a field as property action
     ''' </summary>
     Private Sub InitializeSettings(ByVal prework As NewMethodSettings, ByVal field As CodeModelItem, ByVal accessTypeArg As Definitions.BodyStyle, ByVal template As String)
-        Dim access As Definitions.AccessLevel
+        Dim access As AddInSupport.AccessLevel
         Dim arrayKind As Definitions.ArrayKind = Nothing
         Dim flags As Definitions.AccessFlags
         Dim language As ExecutionFlags = prework._document.GetProjectKind()
         Dim nameSource As Definitions.NameSource = Nothing
         Dim options As NewMethodAssistantOptionsBase
-        Dim tags As TypeTagsEditor = Host.OptionsManager().GetOptions(Of TypeTagsEditor)()
+        Dim tags As TypeTagsEditor = Host.OptionsManager.GetPage(Of TypeTagsEditor)()
 
         options = ResolveTypeInfo(Host, language)
         Dim initializer As String
@@ -154,19 +154,19 @@ Friend Class ConvertFieldToPropertyCommand
         GetTypeInfo(field, prefix, nameSource, declaredType, typeName, arrayKind)
         property_name = GetPropertyName(field, prefix, language, tags, nameSource, typeName)
 
-        Dim fieldAccess As Definitions.AccessLevel = field.GetAccessLevel()
+        Dim fieldAccess As AddInSupport.AccessLevel = field.GetAccessLevel()
         ' A Private field becomes a Public property. Friend, Protected and ProtectedFriend are
         ' kept, and any other level gives Public.
-        If fieldAccess = Definitions.AccessLevel.Friend Then
-            access = Definitions.AccessLevel.Friend
-        ElseIf fieldAccess = Definitions.AccessLevel.Protected Then
-            access = Definitions.AccessLevel.Protected
-        ElseIf fieldAccess = Definitions.AccessLevel.Private Then
-            access = Definitions.AccessLevel.Public
-        ElseIf fieldAccess = Definitions.AccessLevel.ProtectedFriend Then
-            access = Definitions.AccessLevel.ProtectedFriend
+        If fieldAccess = AddInSupport.AccessLevel.FriendAccess Then
+            access = AddInSupport.AccessLevel.FriendAccess
+        ElseIf fieldAccess = AddInSupport.AccessLevel.ProtectedAccess Then
+            access = AddInSupport.AccessLevel.ProtectedAccess
+        ElseIf fieldAccess = AddInSupport.AccessLevel.PrivateAccess Then
+            access = AddInSupport.AccessLevel.PublicAccess
+        ElseIf fieldAccess = AddInSupport.AccessLevel.ProtectedFriendAccess Then
+            access = AddInSupport.AccessLevel.ProtectedFriendAccess
         Else
-            access = Definitions.AccessLevel.Public
+            access = AddInSupport.AccessLevel.PublicAccess
         End If
 
         flags = GetAccessFlags(field)
@@ -174,14 +174,14 @@ Friend Class ConvertFieldToPropertyCommand
 
         prework._targetRange = field
         prework._selectedText = property_name
-        prework._scope = Definitions.MemberKind.Property
+        prework._scope = AddInSupport.MemberRole.Property
         prework._placement = nameSource
         ' _prefix and _suffix carry the declared type and the initializer text, not name affixes.
         prework._prefix = declaredType
         prework._suffix = initializer
         prework._region = arrayKind
         prework._visibility = flags
-        prework._access = Definitions.ConversionMode.None
+        prework._access = AddInSupport.ConversionMode.None
         ' Set again per field, to the same value already assigned before the loop.
         prework._modifier = accessTypeArg
         prework._returnKind = access
@@ -195,25 +195,25 @@ Friend Class ConvertFieldToPropertyCommand
                                      ByVal nameSource As Definitions.NameSource, ByVal typeName As String) As String
         ' The name is returned unchanged for non-private fields and when the pattern yields no
         ' text before the name placeholder.
-        Dim res As String = field.Name(Definitions.AttributeNameKind.Short)
+        Dim res As String = field.Name(AddInSupport.AttributeNameKind.ShortName)
         Dim marker As String
         Dim fieldPrefix As String = Nothing
 
-        If field.GetAccessLevel() = Definitions.AccessLevel.Private Then
-            marker = Host.Placeholders()(Definitions.ExpressionItemId.PropertyName).GetText()
+        If field.GetAccessLevel() = AddInSupport.AccessLevel.PrivateAccess Then
+            marker = Host.Placeholders()(Definitions.ExpressionItemId.PropertyName).Name
             ' The field prefix is the pattern text before the first PropertyName placeholder.
             ' PropertyNameLower is tried only when PropertyName is absent.
             If prefix.Contains(marker) Then
-                fieldPrefix = StringHelpers.TextBeforeFirst(prefix, marker, Definitions.SplitOptions.ReturnEmpty, StringComparison.InvariantCulture)
+                fieldPrefix = StringHelpers.TextBeforeFirst(prefix, marker, Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
             Else
-                marker = Host.Placeholders()(Definitions.ExpressionItemId.PropertyNameLower).GetText()
+                marker = Host.Placeholders()(Definitions.ExpressionItemId.PropertyNameLower).Name
                 If prefix.Contains(marker) Then
-                    fieldPrefix = StringHelpers.TextBeforeFirst(prefix, marker, Definitions.SplitOptions.ReturnEmpty, StringComparison.InvariantCulture)
+                    fieldPrefix = StringHelpers.TextBeforeFirst(prefix, marker, Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
                 End If
             End If
 
             If fieldPrefix <> "" Then
-                marker = Host.Placeholders()(Definitions.ExpressionItemId.TypePrefix).GetText()
+                marker = Host.Placeholders()(Definitions.ExpressionItemId.TypePrefix).Name
                 If fieldPrefix.Contains(marker) Then
                     Dim tag As String = tags.GetTypeTag(typeName, nameSource, Nothing)
                     ' The TypePrefix placeholder is replaced by the tag for the field's type. With
@@ -252,7 +252,7 @@ Friend Class ConvertFieldToPropertyCommand
         ' "Integer()" becomes "Integer". ReturnWhole keeps the full text when no bracket occurs.
         Dim bracket As String = LanguageSyntax.GetOpenBracket(field.GetLanguage())
         If bracket <> "" Then
-            declaredType = StringHelpers.TextBeforeFirst(declaredType, bracket, Definitions.SplitOptions.ReturnWhole, StringComparison.InvariantCulture)
+            declaredType = StringHelpers.TextBeforeFirst(declaredType, bracket, Definitions.SplitOptions.WholeIfNotFound, StringComparison.InvariantCulture)
         End If
 
         typeName = ""
@@ -266,12 +266,12 @@ Friend Class ConvertFieldToPropertyCommand
             nameSource = Definitions.NameSource.Primitive
             typeName = fullName
         Else
-            Dim marker As String = Host.Placeholders()(Definitions.ExpressionItemId.TypePrefix).GetText()
+            Dim marker As String = Host.Placeholders()(Definitions.ExpressionItemId.TypePrefix).Name
             If prefix.Contains(marker) Then
                 symbol = field.GetOrCreateMember(ResolverCache(), Definitions.DeclarationRole.Type)
                 If symbol IsNot Nothing Then
-                    nameSource = symbol.GetSource()
-                    typeName = symbol.GetTypeName()
+                    nameSource = symbol.Kind
+                    typeName = symbol.FullName
                 End If
             End If
         End If

@@ -8,29 +8,29 @@ Friend Class DeadCodeReviewOptionsPage
     Private m_exComponentCSharp As HighlightingRichTextBox
     Private m_exComponentVBNET As HighlightingRichTextBox
 
-    Private Sub IOptionsPage_Cancel() Implements IOptionsPage.Cancel
+    Private Sub IOptionsPage_Cancel() Implements IOptionsPage.DisposePage
 
     End Sub
 
-    Private ReadOnly Property IOptionsPage_ID() As String Implements IOptionsPage.ID
+    Private ReadOnly Property IOptionsPage_ID() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Dead_Code_Review_Options"
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_Title() As String Implements IOptionsPage.Title
+    Private ReadOnly Property IOptionsPage_Title() As String Implements IOptionsPage.Description
         Get
-            Return m_Context.GetText("TextDeadCodeReviewExplanation")
+            Return m_Context.GetString("TextDeadCodeReviewExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_TabVisibility(ByVal document As CodeModelService) As Definitions.ConditionTypes Implements IOptionsPage.TabVisibility
+    Private ReadOnly Property IOptionsPage_TabVisibility(ByVal document As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.All
         End Get
     End Property
 
-    Private Sub IOptionsPage_SetConfig(ByVal config As PageSettings) Implements IOptionsPage.SetConfig
+    Private Sub IOptionsPage_SetConfig(ByVal config As OptionsPageBase) Implements IOptionsPage.LoadOptions
         ' CType throws InvalidCastException unless config is a DeadCodeOptions, so this page only
         ' accepts that settings type.
         Dim deadCodeAdminConfig As DeadCodeOptions = CType(config, DeadCodeOptions)
@@ -39,14 +39,14 @@ Friend Class DeadCodeReviewOptionsPage
         m_Context = deadCodeAdminConfig.Host
 
         ' Image
-        HintPictureBox.Image = m_Context.UserInterface.GetImages(Definitions.ImageKind.Small).ImageList.Images(5)
+        HintPictureBox.Image = m_Context.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList.Images(5)
 
         ' Both loaders use m_Context, so they must stay after the assignment above.
         LoadText()
         LoadExample()
 
         ' Treat as dead code
-        If deadCodeAdminConfig.SearchPublicMethod Then
+        If deadCodeAdminConfig.ReviewPublicMembers Then
             TreatAsDeadCodeRadioButton.Checked = True
         Else
             DoNotTreatRadioButton.Checked = True
@@ -55,12 +55,12 @@ Friend Class DeadCodeReviewOptionsPage
 
     Private Sub LoadText()
         ' Treat as dead code
-        PublicMethodsGroupBox.Text = m_Context.GetText("TextPublicMethodsAsDeadCode")
-        TreatAsDeadCodeRadioButton.Text = m_Context.GetText("TextTreatAsDeadCodeIfUnusedInSolution")
-        DoNotTreatRadioButton.Text = m_Context.GetText("TextDoNotTreatAsDeadCodeIfUnusedInSolution")
+        PublicMethodsGroupBox.Text = m_Context.GetString("TextPublicMethodsAsDeadCode")
+        TreatAsDeadCodeRadioButton.Text = m_Context.GetString("TextTreatAsDeadCodeIfUnusedInSolution")
+        DoNotTreatRadioButton.Text = m_Context.GetString("TextDoNotTreatAsDeadCodeIfUnusedInSolution")
 
         ' Skip
-        SkipReviewLabel.Text = m_Context.GetFormattedText("TextSkipDeadCodeReview", New String() {"SkipCalsaFenDeadCodeReview"})
+        SkipReviewLabel.Text = m_Context.GetString("TextSkipDeadCodeReview", New String() {"SkipCalsaFenDeadCodeReview"})
     End Sub
 
     Private Sub LoadExample()
@@ -116,43 +116,43 @@ Friend Class DeadCodeReviewOptionsPage
     End Sub
 
 
-    Private Sub IOptionsPage_Activate(ByVal enabled As Boolean) Implements IOptionsPage.Activate
+    Private Sub IOptionsPage_Activate(ByVal enabled As Boolean) Implements IOptionsPage.SetReadOnly
         ' Activate can arrive before SetConfig, while m_Context is still Nothing.
         If m_Context IsNot Nothing Then
-            m_Context.UserInterface.SetControlsReadOnly(Controls, Not enabled)
+            m_Context.ThemeManager.SetControlsEnabled(Controls, Not enabled)
         End If
     End Sub
 
-    Private Sub IOptionsPage_Apply(ByVal config As PageSettings, ByRef continue_apply As Boolean, ByRef reason As String) Implements IOptionsPage.Apply
+    Private Sub IOptionsPage_Apply(ByVal config As OptionsPageBase, ByRef continue_apply As Boolean, ByRef reason As String) Implements IOptionsPage.SaveOptions
         Dim deadCodeAdminConfig As DeadCodeOptions = CType(config, DeadCodeOptions)
 
         ' search public method
         If TreatAsDeadCodeRadioButton.Checked Then
-            deadCodeAdminConfig.SearchPublicMethod = True
+            deadCodeAdminConfig.ReviewPublicMembers = True
         Else
-            deadCodeAdminConfig.SearchPublicMethod = False
+            deadCodeAdminConfig.ReviewPublicMembers = False
         End If
     End Sub
 
-    Private Sub IOptionsPage_ApplyProject(ByVal projectConfigurations As Dictionary(Of String, PageHost)) Implements IOptionsPage.ApplyProject
+    Private Sub IOptionsPage_ApplyProject(ByVal projectConfigurations As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
 
     End Sub
 
-    Private Sub IOptionsPage_Help(ByVal sender As Object) Implements IOptionsPage.Help
+    Private Sub IOptionsPage_Help(ByVal sender As Object) Implements IOptionsPage.Navigate
 
     End Sub
 
     Private Sub ExamplesTabControl_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles ExamplesTabControl.DrawItem
         ' DrawItem is raised only when the tab control is owner-drawn, and m_Context is not
         ' checked here.
-        m_Context.UserInterface.DrawTabHeader(ExamplesTabControl, e)
+        m_Context.ThemeManager.DrawTabItem(ExamplesTabControl, e)
     End Sub
 
     Private Sub ExamplesTabControl_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExamplesTabControl.SelectedIndexChanged
         If m_Context IsNot Nothing Then
             ' Both snippet controls are refreshed whichever tab is now selected.
-            m_Context.UserInterface.RefreshControl(m_exComponentVBNET)
-            m_Context.UserInterface.RefreshControl(m_exComponentCSharp)
+            m_Context.ThemeManager.RefreshScrollBars(m_exComponentVBNET)
+            m_Context.ThemeManager.RefreshScrollBars(m_exComponentCSharp)
         End If
     End Sub
 End Class

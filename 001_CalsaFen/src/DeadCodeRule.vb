@@ -38,8 +38,8 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Protected Overrides Sub Initialize(ByVal oPage As OptionsPageBase, ByRef bCancel As Boolean)
-		m_sIldasmFileFullName = FilterHelper.GetIldasmPath(Me.Services().Host())
+	Protected Overrides Sub BeginSession(ByVal oPage As OptionsPageBase, ByRef bCancel As Boolean)
+		m_sIldasmFileFullName = FilterHelper.GetIldasmPath(Me.Host)
 
 		' Create cache
 		m_oIlCodeCache = New Dictionary(Of String, IlCallInfo)
@@ -56,19 +56,19 @@ Friend Class DeadCodeRule
 	''' The temp folder is removed both here and in Cleanup. DeleteTempFolder does nothing while no
 	''' path has been set.
 	''' </summary>
-	Protected Overrides Sub Finish(ByVal oPage As OptionsPageBase, ByRef bCancel As Boolean)
+	Protected Overrides Sub EndSession(ByVal oPage As OptionsPageBase, ByRef bCancel As Boolean)
 		' Delete temp folder
 		DeleteTempFolder()
 	End Sub
 
 
-	Protected Overrides Sub Cleanup(ByVal oNode As SymbolNodeBase)
+	Protected Overrides Sub CloseSession(ByVal oNode As SymbolNodeBase)
 		' Delete temp folder
 		DeleteTempFolder()
 	End Sub
 
 
-	Protected Overrides Sub CheckElement(ByVal oPage As OptionsPageBase, ByVal oFile As AssistantViewHandler, ByVal oCodeElement As CodeModelItem, ByVal oCodeContainer As CodeModelItem, ByRef bCancel As Boolean)
+	Protected Overrides Sub CheckElement(ByVal oPage As OptionsPageBase, ByVal oFile As ProjectItemWrapper, ByVal oCodeElement As CodeModelItem, ByVal oCodeContainer As CodeModelItem, ByRef bCancel As Boolean)
 		Dim oOptions As DeadCodeOptions = DirectCast(CObj(oPage), DeadCodeOptions)
 		' bCancel is the inverse of ReviewElement's continue flag.
 		bCancel = Not ReviewElement(oOptions, oFile, oCodeElement, oCodeContainer)
@@ -99,19 +99,19 @@ Friend Class DeadCodeRule
 
 
 	' Returns True if the review should go on
-	Private Function ReviewElement(ByVal oOptions As DeadCodeOptions, ByVal oFile As AssistantViewHandler, ByVal oCodeElement As CodeModelItem, ByVal oCodeContainer As CodeModelItem) As Boolean
+	Private Function ReviewElement(ByVal oOptions As DeadCodeOptions, ByVal oFile As ProjectItemWrapper, ByVal oCodeElement As CodeModelItem, ByVal oCodeContainer As CodeModelItem) As Boolean
 		Dim bContinue As Boolean = True
 
 		If Not oFile Is Nothing AndAlso Not oCodeElement Is Nothing Then
 			Dim bReviewPublicMembers, bUsed As Boolean
-			Dim eAccess As AddInSupport.ContainerKind
+			Dim eAccess As AddInSupport.AccessLevel
 			Dim eKind As AddInSupport.DeclarationKind
 			Dim eLanguage As ExecutionFlags
 			Dim eMemberKind As AddInSupport.MemberRole
 			Dim sFullName As String = oCodeElement.FullName()
 
 			If sFullName <> "" Then
-				eLanguage = oFile.GetLanguage()
+				eLanguage = oFile.Language()
 				Dim sNamespaceName As String
 				Dim sName As String = oCodeElement.Name(AddInSupport.AttributeNameKind.ShortName)
 				eAccess = oCodeElement.GetAccessLevel()
@@ -119,7 +119,7 @@ Friend Class DeadCodeRule
 				eMemberKind = oCodeElement.GetMemberKind()
 
 				Select Case eKind
-					Case AddInSupport.DeclarationKind.ClassElement, AddInSupport.DeclarationKind.StructElement
+					Case AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Structure
 						' Caches the base types of the current class or struct, so members visited
 						' after it can be tested with ImplementsMemberOf. Members must come after
 						' their type for this to work.
@@ -132,7 +132,7 @@ Friend Class DeadCodeRule
 				Select Case oOutcome.Kind
 					Case OutcomeKind.Report
 						sNamespaceName = GetNamespaceName(oCodeElement)
-						If eKind = AddInSupport.DeclarationKind.PropertyElement Then
+						If eKind = AddInSupport.DeclarationKind.Property Then
 							' The property itself is never reported. ReviewProperty reports its
 							' setter or getter instead, and its result decides whether the review
 							' goes on.
@@ -165,12 +165,12 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function IsUsedInIlCode(ByVal oFile As AssistantViewHandler, ByVal sNamespaceName As String, ByVal sFullName As String, ByVal eKind As AddInSupport.DeclarationKind, ByVal eAccess As AddInSupport.ContainerKind, ByVal eMemberKind As AddInSupport.MemberRole, ByVal eLanguage As ExecutionFlags) As Boolean
+	Private Function IsUsedInIlCode(ByVal oFile As ProjectItemWrapper, ByVal sNamespaceName As String, ByVal sFullName As String, ByVal eKind As AddInSupport.DeclarationKind, ByVal eAccess As AddInSupport.AccessLevel, ByVal eMemberKind As AddInSupport.MemberRole, ByVal eLanguage As ExecutionFlags) As Boolean
 		Dim bUsed As Boolean = False
 
 		If Not oFile Is Nothing Then
 			Dim colIlReferences As List(Of String)
-			Dim oProject As ProjectInfo = oFile.GetProjectInfo()
+			Dim oProject As ProjectInfo = oFile.Project()
 
 			If Not oProject Is Nothing Then
 				colIlReferences = GetIlReferences(sNamespaceName, sFullName, eKind, eMemberKind, eLanguage)
@@ -197,7 +197,7 @@ Friend Class DeadCodeRule
 
 		If Not oCodeElement Is Nothing AndAlso Not oCodeContainer Is Nothing Then
 			bUsed = IsUsedInContainerText(oCodeElement, oCodeContainer, eScope, eMembers, eContainerStartPart, eElementStartPart, eElementEndPart, eContainerEndPart)
-			If Not bUsed AndAlso oCodeContainer.GetKind() = AddInSupport.DeclarationKind.ClassElement Then
+			If Not bUsed AndAlso oCodeContainer.GetKind() = AddInSupport.DeclarationKind.Class Then
 				' Search the other parts of a partial class too
 				bUsed = IsUsedInOtherPartialParts(oCodeElement, oCodeContainer)
 			End If
@@ -207,7 +207,7 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function ReviewProperty(ByVal bReviewPublicMembers As Boolean, ByVal oFile As AssistantViewHandler, ByVal oProperty As CodeModelItem, ByVal sNamespaceName As String, ByVal sFullName As String, ByVal eAccess As AddInSupport.ContainerKind, ByVal eLanguage As ExecutionFlags) As Boolean
+	Private Function ReviewProperty(ByVal bReviewPublicMembers As Boolean, ByVal oFile As ProjectItemWrapper, ByVal oProperty As CodeModelItem, ByVal sNamespaceName As String, ByVal sFullName As String, ByVal eAccess As AddInSupport.AccessLevel, ByVal eLanguage As ExecutionFlags) As Boolean
 		Dim bGetterUsed, bSetterUsed As Boolean
 		Dim bContinue As Boolean = True
 		bSetterUsed = False
@@ -215,7 +215,7 @@ Friend Class DeadCodeRule
 		Dim oSetter As CodeModelItem = oProperty.GetSetterMember()
 
 		If Not oSetter Is Nothing AndAlso IsInReviewScope(oSetter, bReviewPublicMembers) Then
-			bSetterUsed = IsUsedInIlCode(oFile, sNamespaceName, sFullName, AddInSupport.DeclarationKind.MethodElement, eAccess, AddInSupport.MemberRole.PropertySetter, eLanguage)
+			bSetterUsed = IsUsedInIlCode(oFile, sNamespaceName, sFullName, AddInSupport.DeclarationKind.Method, eAccess, AddInSupport.MemberRole.PropertySet, eLanguage)
 			If Not bSetterUsed Then
 				bContinue = ReportElement(oFile, oSetter)
 			End If
@@ -227,7 +227,7 @@ Friend Class DeadCodeRule
 			If Not bSetterUsed Then
 				oGetter = oProperty.GetGetterMember()
 				If Not oGetter Is Nothing AndAlso IsInReviewScope(oGetter, bReviewPublicMembers) Then
-					bGetterUsed = IsUsedInIlCode(oFile, sNamespaceName, sFullName, AddInSupport.DeclarationKind.MethodElement, eAccess, AddInSupport.MemberRole.PropertyGetter, eLanguage)
+					bGetterUsed = IsUsedInIlCode(oFile, sNamespaceName, sFullName, AddInSupport.DeclarationKind.Method, eAccess, AddInSupport.MemberRole.PropertyGet, eLanguage)
 					If Not bGetterUsed Then
 						bContinue = ReportElement(oFile, oGetter)
 					End If
@@ -239,7 +239,7 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function ReviewParameters(ByVal oFile As AssistantViewHandler, ByVal oMethod As CodeModelItem) As Boolean
+	Private Function ReviewParameters(ByVal oFile As ProjectItemWrapper, ByVal oMethod As CodeModelItem) As Boolean
 		Dim bContinue As Boolean = True
 		Dim colParameters As List(Of CodeModelItem) = oMethod.Parameters()
 
@@ -256,7 +256,7 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function ReviewParameter(ByVal oFile As AssistantViewHandler, ByVal oParameter As CodeModelItem, ByVal oMethod As CodeModelItem) As Boolean
+	Private Function ReviewParameter(ByVal oFile As ProjectItemWrapper, ByVal oParameter As CodeModelItem, ByVal oMethod As CodeModelItem) As Boolean
 		Dim bContinue As Boolean = True
 
 		If Not oParameter Is Nothing AndAlso Not oMethod Is Nothing Then
@@ -272,7 +272,7 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function GetReviewOutcome(ByVal bReviewPublicMembers As Boolean, ByVal oFile As AssistantViewHandler, ByVal oCodeElement As CodeModelItem, ByVal oCodeContainer As CodeModelItem, ByVal sFullName As String, ByVal sName As String, ByVal eAccess As AddInSupport.ContainerKind, ByVal eKind As AddInSupport.DeclarationKind, ByVal eMemberKind As AddInSupport.MemberRole, ByVal eLanguage As ExecutionFlags) As ReviewOutcome
+	Private Function GetReviewOutcome(ByVal bReviewPublicMembers As Boolean, ByVal oFile As ProjectItemWrapper, ByVal oCodeElement As CodeModelItem, ByVal oCodeContainer As CodeModelItem, ByVal sFullName As String, ByVal sName As String, ByVal eAccess As AddInSupport.AccessLevel, ByVal eKind As AddInSupport.DeclarationKind, ByVal eMemberKind As AddInSupport.MemberRole, ByVal eLanguage As ExecutionFlags) As ReviewOutcome
 		Dim oOutcome As ReviewOutcome
 		Dim eContainerKind As AddInSupport.DeclarationKind = AddInSupport.DeclarationKind.Unknown
 
@@ -284,11 +284,11 @@ Friend Class DeadCodeRule
 			End If
 
 			' Members of interfaces are not reviewed
-			If eContainerKind <> AddInSupport.DeclarationKind.InterfaceElement Then
+			If eContainerKind <> AddInSupport.DeclarationKind.Interface Then
 				' Kinds not listed here, including struct fields and enum items, keep the outcome
 				' None. They are treated as used.
 				Select Case eKind
-					Case AddInSupport.DeclarationKind.EventElement
+					Case AddInSupport.DeclarationKind.Event
 						If ShouldReviewEvent(oCodeElement, oCodeContainer) Then
 							oOutcome.Kind = OutcomeKind.Check
 							oOutcome.Members = MemberScope.Filtered
@@ -299,19 +299,19 @@ Friend Class DeadCodeRule
 							oOutcome.ContainerEndPart = AddInSupport.ElementPart.Whole
 						End If
 
-					Case AddInSupport.DeclarationKind.PropertyElement
+					Case AddInSupport.DeclarationKind.Property
 						If ShouldReviewProperty(oCodeElement, oCodeContainer) Then
 							oOutcome.Kind = OutcomeKind.Report
 						End If
 
-					Case AddInSupport.DeclarationKind.MethodElement
+					Case AddInSupport.DeclarationKind.Method
 						If ShouldReviewMethod(bReviewPublicMembers, oFile, oCodeElement, oCodeContainer, sFullName, sName, eKind, eMemberKind, eLanguage) Then
 							oOutcome.Kind = OutcomeKind.Report
 						End If
 
 					Case AddInSupport.DeclarationKind.ClassConstant, AddInSupport.DeclarationKind.StructConstant, AddInSupport.DeclarationKind.ModuleConstant
 						' Private constants are searched in the source code
-						If eAccess = AddInSupport.ContainerKind.PrivateAccess Then
+						If eAccess = AddInSupport.AccessLevel.PrivateAccess Then
 							oOutcome.Kind = OutcomeKind.Check
 							oOutcome.Members = MemberScope.Filtered
 							oOutcome.Scope = ReferenceScope.[Global]
@@ -348,15 +348,15 @@ Friend Class DeadCodeRule
 		Dim bResult As Boolean = True
 
 		If Not oCodeElement Is Nothing Then
-			Dim eAccess As AddInSupport.ContainerKind = oCodeElement.GetAccessLevel()
+			Dim eAccess As AddInSupport.AccessLevel = oCodeElement.GetAccessLevel()
 
 			' Private and Friend members are always in scope. Public and protected ones are in
 			' scope when any enclosing element is Private or Friend, or when the option asks for
 			' it. Other access levels are in scope.
 			Select Case eAccess
-				Case AddInSupport.ContainerKind.PrivateAccess, AddInSupport.ContainerKind.FriendAccess
+				Case AddInSupport.AccessLevel.PrivateAccess, AddInSupport.AccessLevel.FriendAccess
 					bResult = True
-				Case AddInSupport.ContainerKind.ProtectedAccess, AddInSupport.ContainerKind.ProtectedFriendAccess, AddInSupport.ContainerKind.PublicAccess
+				Case AddInSupport.AccessLevel.ProtectedAccess, AddInSupport.AccessLevel.ProtectedFriendAccess, AddInSupport.AccessLevel.PublicAccess
 					If HasPrivateOrFriendParent(oCodeElement) Then
 						bResult = True
 					Else
@@ -376,7 +376,7 @@ Friend Class DeadCodeRule
 			Dim oParent As CodeModelItem = oCodeElement.GetParent()
 			Do While Not oParent Is Nothing
 				Select Case oParent.GetAccessLevel()
-					Case AddInSupport.ContainerKind.PrivateAccess, AddInSupport.ContainerKind.FriendAccess
+					Case AddInSupport.AccessLevel.PrivateAccess, AddInSupport.AccessLevel.FriendAccess
 						bResult = True
 						Exit Do
 				End Select
@@ -425,7 +425,7 @@ Friend Class DeadCodeRule
 
 		If Not oCodeElement Is Nothing AndAlso Not oCodeContainer Is Nothing Then
 			If Not oCodeElement.HasAttributeModifier() _
-			AndAlso Not oCodeElement.CanBeModified(AddInSupport.RefactorMode.Standard) _
+			AndAlso Not oCodeElement.CanBeModified(Definitions.RefactorMode.Standard) _
 			AndAlso Not ImplementsBaseMember(oCodeElement, oCodeContainer) Then
 				bResult = True
 			End If
@@ -435,7 +435,7 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function ShouldReviewMethod(ByVal bReviewPublicMembers As Boolean, ByVal oFile As AssistantViewHandler, ByVal oCodeElement As CodeModelItem, ByVal oCodeContainer As CodeModelItem, ByVal sFullName As String, ByVal sName As String, ByVal eKind As AddInSupport.DeclarationKind, ByVal eMemberKind As AddInSupport.MemberRole, ByVal eLanguage As ExecutionFlags) As Boolean
+	Private Function ShouldReviewMethod(ByVal bReviewPublicMembers As Boolean, ByVal oFile As ProjectItemWrapper, ByVal oCodeElement As CodeModelItem, ByVal oCodeContainer As CodeModelItem, ByVal sFullName As String, ByVal sName As String, ByVal eKind As AddInSupport.DeclarationKind, ByVal eMemberKind As AddInSupport.MemberRole, ByVal eLanguage As ExecutionFlags) As Boolean
 		Dim bResult As Boolean = IsReviewableMethodKind(oFile, oCodeElement, sFullName, sName, eKind, eMemberKind, eLanguage)
 
 		If bResult AndAlso Not oCodeElement Is Nothing AndAlso Not oCodeContainer Is Nothing Then
@@ -443,7 +443,7 @@ Friend Class DeadCodeRule
 				bResult = False
 			ElseIf oCodeElement.HasAttributeModifier() Then
 				bResult = False
-			ElseIf oCodeElement.CanBeModified(AddInSupport.RefactorMode.Standard) Then
+			ElseIf oCodeElement.CanBeModified(Definitions.RefactorMode.Standard) Then
 				bResult = False
 			ElseIf ImplementsBaseMember(oCodeElement, oCodeContainer) Then
 				bResult = False
@@ -456,16 +456,16 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function IsReviewableMethodKind(ByVal oFile As AssistantViewHandler, ByVal oCodeElement As CodeModelItem, ByVal sFullName As String, ByVal sName As String, ByVal eKind As AddInSupport.DeclarationKind, ByVal eMemberKind As AddInSupport.MemberRole, ByVal eLanguage As ExecutionFlags) As Boolean
+	Private Function IsReviewableMethodKind(ByVal oFile As ProjectItemWrapper, ByVal oCodeElement As CodeModelItem, ByVal sFullName As String, ByVal sName As String, ByVal eKind As AddInSupport.DeclarationKind, ByVal eMemberKind As AddInSupport.MemberRole, ByVal eLanguage As ExecutionFlags) As Boolean
 		Dim bResult As Boolean = False
 
 		' Roles not listed here are not reviewed.
 		Select Case eMemberKind
 			Case AddInSupport.MemberRole.Constructor
 				bResult = False
-			Case AddInSupport.MemberRole.Finalizer
+			Case AddInSupport.MemberRole.Destructor
 				bResult = False
-			Case AddInSupport.MemberRole.PropertyGetter, AddInSupport.MemberRole.PropertySetter
+			Case AddInSupport.MemberRole.PropertyGet, AddInSupport.MemberRole.PropertySet
 				' Accessors are reviewed with their property
 				bResult = False
 			Case AddInSupport.MemberRole.DeclareMethod, AddInSupport.MemberRole.OverridingMethod, AddInSupport.MemberRole.ImplementingMethod, AddInSupport.MemberRole.VirtualMethod, AddInSupport.MemberRole.InterfaceMethod
@@ -492,11 +492,11 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function IsEventHandler(ByVal oFile As AssistantViewHandler, ByVal oCodeElement As CodeModelItem, ByVal sFullName As String, ByVal eLanguage As ExecutionFlags) As Boolean
+	Private Function IsEventHandler(ByVal oFile As ProjectItemWrapper, ByVal oCodeElement As CodeModelItem, ByVal sFullName As String, ByVal eLanguage As ExecutionFlags) As Boolean
 		Dim bResult As Boolean = False
 
 		If Not oFile Is Nothing Then
-			Dim oProject As ProjectInfo = oFile.GetProjectInfo()
+			Dim oProject As ProjectInfo = oFile.Project()
 			If Not oProject Is Nothing AndAlso Not oCodeElement Is Nothing Then
 				Dim sNamespaceName As String = GetNamespaceName(oCodeElement)
 				' A method counts as an event handler if its address is taken in its own project,
@@ -525,21 +525,21 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function ShouldReviewParameters(ByVal oFile As AssistantViewHandler, ByVal oCodeElement As CodeModelItem, ByVal oCodeContainer As CodeModelItem, ByVal sFullName As String, ByVal eLanguage As ExecutionFlags) As Boolean
+	Private Function ShouldReviewParameters(ByVal oFile As ProjectItemWrapper, ByVal oCodeElement As CodeModelItem, ByVal oCodeContainer As CodeModelItem, ByVal sFullName As String, ByVal eLanguage As ExecutionFlags) As Boolean
 		Dim bResult As Boolean = False
 
 		If Not oCodeElement Is Nothing Then
 			Dim eKind As AddInSupport.DeclarationKind = oCodeElement.GetKind()
 
 			Select Case eKind
-				Case AddInSupport.DeclarationKind.PropertyElement, AddInSupport.DeclarationKind.MethodElement
+				Case AddInSupport.DeclarationKind.Property, AddInSupport.DeclarationKind.Method
 					If Not oCodeElement.IsAbstractMember() Then
 						' Parameters of accessors, whose container is the property, are not
 						' reviewed on their own.
-						If oCodeElement.GetParent().GetKind() <> AddInSupport.DeclarationKind.InterfaceElement AndAlso Not oCodeContainer Is Nothing AndAlso oCodeContainer.GetKind() <> AddInSupport.DeclarationKind.PropertyElement Then
+						If oCodeElement.GetParent().GetKind() <> AddInSupport.DeclarationKind.Interface AndAlso Not oCodeContainer Is Nothing AndAlso oCodeContainer.GetKind() <> AddInSupport.DeclarationKind.Property Then
 							If Not IsEventHandler(oFile, oCodeElement, sFullName, eLanguage) _
 							AndAlso Not oCodeElement.HasAttributeModifier() _
-							AndAlso Not oCodeElement.CanBeModified(AddInSupport.RefactorMode.Standard) _
+							AndAlso Not oCodeElement.CanBeModified(Definitions.RefactorMode.Standard) _
 							AndAlso Not oCodeElement.ImplementsMemberOf(m_oCurrentTypeBaseTypes) _
 							AndAlso Not IsComRegistrationMethod(oCodeElement, eKind) _
 							AndAlso String.Compare(oCodeElement.Name(AddInSupport.AttributeNameKind.ShortName), MainMethodName, True) <> 0 Then
@@ -561,7 +561,7 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function IsUsedInProjects(ByVal sIlReference As String, ByVal oProject As ProjectInfo, ByVal eAccess As AddInSupport.ContainerKind) As Boolean
+	Private Function IsUsedInProjects(ByVal sIlReference As String, ByVal oProject As ProjectInfo, ByVal eAccess As AddInSupport.AccessLevel) As Boolean
 		Dim bUsed As Boolean = False
 
 		If Not oProject Is Nothing Then
@@ -574,12 +574,12 @@ Friend Class DeadCodeRule
 				' members extend to all referencing projects. Other access levels are searched
 				' only in the own project.
 				Select Case eAccess
-					Case AddInSupport.ContainerKind.PrivateAccess
+					Case AddInSupport.AccessLevel.PrivateAccess
 						' Only used inside its own project
-					Case AddInSupport.ContainerKind.FriendAccess
+					Case AddInSupport.AccessLevel.FriendAccess
 						colProjects = GetReferencingProjects(oProject, ProjectSearchScope.Referencing)
 						bUsed = IsUsedInReferencingProjects(sIlReference, oProject, colProjects)
-					Case AddInSupport.ContainerKind.ProtectedAccess, AddInSupport.ContainerKind.ProtectedFriendAccess, AddInSupport.ContainerKind.PublicAccess
+					Case AddInSupport.AccessLevel.ProtectedAccess, AddInSupport.AccessLevel.ProtectedFriendAccess, AddInSupport.AccessLevel.PublicAccess
 						colProjects = GetReferencingProjects(oProject, ProjectSearchScope.Referenced)
 						bUsed = IsUsedInReferencingProjects(sIlReference, oProject, colProjects)
 				End Select
@@ -816,17 +816,17 @@ Friend Class DeadCodeRule
 				' A field counts as used if its name or set_ plus its name is found.
 				AddIlReference(colReferences, sTypeName, "set_" & sMemberName)
 
-			Case AddInSupport.DeclarationKind.MethodElement
+			Case AddInSupport.DeclarationKind.Method
 				Select Case eMemberKind
-					Case AddInSupport.MemberRole.PropertyGetter
+					Case AddInSupport.MemberRole.PropertyGet
 						AddIlReference(colReferences, sTypeName, "get_" & sMemberName)
-					Case AddInSupport.MemberRole.PropertySetter
+					Case AddInSupport.MemberRole.PropertySet
 						AddIlReference(colReferences, sTypeName, "set_" & sMemberName)
 					Case AddInSupport.MemberRole.Method, AddInSupport.MemberRole.SharedMethod, AddInSupport.MemberRole.OverridingMethod, AddInSupport.MemberRole.ImplementingMethod, AddInSupport.MemberRole.VirtualMethod, AddInSupport.MemberRole.InterfaceMethod
 						AddIlReference(colReferences, sTypeName, sMemberName)
 				End Select
 
-			Case AddInSupport.DeclarationKind.DelegateElement
+			Case AddInSupport.DeclarationKind.Delegate
 				' The delegate is found through calls to its Invoke or BeginInvoke.
 				Dim sDelegateName As String = GetIlMemberReference(sTypeName, sMemberName)
 				AddIlReference(colReferences, sDelegateName, "Invoke")
@@ -933,8 +933,8 @@ Friend Class DeadCodeRule
 
 
 	Private Function CreateIlCallInfo(ByVal oProject As ProjectInfo) As IlCallInfo
-		Dim eSupportLevel As AddInSupport.SupportLevel
-		Dim oProcess As Process
+		Dim eSupportLevel As Definitions.SupportLevel
+		Dim oProcess As System.Diagnostics.Process
 		Dim oStartInfo As ProcessStartInfo
 		Dim oInfo As IlCallInfo = Nothing
 		Dim sOutputFileFullName, sIlFileFullName, sIlFileName As String
@@ -947,7 +947,7 @@ Friend Class DeadCodeRule
 		sIlFileFullName = Path.Combine(sProjectFolder, sIlFileName)
 		sOutputFileFullName = oProject.GetOutputFilePath()
 
-		If AssemblyInfo.FileExists(Me.Services().Host(), sOutputFileFullName, AddInSupport.FileOptions.Silent) Then
+		If FileHelper.FileExists(Me.Host, sOutputFileFullName, Definitions.FileOptions.Silent) Then
 			If m_sIldasmFileFullName = "" Then
 				Throw New ApplicationException("m_sIldasmFileFullName is null")
 			End If
@@ -960,12 +960,12 @@ Friend Class DeadCodeRule
 			oStartInfo.Arguments = " /NOBAR /QUOTEALLNAMES /UTF8 /OUT:""" & sIlFileFullName & """ """ & sOutputFileFullName & """"
 			oStartInfo.WindowStyle = ProcessWindowStyle.Hidden
 			oStartInfo.UseShellExecute = True
-			oProcess = Process.Start(oStartInfo)
+			oProcess = System.Diagnostics.Process.Start(oStartInfo)
 			' Blocks until the disassembler has exited, so the output file is complete before it
 			' is read. No exit code is checked; only whether the file exists.
 			oProcess.WaitForExit()
 
-			If AssemblyInfo.FileExists(Me.Services().Host(), sIlFileFullName, AddInSupport.FileOptions.Silent) Then
+			If FileHelper.FileExists(Me.Host, sIlFileFullName, Definitions.FileOptions.Silent) Then
 				oInfo = ReadIlCallInfo(sIlFileFullName)
 			End If
 		End If
@@ -1025,7 +1025,7 @@ Friend Class DeadCodeRule
 
 	Private Sub DeleteTempFolder()
 		If m_sTempFolderPath <> "" Then
-			AssemblyInfo.DeleteFolder(Me.Services().Host(), m_sTempFolderPath)
+			FileHelper.DeleteFolder(Me.Host, m_sTempFolderPath)
 		End If
 	End Sub
 
@@ -1061,7 +1061,7 @@ Friend Class DeadCodeRule
 	End Function
 
 
-	Private Function ReportElement(ByVal oFile As AssistantViewHandler, ByVal oCodeElement As CodeModelItem) As Boolean
+	Private Function ReportElement(ByVal oFile As ProjectItemWrapper, ByVal oCodeElement As CodeModelItem) As Boolean
 		Dim bResult As Boolean = False
 		Dim eKind As AddInSupport.DeclarationKind
 		Dim sMsg As String
@@ -1082,30 +1082,30 @@ Friend Class DeadCodeRule
 						sResourceKey = "MsgVariableNotUsed"
 					Case AddInSupport.DeclarationKind.ClassField, AddInSupport.DeclarationKind.StructField, AddInSupport.DeclarationKind.ModuleField
 						sResourceKey = "MsgFieldNotUsed"
-					Case AddInSupport.DeclarationKind.EnumItem
+					Case AddInSupport.DeclarationKind.EnumMember
 						sResourceKey = "MsgEnumItemNotUsed"
-					Case AddInSupport.DeclarationKind.MethodElement
+					Case AddInSupport.DeclarationKind.Method
 						sResourceKey = "MsgMethodNotUsed"
-					Case AddInSupport.DeclarationKind.EventElement
+					Case AddInSupport.DeclarationKind.Event
 						sResourceKey = "MsgEventNotUsed"
-					Case AddInSupport.DeclarationKind.ClassElement
+					Case AddInSupport.DeclarationKind.Class
 						sResourceKey = "MsgClassNotUsed"
-					Case AddInSupport.DeclarationKind.StructElement
+					Case AddInSupport.DeclarationKind.Structure
 						sResourceKey = "MsgStructNotUsed"
-					Case AddInSupport.DeclarationKind.DelegateElement
+					Case AddInSupport.DeclarationKind.Delegate
 						sResourceKey = "MsgDelegateNotUsed"
-					Case AddInSupport.DeclarationKind.InterfaceElement
+					Case AddInSupport.DeclarationKind.Interface
 						sResourceKey = "MsgInterfaceNotUsed"
-					Case AddInSupport.DeclarationKind.EnumElement
+					Case AddInSupport.DeclarationKind.Enum
 						sResourceKey = "MsgEnumNotUsed"
-					Case AddInSupport.DeclarationKind.AttributeElement
+					Case AddInSupport.DeclarationKind.Attribute
 						sResourceKey = "MsgAttributeNotUsed"
 				End Select
 
-				sMsg = Me.AddIn().GetString(sResourceKey, New String() {oCodeElement.Name(AddInSupport.AttributeNameKind.DisplayName)})
+				sMsg = Me.Host.GetString(sResourceKey, New String() {oCodeElement.Name(AddInSupport.AttributeNameKind.DisplayName)})
 
 				' Add warning
-				bResult = Me.Services().Results().AddItem(Me.Definition(), oFile, oCodeElement, sMsg, Nothing)
+				bResult = Me.Operation.GetState.AddCodeElementResult(Me.Name, oFile, oCodeElement, sMsg, Nothing)
 			End If
 		End If
 
@@ -1117,7 +1117,7 @@ Friend Class DeadCodeRule
 		Dim bResult As Boolean = False
 
 		If Not oCodeElement Is Nothing Then
-			If eKind = AddInSupport.DeclarationKind.MethodElement Then
+			If eKind = AddInSupport.DeclarationKind.Method Then
 				Dim colAttributes As List(Of CodeModelItem) = oCodeElement.GetAttributes()
 				If Not colAttributes Is Nothing Then
 					For Each oAttribute As CodeModelItem In colAttributes
@@ -1143,15 +1143,15 @@ Friend Class DeadCodeRule
 		Dim colResult As New List(Of ResolvedSymbol)
 		Dim oStartPoint As EditPoint
 		Dim oBaseType As CodeModelItem
-		Dim oFile As AssistantViewHandler
+		Dim oFile As ProjectItemWrapper
 		Dim oSymbol As ResolvedSymbol
 		Dim oResolver As ProjectTypeResolver
 
 		Try
 			If Not oType Is Nothing Then
-				colBaseTypes = oType.GetInterfaceMembers(AddInSupport.ChildQuery.BaseTypes)
+				colBaseTypes = oType.GetInterfaceMembers(Definitions.ChildQuery.BaseTypes)
 				If Not colBaseTypes Is Nothing Then
-					oStartPoint = oType.FindDeclarationStart(AddInSupport.ElementKind.Header)
+					oStartPoint = oType.FindDeclarationStart(Definitions.ElementKind.Header)
 
 					For Each oBaseType In colBaseTypes
 						oFile = oBaseType.GetContext()
@@ -1160,8 +1160,8 @@ Friend Class DeadCodeRule
 							oFile = oType.GetContext()
 						End If
 
-						oResolver = Me.Services().GetTypeResolver(oFile.GetProjectInfo())
-						oSymbol = oResolver.ResolveType(oBaseType.FullName(), AddInSupport.DeclarationRole.BaseType, oType.GetContext(), oType, oStartPoint, AddInSupport.ErrorPolicy.IgnoreErrors)
+						oResolver = Me.Operation.GetResultFor(oFile.Project())
+						oSymbol = oResolver.ResolveType(oBaseType.FullName(), Definitions.DeclarationRole.BaseType, oType.GetContext(), oType, oStartPoint, Definitions.ErrorPolicy.Silent)
 						If Not oSymbol Is Nothing Then
 							colResult.Add(oSymbol)
 						End If
@@ -1191,15 +1191,15 @@ Friend Class DeadCodeRule
 			If eMembers = MemberScope.Filtered Then
 				' Filtered searches the container body both before and after the element, skipping
 				' the element itself. Unfiltered searches only after it.
-				oStartPoint = oCodeContainer.GetEditPoint(AddInSupport.BoundaryKind.StartPoint, eContainerStartPart)
-				oEndPoint = oCodeElement.GetEditPoint(AddInSupport.BoundaryKind.StartPoint, eElementStartPart)
+				oStartPoint = oCodeContainer.GetEditPoint(Definitions.BoundaryKind.StartPoint, eContainerStartPart)
+				oEndPoint = oCodeElement.GetEditPoint(Definitions.BoundaryKind.StartPoint, eElementStartPart)
 				bUsed = IsUsedInRange(oCodeElement, oStartPoint, oEndPoint, eLanguage, eScope)
 			End If
 
 			' Search between the element and the end of the container
 			If Not bUsed Then
-				oStartPoint = oCodeElement.GetEditPoint(AddInSupport.BoundaryKind.EndPoint, eElementEndPart)
-				oEndPoint = oCodeContainer.GetEditPoint(AddInSupport.BoundaryKind.EndPoint, eContainerEndPart)
+				oStartPoint = oCodeElement.GetEditPoint(Definitions.BoundaryKind.EndPoint, eElementEndPart)
+				oEndPoint = oCodeContainer.GetEditPoint(Definitions.BoundaryKind.EndPoint, eContainerEndPart)
 				bUsed = IsUsedInRange(oCodeElement, oStartPoint, oEndPoint, eLanguage, eScope)
 			End If
 		End If
@@ -1211,7 +1211,7 @@ Friend Class DeadCodeRule
 	Private Function IsUsedInRange(ByVal oCodeElement As CodeModelItem, ByVal oStartPoint As EditPoint, ByVal oEndPoint As EditPoint, ByVal eLanguage As ExecutionFlags, ByVal eScope As ReferenceScope) As Boolean
 		Dim bFound As Boolean
 		Dim bUsed As Boolean
-		Dim eFlags As AddInSupport.ParseFlags
+		Dim eFlags As AddInSupport.FindOption
 		Dim oPoint As EditPoint
 		Dim oNextPoint As EditPoint = Nothing
 
@@ -1227,13 +1227,13 @@ Friend Class DeadCodeRule
 			Else
 				Dim sName As String = oCodeElement.Name(AddInSupport.AttributeNameKind.ShortName)
 				If sName <> "" Then
-					oPoint = EditHelper.CreateEditPoint(Me.Services().Host(), oStartPoint)
+					oPoint = EditHelper.CreateEditPoint(Me.Host, oStartPoint)
 					If Not oPoint Is Nothing Then
 						' The name is searched as a whole word and a literal. Case matters only in
 						' C-style languages.
-						eFlags = AddInSupport.ParseFlags.WholeWord Or AddInSupport.ParseFlags.Literal
+						eFlags = AddInSupport.FindOption.MatchWholeWord Or AddInSupport.FindOption.Literal
 						If LanguageSyntax.IsCStyleLanguage(eLanguage) Then
-							eFlags = eFlags Or AddInSupport.ParseFlags.MatchCase
+							eFlags = eFlags Or AddInSupport.FindOption.MatchCase
 						End If
 
 						Do
@@ -1243,7 +1243,7 @@ Friend Class DeadCodeRule
 							End If
 
 							Dim oRanges As TextRanges = Nothing
-							If Not EditHelper.FindPatternInRange(Me.Services().Host(), oPoint, oEndPoint, sName, eFlags, AddInSupport.ScanStep.None, AddInSupport.ScanMode.Code, eLanguage, oPoint, oNextPoint, oRanges, bFound) Then
+							If Not EditHelper.FindPatternInRange(Me.Host, oPoint, oEndPoint, sName, eFlags, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.SkipStrings, eLanguage, oPoint, oNextPoint, oRanges, bFound) Then
 								Exit Do
 							End If
 							If Not bFound Then
@@ -1276,7 +1276,7 @@ Friend Class DeadCodeRule
 
 		' A hit inside a comment, at a declaration of the same name, or (for locals and
 		' parameters) after a dot is not a use.
-		If EditHelper.IsInsideComment(Me.Services().Host(), oPoint, eLanguage) Then
+		If EditHelper.IsInsideComment(Me.Host, oPoint, eLanguage) Then
 			bResult = False
 		ElseIf IsDeclarationAt(oCodeElement.Name(AddInSupport.AttributeNameKind.ShortName), eLanguage, oPoint) Then
 			bResult = False
@@ -1293,7 +1293,7 @@ Friend Class DeadCodeRule
 		Dim bCaseSensitive As Boolean
 		Dim bResult As Boolean = False
 		Dim sPrefix, sSeparator As String
-		Dim sText As String = EditHelper.GetTextMoved(Me.Services().Host(), oPoint, AddInSupport.TextPart.ToLineEnd)
+		Dim sText As String = EditHelper.GetTextMoved(Me.Host, oPoint, AddInSupport.TextPart.PointToLineEnd)
 
 		If sText <> "" Then
 			sSeparator = LanguageSyntax.DeclarationSeparator(eLanguage)
@@ -1318,7 +1318,7 @@ Friend Class DeadCodeRule
 
 	Private Function IsQualifiedReference(ByVal oPoint As EditPoint) As Boolean
 		Dim bResult As Boolean = False
-		Dim sText As String = EditHelper.GetTextMoved(Me.Services().Host(), oPoint, AddInSupport.TextPart.FromLineStart)
+		Dim sText As String = EditHelper.GetTextMoved(Me.Host, oPoint, AddInSupport.TextPart.LineStartToPoint)
 
 		' Only a dot directly before the name counts as qualified. "obj.Name" is rejected, but
 		' "obj. Name" is not.
@@ -1335,12 +1335,12 @@ Friend Class DeadCodeRule
 		Dim colParts As List(Of CodeModelItem)
 		Dim oEndPoint As EditPoint
 		Dim oPart As CodeModelItem
-		Dim oPartFile As AssistantViewHandler
-		Dim oFile As AssistantViewHandler = oClass.GetContext()
+		Dim oPartFile As ProjectItemWrapper
+		Dim oFile As ProjectItemWrapper = oClass.GetContext()
 
 		If Not oFile Is Nothing Then
 			Dim oStartPoint As EditPoint
-			Dim sFileName As String = oFile.GetName(AddInSupport.NameKind.FullPath)
+			Dim sFileName As String = oFile.GetPath(Definitions.NameKind.FullPath)
 
 			If sFileName <> "" Then
 				colParts = oClass.GetPartialClassParts()
@@ -1348,14 +1348,14 @@ Friend Class DeadCodeRule
 					For Each oPart In colParts
 						oPartFile = oPart.GetContext()
 						If Not oPartFile Is Nothing Then
-							Dim sPartFileName As String = oPartFile.GetName(AddInSupport.NameKind.FullPath)
+							Dim sPartFileName As String = oPartFile.GetPath(Definitions.NameKind.FullPath)
 							If sPartFileName <> "" Then
 								' The part in the same file was already searched
 								If sFileName <> sPartFileName Then
 									' Other partial parts are searched in full from their body
 									' start.
-									oStartPoint = oPart.GetEditPoint(AddInSupport.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
-									oEndPoint = oPart.GetEditPoint(AddInSupport.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
+									oStartPoint = oPart.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
+									oEndPoint = oPart.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
 									bUsed = IsUsedInRange(oCodeElement, oStartPoint, oEndPoint, oPart.GetLanguage(), ReferenceScope.[Global])
 									If bUsed Then
 										Exit For

@@ -2,7 +2,7 @@
 ''' One default: the value to set on a named property of controls of one type from one assembly.
 ''' All four parts are kept as strings.
 ''' </summary>
-Friend Class DefaultPropertyItem
+Partial Friend Class DefaultPropertyItem
     Implements IDataItem
 
     Private Const strXmlProperty As String = "Property"
@@ -61,7 +61,7 @@ Friend Class DefaultPropertyItem
         End Get
     End Property
 
-    Private Function IExportable_Level() As Integer Implements IExportable.Level
+    Private Function IExportable_Level() As Integer
         Return Kind
     End Function
 
@@ -81,7 +81,7 @@ Friend Class DefaultPropertyItem
     ''' <summary>
     ''' A new ComponentEditorArgs is built on every read, and assignments are discarded.
     ''' </summary>
-    Private Property IDataItem_Value() As Object Implements IDataItem.Value
+    Private Property IDataItem_Value() As Object
         Get
             Return New ComponentEditorArgs(Assembly, ComponentType)
         End Get
@@ -122,10 +122,10 @@ Friend Class DefaultPropertyItem
     ''' string.
     ''' </summary>
     Friend Sub WriteNode(ByVal node As System.Xml.XmlNode)
-        Assembly = OptionsPageBase.GetStringAttribute(node, cstrXmlAttributAssemblyName, "")
-        ComponentType = OptionsPageBase.GetStringAttribute(node, cstrXmlAttributComponentTypeFullName, "")
-        ItemName = OptionsPageBase.GetStringAttribute(node, strXmlAttributName, "")
-        ItemValue = OptionsPageBase.GetStringAttribute(node, strXmlAttributValue, "")
+        Assembly = OptionsPageBase.ReadValue(node, cstrXmlAttributAssemblyName, "")
+        ComponentType = OptionsPageBase.ReadValue(node, cstrXmlAttributComponentTypeFullName, "")
+        ItemName = OptionsPageBase.ReadValue(node, strXmlAttributName, "")
+        ItemValue = OptionsPageBase.ReadValue(node, strXmlAttributValue, "")
     End Sub
 
     Private Sub IExportable_WriteNode(ByVal node As System.Xml.XmlNode) Implements IExportable.WriteNode
@@ -138,10 +138,10 @@ Friend Class DefaultPropertyItem
     Friend Sub WriteTo(ByVal writer As System.Xml.XmlTextWriter)
         writer.WriteStartElement(strXmlProperty)
 
-        OptionsPageBase.SetStringAttribute(writer, cstrXmlAttributAssemblyName, Assembly)
-        OptionsPageBase.SetStringAttribute(writer, cstrXmlAttributComponentTypeFullName, ComponentType)
-        OptionsPageBase.SetStringAttribute(writer, strXmlAttributName, ItemName)
-        OptionsPageBase.SetStringAttribute(writer, strXmlAttributValue, ItemValue)
+        OptionsPageBase.WriteValue(writer, cstrXmlAttributAssemblyName, Assembly)
+        OptionsPageBase.WriteValue(writer, cstrXmlAttributComponentTypeFullName, ComponentType)
+        OptionsPageBase.WriteValue(writer, strXmlAttributName, ItemName)
+        OptionsPageBase.WriteValue(writer, strXmlAttributValue, ItemValue)
 
         writer.WriteEndElement()
     End Sub

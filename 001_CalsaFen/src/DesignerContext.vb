@@ -179,7 +179,7 @@ Friend Class DesignerContext
                     End If
                 Catch ex As Exception
                     If FilterHelper.IsFatalException(ex) Then Throw
-                    m_Addin.LogError(ex, "")
+                    m_Addin.ShowException(ex, "")
                 End Try
                 GetComponents = ToolboxHelper.BuildItemList(m_Addin, components, Me)
             End If
@@ -430,7 +430,7 @@ Friend Class DesignerContext
                     InTransaction = m_Host.InTransaction
                 Catch ex As Exception
                     If FilterHelper.IsFatalException(ex) Then Throw
-                    m_Addin.LogError(ex, "")
+                    m_Addin.ShowException(ex, "")
                 End Try
             End If
         End Get
@@ -459,7 +459,7 @@ Friend Class DesignerContext
             If m_Host IsNot Nothing Then root = m_Host.RootComponent
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
-            m_Addin.LogError(ex, "")
+            m_Addin.ShowException(ex, "")
         End Try
         If root Is Nothing Then
             Return Nothing

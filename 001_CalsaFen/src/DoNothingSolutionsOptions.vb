@@ -10,7 +10,7 @@ Friend Class DoNothingSolutionsOptions
     ''' <summary>
     ''' Returns False, so unlike ToolbarsAndMenusOptions this page reports no admin menu.
     ''' </summary>
-    Protected Overrides ReadOnly Property ShowsAdminMenu() As Boolean
+    Protected Overrides ReadOnly Property IsEnabled() As Boolean
         Get
             Return False
         End Get

@@ -121,7 +121,7 @@ Friend Class DocumentWrapper
                     If FilterHelper.IsFatalException(ex) Then
                         Throw
                     End If
-                    _host.HandleError(ex, "")
+                    _host.ShowException(ex, "")
                 End Try
             End If
             Return result
@@ -148,7 +148,7 @@ Friend Class DocumentWrapper
     ''' <summary>
     ''' Does nothing for a document with no full path. Non-fatal close failures are ignored.
     ''' </summary>
-    Friend Sub Close(ByVal mode As Definitions.CloseMode)
+    Friend Sub Close(ByVal mode As AddInSupport.CloseMode)
         If HasFullName() Then
             Try
                 _document.Close(FilterHelper.ToSaveChanges(mode))
@@ -276,7 +276,7 @@ Friend Class DocumentWrapper
             Dim result As ExecutionFlags = ExecutionFlags.None
             Dim item As ProjectItemWrapper = Me.GetProjectItem
             If item IsNot Nothing Then
-                result = item.ProjectKind
+                result = item.Language
             End If
             Return result
         End Get

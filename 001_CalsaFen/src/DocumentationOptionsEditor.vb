@@ -12,16 +12,16 @@ Partial Friend Class DocumentationOptionsEditor
         ' Keep a reference to the connect object
         _oConnect = oConnect
 
-        Me.HintPictureBox.Image = oConnect.ImageManager.GetImageSet(AddInSupport.ImageKind.Standard).GetImageList().Images.Item(5)
+        Me.HintPictureBox.Image = oConnect.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList.Images.Item(5)
 
         ' The binder works on the location text box and the insert button.
         _documentationBinder = New DocumentationBinder(Me, oConnect, buildHelpTextKey, Me.LocationTextBox, Me.InsertButton)
     End Sub
 
-    Private Sub DocumentationBinder_Changed(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles _documentationBinder.Changed
-        ' Every Changed event adds these two flags to the builder.
-        builder.Include(AddInSupport.ConditionFlags.Flag9)
-        builder.Include(AddInSupport.EditFlags.Flag4)
+    Private Sub DocumentationBinder_Changed(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles _documentationBinder.Populating
+        ' Every Populating event adds these two flags to the builder.
+        builder.Add(Definitions.ConditionFlags.Flag9)
+        builder.Add(Definitions.EditFlags.Flag4)
     End Sub
 
     ''' <summary>
@@ -34,7 +34,7 @@ Partial Friend Class DocumentationOptionsEditor
         FormLayout.SetLocalizedCaption(_oConnect, Me.GenerateOnBuildCheckBox, "TextGenerateOnBuild")
         FormLayout.SetLocalizedCaption(_oConnect, Me.LocationLabel, "TextFolderLocation")
 
-        _documentationBinder.Initialize()
+        _documentationBinder.UpdateTexts()
 
         FormLayout.SetLocalizedCaption(_oConnect, Me.ExampleLabel, "TextExamples")
         ' Set after the caption, because the caption length decides where ExampleLabel ends.
@@ -45,9 +45,9 @@ Partial Friend Class DocumentationOptionsEditor
     Friend Sub LoadSettings(ByVal generateOnBuild As Boolean, ByVal filename As String)
         Me.GenerateOnBuildCheckBox.Checked = generateOnBuild
 
-        DocumentationBinder.SetLocation(_oConnect, Me.LocationTextBox, filename, _documentationBinder)
+        DocumentationBinder.SetText(_oConnect, Me.LocationTextBox, filename, _documentationBinder)
 
-        If _oConnect.Language = AddInSupport.CommandDefinition.English Then
+        If _oConnect.UILanguage = Definitions.CommandDefinition.English Then
             Me.FolderButton.PerformClick()
         End If
     End Sub
@@ -62,7 +62,7 @@ Partial Friend Class DocumentationOptionsEditor
 
     Friend Sub UpdateHelper()
         If _documentationBinder IsNot Nothing Then
-            _documentationBinder.UpdateText()
+            _documentationBinder.UpdateTexts()
         End If
     End Sub
 

@@ -92,19 +92,19 @@ Friend Class EditHelper
     ''' <summary>
     ''' Searches the code element related to a point, first among the children of a method, then in a list
     ''' </summary>
-    Private Shared Function GetTopLevelCommentItem(ByVal oMethod As CodeModelItem, ByVal oList As List(Of CodeModelItem), ByVal p As TextPoint, ByVal eHow As Definitions.ElementKind, ByVal eLocation As Definitions.SearchScope) As CodeModelItem
+    Private Shared Function GetTopLevelCommentItem(ByVal oMethod As CodeModelItem, ByVal oList As List(Of CodeModelItem), ByVal p As TextPoint, ByVal eHow As Definitions.ElementKind, ByVal eLocation As AddInSupport.SearchScope) As CodeModelItem
         ' The method's children are searched only when the point is inside the method; if none
         ' matches, the method itself is the answer. The list is searched only when no method
         ' was given or the point lies outside it.
         Dim oComment As CodeModelItem = Nothing
         If oMethod IsNot Nothing AndAlso oMethod.ContainsPoint(p, eHow) Then
-            oComment = CodeModelItem.FindElementInList(oMethod.GetChildren(Definitions.SearchScope.b, Definitions.ChildQuery.b), p, eHow, eLocation, New Definitions.ElementKind2() {Definitions.ElementKind2.a})
+            oComment = CodeModelItem.FindElementInList(oMethod.GetChildren(AddInSupport.SearchScope.b, Definitions.ChildQuery.b), p, eHow, eLocation, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.a})
             If oComment Is Nothing Then
                 oComment = oMethod
             End If
         End If
         If oComment Is Nothing AndAlso oList IsNot Nothing Then
-            oComment = CodeModelItem.FindElementInList(oList, p, eHow, Definitions.SearchScope.b, New Definitions.ElementKind2() {Definitions.ElementKind2.a})
+            oComment = CodeModelItem.FindElementInList(oList, p, eHow, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.a})
         End If
 
         Return oComment
@@ -113,7 +113,7 @@ Friend Class EditHelper
     ''' <summary>
     ''' Calls the handler for each occurrence of the pattern between the start point and the end point
     ''' </summary>
-    Friend Shared Function ForEachMatch(ByVal fm As AddInHost, ByVal oStart As EditPoint, ByVal oEnd As EditPoint, ByVal oItem As ProjectItemWrapper, ByVal oScope As PageSettings, ByVal oCR As CodeCommand, ByVal sSearch As String, ByVal nFindOptions As Definitions.FindOption, ByVal eMultiline As Definitions.CommentHandling, ByVal eMatchCase As Definitions.ContentFilter, ByVal eRelatedItem As Definitions.InsertMode, ByVal oHandler As MatchHandler) As Boolean
+    Friend Shared Function ForEachMatch(ByVal fm As AddInHost, ByVal oStart As EditPoint, ByVal oEnd As EditPoint, ByVal oItem As ProjectItemWrapper, ByVal oScope As OptionsPageBase, ByVal oCR As CodeCommand, ByVal sSearch As String, ByVal nFindOptions As AddInSupport.FindOption, ByVal eMultiline As AddInSupport.CommentHandling, ByVal eMatchCase As AddInSupport.ContentFilter, ByVal eRelatedItem As AddInSupport.InsertMode, ByVal oHandler As MatchHandler) As Boolean
         ' Returns False when a search failed or the handler asked to stop, and True otherwise,
         ' including when oItem is Nothing or sSearch is empty.
         Dim bMethodAsBeenSearched As Boolean = False
@@ -129,7 +129,7 @@ Friend Class EditHelper
         Dim oCommentItemRelatedForNext As CodeModelItem = Nothing
         Dim oMatchStart As EditPoint = Nothing
         If oItem IsNot Nothing Then
-            oLang = oItem.am()
+            oLang = oItem.Language()
             If sSearch <> "" Then
                 oSearchStart = CreateEditPoint(fm, oStart)
                 If oSearchStart IsNot Nothing Then
@@ -145,17 +145,17 @@ Friend Class EditHelper
                         Dim sMatchText As String = GetTextRange(fm, oMatchStart, oMatchEnd)
                         Dim sLine As String = GetLines(oMatchStart, 1)
                         Dim sExtra As String = ""
-                        If eRelatedItem = Definitions.InsertMode.b Then
+                        If eRelatedItem = AddInSupport.InsertMode.b Then
                             ' The item's code elements are read once, on the first match, and
                             ' only when related items are requested.
                             If Not bMethodAsBeenSearched Then
-                                oMethods = oItem.y()
+                                oMethods = oItem.CodeElements()
                                 bMethodAsBeenSearched = True
                             End If
                             ' The related item of the previous match is tried first, so
                             ' consecutive matches in the same method are resolved among its
                             ' children before falling back to the whole list.
-                            oCommentItemRelated = GetTopLevelCommentItem(oCommentItemRelatedForNext, oMethods, oMatchStart, Definitions.ElementKind.a, Definitions.SearchScope.b)
+                            oCommentItemRelated = GetTopLevelCommentItem(oCommentItemRelatedForNext, oMethods, oMatchStart, Definitions.ElementKind.a, AddInSupport.SearchScope.b)
                         End If
                         bContinue = oHandler.Invoke(oScope, oCR, oItem, oMatchStart, oMatchEnd, sSearch, nFindOptions, eMultiline, eMatchCase, sMatchText, oRanges, sLine, oCommentItemRelated, sExtra, eVisibility)
                         If Not bContinue Then Exit Do
@@ -265,7 +265,7 @@ Friend Class EditHelper
         Dim bOk As Boolean = False
         oMethod = FindMethodForDocument(fm, oLang, ePolicy, Definitions.ElementKind.a, Definitions.LookupMode3.b)
         If oMethod IsNot Nothing Then
-            oFile = ElementLocator.a(fm, Definitions.ElementSource.b, oLang, ePolicy)
+            oFile = DocumentFactory.GetDocument(fm, Definitions.ElementSource.b, oLang, ePolicy)
             If oFile Is Nothing Then
                 oMethod = Nothing
             Else
@@ -281,9 +281,9 @@ Friend Class EditHelper
     ''' </summary>
     Friend Shared Function TryLocateMethod(ByVal fm As AddInHost, ByVal oLang As ExecutionFlags, ByVal ePolicy As Definitions.ErrorPolicy, ByRef oFile As DocumentWrapper, ByRef oMethod As CodeModelItem) As Boolean
         Dim bOk As Boolean = False
-        oMethod = CodeModelItem.FindElementAt(fm, oLang, ePolicy, Definitions.ElementKind.a, Definitions.SearchScope.b, New Definitions.ElementKind2() {Definitions.ElementKind2.d, Definitions.ElementKind2.i, Definitions.ElementKind2.f, Definitions.ElementKind2.g})
+        oMethod = CodeModelItem.FindElementAt(fm, oLang, ePolicy, Definitions.ElementKind.a, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Module, AddInSupport.DeclarationKind.Structure, AddInSupport.DeclarationKind.Interface})
         If oMethod IsNot Nothing Then
-            oFile = ElementLocator.a(fm, Definitions.ElementSource.b, oLang, ePolicy)
+            oFile = DocumentFactory.GetDocument(fm, Definitions.ElementSource.b, oLang, ePolicy)
             If oFile Is Nothing Then
                 oMethod = Nothing
             Else
@@ -365,7 +365,7 @@ Friend Class EditHelper
         If ep IsNot Nothing AndAlso oItem IsNot Nothing Then
             Dim oElement As CodeModelItem
             Dim sText As String
-            oElement = CodeModelItem.FindElementInList(oItem.GetChildren(Definitions.SearchScope.a, Definitions.ChildQuery.b), ep, Definitions.ElementKind.a, Definitions.SearchScope.b, New Definitions.ElementKind2() {Definitions.ElementKind2.m, Definitions.ElementKind2.n, Definitions.ElementKind2.q, Definitions.ElementKind2.r, Definitions.ElementKind2.o, Definitions.ElementKind2.p})
+            oElement = CodeModelItem.FindElementInList(oItem.GetChildren(AddInSupport.SearchScope.a, Definitions.ChildQuery.b), ep, Definitions.ElementKind.a, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.ClassConstant, AddInSupport.DeclarationKind.ClassField, AddInSupport.DeclarationKind.StructConstant, AddInSupport.DeclarationKind.StructField, AddInSupport.DeclarationKind.ModuleConstant, AddInSupport.DeclarationKind.ModuleField})
             If oElement IsNot Nothing Then
                 sText = GetTextMoved(fm, ep, Definitions.EditAction.c)
                 If sText <> "" AndAlso sText.IndexOf("=") >= 0 Then
@@ -384,8 +384,8 @@ Friend Class EditHelper
         Dim bResult As Boolean = False
         If ep IsNot Nothing AndAlso oItem IsNot Nothing Then
             Dim oEnd As EditPoint
-            Dim oStart As EditPoint = oItem.GetEditPoint(Definitions.BoundaryKind.a, Definitions.ElementPart.b)
-            oEnd = oItem.GetEditPoint(Definitions.BoundaryKind.b, Definitions.ElementPart.b)
+            Dim oStart As EditPoint = oItem.GetEditPoint(Definitions.BoundaryKind.a, AddInSupport.ElementPart.b)
+            oEnd = oItem.GetEditPoint(Definitions.BoundaryKind.b, AddInSupport.ElementPart.b)
             If (oStart IsNot Nothing And oEnd IsNot Nothing) AndAlso (ComparePoints(oStart, ep) = -1 And ComparePoints(ep, oEnd) = -1) Then
                 bResult = True
             End If
@@ -459,14 +459,14 @@ Friend Class EditHelper
                     ' CommentHandling.a keeps this search from calling IsInsideComment again.
                     ' ContentFilter.b skips tags that follow an unclosed quote on their line,
                     ' so tags inside string literals are ignored.
-                    If FindPatternInRange(fm, oDocStart, ep, sStartTag, Definitions.FindOption.h, Definitions.CommentHandling.a, Definitions.ContentFilter.b, oLang, oOpenStart, oOpenEnd, oRanges, bFound) Then
+                    If FindPatternInRange(fm, oDocStart, ep, sStartTag, AddInSupport.FindOption.Backwards, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.SkipStrings, oLang, oOpenStart, oOpenEnd, oRanges, bFound) Then
                         If bFound Then
                             sEndTag = LanguageSyntax.GetBlockCommentEnd(oLang)
                             If sEndTag <> "" Then
                                 oDocEnd = CreateEditPoint(fm, ep)
                                 If MoveCursor(fm, oDocEnd, Definitions.EditAction.b) Then
                                     oRanges = Nothing
-                                    If FindPatternInRange(fm, oOpenEnd, oDocEnd, sEndTag, Definitions.FindOption.a, Definitions.CommentHandling.a, Definitions.ContentFilter.b, oLang, oCloseStart, oCloseEnd, oRanges, bFound) Then
+                                    If FindPatternInRange(fm, oOpenEnd, oDocEnd, sEndTag, AddInSupport.FindOption.None, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.SkipStrings, oLang, oCloseStart, oCloseEnd, oRanges, bFound) Then
                                         ' Both comparisons are strict: a point right at the
                                         ' end of the opener or at the start of the closer is
                                         ' not inside.
@@ -526,7 +526,7 @@ Friend Class EditHelper
                 bOk = True
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                fm.a(ex, "")
+                fm.ShowException(ex, "")
             End Try
         End If
         Return bOk
@@ -578,11 +578,11 @@ Friend Class EditHelper
 
     ''' <summary>
     ''' Inserting then deleting a space leaves the text as it was; False means the insert threw.
-    ''' When the FileHelper.a check fails nothing is tried and True is returned.
+    ''' When the FileHelper.Import check fails nothing is tried and True is returned.
     ''' </summary>
     Friend Shared Function TryInsertSpace(ByVal fm As AddInHost, ByVal oFile As DocumentWrapper) As Boolean
         Dim bOk As Boolean = True
-        If FileHelper.a(fm, oFile.GetFullName(), Definitions.FileOptions.b, Definitions.LookupOption.a) Then
+        If FileHelper.Import(fm, oFile.GetFullName(), Definitions.FileOptions.b, Definitions.LookupOption.a) Then
             Dim ep As EditPoint = CreateStartEditPoint(fm, oFile.GetTextDocument())
             Try
                 ep.Insert(" ")
@@ -600,7 +600,7 @@ Friend Class EditHelper
     End Function
 
     ''' <summary>
-    ''' The report is suppressed when the document passes the FileHelper.a check with
+    ''' The report is suppressed when the document passes the FileHelper.Import check with
     ''' FileOptions.a. Without an edit point, text document or document, the error is always
     ''' reported.
     ''' </summary>
@@ -611,13 +611,13 @@ Friend Class EditHelper
             Dim oTextDoc As TextDocument = ep.Parent
             If oTextDoc IsNot Nothing Then
                 oDocument = oTextDoc.Parent
-                If oDocument IsNot Nothing AndAlso FileHelper.a(fm, oDocument.FullName, Definitions.FileOptions.a, Definitions.LookupOption.a) Then
+                If oDocument IsNot Nothing AndAlso FileHelper.Import(fm, oDocument.FullName, Definitions.FileOptions.a, Definitions.LookupOption.a) Then
                     bReport = False
                 End If
             End If
         End If
         If bReport Then
-            fm.a(ex, "")
+            fm.ShowException(ex, "")
         End If
     End Sub
 
@@ -819,18 +819,18 @@ Friend Class EditHelper
         Dim ep As EditPoint
         Dim oFile As DocumentWrapper
         Try
-            oFile = ElementLocator.a(fm, eSource, oLang, Definitions.ErrorPolicy.b)
+            oFile = DocumentFactory.GetDocument(fm, eSource, oLang, Definitions.ErrorPolicy.b)
             If oFile IsNot Nothing Then
                 ep = GetSelectionStart(fm, oFile)
                 If ep IsNot Nothing Then
                     bOk = True
                     If ePlacement = Definitions.Placement.b Then
-                        If CodeModelItem.FindElementInDocument(fm, ep, Definitions.ErrorPolicy.b, Definitions.ElementKind.a, Definitions.SearchScope.b, New Definitions.ElementKind2() {Definitions.ElementKind2.l}) Is Nothing Then
+                        If CodeModelItem.FindElementInDocument(fm, ep, Definitions.ErrorPolicy.b, Definitions.ElementKind.a, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Method}) Is Nothing Then
                             bOk = False
                         End If
                     End If
                     If bOk Then
-                        InsertCodeAtSelection(fm, oFile, ep, sCode, Definitions.InsertPlacement.a, sFileToOpen)
+                        InsertCodeAtSelection(fm, oFile, ep, sCode, AddInSupport.InsertPlacement.a, sFileToOpen)
                     End If
                 End If
             End If
@@ -856,7 +856,7 @@ Friend Class EditHelper
         Return sLine
     End Function
 
-    Friend Shared Function InsertCodeAtSelection(ByVal fm As AddInHost, ByVal oFile As DocumentWrapper, ByVal oEp As EditPoint, ByVal sCode As String, ByVal ePlacement As Definitions.InsertPlacement, ByVal sFileToOpen As String) As Boolean
+    Friend Shared Function InsertCodeAtSelection(ByVal fm As AddInHost, ByVal oFile As DocumentWrapper, ByVal oEp As EditPoint, ByVal sCode As String, ByVal ePlacement As AddInSupport.InsertPlacement, ByVal sFileToOpen As String) As Boolean
         ' Returns True without changes when sCode is empty. A non-empty selection is deleted
         ' first and its text handed to the expansion; if that deletion fails nothing is
         ' inserted and False is returned.
@@ -887,7 +887,7 @@ Friend Class EditHelper
             oSelection = oFile.GetTextSelection()
             ' InsertPlacement.b keeps the top of the selection as captured before the insert;
             ' otherwise the cursor goes to the first non-blank line from oEp downwards.
-            If oSelection IsNot Nothing AndAlso ePlacement = Definitions.InsertPlacement.b Then
+            If oSelection IsNot Nothing AndAlso ePlacement = AddInSupport.InsertPlacement.b Then
                 oCursor = CreateEditPoint(fm, oSelection.TopPoint)
             End If
             ' oInsertPoint is a copy, so after Insert it sits at the end of the new code while
@@ -899,8 +899,8 @@ Friend Class EditHelper
                 bOk = TryDeleteTo(fm, oSelStart, oSelEnd)
             End If
             If bOk Then
-                sMarker = fm.a2()(Definitions.ExpressionItemId.v).a()
-                sCode = fm.a(sCode, sSelectedText, oFile.GetProjectKind())
+                sMarker = fm.Placeholders()(Definitions.ExpressionItemId.v).Name
+                sCode = fm.ExpandSelection(sCode, sSelectedText, oFile.GetProjectKind())
                 ' A multi-line template starting with the cursor marker just drops it, and the
                 ' cursor is placed by ePlacement alone. Otherwise every marker gets a
                 ' line-comment prefix so formatting treats it as a comment. It is then found,
@@ -918,7 +918,7 @@ Friend Class EditHelper
                     If FilterHelper.IsFatalException(ex) Then Throw
                 End Try
                 Try
-                    If ePlacement <> Definitions.InsertPlacement.b Then
+                    If ePlacement <> AddInSupport.InsertPlacement.b Then
                         oCursor = CreateEditPoint(fm, oEp)
                         Do While GetLineText(fm, oFile, oCursor.Line) = ""
                             MoveCursor(fm, oCursor, Definitions.EditAction.d)
@@ -928,7 +928,7 @@ Friend Class EditHelper
                     Dim oRanges As TextRanges = Nothing
                     ' When the marker was dropped, sCommentedMarker is still Nothing, so this
                     ' search finds nothing and the cursor stays where ePlacement put it.
-                    If FindPatternInRange(fm, oEp, oInsertPoint, sCommentedMarker, Definitions.FindOption.c, Definitions.CommentHandling.a, Definitions.ContentFilter.a, oFile.GetProjectKind(), oFoundStart, oFoundEnd, oRanges, bFound) Then
+                    If FindPatternInRange(fm, oEp, oInsertPoint, sCommentedMarker, AddInSupport.FindOption.MatchCase, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.None, oFile.GetProjectKind(), oFoundStart, oFoundEnd, oRanges, bFound) Then
                         If bFound Then
                             TryDeleteTo(fm, oFoundStart, oFoundEnd)
                             oCursor = oFoundStart
@@ -941,7 +941,7 @@ Friend Class EditHelper
                     bResult = True
                 Catch ex As Exception
                     If FilterHelper.IsFatalException(ex) Then Throw
-                    fm.a(ex, "")
+                    fm.ShowException(ex, "")
                 End Try
             End If
             If sFileToOpen <> "" Then
@@ -957,9 +957,9 @@ Friend Class EditHelper
     ''' </summary>
     Friend Shared Sub OpenDocumentIfNeeded(ByVal fm As AddInHost, ByVal sPath As String, ByRef bWasOpen As Boolean)
         Try
-            bWasOpen = fm.au().v().IsOpen
+            bWasOpen = fm.Ide.UndoContext.IsOpen
             If sPath <> "" AndAlso Not bWasOpen Then
-                fm.au().v().Open(sPath, False)
+                fm.Ide.UndoContext.Open(sPath, False)
             End If
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
@@ -969,7 +969,7 @@ Friend Class EditHelper
     Friend Shared Sub CloseDocument(ByVal fm As AddInHost, ByVal bWasOpen As Boolean)
         Try
             If Not bWasOpen Then
-                fm.au().v().Close()
+                fm.Ide.UndoContext.Close()
             End If
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
@@ -1002,10 +1002,10 @@ Friend Class EditHelper
         Dim eOptions As vsEPReplaceTextOptions
         If oStart IsNot Nothing AndAlso oEnd IsNot Nothing Then
             Try
-                If (eFlags And Definitions.ReplaceFlags.a) <> 0 Then
+                If (eFlags And Definitions.ReplaceFlags.Autoformat) <> 0 Then
                     eOptions = eOptions Or vsEPReplaceTextOptions.vsEPReplaceTextAutoformat
                 End If
-                If (eFlags And Definitions.ReplaceFlags.b) <> 0 Then
+                If (eFlags And Definitions.ReplaceFlags.KeepMarkers) <> 0 Then
                     eOptions = eOptions Or vsEPReplaceTextOptions.vsEPReplaceTextKeepMarkers
                 End If
                 oStart.ReplaceText(oEnd, sText, CInt(eOptions))
@@ -1019,30 +1019,30 @@ Friend Class EditHelper
     End Function
 
     ''' <summary>
-    ''' Each bit maps on its own, and no bits gives 0, the plain search. FindOption.h is also
+    ''' Each bit maps on its own, and no bits gives 0, the plain search. FindOption.Backwards is also
     ''' read directly by FindPatternInRange to choose where the search starts.
     ''' </summary>
-    Friend Shared Function ToFindOptions(ByVal nFindOptions As Definitions.FindOption) As vsFindOptions
+    Friend Shared Function ToFindOptions(ByVal nFindOptions As AddInSupport.FindOption) As vsFindOptions
         Dim eOptions As vsFindOptions
-        If (nFindOptions And Definitions.FindOption.b) <> 0 Then
+        If (nFindOptions And AddInSupport.FindOption.Wildcards) <> 0 Then
             eOptions = eOptions Or vsFindOptions.vsFindOptionsWildcards
         End If
-        If (nFindOptions And Definitions.FindOption.c) <> 0 Then
+        If (nFindOptions And AddInSupport.FindOption.MatchCase) <> 0 Then
             eOptions = eOptions Or vsFindOptions.vsFindOptionsMatchCase
         End If
-        If (nFindOptions And Definitions.FindOption.d) <> 0 Then
+        If (nFindOptions And AddInSupport.FindOption.MatchWholeWord) <> 0 Then
             eOptions = eOptions Or vsFindOptions.vsFindOptionsMatchWholeWord
         End If
-        If (nFindOptions And Definitions.FindOption.e) <> 0 Then
+        If (nFindOptions And AddInSupport.FindOption.RegularExpression) <> 0 Then
             eOptions = eOptions Or vsFindOptions.vsFindOptionsRegularExpression
         End If
-        If (nFindOptions And Definitions.FindOption.f) <> 0 Then
+        If (nFindOptions And AddInSupport.FindOption.MatchInHiddenText) <> 0 Then
             eOptions = eOptions Or vsFindOptions.vsFindOptionsMatchInHiddenText
         End If
-        If (nFindOptions And Definitions.FindOption.g) <> 0 Then
+        If (nFindOptions And AddInSupport.FindOption.FromStart) <> 0 Then
             eOptions = eOptions Or vsFindOptions.vsFindOptionsFromStart
         End If
-        If (nFindOptions And Definitions.FindOption.h) <> 0 Then
+        If (nFindOptions And AddInSupport.FindOption.Backwards) <> 0 Then
             eOptions = eOptions Or vsFindOptions.vsFindOptionsBackwards
         End If
         Return eOptions
@@ -1052,7 +1052,7 @@ Friend Class EditHelper
     ''' Searches a pattern between two points, skipping matches in comments or strings when asked
     ''' </summary>
     ''' <returns>False if the search failed</returns>
-    Friend Shared Function FindPatternInRange(ByVal fm As AddInHost, ByVal oStart As EditPoint, ByVal oEnd As EditPoint, ByVal sPattern As String, ByVal nFindOptions As Definitions.FindOption, ByVal eMultiline As Definitions.CommentHandling, ByVal eMatchCase As Definitions.ContentFilter, ByVal oLang As ExecutionFlags, ByRef oMatchStart As EditPoint, ByRef oMatchEnd As EditPoint, ByRef oRanges As TextRanges, ByRef bFound As Boolean) As Boolean
+    Friend Shared Function FindPatternInRange(ByVal fm As AddInHost, ByVal oStart As EditPoint, ByVal oEnd As EditPoint, ByVal sPattern As String, ByVal nFindOptions As AddInSupport.FindOption, ByVal eMultiline As AddInSupport.CommentHandling, ByVal eMatchCase As AddInSupport.ContentFilter, ByVal oLang As ExecutionFlags, ByRef oMatchStart As EditPoint, ByRef oMatchEnd As EditPoint, ByRef oRanges As TextRanges, ByRef bFound As Boolean) As Boolean
         ' Returns False only when a search threw. Whether a match was accepted comes back in
         ' bFound, and the ByRef match points and ranges are written only when bFound is True.
         ' An empty or Nothing pattern returns True with bFound False.
@@ -1065,7 +1065,7 @@ Friend Class EditHelper
         bFound = False
         If sPattern <> "" Then
             bBackwards = False
-            If (nFindOptions And Definitions.FindOption.h) <> 0 Then
+            If (nFindOptions And AddInSupport.FindOption.Backwards) <> 0 Then
                 bBackwards = True
             End If
             Dim eVsOptions As vsFindOptions
@@ -1101,10 +1101,10 @@ Friend Class EditHelper
                         ' For regular-expression or wildcard searches the user sees the
                         ' pattern and the error text; other failures go to the general error
                         ' report.
-                        If (nFindOptions And Definitions.FindOption.e) <> 0 Or (nFindOptions And Definitions.FindOption.b) <> 0 Then
-                            fm.a(fm.a("MsgErrorInFindPattern", New String() {sPattern, ex.Message}), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                        If (nFindOptions And AddInSupport.FindOption.RegularExpression) <> 0 Or (nFindOptions And AddInSupport.FindOption.Wildcards) <> 0 Then
+                            fm.ShowMessage(fm.GetString("MsgErrorInFindPattern", New String() {sPattern, ex.Message}), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                         Else
-                            fm.a(ex, "")
+                            fm.ShowException(ex, "")
                         End If
                         Exit Do
                     End Try
@@ -1130,7 +1130,7 @@ Friend Class EditHelper
                     Catch ex As Exception
                         If FilterHelper.IsFatalException(ex) Then Throw
                         bOk = False
-                        fm.a(ex, "")
+                        fm.ShowException(ex, "")
                         Exit Do
                     End Try
                 Loop
@@ -1171,16 +1171,16 @@ Friend Class EditHelper
     ''' skips one whose start or end follows an unclosed quote on its line. The quote test only
     ''' runs when the comment test passed.
     ''' </summary>
-    Private Shared Function ShouldSkipMatch(ByVal fm As AddInHost, ByVal oMatchStart As EditPoint, ByVal oMatchEnd As EditPoint, ByVal eMultiline As Definitions.CommentHandling, ByVal eMatchCase As Definitions.ContentFilter, ByVal oLang As ExecutionFlags) As Boolean
+    Private Shared Function ShouldSkipMatch(ByVal fm As AddInHost, ByVal oMatchStart As EditPoint, ByVal oMatchEnd As EditPoint, ByVal eMultiline As AddInSupport.CommentHandling, ByVal eMatchCase As AddInSupport.ContentFilter, ByVal oLang As ExecutionFlags) As Boolean
         Dim bSkip As Boolean = False
-        If eMultiline = Definitions.CommentHandling.b Then
+        If eMultiline = AddInSupport.CommentHandling.SkipComments Then
             If IsInsideComment(fm, oMatchStart, oLang) Then
                 bSkip = True
             ElseIf IsInsideComment(fm, oMatchEnd, oLang) Then
                 bSkip = True
             End If
         End If
-        If Not bSkip AndAlso eMatchCase = Definitions.ContentFilter.b Then
+        If Not bSkip AndAlso eMatchCase = AddInSupport.ContentFilter.SkipStrings Then
             If HasUnclosedQuote(fm, oMatchStart, oLang) Then
                 bSkip = True
             ElseIf HasUnclosedQuote(fm, oMatchEnd, oLang) Then
@@ -1194,15 +1194,15 @@ Friend Class EditHelper
     ''' Falls back to ElementPart.c for the start when ePart has none; the end always comes from
     ''' ElementPart.c. Returns False when either point is missing.
     ''' </summary>
-    Friend Shared Function FindPatternInElement(ByVal fm As AddInHost, ByVal oItem As CodeModelItem, ByVal ePart As Definitions.ElementPart, ByVal sPattern As String, ByVal nFindOptions As Definitions.FindOption, ByVal eMultiline As Definitions.CommentHandling, ByVal eMatchCase As Definitions.ContentFilter, ByRef oMatchStart As EditPoint, ByRef oMatchEnd As EditPoint, ByRef oRanges As TextRanges, ByRef bFound As Boolean) As Boolean
+    Friend Shared Function FindPatternInElement(ByVal fm As AddInHost, ByVal oItem As CodeModelItem, ByVal ePart As AddInSupport.ElementPart, ByVal sPattern As String, ByVal nFindOptions As AddInSupport.FindOption, ByVal eMultiline As AddInSupport.CommentHandling, ByVal eMatchCase As AddInSupport.ContentFilter, ByRef oMatchStart As EditPoint, ByRef oMatchEnd As EditPoint, ByRef oRanges As TextRanges, ByRef bFound As Boolean) As Boolean
         Dim bOk As Boolean = False
         bFound = False
         If oItem IsNot Nothing Then
             Dim oStart As EditPoint = oItem.GetEditPoint(Definitions.BoundaryKind.a, ePart)
             If oStart Is Nothing Then
-                oStart = oItem.GetEditPoint(Definitions.BoundaryKind.a, Definitions.ElementPart.c)
+                oStart = oItem.GetEditPoint(Definitions.BoundaryKind.a, AddInSupport.ElementPart.c)
             End If
-            Dim oEnd As EditPoint = oItem.GetEditPoint(Definitions.BoundaryKind.b, Definitions.ElementPart.c)
+            Dim oEnd As EditPoint = oItem.GetEditPoint(Definitions.BoundaryKind.b, AddInSupport.ElementPart.c)
             If oStart IsNot Nothing And oEnd IsNot Nothing Then
                 bOk = FindPatternInRange(fm, oStart, oEnd, sPattern, nFindOptions, eMultiline, eMatchCase, oItem.GetLanguage(), oMatchStart, oMatchEnd, oRanges, bFound)
             End If
@@ -1220,7 +1220,7 @@ Friend Class EditHelper
                 ep = oDoc.CreateEditPoint(Nothing)
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                fm.a(ex, "")
+                fm.ShowException(ex, "")
             End Try
         End If
         Return ep
@@ -1233,7 +1233,7 @@ Friend Class EditHelper
                 ep = p.CreateEditPoint()
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                fm.a(ex, "")
+                fm.ShowException(ex, "")
             End Try
         End If
         Return ep
@@ -1244,14 +1244,14 @@ Friend Class EditHelper
         Dim oWindow As WindowWrapper
         Dim sText As String = Nothing
         If oItem IsNot Nothing Then
-            oFile = oItem.af()
+            oFile = oItem.Document()
             If oFile IsNot Nothing Then
                 sText = GetLinesText(fm, oFile.GetTextDocument(), 1, oFile.GetEndEditPoint().Line)
             Else
-                oWindow = oItem.a(ScopeFlags.Scope8, Definitions.ErrorPolicy.a, Definitions.LookupMode.a)
+                oWindow = oItem.GetWindow(ScopeFlags.Scope8, Definitions.ErrorPolicy.a, Definitions.LookupMode.a)
                 oFile = oWindow.Document()
                 sText = GetLinesText(fm, oFile.GetTextDocument(), 1, oFile.GetEndEditPoint().Line)
-                oWindow.CloseWindow(Definitions.CloseMode.a)
+                oWindow.CloseWindow(AddInSupport.CloseMode.a)
             End If
         End If
         Return sText
@@ -1284,7 +1284,7 @@ Friend Class EditHelper
     Friend Shared Function FindMethodForDocument(ByVal fm As AddInHost, ByVal oLang As ExecutionFlags, ByVal ePolicy As Definitions.ErrorPolicy, ByVal eHow As Definitions.ElementKind, ByVal eMode As Definitions.LookupMode3) As CodeModelItem
         Dim p As TextPoint
         Dim oMethod As CodeModelItem = Nothing
-        Dim oFile As DocumentWrapper = ElementLocator.a(fm, Definitions.ElementSource.b, oLang, ePolicy)
+        Dim oFile As DocumentWrapper = DocumentFactory.GetDocument(fm, Definitions.ElementSource.b, oLang, ePolicy)
         If oFile IsNot Nothing Then
             p = GetSelectionStart(fm, oFile)
             If p IsNot Nothing Then
@@ -1340,16 +1340,16 @@ Friend Class EditHelper
         Dim oMethod As CodeModelItem = Nothing
         If p IsNot Nothing Then
             If eMode = Definitions.LookupMode3.b Then
-                oElement = CodeModelItem.FindElementInDocument(fm, p, Definitions.ErrorPolicy.a, eHow, Definitions.SearchScope.b, New Definitions.ElementKind2() {Definitions.ElementKind2.k, Definitions.ElementKind2.l, Definitions.ElementKind2.j})
+                oElement = CodeModelItem.FindElementInDocument(fm, p, Definitions.ErrorPolicy.a, eHow, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Property, AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.Event})
             Else
-                oElement = CodeModelItem.FindElementInDocument(fm, p, Definitions.ErrorPolicy.a, eHow, Definitions.SearchScope.b, New Definitions.ElementKind2() {Definitions.ElementKind2.l})
+                oElement = CodeModelItem.FindElementInDocument(fm, p, Definitions.ErrorPolicy.a, eHow, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Method})
             End If
             If oElement IsNot Nothing AndAlso oElement.IsMemberLike() Then
                 oMethod = oElement
             End If
         End If
         If oMethod Is Nothing AndAlso ePolicy = Definitions.ErrorPolicy.b Then
-            fm.a(fm.n("MsgLineDoesNotBelongToMethod"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            fm.ShowMessage(fm.GetString("MsgLineDoesNotBelongToMethod"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             ShowPoint(p, Definitions.FieldState.a)
         End If
         Return oMethod
@@ -1540,7 +1540,7 @@ Friend Class EditHelper
     End Function
 
     ''' <summary>
-    ''' True when sText contains the text of any fm.a2() entry whose kind is e, f or g; stops at
+    ''' True when sText contains the text of any fm.Placeholders() entry whose kind is e, f or g; stops at
     ''' the first hit. An empty sText gives False.
     ''' </summary>
     Friend Shared Function HasUnsavedDocuments(ByVal fm As AddInHost, ByVal sText As String) As Boolean
@@ -1550,10 +1550,10 @@ Friend Class EditHelper
         aKinds = New Definitions.DeclarationKind2() {Definitions.DeclarationKind2.e, Definitions.DeclarationKind2.f, Definitions.DeclarationKind2.g}
         bFound = False
         If sText <> "" Then
-            For Each oState As DocumentState In fm.a2().Values
-                eKind = oState.e()
+            For Each oState As DocumentState In fm.Placeholders().Values
+                eKind = oState.Level
                 For Each eCandidate As Definitions.DeclarationKind2 In aKinds
-                    If eKind = eCandidate AndAlso sText.IndexOf(oState.a()) >= 0 Then
+                    If eKind = eCandidate AndAlso sText.IndexOf(oState.Name) >= 0 Then
                         bFound = True
                         Exit For
                     End If
@@ -1571,10 +1571,10 @@ Friend Class EditHelper
         ' Only TemplateSource.b with a non-empty expansion asks the user for placeholder
         ' values; a Nothing item uses ExecutionFlags.None as the language.
         Dim oLang As ExecutionFlags
-        Dim sBack As String = fm.a(sParam, mth, Comitm, Definitions.ExpansionMode.a)
+        Dim sBack As String = fm.ExpandVariables(sParam, mth, Comitm, Definitions.ExpansionMode.a)
         If eSource = Definitions.TemplateSource.b AndAlso sBack <> "" Then
             If mth IsNot Nothing Then
-                oLang = mth.am()
+                oLang = mth.Language()
             Else
                 oLang = ExecutionFlags.None
             End If
@@ -1596,13 +1596,13 @@ Friend Class EditHelper
         Dim sResult As String = sParam
 
         oCollIni = New List(Of String)()
-        CommandOptions.a(sParam, oCollIni)
+        CommandOptions.CollectUserVariables(sParam, oCollIni)
 
         ' Treat the param only if at least one placeholder was found
         If oCollIni.Count > 0 Then
             oCollNewArgs = New List(Of String)()
             Using m As New TemplateDialog()
-                If m.a(fm, sIni, sParam, l, oCollIni, oCollNewArgs) = DialogResult.OK Then
+                If m.AskUserVariables(fm, sIni, sParam, l, oCollIni, oCollNewArgs) = DialogResult.OK Then
                     For i = 0 To oCollIni.Count - 1
                         sResult = sResult.Replace("$U[" & oCollIni.Item(i) & "]", oCollNewArgs.Item(i))
                     Next
@@ -1629,7 +1629,7 @@ Friend Class EditHelper
         ' In CommandDefinition.b every line but the last must end with CR LF, or the call
         ' throws naming the file and the line. The last piece after splitting on LF has no
         ' terminator, so it is not checked.
-        If fm.bg() = Definitions.CommandDefinition.b Then
+        If fm.RunMode = Definitions.CommandDefinition.b Then
             Dim i As Integer
             aLines = sText.Split(New Char() {ControlChars.Lf})
             For i = 0 To aLines.Length - 1
@@ -1706,7 +1706,7 @@ Friend Class EditHelper
                 End If
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                fm.a(ex, "")
+                fm.ShowException(ex, "")
             End Try
         End If
         Return sText
@@ -1736,13 +1736,13 @@ Friend Class EditHelper
             End Select
         End If
         If Not bAllowed AndAlso ePolicy = Definitions.ErrorPolicy.b Then
-            sLanguageName = LanguageNameMap.GetDisplayName(fm, eLanguage, Definitions.DisplayScope.b)
+            sLanguageName = LanguageNameMap.GetDisplayName(fm, eLanguage, AddInSupport.DisplayScope.b)
             For Each eFlag As ExecutionFlags In [Enum].GetValues(eAllowed.GetType())
                 If eFlag <> ExecutionFlags.None AndAlso (eAllowed And eFlag) = eFlag Then
-                    sAllowedList = sAllowedList & "- " & LanguageNameMap.GetDisplayName(fm, eFlag, Definitions.DisplayScope.b) & vbCrLf
+                    sAllowedList = sAllowedList & "- " & LanguageNameMap.GetDisplayName(fm, eFlag, AddInSupport.DisplayScope.b) & vbCrLf
                 End If
             Next
-            fm.a(fm.a("MsgLanguageNotAllowed", New String() {sLanguageName, sFeature, sAllowedList}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            fm.ShowMessage(fm.GetString("MsgLanguageNotAllowed", New String() {sLanguageName, sFeature, sAllowedList}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
         Return bAllowed
     End Function
@@ -1750,6 +1750,6 @@ Friend Class EditHelper
     ''' <summary>
     ''' Returning False stops ForEachMatch, which then returns False too.
     ''' </summary>
-    Friend Delegate Function MatchHandler(ByVal oScope As PageSettings, ByVal oCR As CodeCommand, ByVal oItem As ProjectItemWrapper, ByVal oMatchStart As EditPoint, ByVal oMatchEnd As EditPoint, ByVal sSearch As String, ByVal nFindOptions As Definitions.FindOption, ByVal eMultiline As Definitions.CommentHandling, ByVal eMatchCase As Definitions.ContentFilter, ByVal sMatchText As String, ByVal oRanges As TextRanges, ByVal sLine As String, ByVal oRelatedItem As CodeModelItem, ByVal sExtra As String, ByVal eVisibility As Definitions.CommandVisibility) As Boolean
+    Friend Delegate Function MatchHandler(ByVal oScope As OptionsPageBase, ByVal oCR As CodeCommand, ByVal oItem As ProjectItemWrapper, ByVal oMatchStart As EditPoint, ByVal oMatchEnd As EditPoint, ByVal sSearch As String, ByVal nFindOptions As AddInSupport.FindOption, ByVal eMultiline As AddInSupport.CommentHandling, ByVal eMatchCase As AddInSupport.ContentFilter, ByVal sMatchText As String, ByVal oRanges As TextRanges, ByVal sLine As String, ByVal oRelatedItem As CodeModelItem, ByVal sExtra As String, ByVal eVisibility As Definitions.CommandVisibility) As Boolean
 
 End Class

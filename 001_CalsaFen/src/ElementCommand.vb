@@ -6,10 +6,10 @@ Friend Class ElementCommand
 
     Private mOperation As CodeOperationBase
 
-    Friend Sub New(ByVal operation As CodeOperationBase, ByVal placement As Definitions.CommandFlags2, ByVal context As Definitions.CommandFlags2)
+    Friend Sub New(ByVal operation As CodeOperationBase, ByVal placement As AddInSupport.CommandFlags2, ByVal context As AddInSupport.CommandFlags2)
         ' operation must not be Nothing, because its members are read here before mOperation is
         ' set.
-        MyBase.New(operation.Host, operation.ElementFullName, operation.MaxAttempts, placement, context, operation.Settings, Definitions.CommandCategory.General)
+        MyBase.New(operation.Host, operation.ElementFullName, operation.MaxAttempts, placement, context, operation.Settings, AddInSupport.CommandCategory.General)
         mOperation = operation
     End Sub
 
@@ -30,9 +30,9 @@ Friend Class ElementCommand
     ''' <summary>
     ''' The default text for the command.
     ''' </summary>
-    Protected Overrides ReadOnly Property GetCommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return mOperation.Title
+            Return mOperation.GetToolName()
         End Get
     End Property
 

@@ -44,31 +44,31 @@ Friend Class ExceptionHandlerItem
     End Property
 
     Friend Sub WriteNode(ByVal node As XmlNode) Implements IExportable.WriteNode
-        MyBase.b(node)
+        MyBase.Load(node)
 
         ' Active is optional
-        IsEnabled = OptionsPageBase.a(node, activePropertyParseName, True)
+        IsEnabled = OptionsPageBase.ReadValue(node, activePropertyParseName, True)
 
     End Sub
 
     Friend Sub WriteTo(ByVal xmlTextWriter As XmlTextWriter) Implements IExportable.WriteTo
         xmlTextWriter.WriteStartElement(elementName)
 
-        MyBase.b(xmlTextWriter)
+        MyBase.Save(xmlTextWriter)
         ' Active is always written after the base fields and inside the ExceptionHandler element.
-        OptionsPageBase.a(xmlTextWriter, activePropertyParseName, IsEnabled)
+        OptionsPageBase.WriteValue(xmlTextWriter, activePropertyParseName, IsEnabled)
 
         xmlTextWriter.WriteEndElement()
     End Sub
 
     ''' <summary>
-    ''' Only o() and u() are compared here. Two items can match while Equals, which also compares
+    ''' Only Name and Language are compared here. Two items can match while Equals, which also compares
     ''' IsEnabled and other values, returns False.
     ''' </summary>
     Private Function Matches(ByVal item As IExportable) As Boolean Implements IExportable.Matches
         Dim result As Boolean = False
         Dim other As TemplateBase = CType(item, TemplateBase)
-        If other.o() = Me.o() AndAlso other.u() = Me.u() Then
+        If other.Name = Me.Name AndAlso other.Language = Me.Language Then
             result = True
         End If
         Return result
@@ -78,10 +78,10 @@ Friend Class ExceptionHandlerItem
 
     Private Function GetItems() As Object() Implements IItemProvider.IsEnabled
         Dim result(3) As Object
-        result(0) = Me.o()
-        result(1) = Me.s()
-        result(2) = Me.m()
-        result(3) = Me.k()
+        result(0) = Me.Name
+        result(1) = Me.LanguageName
+        result(2) = Me.CommandName
+        result(3) = Me.ExpansionKeyword
         Return result
     End Function
 
@@ -93,7 +93,7 @@ Friend Class ExceptionHandlerItem
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         Dim result As Boolean = False
         Dim other As ExceptionHandlerItem = CType(obj, ExceptionHandlerItem)
-        If other.o() = Me.o() AndAlso other.u() = Me.u() AndAlso other.q() = Me.q() AndAlso other.j() = Me.j() AndAlso other.k() = Me.k() AndAlso other.IsEnabled = Me.IsEnabled AndAlso other.p() = Me.p() Then
+        If other.Name = Me.Name AndAlso other.Language = Me.Language AndAlso other.CommandName = Me.CommandName AndAlso other.Category = Me.Category AndAlso other.ExpansionKeyword = Me.ExpansionKeyword AndAlso other.IsEnabled = Me.IsEnabled AndAlso other.Text = Me.Text Then
             result = True
         End If
         Return result

@@ -7,12 +7,12 @@ Friend Class ExpandKeywordCommand
     Inherits CommandBase
 
     Friend Sub New(ByVal applicationObject As AddInHost)
-        MyBase.New(applicationObject, "ExpandKeyword", -1, AddInSupport.ft.a, AddInSupport.ft.a, SearchOptions.Option1, AddInSupport.ex.a)
+        MyBase.New(applicationObject, "ExpandKeyword", -1, AddInSupport.CommandFlags2.a, AddInSupport.CommandFlags2.a, SearchOptions.Option1, AddInSupport.CommandCategory.General)
     End Sub
 
-    Protected Overrides ReadOnly Property CommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return q().n("TextCommandExpandKeyword")
+            Return Host.GetString("TextCommandExpandKeyword")
         End Get
     End Property
 
@@ -25,7 +25,7 @@ Friend Class ExpandKeywordCommand
         ' A Nothing edit point gives False.
         Dim result As Boolean = False
         If wordInsertPoint IsNot Nothing Then
-            Dim previousCharacter As String = EditHelper.GetTextMoved(q(), wordInsertPoint, AddInSupport.TextPart.l)
+            Dim previousCharacter As String = EditHelper.GetTextMoved(Host, wordInsertPoint, AddInSupport.TextPart.l)
             Select Case previousCharacter
                 ' An empty result counts as a boundary, so a word at the edge of the document
                 ' still qualifies.
@@ -42,26 +42,26 @@ Friend Class ExpandKeywordCommand
     ''' <summary>
     ''' Expand a keyword
     ''' </summary>
-    Protected NotOverridable Overrides Function TryExpandKeyword() As Boolean
+    Protected NotOverridable Overrides Function Execute() As Boolean
 
         Dim found As Boolean = False
-        Dim activeDocument As DocumentWrapper = DocumentFactory.a(q(), AddInSupport.at.d, ExecutionFlags.Option1, AddInSupport.ff.b)
+        Dim activeDocument As DocumentWrapper = DocumentFactory.GetDocument(Host, Definitions.ElementSource.d, ExecutionFlags.Option1, Definitions.ErrorPolicy.b)
         If activeDocument IsNot Nothing Then
 
             ' Determine if the cursor points to a keyword
             ' ===========================================
 
             ' Get the full word at the cursor position
-            Dim wordInsertPoint As EditPoint = EditHelper.GetSelectionStart(q(), activeDocument)
+            Dim wordInsertPoint As EditPoint = EditHelper.GetSelectionStart(Host, activeDocument)
             ' The command gives up without reading the word when there is no selection start or
             ' the boundary test fails.
             If wordInsertPoint Is Nothing OrElse AfterWhitespace(wordInsertPoint) = False Then
                 Return found
             End If
-            Dim wordEndPoint As EditPoint = EditHelper.CreateEditPoint(q(), wordInsertPoint)
+            Dim wordEndPoint As EditPoint = EditHelper.CreateEditPoint(Host, wordInsertPoint)
             ' If the cursor cannot be moved to the word end, found stays False.
-            If wordEndPoint IsNot Nothing AndAlso EditHelper.MoveCursor(q(), wordEndPoint, AddInSupport.TextPart.i) Then
-                Dim wordAtInsertPoint As String = EditHelper.GetTextRange(q(), wordInsertPoint, wordEndPoint)
+            If wordEndPoint IsNot Nothing AndAlso EditHelper.MoveCursor(Host, wordEndPoint, AddInSupport.TextPart.i) Then
+                Dim wordAtInsertPoint As String = EditHelper.GetTextRange(Host, wordInsertPoint, wordEndPoint)
                 ' An empty word never reaches the keyword lookup.
                 If wordAtInsertPoint <> "" Then
 
@@ -69,13 +69,13 @@ Friend Class ExpandKeywordCommand
                     ' Is it a keyword ?
 
                     ' Check if the previous word is a keyword, then expand the keyword if it exists
-                    found = q().a(wordAtInsertPoint, wordInsertPoint, wordEndPoint)
+                    found = Host.ExpandKeyword(wordAtInsertPoint, wordInsertPoint, wordEndPoint)
 
                 End If
             End If
         End If
 
-        ' This is True only when q().a reported an expansion.
+        ' This is True only when Host.ExpandKeyword reported an expansion.
         Return found
 
 

@@ -19,17 +19,17 @@ Friend Class ExplanationControl
     ''' <summary>
     ''' Throws InvalidCastException if options is not a SortCodeElementsAdminOptionsPage.
     ''' </summary>
-    Private Sub Initialize(ByVal options As OptionsPageBase) Implements IOptionsPage.Initialize
+    Private Sub Initialize(ByVal options As OptionsPageBase) Implements IOptionsPage.LoadOptions
         Dim optionsForm As SortCodeElementsAdminOptionsPage = DirectCast(options, SortCodeElementsAdminOptionsPage)
-        mApplication = optionsForm.Application
+        mApplication = optionsForm.Host
         Translate()
     End Sub
 
-    Private Sub ApplyToLanguageRelativeEditors() Implements IOptionsPage.ApplyToLanguageRelativeEditors
+    Private Sub ApplyToLanguageRelativeEditors() Implements IOptionsPage.DisposePage
 
     End Sub
 
-    Private ReadOnly Property HelpFile() As String Implements IOptionsPage.HelpFile
+    Private ReadOnly Property HelpFile() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Code_Elements_Order_Options"
         End Get
@@ -44,9 +44,9 @@ Friend Class ExplanationControl
         End Get
     End Property
 
-    Private ReadOnly Property Icon(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.Icon
+    Private ReadOnly Property Icon(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
-            Return AddInSupport.ConditionTypes.Wrench
+            Return Definitions.ConditionTypes.Wrench
         End Get
     End Property
 
@@ -60,15 +60,15 @@ Friend Class ExplanationControl
     ''' <summary>
     ''' The page edits nothing, so OK and cancel have nothing to store or undo.
     ''' </summary>
-    Private Sub [Return](ByVal options As OptionsPageBase, ByRef pCancel As Boolean, ByRef pErrorMessage As String) Implements IOptionsPage.Return
+    Private Sub [Return](ByVal options As OptionsPageBase, ByRef pCancel As Boolean, ByRef pErrorMessage As String) Implements IOptionsPage.SaveOptions
 
     End Sub
 
-    Private Sub SetErrors(ByVal errors As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetErrors
+    Private Sub SetErrors(ByVal errors As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
 
     End Sub
 
-    Private Sub ShowToolTip(ByVal tooltip As Object) Implements IOptionsPage.ShowToolTip
+    Private Sub ShowToolTip(ByVal tooltip As Object) Implements IOptionsPage.Navigate
 
     End Sub
 

@@ -12,7 +12,7 @@ Friend Class FavoriteCodeElementsCommand
 #Region "Constructor"
 
     Friend Sub New(ByVal AddinContext As AddInHost)
-        MyBase.New(AddinContext, "FavoriteCodeElements", 112, AddInSupport.CommandFlags2.eCommandScope_Solution Or AddInSupport.CommandFlags2.eCodeWindowScope_All, AddInSupport.CommandFlags2.eCommandPlacement_ToolsMenu, SearchOptions.Option1 Or SearchOptions.Option2, AddInSupport.CommandCategory.eContext_All)
+        MyBase.New(AddinContext, "FavoriteCodeElements", 112, AddInSupport.CommandFlags2.Solution Or AddInSupport.CommandFlags2.eCodeWindowScope_All, AddInSupport.CommandFlags2.eCommandPlacement_ToolsMenu, SearchOptions.Option1 Or SearchOptions.Option2, AddInSupport.CommandCategory.eContext_All)
     End Sub
 
 #End Region
@@ -24,7 +24,7 @@ Friend Class FavoriteCodeElementsCommand
     ''' first call passes ContentInitializationNeeded to LoadItemsAndFocus; later calls pass
     ''' NoAction.
     ''' </summary>
-    Protected Overrides Function ShowPanel() As Boolean
+    Protected Overrides Function Execute() As Boolean
         Dim Success As Boolean = False
         Dim State As AddInSupport.UpdateContentState = AddInSupport.UpdateContentState.eUpdateContentState_NoAction
 
@@ -33,8 +33,8 @@ Friend Class FavoriteCodeElementsCommand
 
         If m_UserControlFavoriteCodeElements Is Nothing Then
             m_UserControlFavoriteCodeElements = New FavoriteCodeElementsPanel()
-            Dim CommandName As String = Host.GetLocalizedText("TextCommandFavoriteCodeElements")
-            Host.CreateDockableWindow(m_UserControlFavoriteCodeElements, FriendlyName, CommandName, NeedIdeLoaded, AddInSupport.WindowPosition.eWindowPosition_Floating)
+            Dim CommandName As String = Host.GetString("TextCommandFavoriteCodeElements")
+            Host.CreateToolWindow(m_UserControlFavoriteCodeElements, Name, CommandName, ImageId, Definitions.ToolWindowKind.eWindowPosition_Floating)
 
             State = AddInSupport.UpdateContentState.eUpdateContentState_ContentInitializationNeeded
         End If
@@ -51,7 +51,7 @@ Friend Class FavoriteCodeElementsCommand
 
     Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Host.GetLocalizedCaption("TextCommandFavoriteCodeElements")
+            Return Host.GetString("TextCommandFavoriteCodeElements")
         End Get
     End Property
 
@@ -60,7 +60,7 @@ Friend Class FavoriteCodeElementsCommand
 #Region "Properties"
 
     ''' <summary>
-    ''' Nothing until ShowPanel has run at least once.
+    ''' Nothing until Execute has run at least once.
     ''' </summary>
     Friend ReadOnly Property Panel() As FavoriteCodeElementsPanel
         Get

@@ -129,7 +129,7 @@ Friend Class FavoriteCodeElementsOptions
 
 #End Region
 
-    Friend Sub New(ByVal AddinContext As AddInHost, ByVal FileType As AddInSupport.ResourceProvider)
+    Friend Sub New(ByVal AddinContext As AddInHost, ByVal FileType As Definitions.ResourceProvider)
         MyBase.New(AddinContext, m_NodeAppName, FileType, "", "TextNone", -1, AddInSupport.OptionsCategory.eLanguage_None)
     End Sub
 
@@ -142,7 +142,7 @@ Friend Class FavoriteCodeElementsOptions
     ''' </summary>
     Friend ReadOnly Property Elements() As Dictionary(Of String, FavoriteItem)
         Get
-            EnsureOptionsLoaded()
+            EnsureLoaded()
             Return m_CodeElements
         End Get
     End Property
@@ -556,7 +556,7 @@ Friend Class FavoriteCodeElementsOptions
     ''' Rebuilds the dictionary from the saved XML. It clears first, so a reload replaces the
     ''' favourites instead of merging them. A Nothing node leaves the dictionary empty.
     ''' </summary>
-    Protected Overrides Sub LoadElements(ByVal Node As System.Xml.XmlNode)
+    Protected Overrides Sub LoadSettings(ByVal Node As System.Xml.XmlNode)
 
         Dim CodeElementKind As AddInSupport.GlyphKind
         Dim CodeElementRelativeLine As Integer
@@ -580,18 +580,18 @@ Friend Class FavoriteCodeElementsOptions
             Nodes = Node.SelectNodes(m_NodeCodeElement)
             If Not Nodes Is Nothing Then
                 For Each CodeElementNode In Nodes
-                    ProjectUniqueName = ReadTextNode(CodeElementNode, m_NodeProjectUniqueName, "")
-                    ProjectItemFilename = ReadTextNode(CodeElementNode, m_NodeProjectItemFilename, "")
-                    CodeElementFullName = ReadTextNode(CodeElementNode, m_NodeCodeElementFullName, "")
-                    CodeElementName = ReadTextNode(CodeElementNode, m_NodeCodeElementName, "")
-                    CodeElementRelativeLine = ReadTextNode(CodeElementNode, m_NodeCodeElementRelativeLine, 0)
-                    CodeElementLineText = ReadTextNode(CodeElementNode, m_NodeCodeElementLineText, "")
-                    CodeElementDeclaration = ReadTextNode(CodeElementNode, m_NodeCodeElementDeclaration, "")
-                    KindString = ReadTextNode(CodeElementNode, m_NodeCodeElementImage, "")
+                    ProjectUniqueName = ReadValue(CodeElementNode, m_NodeProjectUniqueName, "")
+                    ProjectItemFilename = ReadValue(CodeElementNode, m_NodeProjectItemFilename, "")
+                    CodeElementFullName = ReadValue(CodeElementNode, m_NodeCodeElementFullName, "")
+                    CodeElementName = ReadValue(CodeElementNode, m_NodeCodeElementName, "")
+                    CodeElementRelativeLine = ReadValue(CodeElementNode, m_NodeCodeElementRelativeLine, 0)
+                    CodeElementLineText = ReadValue(CodeElementNode, m_NodeCodeElementLineText, "")
+                    CodeElementDeclaration = ReadValue(CodeElementNode, m_NodeCodeElementDeclaration, "")
+                    KindString = ReadValue(CodeElementNode, m_NodeCodeElementImage, "")
                     CodeElementKind = KindFromString(KindString)
-                    KindDescription = ReadTextNode(CodeElementNode, m_NodeCodeElementKindDescription, "")
+                    KindDescription = ReadValue(CodeElementNode, m_NodeCodeElementKindDescription, "")
 
-                    FavoriteCodeElement = New FavoriteItem(CodeElementsManager, ProjectUniqueName, ProjectItemFilename, CodeElementFullName, _
+                    FavoriteCodeElement = New FavoriteItem(Host, ProjectUniqueName, ProjectItemFilename, CodeElementFullName, _
                                                  CodeElementName, CodeElementRelativeLine, CodeElementLineText, KindDescription, _
                                                  CodeElementKind, CodeElementDeclaration)
                     ' The key is not read from the file; it is recomputed from the loaded fields.
@@ -608,24 +608,24 @@ Friend Class FavoriteCodeElementsOptions
     ''' key itself is not written, because LoadElements recomputes it with GetUniqueKey. Every field
     ''' that key depends on must therefore be saved here.
     ''' </summary>
-    Protected Overrides Sub SaveElements(ByVal XmlWriter As System.Xml.XmlTextWriter)
+    Protected Overrides Sub SaveSettings(ByVal XmlWriter As System.Xml.XmlTextWriter)
 
         Dim FavoriteCodeElement As FavoriteItem
         Dim KindString As String
 
         For Each FavoriteCodeElement In m_CodeElements.Values
             XmlWriter.WriteStartElement(m_NodeCodeElement)
-            WriteTextNode(XmlWriter, m_NodeProjectUniqueName, FavoriteCodeElement.ProjectUniqueName)
-            WriteTextNode(XmlWriter, m_NodeProjectItemFilename, FavoriteCodeElement.ProjectItemFileName)
-            WriteTextNode(XmlWriter, m_NodeCodeElementName, FavoriteCodeElement.Name)
-            WriteTextNode(XmlWriter, m_NodeCodeElementRelativeLine, FavoriteCodeElement.RelativeLine)
-            WriteTextNode(XmlWriter, m_NodeCodeElementLineText, FavoriteCodeElement.LineText)
-            WriteTextNode(XmlWriter, m_NodeCodeElementDeclaration, FavoriteCodeElement.Declaration)
+            WriteValue(XmlWriter, m_NodeProjectUniqueName, FavoriteCodeElement.ProjectUniqueName)
+            WriteValue(XmlWriter, m_NodeProjectItemFilename, FavoriteCodeElement.ProjectItemFileName)
+            WriteValue(XmlWriter, m_NodeCodeElementName, FavoriteCodeElement.Name)
+            WriteValue(XmlWriter, m_NodeCodeElementRelativeLine, FavoriteCodeElement.RelativeLine)
+            WriteValue(XmlWriter, m_NodeCodeElementLineText, FavoriteCodeElement.LineText)
+            WriteValue(XmlWriter, m_NodeCodeElementDeclaration, FavoriteCodeElement.Declaration)
             ' The kind is written as its fixed code, not as the enum value.
             KindString = KindToString(FavoriteCodeElement.ImageKind)
-            WriteTextNode(XmlWriter, m_NodeCodeElementImage, KindString)
-            WriteTextNode(XmlWriter, m_NodeCodeElementKindDescription, FavoriteCodeElement.KindDescription)
-            WriteTextNode(XmlWriter, m_NodeCodeElementFullName, FavoriteCodeElement.FullName)
+            WriteValue(XmlWriter, m_NodeCodeElementImage, KindString)
+            WriteValue(XmlWriter, m_NodeCodeElementKindDescription, FavoriteCodeElement.KindDescription)
+            WriteValue(XmlWriter, m_NodeCodeElementFullName, FavoriteCodeElement.FullName)
             XmlWriter.WriteEndElement()
         Next
     End Sub
@@ -636,7 +636,7 @@ Friend Class FavoriteCodeElementsOptions
         End Get
     End Property
 
-    Protected Overrides ReadOnly Property CanResetDefaults() As Boolean
+    Protected Overrides ReadOnly Property IsEnabled() As Boolean
         Get
             Return False
         End Get

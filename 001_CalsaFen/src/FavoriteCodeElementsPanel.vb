@@ -45,12 +45,12 @@ Friend NotInheritable Class FavoriteCodeElementsPanel
 		' the other members use this field.
 		m_AddinContext = Me.Host
 
-		m_AddCurrentCodeElementToFavorites = CType(m_AddinContext.ContextualCommandsManager("AddCurrentCodeElementToFavorites"), AddCurrentCodeElementCommand)
+		m_AddCurrentCodeElementToFavorites = CType(m_AddinContext.GetCommand("AddCurrentCodeElementToFavorites"), AddCurrentCodeElementCommand)
 
 		CommandName = "Favorite_Code_Elements"
 		' Must match the five columns, indices 0 to 4, named in UpdateColumnHeaders.
 		ColumnCount = 5
-		SortColumnOptionName = m_AddinContext.GetPanelOptionName(AddInSupport.PanelKind.FavoriteCodeElements, m_AddinContext.Environment.VersionSuffix)
+		SortColumnOptionName = m_AddinContext.GetRegistryPath(Definitions.RegistryArea.FavoriteCodeElements, m_AddinContext.Ide.VersionString)
 
 	End Sub
 
@@ -59,23 +59,23 @@ Friend NotInheritable Class FavoriteCodeElementsPanel
 
 		' Assigning the WithEvents field hooks EnableAction and ExecuteAction to this toolbar's
 		' ItemStateQuery and ItemClicked.
-		m_CodeElementsManager = New ToolbarManager(m_AddinContext, "FavoriteCodeElements", MyBase.ButtonToolStrip, AddInSupport.ImageKind.Favorites, AddInSupport.ToolbarMode.Standard)
+		m_CodeElementsManager = New ToolbarManager(m_AddinContext, "FavoriteCodeElements", MyBase.ButtonToolStrip, Definitions.ImageKind.FavoriteCodeElements, Definitions.ToolbarMode.Standard)
 
-		m_CodeElementsManager.GetItems().Add(GotoCommandId, "TextGoToCodeElement", 0, AddInSupport.CheckState3.eButtonPosition_Left, AddInSupport.CommandGroup.eButtonStyle_Image, AddInSupport.CommandFlags.eCheckbox_Selected Or AddInSupport.CommandFlags.eCheckbox_Enabled, AddInSupport.CommandCategory.eContext_All)
-		m_CodeElementsManager.GetItems().Add(GotoAndCloseCommandId, "TextGoToCodeElementAndCloseWindow", 1, AddInSupport.CheckState3.eButtonPosition_Left, AddInSupport.CommandGroup.eButtonStyle_Image, AddInSupport.CommandFlags.eCheckbox_Selected Or AddInSupport.CommandFlags.eCheckbox_Enabled, AddInSupport.CommandCategory.eContext_All)
-		m_CodeElementsManager.GetItems().Add(RemoveCommandId, "TextRemoveCodeElement", 2, AddInSupport.CheckState3.eButtonPosition_Left, AddInSupport.CommandGroup.eButtonStyle_Image, AddInSupport.CommandFlags.eCheckbox_Selected Or AddInSupport.CommandFlags.eCheckbox_Enabled, AddInSupport.CommandCategory.eContext_All)
-		m_CodeElementsManager.GetItems().Add(AddCurrentCommandId, "TextCommandAddCurrentCodeElementToFavorites", 3, AddInSupport.CheckState3.eButtonPosition_Left, AddInSupport.CommandGroup.eButtonStyle_ImageAndText, AddInSupport.CommandFlags.eCheckbox_Enabled, AddInSupport.CommandCategory.eContext_All)
-		m_CodeElementsManager.GetItems().Add(OptionsCommandId, "TextOptions", 4, AddInSupport.CheckState3.eButtonPosition_Left, AddInSupport.CommandGroup.eButtonStyle_ImageAndText, AddInSupport.CommandFlags.eCheckbox_Enabled, AddInSupport.CommandCategory.eContext_CommandBarOnly)
+		m_CodeElementsManager.GetItems().AddItem(GotoCommandId, "TextGoToCodeElement", 0, Definitions.CheckState3.eButtonPosition_Left, Definitions.CommandGroup.eButtonStyle_Image, Definitions.CommandFlags.eCheckbox_Selected Or Definitions.CommandFlags.Enabled, AddInSupport.CommandCategory.eContext_All)
+		m_CodeElementsManager.GetItems().AddItem(GotoAndCloseCommandId, "TextGoToCodeElementAndCloseWindow", 1, Definitions.CheckState3.eButtonPosition_Left, Definitions.CommandGroup.eButtonStyle_Image, Definitions.CommandFlags.eCheckbox_Selected Or Definitions.CommandFlags.Enabled, AddInSupport.CommandCategory.eContext_All)
+		m_CodeElementsManager.GetItems().AddItem(RemoveCommandId, "TextRemoveCodeElement", 2, Definitions.CheckState3.eButtonPosition_Left, Definitions.CommandGroup.eButtonStyle_Image, Definitions.CommandFlags.eCheckbox_Selected Or Definitions.CommandFlags.Enabled, AddInSupport.CommandCategory.eContext_All)
+		m_CodeElementsManager.GetItems().AddItem(AddCurrentCommandId, "TextCommandAddCurrentCodeElementToFavorites", 3, Definitions.CheckState3.eButtonPosition_Left, Definitions.CommandGroup.eButtonStyle_ImageAndText, Definitions.CommandFlags.Enabled, AddInSupport.CommandCategory.eContext_All)
+		m_CodeElementsManager.GetItems().AddItem(OptionsCommandId, "TextOptions", 4, Definitions.CheckState3.eButtonPosition_Left, Definitions.CommandGroup.eButtonStyle_ImageAndText, Definitions.CommandFlags.Enabled, AddInSupport.CommandCategory.eContext_CommandBarOnly)
 
 		Return m_CodeElementsManager
 	End Function
 
     Protected Overrides Sub UpdateColumnHeaders()
-        MyBase.FavoriteItemsListView.Columns(0).Text = m_AddinContext.GetLocalizedText("TextFavoriteCodeElementName")
-        MyBase.FavoriteItemsListView.Columns(1).Text = m_AddinContext.GetLocalizedText("TextFavoriteCodeElementLineText")
-        MyBase.FavoriteItemsListView.Columns(2).Text = m_AddinContext.GetLocalizedText("TextFile")
-        MyBase.FavoriteItemsListView.Columns(3).Text = m_AddinContext.GetLocalizedText("TextFavoriteCodeElementKind")
-        MyBase.FavoriteItemsListView.Columns(4).Text = m_AddinContext.GetLocalizedCaption("TextProject")
+        MyBase.FavoriteItemsListView.Columns(0).Text = m_AddinContext.GetString("TextFavoriteCodeElementName")
+        MyBase.FavoriteItemsListView.Columns(1).Text = m_AddinContext.GetString("TextFavoriteCodeElementLineText")
+        MyBase.FavoriteItemsListView.Columns(2).Text = m_AddinContext.GetString("TextFile")
+        MyBase.FavoriteItemsListView.Columns(3).Text = m_AddinContext.GetString("TextFavoriteCodeElementKind")
+        MyBase.FavoriteItemsListView.Columns(4).Text = m_AddinContext.GetString("TextProject")
     End Sub
 
     ''' <summary>
@@ -115,7 +115,7 @@ Friend NotInheritable Class FavoriteCodeElementsPanel
 
 		Dim Options As FavoriteCodeElementsOptions
 
-		Options = m_AddinContext.OptionsManager.GetOptions(Of FavoriteCodeElementsOptions)()
+		Options = m_AddinContext.OptionsManager.GetPage(Of FavoriteCodeElementsOptions)()
 
 		Return Options
 
@@ -143,7 +143,7 @@ Friend NotInheritable Class FavoriteCodeElementsPanel
 				Dim ProjectUniqueName As String
 				Dim Project As ProjectInfo
 
-				ProjectsManager = m_AddinContext.ProjectsManager
+				ProjectsManager = m_AddinContext.SolutionManager
 				If Not ProjectsManager Is Nothing Then
 					ProjectUniqueName = CodeElement.ProjectUniqueName
 
@@ -174,7 +174,7 @@ Friend NotInheritable Class FavoriteCodeElementsPanel
 	Protected Overrides Sub OnBeforeLoadItems()
 
 		If Not m_AddinContext Is Nothing Then
-			Dim ProjectsManager As SolutionManager = m_AddinContext.ProjectsManager
+			Dim ProjectsManager As SolutionManager = m_AddinContext.SolutionManager
 			If Not ProjectsManager Is Nothing Then
 				' Snapshot of the solution's projects, used by IsFavorite during this load only;
 				' OnAfterLoadItems drops it.
@@ -245,7 +245,7 @@ Friend NotInheritable Class FavoriteCodeElementsPanel
             Case AddCurrentCommandId
                 ' Follows the status of the add-current command, so this button is enabled exactly
                 ' when that command is.
-                If m_AddCurrentCodeElementToFavorites.Status = AddInSupport.CommandStatusFlags.SupportedAndEnabled Then
+                If m_AddCurrentCodeElementToFavorites.QueryStatus() = AddInSupport.CommandStatusFlags.SupportedAndEnabled Then
                     Enable = True
                 End If
             Case OptionsCommandId
@@ -284,7 +284,7 @@ Friend NotInheritable Class FavoriteCodeElementsPanel
             End Select
         Catch ex As Exception
             ' Any failure of an action is reported here instead of escaping the click handler.
-            m_AddinContext.ShowError(ex, "")
+            m_AddinContext.ShowException(ex, "")
         End Try
     End Sub
 
@@ -297,7 +297,7 @@ Friend NotInheritable Class FavoriteCodeElementsPanel
 
         If Not Item Is Nothing Then
             Dim CodeElement As FavoriteItem
-            Dim CodeElementsOptions As FavoriteCodeElementsOptions = m_AddinContext.OptionsManager.GetOptions(Of FavoriteCodeElementsOptions)()
+            Dim CodeElementsOptions As FavoriteCodeElementsOptions = m_AddinContext.OptionsManager.GetPage(Of FavoriteCodeElementsOptions)()
             ' The dictionary indexer throws KeyNotFoundException when the key is absent. When
             ' called from ExecuteAction, that exception reaches ShowError.
             CodeElement = CodeElementsOptions.Elements(Item.FilePath)

@@ -97,7 +97,7 @@ Friend MustInherit Class FavoriteItemsBaseControl
             End If
 
         Catch ex As Exception
-            _host.ShowErrorMessage(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -138,7 +138,7 @@ Friend MustInherit Class FavoriteItemsBaseControl
         Try
             _host.ShowOptions(_host, GetType(FavoriteItemsSettings), Nothing, AddInSupport.ReportMode.Default, Nothing, Nothing)
         Catch ex As Exception
-            _host.ShowErrorMessage(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -153,7 +153,7 @@ Friend MustInherit Class FavoriteItemsBaseControl
 
         ' Favorites key handling gets first chance; the base class sees the key only when it is
         ' declined.
-        bRes = KeyRouter.ProcessFavoriteItemsCmdKey(_host, Me, msg, keyData, _window, AddInSupport.CommandIDObsolete.ShowPrivateFavorites, _ResourceBaseName)
+        bRes = KeyRouter.ProcessCommandKey(_host, Me, msg, keyData, _window, AddInSupport.CommandIDObsolete.ShowPrivateFavorites, _ResourceBaseName)
         If Not bRes Then
             bRes = MyBase.ProcessCmdKey(msg, keyData)
         End If
@@ -177,7 +177,7 @@ Friend MustInherit Class FavoriteItemsBaseControl
                 Me.FavoriteItemsListView.Focus()
             End If
         Catch ex As Exception
-            _host.ShowErrorMessage(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -213,7 +213,7 @@ Friend MustInherit Class FavoriteItemsBaseControl
                             ' KeepSort reapplies the saved sort state; any other mode sorts
                             ' afresh.
                             If mode = AddInSupport.RefreshMode.KeepSort Then
-                                ListViewHelper.ApplySortState(_host, Me.FavoriteItemsListView, AddInSupport.ItemSelectMode.Default)
+                                ListViewHelper.ApplySortState(_host, Me.FavoriteItemsListView, Definitions.ItemSelectMode.Default)
                             Else
                                 ListViewHelper.SortAndRefresh(_host, Me.FavoriteItemsListView)
                             End If
@@ -233,7 +233,7 @@ Friend MustInherit Class FavoriteItemsBaseControl
             Me._toolbar.QueryItemStates()
 
         Catch ex As Exception
-            _host.ShowErrorMessage(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -279,14 +279,14 @@ Friend MustInherit Class FavoriteItemsBaseControl
     End Sub
 
     Private Sub Activate() Implements IAssistantHost.Activate
-        _host.CommandBarsHelper.AddControl(Me)
+        _host.ThemeManager.ThemeUserControl(Me)
 
         Me._toolbar.RefreshImageList()
-        Me.FavoriteItemsListView.SmallImageList = _host.CommandBarsHelper.GetImageList(AddInSupport.ImageKind.Small).ImageList
+        Me.FavoriteItemsListView.SmallImageList = _host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
         Me.Refresh()
     End Sub
 
-    Private Sub Deactivate() Implements IAssistantHost.Deactivate
+    Private Sub Deactivate() Implements IAssistantHost.RefreshCaptions
         Me._toolbar.DetachMenus()
         ' Headers and column widths are recomputed on every Deactivate.
         Me.UpdateColumnHeaders()
@@ -294,14 +294,14 @@ Friend MustInherit Class FavoriteItemsBaseControl
     End Sub
 
     Private Sub UnInitialize() Implements IAssistantHost.UnInitialize
-        _host.CommandBarsHelper.RemoveControl(Me.FavoriteItemsListView)
+        _host.ThemeManager.ReleaseListView(Me.FavoriteItemsListView)
 
         Try
             ' Saved under the same _ColumnName key used for restoring. A failure is shown but does
             ' not stop teardown.
             ListViewHelper.SaveColumnOrder(_host, Me.FavoriteItemsListView, _ColumnName)
         Catch ex As Exception
-            _host.ShowErrorMessage(ex, "")
+            _host.ShowException(ex, "")
         End Try
 
         ' After this _listController is Nothing, so its events no longer reach this control.
@@ -320,7 +320,7 @@ Friend MustInherit Class FavoriteItemsBaseControl
             ' The clicked column is passed as both sort columns.
             ListViewHelper.SortByColumns(_host, Me.FavoriteItemsListView, e.Column, e.Column)
         Catch ex As Exception
-            _host.ShowErrorMessage(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -332,7 +332,7 @@ Friend MustInherit Class FavoriteItemsBaseControl
                 Me.RemoveItem(fav2)
             End If
         Catch ex As Exception
-            _host.ShowErrorMessage(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -346,7 +346,7 @@ Friend MustInherit Class FavoriteItemsBaseControl
                 If IsSelectableItem(fav2) Then
                     ' The setting is read at each activation, so a change on the options page
                     ' applies at once.
-                    settings = _host.AddinOptions.GetAddinOptionsByType(Of FavoriteItemsSettings)()
+                    settings = _host.OptionsManager.GetPage(Of FavoriteItemsSettings)()
                     If settings.CloseWindowWhenSelectingFavoriteItem Then
                         ' The window is hidden rather than closed.
                         _window.CloseWindow(AddInSupport.CloseMode.Hide)
@@ -356,7 +356,7 @@ Friend MustInherit Class FavoriteItemsBaseControl
                 End If
             End If
         Catch ex As Exception
-            _host.ShowErrorMessage(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 

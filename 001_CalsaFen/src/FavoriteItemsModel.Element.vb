@@ -124,25 +124,25 @@ Friend Class FavoriteItem
     Friend Function Reposition() As Boolean
         Dim lineFound As Boolean
         Dim res As Boolean = False
-        Dim res1 As AddInSupport.ParseFlags
+        Dim res1 As AddInSupport.FindOption
         Dim newLine As Integer
         Dim lineInfo As Integer
         Dim GotoLine As Integer = 0
         Dim elem As CodeModelItem
-        Dim item As AssistantViewHandler
+        Dim item As ProjectItemWrapper
         Dim line As EnvDTE.EditPoint = Nothing
         ' With an empty project name nothing is opened and False is returned.
         If Me.ProjectUniqueName <> "" Then
-            item = AssistantViewHandler.FindProjectItem(_host, Me.ProjectUniqueName, Me.ProjectItemFileName, AddInSupport.ItemOptions.Default, AddInSupport.FileOptions.Open)
+            item = ProjectItemWrapper.FindProjectItem(_host, Me.ProjectUniqueName, Me.ProjectItemFileName, Definitions.ItemOptions.Default, Definitions.FileOptions.Open)
             If item IsNot Nothing Then
-                elem = item.GetCodeElement(Me.FullName, Me.Declaration)
+                elem = item.FindCodeElement(Me.FullName, Me.Declaration)
                 Dim lineText As String
                 If elem Is Nothing Then
                     Dim message As String
                     Dim args As String()
                     ' A second lookup without the declaration tells whether the name is missing or
                     ' only the declaration differs, and picks the message to match.
-                    If item.GetCodeElement(Me.FullName, "") Is Nothing Then
+                    If item.FindCodeElement(Me.FullName, "") Is Nothing Then
                         args = New String() {Me.FullName}
                         message = _host.GetString("MsgCodeElementWithFullNameNotFound", args)
                     Else
@@ -163,10 +163,10 @@ Friend Class FavoriteItem
                         Else
                             ' When the offset line no longer matches, the element body is searched
                             ' downward for the stored text.
-                            res1 = AddInSupport.ParseFlags.Down Or AddInSupport.ParseFlags.StartOfLine
+                            res1 = AddInSupport.FindOption.Down Or AddInSupport.FindOption.LineStart
                             Dim endPoint As EnvDTE.EditPoint = Nothing
                             Dim tr As EnvDTE.TextRanges = Nothing
-                            If EditHelper.FindPatternInElement(_host, elem, AddInSupport.ElementPart.Body, Me.LineText, res1, AddInSupport.ScanStep.None, AddInSupport.ScanMode.None, line, endPoint, tr, lineFound) Then
+                            If EditHelper.FindPatternInElement(_host, elem, AddInSupport.ElementPart.Body, Me.LineText, res1, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.None, line, endPoint, tr, lineFound) Then
                                 If lineFound Then
                                     GotoLine = line.Line
                                 End If

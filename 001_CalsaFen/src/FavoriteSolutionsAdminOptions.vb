@@ -7,11 +7,11 @@ Friend Class FavoriteSolutionsAdminOptions
 
     Private Const Id As String = "FavoriteSolutionsAdminOptions"
 
-    Friend Sub New(ByVal addIn As AddInHost, ByVal solutionType As AddInSupport.ResourceProvider)
+    Friend Sub New(ByVal addIn As AddInHost, ByVal solutionType As Definitions.ResourceProvider)
         MyBase.New(addIn, Id, solutionType)
     End Sub
 
-    Protected Overrides ReadOnly Property IsOptionsEnabled() As Boolean
+    Protected Overrides ReadOnly Property IsEnabled() As Boolean
         Get
             Return False
         End Get

@@ -22,8 +22,8 @@ Friend Class FavoriteSolutionsCommand
         ' Create form
         If _userControl Is Nothing Then
             _userControl = New FavoriteSolutionsControl
-            Dim caption As String = App.GetText("TextCommandFavoriteSolutions")
-            App.CreateToolWindow(_userControl, Position, caption, PictureResource, AddInSupport.ToolWindowKind.Dockable)
+            Dim caption As String = Host.GetString("TextCommandFavoriteSolutions")
+            Host.CreateToolWindow(_userControl, Name, caption, ImageId, Definitions.ToolWindowKind.Dockable)
             windowState = AddInSupport.ToolWindowState.Created
         End If
 
@@ -37,9 +37,9 @@ Friend Class FavoriteSolutionsCommand
         Return ret
     End Function
 
-    Protected Overrides ReadOnly Property CommandTextName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return App.GetCommandText("TextCommandFavoriteSolutions")
+            Return Host.GetString("TextCommandFavoriteSolutions")
         End Get
     End Property
 

@@ -48,23 +48,23 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
         ' Initialize root sections and icons
         tableName = "Favorite_Solutions"
         imagesBitmapId = 3
-        imagesColor = App.GetThemeColor(AddInSupport.ColorKind.ToolWindowBackground, App.Ide.Version)
+        imagesColor = App.GetRegistryPath(Definitions.RegistryArea.FavoriteSolutions, App.Ide.VersionString)
     End Sub
 
     Protected Overrides Function CreateToolbar() As ToolbarManager
 
         ' Create Menu Manager
-        MenuManager = New ToolbarManager(App, "FavoriteSolutions", MyBase.ButtonToolStrip, AddInSupport.ImageKind.Toolbar, AddInSupport.ToolbarMode.ToolWindow)
-        MenuManager.GetItems().AddButton(LoadSolutionButtonId, "TextLoadSolution", 0, AddInSupport.CheckState3.NotCheckable, AddInSupport.CommandGroup.Primary, AddInSupport.CommandFlags.Toolbar Or AddInSupport.CommandFlags.ContextMenu, AddInSupport.CommandCategory.General)
-        MenuManager.GetItems().AddButton(LoadAndCloseButtonId, "TextLoadSolutionAndCloseWindow", 1, AddInSupport.CheckState3.NotCheckable, AddInSupport.CommandGroup.Primary, AddInSupport.CommandFlags.Toolbar Or AddInSupport.CommandFlags.ContextMenu, AddInSupport.CommandCategory.General)
-        MenuManager.GetItems().AddButton(RemoveSolutionButtonId, "TextRemoveSolution", 2, AddInSupport.CheckState3.NotCheckable, AddInSupport.CommandGroup.Primary, AddInSupport.CommandFlags.Toolbar Or AddInSupport.CommandFlags.ContextMenu, AddInSupport.CommandCategory.General)
-        MenuManager.GetItems().AddButton(OpenFolderButtonId, "TextOpenSolutionFolder", 4, AddInSupport.CheckState3.NotCheckable, AddInSupport.CommandGroup.Secondary, AddInSupport.CommandFlags.Toolbar Or AddInSupport.CommandFlags.ContextMenu, AddInSupport.CommandCategory.General)
-        MenuManager.GetItems().AddButton(AddToFavoritesButtonId, "TextCommandAddCurrentSolutionToFavorites", 3, AddInSupport.CheckState3.NotCheckable, AddInSupport.CommandGroup.Secondary, AddInSupport.CommandFlags.Toolbar, AddInSupport.CommandCategory.General)
-        _reuseSameInstance = MenuManager.GetItems().AddButton(ReuseInstanceButtonId, "TextReuseCurrentVSNETInstance", 5, AddInSupport.CheckState3.Unchecked, AddInSupport.CommandGroup.Secondary, AddInSupport.CommandFlags.Toolbar, AddInSupport.CommandCategory.General)
-        MenuManager.GetItems().AddButton(OptionsButtonId, "TextOptions", 6, AddInSupport.CheckState3.NotCheckable, AddInSupport.CommandGroup.Secondary, AddInSupport.CommandFlags.Toolbar, AddInSupport.CommandCategory.Options)
+        MenuManager = New ToolbarManager(App, "FavoriteSolutions", MyBase.ButtonToolStrip, Definitions.ImageKind.ExplanationPanel, Definitions.ToolbarMode.ToolWindow)
+        MenuManager.GetItems().AddItem(LoadSolutionButtonId, "TextLoadSolution", 0, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.Primary, Definitions.CommandFlags.Toolbar Or Definitions.CommandFlags.ContextMenu, AddInSupport.CommandCategory.General)
+        MenuManager.GetItems().AddItem(LoadAndCloseButtonId, "TextLoadSolutionAndCloseWindow", 1, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.Primary, Definitions.CommandFlags.Toolbar Or Definitions.CommandFlags.ContextMenu, AddInSupport.CommandCategory.General)
+        MenuManager.GetItems().AddItem(RemoveSolutionButtonId, "TextRemoveSolution", 2, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.Primary, Definitions.CommandFlags.Toolbar Or Definitions.CommandFlags.ContextMenu, AddInSupport.CommandCategory.General)
+        MenuManager.GetItems().AddItem(OpenFolderButtonId, "TextOpenSolutionFolder", 4, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.Secondary, Definitions.CommandFlags.Toolbar Or Definitions.CommandFlags.ContextMenu, AddInSupport.CommandCategory.General)
+        MenuManager.GetItems().AddItem(AddToFavoritesButtonId, "TextCommandAddCurrentSolutionToFavorites", 3, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.Secondary, Definitions.CommandFlags.Toolbar, AddInSupport.CommandCategory.General)
+        _reuseSameInstance = MenuManager.GetItems().AddItem(ReuseInstanceButtonId, "TextReuseCurrentVSNETInstance", 5, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Secondary, Definitions.CommandFlags.Toolbar, AddInSupport.CommandCategory.General)
+        MenuManager.GetItems().AddItem(OptionsButtonId, "TextOptions", 6, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.Secondary, Definitions.CommandFlags.Toolbar, AddInSupport.CommandCategory.Options)
 
         ' Initial state of Reuse Same Instance
-        If App.SolutionManager.EnsureSolutionOpen(AddInSupport.ErrorPolicy.Silent) Then
+        If App.SolutionManager.EnsureSolutionOpen(Definitions.ErrorPolicy.Silent) Then
             _reuseSameInstance.Checked = False
         Else
             _reuseSameInstance.Checked = True
@@ -82,9 +82,9 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
     Protected Overrides Sub UpdateColumnHeaders()
 
         ' Labels
-        MyBase.FavoriteItemsListView.Columns.Item(0).Text = App.GetText("TextFile")
-        MyBase.FavoriteItemsListView.Columns.Item(1).Text = App.GetText("TextVersion")
-        MyBase.FavoriteItemsListView.Columns.Item(2).Text = App.GetText("TextFolder")
+        MyBase.FavoriteItemsListView.Columns.Item(0).Text = App.GetString("TextFile")
+        MyBase.FavoriteItemsListView.Columns.Item(1).Text = App.GetString("TextVersion")
+        MyBase.FavoriteItemsListView.Columns.Item(2).Text = App.GetString("TextFolder")
 
     End Sub
 
@@ -110,7 +110,7 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
 
         If TypeOf selectedObject Is String Then
             Dim solutionFileName As String = DirectCast(selectedObject, String)
-            If AssemblyInfo.FileExists(App, solutionFileName, AddInSupport.FileOptions.None) Then
+            If FileHelper.FileExists(App, solutionFileName, Definitions.FileOptions.None) Then
                 ' Store solutions
                 solutionVersion = GetSolutionVersion(solutionFileName)
                 If solutionVersion <> PageKindRequest.None Then
@@ -129,7 +129,7 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
                                 ver = "Visual Studio 2012"
                         End Select
                         .SubItems.Add(ver)
-                        .SubItems.Add(AssemblyInfo.GetDirectoryName(solutionFileName))
+                        .SubItems.Add(FileHelper.GetFolder(solutionFileName))
                     End With
                 End If
             End If
@@ -138,7 +138,7 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
     End Function
 
     Protected Overrides Function GetOptions() As OptionsPageBase
-        Dim options As FavoriteSolutionsAdminOptions = App.OptionsManager.GetOptions(Of FavoriteSolutionsAdminOptions)()
+        Dim options As FavoriteSolutionsAdminOptions = App.OptionsManager.GetPage(Of FavoriteSolutionsAdminOptions)()
         Return options
     End Function
 
@@ -180,7 +180,7 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
         Dim reader As IO.StreamReader = Nothing
         GetSolutionVersion = PageKindRequest.None
         Try
-            If AssemblyInfo.FileExists(App, solutionFileName, AddInSupport.FileOptions.None) Then
+            If FileHelper.FileExists(App, solutionFileName, Definitions.FileOptions.None) Then
                 reader = New IO.StreamReader(solutionFileName)
                 Dim line As String
                 Do
@@ -217,7 +217,7 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
             Dim favoriteItem As VersionedSolutionItem = DirectCast(item, VersionedSolutionItem)
             Dim manager As SolutionManager
             Dim solutionFileName As String = favoriteItem.SolutionPath
-            If AssemblyInfo.FileExists(App, solutionFileName, AddInSupport.FileOptions.ReportMissing) Then
+            If FileHelper.FileExists(App, solutionFileName, Definitions.FileOptions.ShowMessage) Then
                 ' The user may save pending changes first. Cancel aborts the load and leaves the
                 ' current solution open.
                 promptResult = DirectCast(App.Ide.Dte, EnvDTE._DTE).ItemOperations.PromptToSave
@@ -238,7 +238,7 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
                     Else
                         ' Quotes keep a path with spaces together as one argument for the new
                         ' instance.
-                        ret = AssemblyInfo.StartProcess(App, """" & solutionFileName & """", "open", "", ProcessWindowStyle.Maximized, AddInSupport.OpenOptions.Normal, AddInSupport.ErrorPolicy.ShowErrors)
+                        ret = FileHelper.StartProcess(App, """" & solutionFileName & """", "open", "", ProcessWindowStyle.Maximized, Definitions.OpenOptions.Normal, Definitions.ErrorPolicy.ShowMessage)
                     End If
                 End If
             End If
@@ -256,7 +256,7 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
                 item = DirectCast(selectedItem, VersionedSolutionItem)
 
                 ' Show Folder
-                AssemblyInfo.OpenFolder(App, item.SolutionPath, AddInSupport.LinkTarget.Folder)
+                FileHelper.OpenInExplorer(App, item.SolutionPath, AddInSupport.LinkTarget.Folder)
             End If
         Catch ex As Exception
             App.ShowException(ex, "")
@@ -333,7 +333,7 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
             Case AddToFavoritesButtonId
                 ' Enabled only when the status is exactly Supported Or Enabled. Any extra or
                 ' missing flag leaves it disabled.
-                If _addCurrentSolutionCommand.Status = (AddInSupport.CommandStatusFlags.Supported Or AddInSupport.CommandStatusFlags.Enabled) Then status = True
+                If _addCurrentSolutionCommand.QueryStatus() = (AddInSupport.CommandStatusFlags.Supported Or AddInSupport.CommandStatusFlags.Enabled) Then status = True
             Case ReuseInstanceButtonId
                 ' With no selection the reuse button stays disabled and its check state is
                 ' untouched.

@@ -9,18 +9,18 @@ Friend MustInherit Class FieldRefactorCommand
 
     Private _textId As String
 
-    Protected Sub New(ByVal addIn As AddInHost, ByVal name As String, ByVal imageId As Integer, ByVal flags As Definitions.CommandFlags2, ByVal textId As String)
+    Protected Sub New(ByVal addIn As AddInHost, ByVal name As String, ByVal imageId As Integer, ByVal flags As AddInSupport.CommandFlags2, ByVal textId As String)
         ' The document, selection and code element requirements are always set. The subclass flags
         ' are passed as the separate second set.
-        MyBase.New(addIn, name, imageId, Definitions.CommandFlags2.RequiresDocument Or Definitions.CommandFlags2.RequiresSelection Or Definitions.CommandFlags2.RequiresCodeElement, _
-                   flags, SearchOptions.Option1, Definitions.CommandCategory.General)
+        MyBase.New(addIn, name, imageId, AddInSupport.CommandFlags2.RequireValidDocument Or AddInSupport.CommandFlags2.RequiresSelection Or AddInSupport.CommandFlags2.RequiresCodeElement, _
+                   flags, SearchOptions.Option1, AddInSupport.CommandCategory.General)
         _textId = textId
     End Sub
 
     ''' <summary>
     ''' Sealed so every field command takes its name from the text id given at construction.
     ''' </summary>
-    Protected NotOverridable Overrides ReadOnly Property GetName() As String
+    Protected NotOverridable Overrides ReadOnly Property CommandText() As String
         Get
             Return Host.GetString(_textId)
         End Get
@@ -50,7 +50,7 @@ Friend MustInherit Class FieldRefactorCommand
     ''' </summary>
     Friend Function CreateContext(ByVal flags As ExecutionFlags) As NewMethodSettings
         Dim point As EditPoint
-        Dim document As DocumentWrapper = DocumentFactory.GetActiveDocument(Host, Definitions.ElementSource.ActiveDocument, flags, Definitions.ErrorPolicy.ShowMessage)
+        Dim document As DocumentWrapper = DocumentFactory.GetDocument(Host, Definitions.ElementSource.ActiveDocument, flags, Definitions.ErrorPolicy.ShowMessage)
         Dim res As NewMethodSettings = Nothing
 
         If document IsNot Nothing Then
@@ -59,8 +59,8 @@ Friend MustInherit Class FieldRefactorCommand
                 Dim item As CodeModelItem
                 ' The selection start must lie inside a class, module or structure. Otherwise
                 ' Nothing is returned.
-                item = CodeModelItem.FindElementInDocument(Host, point, Definitions.ErrorPolicy.ShowMessage, Definitions.ElementKind.Any, Definitions.SearchScope.Containing, _
-                    New Definitions.ElementKind2() {Definitions.ElementKind2.Class, Definitions.ElementKind2.Module, Definitions.ElementKind2.Structure})
+                item = CodeModelItem.FindElementInDocument(Host, point, Definitions.ErrorPolicy.ShowMessage, Definitions.ElementKind.Any, AddInSupport.SearchScope.Containing, _
+                    New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Module, AddInSupport.DeclarationKind.Structure})
                 If item IsNot Nothing Then
                     res = New NewMethodSettings()
                     res._document = document
@@ -76,13 +76,13 @@ Friend MustInherit Class FieldRefactorCommand
     End Function
 
     Friend Shared Function Localize(ByVal addIn As AddInHost, ByVal key As String, ByVal arg1 As String, ByVal arg2 As String) As String
-        Dim res As String = addIn.FormatString(key, arg1, arg2)
+        Dim res As String = addIn.GetString(key, arg1, arg2)
         Return res
     End Function
 
     Friend Shared Function ResolveTypeInfo(ByVal addIn As AddInHost, ByVal language As ExecutionFlags) As NewMethodAssistantOptionsBase
         Dim res As NewMethodAssistantOptionsBase
-        Dim page As NewMethodAssistantPage = addIn.OptionsManager().GetOptions(Of NewMethodAssistantPage)()
+        Dim page As NewMethodAssistantPage = addIn.OptionsManager.GetPage(Of NewMethodAssistantPage)()
         ' Options are kept per language, so the prefix pattern depends on the project kind passed
         ' in.
         res = page.GetPageForLanguage(language)

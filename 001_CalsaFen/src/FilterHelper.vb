@@ -95,14 +95,14 @@ Friend Class FilterHelper
 
     Friend Shared Sub ConfigureTabs(ByVal addinObject As AddInHost, ByVal tcCriteriaTabs As TabControl, ByVal tpFilters As TabPage, ByVal tpSorts As TabPage, ByVal ucFiltersFormatting As HighlightingRichTextBox, ByVal ucSortsFormatting As HighlightingRichTextBox, ByVal filtersStringFormat As String, ByVal sortStringFormat As String)
         ' The image list must be set before the indexes below, which refer to positions in it.
-        tcCriteriaTabs.ImageList = addinObject.ImageList.CreateInstance(AddInSupport.ImageKind.IconsFilters).GetImageList
+        tcCriteriaTabs.ImageList = addinObject.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
 
         ' Set the image for the tabs
         tpFilters.ImageIndex = 68
         tpSorts.ImageIndex = 67
 
-        ucFiltersFormatting.RenderText(filtersStringFormat, Nothing, "", AddInSupport.CursorMode.Internal, AddInSupport.InsertScope.Braces)
-        ucSortsFormatting.RenderText(sortStringFormat, Nothing, "", AddInSupport.CursorMode.Internal, AddInSupport.InsertScope.Braces)
+        ucFiltersFormatting.RenderText(filtersStringFormat, Nothing, "", Definitions.CursorMode.Internal, Definitions.InsertScope.Braces)
+        ucSortsFormatting.RenderText(sortStringFormat, Nothing, "", Definitions.CursorMode.Internal, Definitions.InsertScope.Braces)
 
     End Sub
 
@@ -113,41 +113,41 @@ Friend Class FilterHelper
     ''' </summary>
     Friend Shared Function GetTypeName(ByVal addinObject As AddInHost, ByVal kind As AddInSupport.PropertyKind) As String
         Select Case kind
-            Case AddInSupport.PropertyKind.TypeString
+            Case AddInSupport.PropertyKind.String
                 Return "System.String"
-            Case AddInSupport.PropertyKind.TypeInt8
+            Case AddInSupport.PropertyKind.Byte
                 Return "System.Byte"
-            Case AddInSupport.PropertyKind.TypeSignedInt8
+            Case AddInSupport.PropertyKind.SByte
                 Return "System.SByte"
-            Case AddInSupport.PropertyKind.TypeInt16
+            Case AddInSupport.PropertyKind.Int16
                 Return "System.Int16"
-            Case AddInSupport.PropertyKind.TypeUnsignedInt16
+            Case AddInSupport.PropertyKind.UInt16
                 Return "System.UInt16"
-            Case AddInSupport.PropertyKind.TypeInt32
+            Case AddInSupport.PropertyKind.Int32
                 Return "System.Int32"
-            Case AddInSupport.PropertyKind.TypeUnsignedInt32
+            Case AddInSupport.PropertyKind.UInt32
                 Return "System.UInt32"
-            Case AddInSupport.PropertyKind.TypeInt64
+            Case AddInSupport.PropertyKind.Int64
                 Return "System.Int64"
-            Case AddInSupport.PropertyKind.TypeUnsignedInt64
+            Case AddInSupport.PropertyKind.UInt64
                 Return "System.UInt64"
-            Case AddInSupport.PropertyKind.TypeFloatingPointNumber32
+            Case AddInSupport.PropertyKind.Single
                 Return "System.Single"
-            Case AddInSupport.PropertyKind.TypeFloatingPointNumber64
+            Case AddInSupport.PropertyKind.Double
                 Return "System.Double"
-            Case AddInSupport.PropertyKind.TypeDecimal
+            Case AddInSupport.PropertyKind.Decimal
                 Return "System.Decimal"
-            Case AddInSupport.PropertyKind.TypeBoolean
+            Case AddInSupport.PropertyKind.Boolean
                 Return "Boolean"
-            Case AddInSupport.PropertyKind.TypeDate
+            Case AddInSupport.PropertyKind.DateTime
                 Return "Date"
-            Case AddInSupport.PropertyKind.TypeUniqueValue
+            Case AddInSupport.PropertyKind.Enum
                 Return addinObject.GetString("TextUniqueValue")
-            Case AddInSupport.PropertyKind.TypeCombinationOfValues
+            Case AddInSupport.PropertyKind.FlagsEnum
                 Return addinObject.GetString("TextCombinationOfValues")
-            Case AddInSupport.PropertyKind.TypeColor
+            Case AddInSupport.PropertyKind.Color
                 Return "System.Drawing.Color"
-            Case AddInSupport.PropertyKind.TypeNotSet
+            Case AddInSupport.PropertyKind.None
                 Return ""
         End Select
         Return Nothing
@@ -310,13 +310,13 @@ Friend Class FilterHelper
 
     Friend Shared Function CaseStyleToString(ByVal style As AddInSupport.CaseStyle) As String
         Select Case style
-            Case AddInSupport.CaseStyle.Camel
+            Case AddInSupport.CaseStyle.CamelCase
                 Return "Camel"
-            Case AddInSupport.CaseStyle.Pascal
+            Case AddInSupport.CaseStyle.PascalCase
                 Return "Pascal"
-            Case AddInSupport.CaseStyle.Upper
+            Case AddInSupport.CaseStyle.UpperCase
                 Return "Upper"
-            Case AddInSupport.CaseStyle.Lower
+            Case AddInSupport.CaseStyle.LowerCase
                 Return "Lower"
             Case Else
                 Return ""
@@ -330,15 +330,15 @@ Friend Class FilterHelper
     Friend Shared Function ParseCaseStyle(ByVal styleText As String) As AddInSupport.CaseStyle
         Select Case styleText
             Case "Camel"
-                Return AddInSupport.CaseStyle.Camel
+                Return AddInSupport.CaseStyle.CamelCase
             Case "Pascal"
-                Return AddInSupport.CaseStyle.Pascal
+                Return AddInSupport.CaseStyle.PascalCase
             Case "Upper"
-                Return AddInSupport.CaseStyle.Upper
+                Return AddInSupport.CaseStyle.UpperCase
             Case "Lower"
-                Return AddInSupport.CaseStyle.Lower
+                Return AddInSupport.CaseStyle.LowerCase
             Case Else
-                Return AddInSupport.CaseStyle.Pascal
+                Return AddInSupport.CaseStyle.PascalCase
         End Select
     End Function
 
@@ -441,12 +441,12 @@ Friend Class FilterHelper
                 ' ReadOperator turns back into OperatorNone.
                 value = ""
         End Select
-        OptionsPageBase.WriteProperty(writer, propertyName, value)
+        OptionsPageBase.WriteValue(writer, propertyName, value)
     End Sub
 
     Friend Shared Function ReadOperator(ByVal node As XmlNode, ByVal propertyName As String) As AddInSupport.CountOperatorKind
         ' A missing property defaults to an empty string and so also gives OperatorNone.
-        Dim value As String = OptionsPageBase.ReadProperty(node, propertyName, "")
+        Dim value As String = OptionsPageBase.ReadValue(node, propertyName, "")
         Select Case value
             Case keyEqual
                 Return AddInSupport.CountOperatorKind.OperatorEqual
@@ -547,7 +547,7 @@ Friend Class FilterHelper
         ' three below all count as satisfied.
         Dim allFound As Boolean = True
         If items IsNot Nothing Then
-            Select Case condition.OperatorKind
+            Select Case condition.ComparisonOperator
                 Case AddInSupport.CountOperatorKind.OperatorAllSelectedValues
                     allFound = ApplyInVariablesCondition(condition.Values.MultipleValues, items)
                 Case AddInSupport.CountOperatorKind.OperatorOneOrMoreOfSelectedValues
@@ -644,9 +644,9 @@ Friend Class FilterHelper
     ''' is neither leaves result as constructed.
     ''' </summary>
     Friend Shared Function EvaluateCondition(ByVal value As Object, ByVal condition As ItemCondition) As ParseResult
-        Dim dataType As AddInSupport.PropertyKind = condition.Kind
+        Dim dataType As AddInSupport.PropertyKind = condition.PropertyKind
         Dim result As New ParseResult()
-        If dataType = AddInSupport.PropertyKind.TypeCombinationOfValues Then
+        If dataType = AddInSupport.PropertyKind.FlagsEnum Then
             If TypeOf value Is ICollection Then
                 Dim items As ICollection = CType(value, ICollection)
                 result.IsValid = ApplyInCollectionCondition(items, condition)
@@ -675,7 +675,7 @@ Friend Class FilterHelper
                 result.IsValid = ApplyInCollectionCondition(integerValues, condition)
             End If
         Else
-            result = EvaluateFilter(value, condition.OperatorKind, condition.Values)
+            result = EvaluateFilter(value, condition.ComparisonOperator, condition.Values)
         End If
         Return result
     End Function
@@ -892,7 +892,7 @@ Friend Class FilterHelper
     ''' <summary>
     ''' Returns an enumerator for the given IEnumerable taking into account errors.
     ''' </summary>
-    Friend Shared Function GetEnumeratorSafe(ByVal addinObject As AddInHost, ByVal enumerable As IEnumerable, ByVal errorPolicy As AddInSupport.ErrorPolicy) As IEnumerator
+    Friend Shared Function GetEnumeratorSafe(ByVal addinObject As AddInHost, ByVal enumerable As IEnumerable, ByVal errorPolicy As Definitions.ErrorPolicy) As IEnumerator
         ' Returns Nothing when enumerable is Nothing or when GetEnumerator fails with a non-fatal
         ' error, so callers must check the result. The error is shown only when errorPolicy is
         ' bTrue.
@@ -901,8 +901,8 @@ Friend Class FilterHelper
                 Return enumerable.GetEnumerator
             Catch ex As Exception
                 If IsFatalException(ex) Then Throw
-                If errorPolicy = AddInSupport.ErrorPolicy.bTrue Then
-                    addinObject.ShowError(ex, "")
+                If errorPolicy = Definitions.ErrorPolicy.bTrue Then
+                    addinObject.ShowException(ex, "")
                 End If
             End Try
         End If
@@ -934,12 +934,12 @@ Friend Class FilterHelper
         runtimePath = System.Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory()
         ' A trailing backslash lets callers append file names directly; an empty path is left
         ' empty.
-        If runtimePath <> "" Then runtimePath = AssemblyInfo.AddTrailingBackslash(runtimePath)
+        If runtimePath <> "" Then runtimePath = FileHelper.AddDirectorySeparator(runtimePath)
         Return runtimePath
     End Function
 
     Friend Shared Sub OpenPath(ByVal addinObject As AddInHost, ByVal targetPath As String)
-        Call AssemblyInfo.LaunchProgram(addinObject, targetPath, "open", "", ProcessWindowStyle.Normal, AddInSupport.OpenOptions.Failed, AddInSupport.ErrorPolicy.bTrue)
+        Call FileHelper.StartProcess(addinObject, targetPath, "open", "", ProcessWindowStyle.Normal, Definitions.OpenOptions.Failed, Definitions.ErrorPolicy.bTrue)
     End Sub
 
     Friend Shared Sub ShowDialogForm(ByVal addinObject As AddInHost)
@@ -959,13 +959,13 @@ Friend Class FilterHelper
         Return ex
     End Function
 
-    Friend Shared Sub ApplyFlagsToControls(ByVal chkInclusionCriterias As CheckBox, ByVal cboInclusionCondition As ComboBox, ByVal defaultFilter As AddInSupport.ParseFlags)
+    Friend Shared Sub ApplyFlagsToControls(ByVal chkInclusionCriterias As CheckBox, ByVal cboInclusionCondition As ComboBox, ByVal defaultFilter As AddInSupport.FindOption)
         ' Public is checked before Private, so the public entry wins when both flags are set.
         ' Index 1 is public and 0 is private, the same mapping ReadControlFlags uses.
-        If (defaultFilter And AddInSupport.ParseFlags.InclusionCriteriaPublicElement) <> 0 Then
+        If (defaultFilter And AddInSupport.FindOption.InclusionCriteriaPublicElement) <> 0 Then
             chkInclusionCriterias.Checked = True
             cboInclusionCondition.SelectedIndex = 1
-        ElseIf (defaultFilter And AddInSupport.ParseFlags.InclusionCriteriaPrivateElement) <> 0 Then
+        ElseIf (defaultFilter And AddInSupport.FindOption.InclusionCriteriaPrivateElement) <> 0 Then
             chkInclusionCriterias.Checked = True
             cboInclusionCondition.SelectedIndex = 0
         Else
@@ -974,23 +974,23 @@ Friend Class FilterHelper
         End If
     End Sub
 
-    Friend Shared Sub ReadControlFlags(ByVal chkInclusionCriterias1 As CheckBox, ByVal chkInclusionCriterias2 As CheckBox, ByVal chkInclusionCriterias3 As CheckBox, ByVal cboInclusionCondition As ComboBox, ByVal chkExclusionCriterias1 As CheckBox, ByVal chkExclusionCriterias2 As CheckBox, ByRef defaultFilter As AddInSupport.ParseFlags, ByRef customFilterAction As AddInSupport.ScanStep, ByRef customFilterMemberSorting As AddInSupport.ScanMode)
-        defaultFilter = AddInSupport.ParseFlags.None
-        If chkInclusionCriterias1.Checked Then defaultFilter = defaultFilter Or AddInSupport.ParseFlags.InclusionCriteriaDeclaredWithEvents
-        If chkInclusionCriterias2.Checked Then defaultFilter = defaultFilter Or AddInSupport.ParseFlags.InclusionCriteriaExport
+    Friend Shared Sub ReadControlFlags(ByVal chkInclusionCriterias1 As CheckBox, ByVal chkInclusionCriterias2 As CheckBox, ByVal chkInclusionCriterias3 As CheckBox, ByVal cboInclusionCondition As ComboBox, ByVal chkExclusionCriterias1 As CheckBox, ByVal chkExclusionCriterias2 As CheckBox, ByRef defaultFilter As AddInSupport.FindOption, ByRef customFilterAction As AddInSupport.CommentHandling, ByRef customFilterMemberSorting As AddInSupport.ContentFilter)
+        defaultFilter = AddInSupport.FindOption.None
+        If chkInclusionCriterias1.Checked Then defaultFilter = defaultFilter Or AddInSupport.FindOption.InclusionCriteriaDeclaredWithEvents
+        If chkInclusionCriterias2.Checked Then defaultFilter = defaultFilter Or AddInSupport.FindOption.InclusionCriteriaExport
         If chkInclusionCriterias3.Checked Then
             ' If the box is checked but no entry is selected, index is -1 and neither flag is
             ' added.
             Select Case cboInclusionCondition.SelectedIndex
                 Case 1
-                    defaultFilter = defaultFilter Or AddInSupport.ParseFlags.InclusionCriteriaPublicElement
+                    defaultFilter = defaultFilter Or AddInSupport.FindOption.InclusionCriteriaPublicElement
                 Case 0
-                    defaultFilter = defaultFilter Or AddInSupport.ParseFlags.InclusionCriteriaPrivateElement
+                    defaultFilter = defaultFilter Or AddInSupport.FindOption.InclusionCriteriaPrivateElement
             End Select
         End If
         ' All three ByRef outputs are assigned on every call.
-        If chkExclusionCriterias1.Checked Then customFilterAction = AddInSupport.ScanStep.CompleteApproachCustom Else customFilterAction = AddInSupport.ScanStep.CompleteApproachDefault
-        If chkExclusionCriterias2.Checked Then customFilterMemberSorting = AddInSupport.ScanMode.SortingAlphabeticallyByCategory Else customFilterMemberSorting = AddInSupport.ScanMode.SortingDeclarationOrder
+        If chkExclusionCriterias1.Checked Then customFilterAction = AddInSupport.CommentHandling.CompleteApproachCustom Else customFilterAction = AddInSupport.CommentHandling.CompleteApproachDefault
+        If chkExclusionCriterias2.Checked Then customFilterMemberSorting = AddInSupport.ContentFilter.SortingAlphabeticallyByCategory Else customFilterMemberSorting = AddInSupport.ContentFilter.SortingDeclarationOrder
     End Sub
 
     Friend Shared Function CopyToClipboard(ByVal addinObject As AddInHost, ByVal clipboardText As String) As Boolean
@@ -1029,37 +1029,37 @@ Friend Class FilterHelper
         Return result
     End Function
 
-    Friend Shared Function ToAccessModifier(ByVal attributes As MemberAttributes) As AddInSupport.ContainerKind
+    Friend Shared Function ToAccessModifier(ByVal attributes As MemberAttributes) As AddInSupport.AccessLevel
         ' The whole value is compared, so attributes that carry flags besides the access bits,
         ' such as Public Or Final, map to NotSet. Only the access bits get a match.
         Select Case attributes
             Case MemberAttributes.Private
-                Return AddInSupport.ContainerKind.Private
+                Return AddInSupport.AccessLevel.PrivateAccess
             Case MemberAttributes.Assembly
-                Return AddInSupport.ContainerKind.Friend
+                Return AddInSupport.AccessLevel.FriendAccess
             Case MemberAttributes.Public
-                Return AddInSupport.ContainerKind.Public
+                Return AddInSupport.AccessLevel.PublicAccess
             Case MemberAttributes.Family
-                Return AddInSupport.ContainerKind.Protected
+                Return AddInSupport.AccessLevel.ProtectedAccess
             Case MemberAttributes.FamilyOrAssembly
-                Return AddInSupport.ContainerKind.ProtectedFriend
+                Return AddInSupport.AccessLevel.ProtectedFriendAccess
             Case Else
-                Return AddInSupport.ContainerKind.NotSet
+                Return AddInSupport.AccessLevel.NotSet
         End Select
     End Function
 
-    Friend Shared Function ToMemberAttributes(ByVal kind As AddInSupport.ContainerKind) As MemberAttributes
+    Friend Shared Function ToMemberAttributes(ByVal kind As AddInSupport.AccessLevel) As MemberAttributes
         Dim result As MemberAttributes
         Select Case kind
-            Case AddInSupport.ContainerKind.Private
+            Case AddInSupport.AccessLevel.PrivateAccess
                 result = MemberAttributes.Private
-            Case AddInSupport.ContainerKind.Friend
+            Case AddInSupport.AccessLevel.FriendAccess
                 result = MemberAttributes.Assembly
-            Case AddInSupport.ContainerKind.Public
+            Case AddInSupport.AccessLevel.PublicAccess
                 result = MemberAttributes.Public
-            Case AddInSupport.ContainerKind.Protected
+            Case AddInSupport.AccessLevel.ProtectedAccess
                 result = MemberAttributes.Family
-            Case AddInSupport.ContainerKind.ProtectedFriend
+            Case AddInSupport.AccessLevel.ProtectedFriendAccess
                 result = MemberAttributes.FamilyOrAssembly
         End Select
         ' NotSet and unlisted kinds return zero, which has no access bits.
@@ -1073,7 +1073,7 @@ Friend Class FilterHelper
         Dim keyName As String
         ' The VS2005 and VS2008 registry values name an SDK root, so "bin" is appended; the VS2010
         ' and VS2012 values already name the tools folder. Other host versions return Nothing.
-        Select Case addinObject.HostInfo.Version
+        Select Case addinObject.Ide.Version
             Case PageKindRequest.VS2005
                 keyName = "SOFTWARE\Microsoft\.NETFramework"
                 valueName = "sdkInstallRootv2.0"
@@ -1108,11 +1108,11 @@ Friend Class FilterHelper
 
         Dim ildasmPath As String = Path.Combine(sdkFolder, "ildasm.exe")
         ' An empty string, not an exception, signals that ildasm.exe is not in the folder.
-        If Not AssemblyInfo.FileExists(addinObject, ildasmPath, AddInSupport.FileOptions.Internal) Then ildasmPath = ""
+        If Not FileHelper.FileExists(addinObject, ildasmPath, Definitions.FileOptions.Internal) Then ildasmPath = ""
         Return ildasmPath
     End Function
 
-    Friend Shared Function GetEmbeddedResource(ByVal addinObject As AddInHost, ByVal defaultNamespace As String, ByVal fileName As String, ByVal errorPolicy As AddInSupport.ErrorPolicy) As Stream
+    Friend Shared Function GetEmbeddedResource(ByVal addinObject As AddInHost, ByVal defaultNamespace As String, ByVal fileName As String, ByVal errorPolicy As Definitions.ErrorPolicy) As Stream
         Dim result As Stream
         Dim resource As String
         ' Manifest resource names are the default namespace, a dot and the file name, matched
@@ -1125,7 +1125,7 @@ Friend Class FilterHelper
         ' Nothing is returned for a missing resource even when the message is shown. The caller
         ' owns any returned stream and must dispose it.
         result = addinObject.Assembly.GetManifestResourceStream(resource)
-        If result Is Nothing AndAlso errorPolicy = AddInSupport.ErrorPolicy.bTrue Then
+        If result Is Nothing AndAlso errorPolicy = Definitions.ErrorPolicy.bTrue Then
             addinObject.ShowMessage("The assembly has not embedded the resource file '" & fileName & "'.", MessageBoxButtons.OK, MessageBoxIcon.Hand)
         End If
         Return result

@@ -6,9 +6,9 @@ Friend Class FindInFilesOptions
     Inherits ConfigurableCommandBase
 
     Private _searchText As String
-    Private _searchFlags As AddInSupport.ParseFlags
-    Private _commentHandling As AddInSupport.ScanStep
-    Private _literalHandling As AddInSupport.ScanMode
+    Private _searchFlags As AddInSupport.FindOption
+    Private _commentHandling As AddInSupport.CommentHandling
+    Private _literalHandling As AddInSupport.ContentFilter
 
 
     Friend Sub New(ByVal command As FindInFilesCommand, ByVal state As AddInSupport.ActivationState)
@@ -28,31 +28,31 @@ Friend Class FindInFilesOptions
     End Property
 
 
-    Friend Property CommentHandling() As AddInSupport.ScanStep
+    Friend Property CommentHandling() As AddInSupport.CommentHandling
         Get
             Return _commentHandling
         End Get
-        Set(ByVal value As AddInSupport.ScanStep)
+        Set(ByVal value As AddInSupport.CommentHandling)
             _commentHandling = value
         End Set
     End Property
 
 
-    Friend Property LiteralHandling() As AddInSupport.ScanMode
+    Friend Property LiteralHandling() As AddInSupport.ContentFilter
         Get
             Return _literalHandling
         End Get
-        Set(ByVal value As AddInSupport.ScanMode)
+        Set(ByVal value As AddInSupport.ContentFilter)
             _literalHandling = value
         End Set
     End Property
 
 
-    Friend Property SearchFlags() As AddInSupport.ParseFlags
+    Friend Property SearchFlags() As AddInSupport.FindOption
         Get
             Return _searchFlags
         End Get
-        Set(ByVal value As AddInSupport.ParseFlags)
+        Set(ByVal value As AddInSupport.FindOption)
             _searchFlags = value
         End Set
     End Property
@@ -72,32 +72,32 @@ Friend Class FindInFilesOptions
     ''' result is "&lt;search options&gt;: &lt;match case&gt;, &lt;exclude comments&gt;". With no
     ''' option set, nothing follows the colon.
     ''' </summary>
-    Protected Overrides ReadOnly Property DescribeOptions() As String
+    Friend Overrides ReadOnly Property Details() As String
         Get
             Dim message As String = ""
 
-            If (_searchFlags And AddInSupport.ParseFlags.MatchCase) <> 0 Then
-                message = message + ", " + Me.Host.GetText("TextMatchCase")
+            If (_searchFlags And AddInSupport.FindOption.MatchCase) <> 0 Then
+                message = message + ", " + Me.Host.GetString("TextMatchCase")
             End If
 
-            If (_searchFlags And AddInSupport.ParseFlags.MatchWholeWord) <> 0 Then
-                message = message + ", " + Me.Host.GetText("TextMatchWholeWord")
+            If (_searchFlags And AddInSupport.FindOption.MatchWholeWord) <> 0 Then
+                message = message + ", " + Me.Host.GetString("TextMatchWholeWord")
             End If
 
-            If (_searchFlags And AddInSupport.ParseFlags.Wildcards) <> 0 Then
+            If (_searchFlags And AddInSupport.FindOption.Wildcards) <> 0 Then
                 message = message + ", " + Me.Host.GetString("TextWildcards")
             End If
 
-            If (_searchFlags And AddInSupport.ParseFlags.RegularExpression) <> 0 Then
-                message = message + ", " + Me.Host.RegularExpressionsText()
+            If (_searchFlags And AddInSupport.FindOption.RegularExpression) <> 0 Then
+                message = message + ", " + Me.Host.GetString("TextRegularExpressions")
             End If
 
-            If _commentHandling = AddInSupport.ScanStep.Exclude Then
-                message = message + ", " + Me.Host.GetText("TextExcludeComments")
+            If _commentHandling = AddInSupport.CommentHandling.SkipComments Then
+                message = message + ", " + Me.Host.GetString("TextExcludeComments")
             End If
 
-            If _literalHandling = AddInSupport.ScanMode.Exclude Then
-                message = message + ", " + Me.Host.GetText("TextExcludeLiterals")
+            If _literalHandling = AddInSupport.ContentFilter.SkipStrings Then
+                message = message + ", " + Me.Host.GetString("TextExcludeLiterals")
             End If
 
             ' Drops the separator left in front of the first item.
@@ -105,11 +105,11 @@ Friend Class FindInFilesOptions
                 message = message.Substring(", ".Length)
             End If
 
-            message = Me.Host.GetText("TextSearchOptions") + ": " + message
+            message = Me.Host.GetString("TextSearchOptions") + ": " + message
 
             ' A file filter is put before the option list, separated by "; ".
-            If Me.FileFilter <> "" Then
-                message = Me.Host.GetText("TextOperationScopeFilesWithNameMatchingRegEx") + ": " + Me.FileFilter + "; " + message
+            If Me.Filter <> "" Then
+                message = Me.Host.GetString("TextOperationScopeFilesWithNameMatchingRegEx") + ": " + Me.Filter + "; " + message
             End If
 
             Return message

@@ -9,7 +9,7 @@ Friend Class FindItemOperation
 
     Private mControlName As String
 
-    Friend Sub New(ByVal host As AddInHost, ByVal project As ProjectInfo, ByVal item As AssistantViewHandler, ByVal control As ControlWrapper)
+    Friend Sub New(ByVal host As AddInHost, ByVal project As ProjectInfo, ByVal item As ProjectItemWrapper, ByVal control As ControlWrapper)
         MyBase.New(host, project, item, ScopeFlags.Scope2)
         If control IsNot Nothing Then
             mControlName = control.Name()
@@ -21,7 +21,7 @@ Friend Class FindItemOperation
         Cursor.Current = Cursors.WaitCursor
 
         Dim control As ControlWrapper
-        Dim item As AssistantViewHandler = Nothing
+        Dim item As ProjectItemWrapper = Nothing
         Dim window As WindowWrapper = Nothing
         ' The result is True only when the control exists in the opened window.
         If TryGetSymbol(item, window) AndAlso mControlName <> "" Then

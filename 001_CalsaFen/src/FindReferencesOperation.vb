@@ -17,7 +17,7 @@ Friend Class FindReferencesOperation
 
         Dim project As ProjectInfo = GetProject(AddInSupport.ScopeSelector.Active)
         If project IsNot Nothing Then
-            result = Me.Host.SelectInSolutionExplorer(Me.ProjectUniqueName, "References", AddInSupport.ReferenceMessageKind.ReferencesFolder, AddInSupport.ExpandMode.Default)
+            result = Me.Host.SelectInSolutionExplorer(Me.ProjectUniqueName, "References", Definitions.ReferenceMessageKind.ReferencesFolder, AddInSupport.ExpandMode.Default)
 
             ' The processor runs only after the folder was selected. A failed selection
             ' returns False without invoking it.

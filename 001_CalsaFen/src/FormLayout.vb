@@ -180,7 +180,7 @@ Friend Class FormLayout
          lDefaultFileName = "UnitTesting.txt"
       End If
 
-      lFileName = AssemblyInfo.SelectOutputFile(pCommand, pHwnd, "", "", lFilter, lDefaultFileName)
+      lFileName = FileHelper.AskSaveFileName(pCommand, pHwnd, "", "", lFilter, lDefaultFileName)
       ' An empty name means the user cancelled the file selection.
       If lFileName = "" Then Exit Sub
 
@@ -188,14 +188,14 @@ Friend Class FormLayout
          Cursor.Current = Cursors.WaitCursor
 
          ' Copy the control into the file
-         lStream = AssemblyInfo.CreateTextFile(pCommand, lFileName, AddInSupport.ErrorMode.Report)
+         lStream = FileHelper.CreateTextFile(pCommand, lFileName, AddInSupport.ErrorMode.Report)
          If lStream Is Nothing = False Then
             If lTreeView Is Nothing = False Then
                TreeViewHelper.WriteNodesToStream(pCommand, lTreeView.Nodes, lStream, 1)
             ElseIf lListView Is Nothing = False Then
                Dim lText As String
                lText = ListViewHelper.ExportToText(lListView)
-               AssemblyInfo.WriteInTextFile(pCommand, lStream, lText, False)
+               FileHelper.WriteLine(pCommand, lStream, lText, False)
             End If
             lStream.Close()
          End If
@@ -208,7 +208,7 @@ Friend Class FormLayout
       If pCommand.IsUnitTestingEnabled = AddInSupport.TestingMode.Disabled Then
 
          ' Open the file
-         AssemblyInfo.OpenOutputFile(pCommand, lFileName, "open", "", System.Diagnostics.ProcessWindowStyle.Normal, AddInSupport.OpenMode.Normal, AddInSupport.ErrorMode.Report)
+         FileHelper.StartProcess(pCommand, lFileName, "open", "", System.Diagnostics.ProcessWindowStyle.Normal, AddInSupport.OpenMode.Normal, AddInSupport.ErrorMode.Report)
       End If
    End Sub
 

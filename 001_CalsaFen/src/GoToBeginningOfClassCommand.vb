@@ -8,9 +8,9 @@ Friend Class GoToBeginningOfClassCommand
         MyBase.New(addIn, "GoToBeginningOfClass", 126, AddInSupport.CommandFlags2.BeginGroup, AddInSupport.NavigationPoint.Beginning)
     End Sub
 
-    Protected Overrides ReadOnly Property CommandTextName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return App.GetCommandText("TextCommandGoToBeginningOfClass")
+            Return Host.GetString("TextCommandGoToBeginningOfClass")
         End Get
     End Property
 

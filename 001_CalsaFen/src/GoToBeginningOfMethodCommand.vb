@@ -8,9 +8,9 @@ Friend Class GoToBeginningOfMethodCommand
         MyBase.New(addIn, "GoToBeginningOfMethod", 124, AddInSupport.CommandFlags2.BeginGroup, AddInSupport.NavigationPoint.Beginning)
     End Sub
 
-    Protected Overrides ReadOnly Property CommandTextName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return App.GetCommandText("TextCommandGoToBeginningOfMethod")
+            Return Host.GetString("TextCommandGoToBeginningOfMethod")
         End Get
     End Property
 

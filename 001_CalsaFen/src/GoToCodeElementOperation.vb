@@ -15,11 +15,11 @@ Friend Class GoToCodeElementOperation
     Private mParentDeclaration As String
     Private mParentKind As AddInSupport.DeclarationKind
 
-    Friend Sub New(ByVal host As AddInHost, ByVal project As ProjectInfo, ByVal item As AssistantViewHandler, ByVal element As CodeModelItem)
+    Friend Sub New(ByVal host As AddInHost, ByVal project As ProjectInfo, ByVal item As ProjectItemWrapper, ByVal element As CodeModelItem)
         MyBase.New(host, project, item, ScopeFlags.Scope4)
         If element IsNot Nothing Then
             mFullName = element.FullName()
-            mDeclaration = element.GetDeclarationText(AddInSupport.DeclarationTextKind.Full)
+            mDeclaration = element.GetDeclarationText(AddInSupport.DeclarationKind.Complete)
             mElementKind = element.GetKind()
             Dim parent As CodeModelItem = element.GetParent()
             ' Without a parent, the parent fields stay empty. FindInParent then finds no
@@ -27,7 +27,7 @@ Friend Class GoToCodeElementOperation
             ' elements.
             If parent IsNot Nothing Then
                 mParentFullName = parent.FullName()
-                mParentDeclaration = parent.GetDeclarationText(AddInSupport.DeclarationTextKind.Full)
+                mParentDeclaration = parent.GetDeclarationText(AddInSupport.DeclarationKind.Complete)
                 mParentKind = parent.GetKind()
             End If
         End If
@@ -39,14 +39,14 @@ Friend Class GoToCodeElementOperation
         If element IsNot Nothing Then
             ' The target is the start of the element body. When no edit point is available, a
             ' warning is shown and the result stays False.
-            Dim point As EnvDTE.EditPoint = element.GetEditPoint(AddInSupport.BoundaryKind.Start, AddInSupport.ElementPart.Body)
+            Dim point As EnvDTE.EditPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
             If point Is Nothing Then
-                Dim message As String = Me.Host.GetFormattedText("MsgCodeElementWithFullNameNotFound", New String() {mFullName})
+                Dim message As String = Me.Host.GetString("MsgCodeElementWithFullNameNotFound", New String() {mFullName})
                 Me.Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Else
                 ' Start and end are the same point, so the caret is placed without selecting
                 ' text.
-                element.GetContext().ApplyLayout(point.Line, point.LineCharOffset, point.Line, point.LineCharOffset)
+                element.GetContext().ShowTextDocument(point.Line, point.LineCharOffset, point.Line, point.LineCharOffset)
                 If processor IsNot Nothing Then
                     processor.InvokeExecuteWithKind(context, command, text, element, arguments)
                 End If
@@ -62,7 +62,7 @@ Friend Class GoToCodeElementOperation
     ''' </summary>
     Private Function LocateCodeElement() As CodeModelItem
         Dim element As CodeModelItem = Nothing
-        Dim item As AssistantViewHandler = Nothing
+        Dim item As ProjectItemWrapper = Nothing
         Dim window As WindowWrapper = Nothing
         Cursor.Current = Cursors.WaitCursor
 
@@ -74,21 +74,21 @@ Friend Class GoToCodeElementOperation
             Dim message As String
             If mFullName <> "" Then
                 searchInParent = False
-                If mElementKind = AddInSupport.DeclarationKind.AttributeElement Then
+                If mElementKind = AddInSupport.DeclarationKind.Attribute Then
                     searchInParent = True
                 Else
                     Select Case mParentKind
-                        Case AddInSupport.DeclarationKind.PropertyElement
+                        Case AddInSupport.DeclarationKind.Property
                             Select Case mElementKind
-                                Case AddInSupport.DeclarationKind.GetterElement, AddInSupport.DeclarationKind.SetterElement, AddInSupport.DeclarationKind.ParameterElement
+                                Case AddInSupport.DeclarationKind.PropertyGetter, AddInSupport.DeclarationKind.PropertySetter, AddInSupport.DeclarationKind.Parameter
                                     searchInParent = True
                             End Select
-                        Case AddInSupport.DeclarationKind.MethodElement
-                            If mElementKind = AddInSupport.DeclarationKind.ParameterElement Then
+                        Case AddInSupport.DeclarationKind.Method
+                            If mElementKind = AddInSupport.DeclarationKind.Parameter Then
                                 searchInParent = True
                             End If
-                        Case AddInSupport.DeclarationKind.DelegateElement
-                            If mElementKind = AddInSupport.DeclarationKind.ParameterElement Then
+                        Case AddInSupport.DeclarationKind.Delegate
+                            If mElementKind = AddInSupport.DeclarationKind.Parameter Then
                                 searchInParent = True
                             End If
                     End Select
@@ -106,10 +106,10 @@ Friend Class GoToCodeElementOperation
                 Dim messageArguments As String()
                 If mDeclaration <> "" Then
                     messageArguments = New String() {mFullName, mDeclaration}
-                    message = Me.Host.GetFormattedText("MsgCodeElementWithFullNameAndDeclarationNotFound", messageArguments)
+                    message = Me.Host.GetString("MsgCodeElementWithFullNameAndDeclarationNotFound", messageArguments)
                 Else
                     messageArguments = New String() {mFullName}
-                    message = Me.Host.GetFormattedText("MsgCodeElementWithFullNameNotFound", messageArguments)
+                    message = Me.Host.GetString("MsgCodeElementWithFullNameNotFound", messageArguments)
                 End If
                 Me.Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
@@ -124,7 +124,7 @@ Friend Class GoToCodeElementOperation
     ''' element's unqualified name. Returns Nothing when the parent details are empty or nothing
     ''' matches.
     ''' </summary>
-    Private Function FindInParent(ByVal item As AssistantViewHandler) As CodeModelItem
+    Private Function FindInParent(ByVal item As ProjectItemWrapper) As CodeModelItem
         Dim children As List(Of CodeModelItem) = Nothing
         Dim element As CodeModelItem = Nothing
         If item IsNot Nothing Then
@@ -135,7 +135,7 @@ Friend Class GoToCodeElementOperation
                 Select Case mElementKind
                     ' A parameter is matched by name and kind among its parent's parameters
                     ' only.
-                    Case AddInSupport.DeclarationKind.ParameterElement
+                    Case AddInSupport.DeclarationKind.Parameter
                         If mParentFullName <> "" And mParentDeclaration <> "" Then
                             parent = CodeModelItem.FindByNameAndType(elements, mParentFullName, mParentDeclaration)
                             If parent IsNot Nothing Then
@@ -149,16 +149,16 @@ Friend Class GoToCodeElementOperation
 
                     ' Members and accessors are resolved by name through the parent's member
                     ' lookup.
-                    Case AddInSupport.DeclarationKind.EventAddElement, AddInSupport.DeclarationKind.EventRemoveElement, AddInSupport.DeclarationKind.EventRaiseElement, AddInSupport.DeclarationKind.FieldElement, AddInSupport.DeclarationKind.ConstantElement, AddInSupport.DeclarationKind.EnumMemberElement, AddInSupport.DeclarationKind.GetterElement, AddInSupport.DeclarationKind.SetterElement
+                    Case AddInSupport.DeclarationKind.EventAddElement, AddInSupport.DeclarationKind.EventRemoveElement, AddInSupport.DeclarationKind.EventRaiseElement, AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.EnumMember, AddInSupport.DeclarationKind.PropertyGetter, AddInSupport.DeclarationKind.PropertySetter
                         If mParentFullName <> "" And mParentDeclaration <> "" Then
                             parent = CodeModelItem.FindByNameAndType(elements, mParentFullName, mParentDeclaration)
                             If parent IsNot Nothing Then
                                 name = StringHelpers.RemoveQualifierBefore(mFullName, item.Language())
-                                element = parent.ResolveChild(AddInSupport.ReviewState.Default, name, Nothing, AddInSupport.DeclarationRole.Member, Nothing)
+                                element = parent.ResolveChild(AddInSupport.ReviewState.Default, name, Nothing, Definitions.DeclarationRole.Member, Nothing)
                             End If
                         End If
 
-                    Case AddInSupport.DeclarationKind.AttributeElement
+                    Case AddInSupport.DeclarationKind.Attribute
                         If mParentFullName <> "" And mParentDeclaration <> "" Then
                             parent = CodeModelItem.FindByNameAndType(elements, mParentFullName, mParentDeclaration)
                             If parent IsNot Nothing Then

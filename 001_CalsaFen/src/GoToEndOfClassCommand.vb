@@ -8,9 +8,9 @@ Friend Class GoToEndOfClassCommand
         MyBase.New(addIn, "GoToEndOfClass", 127, AddInSupport.CommandFlags2.None, AddInSupport.NavigationPoint.Ending)
     End Sub
 
-    Protected Overrides ReadOnly Property CommandTextName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return App.GetCommandText("TextCommandGoToEndOfClass")
+            Return Host.GetString("TextCommandGoToEndOfClass")
         End Get
     End Property
 

@@ -8,9 +8,9 @@ Friend Class GoToEndOfMethodCommand
         MyBase.New(addIn, "GoToEndOfMethod", 125, AddInSupport.CommandFlags2.None, AddInSupport.NavigationPoint.Ending)
     End Sub
 
-    Protected Overrides ReadOnly Property CommandTextName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return App.GetCommandText("TextCommandGoToEndOfMethod")
+            Return Host.GetString("TextCommandGoToEndOfMethod")
         End Get
     End Property
 

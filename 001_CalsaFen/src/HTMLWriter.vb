@@ -28,7 +28,7 @@ Friend NotInheritable Class HtmlDocumentationGenerator
         ' exist.
         m_xslPath = GetXslFilePath(o)
         If m_xslPath = "" Then
-            Host.ShowMessage(Host.GetText("MsgXSLFileNotSet"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+            Host.ShowMessage(Host.GetString("MsgXSLFileNotSet"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
             isErrorOrCancel = True
             Exit Sub
         End If
@@ -54,7 +54,7 @@ Friend NotInheritable Class HtmlDocumentationGenerator
 
         Dim folder As String
         Dim subfolder As String
-        Dim xmlSettings As XmlSettings = Host.SettingsStore.GetSettings(Of XmlSettings)()
+        Dim xmlSettings As XmlSettings = Host.OptionsManager.GetPage(Of XmlSettings)()
         folder = FileHelper.GetFolder(m_xmlPath)
         subfolder = o.DestinationSubfolder
         ' A non-empty subfolder is created below the output file's folder before export. An empty
@@ -64,7 +64,7 @@ Friend NotInheritable Class HtmlDocumentationGenerator
             Directory.CreateDirectory(folder) ' Make sure that the folder exists
         End If
 
-        BeginExport(folder, xmlSettings.OnlyPublicDeclarations, System.Text.Encoding.UTF8, m_currentXmlPath, htmlOptions.Target, isErrorOrCancel)
+        BeginExport(folder, xmlSettings.OnlyPublicDeclarations, System.Text.Encoding.UTF8, m_currentXmlPath, htmlOptions.Kind, isErrorOrCancel)
 
         Dim outputFile As String = GetImageFileName(0)
         SaveImage(outputFile, 4)
@@ -85,7 +85,7 @@ Friend NotInheritable Class HtmlDocumentationGenerator
                 xslt.Transform(m_currentXmlPath, m_xmlPath)
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                Host.ShowError(ex, "")
+                Host.ShowException(ex, "")
             End Try
             FileHelper.DeleteFile(Me.m_currentXmlPath)
 
@@ -104,9 +104,9 @@ Friend NotInheritable Class HtmlDocumentationGenerator
         settings.Pattern = "HTMLDocumentationGeneration"
         settings.Index = 113
         settings.MatchMode = SearchOptions.Option1
-        settings.Includes = Definitions.CommandFlags2.Projects Or Definitions.CommandFlags2.ProjectItems
-        settings.Excludes = Definitions.CommandFlags2.WebSites
-        settings.Replacement = Host.GetText("TextCommandHTMLDocumentationGeneration")
+        settings.Includes = AddInSupport.CommandFlags2.Project Or AddInSupport.CommandFlags2.ProjectItems
+        settings.Excludes = AddInSupport.CommandFlags2.WebSite
+        settings.Replacement = Host.GetString("TextCommandHTMLDocumentationGeneration")
     End Sub
 
     Protected Overrides Sub CompleteCommand(ByVal operation As ContextualOperation, ByVal command As CodeCommand)
@@ -185,9 +185,9 @@ Friend Class HtmlOutputOptions
         Return New HtmlOptionsControl
     End Function
 
-    Protected Overrides ReadOnly Property OutputFileCaption() As String
+    Protected Overrides ReadOnly Property Title() As String
         Get
-            Return Me.Host.GetText("TextOutputFile")
+            Return Me.Host.GetString("TextOutputFile")
         End Get
     End Property
 

@@ -12,13 +12,13 @@ Friend Class HelpCommand
     ''' Always reports success, whatever ShowHelp does.
     ''' </summary>
     Protected Overrides Function Execute() As Boolean
-        HelpService.ShowHelp(App)
+        HelpService.ShowHelp(Host)
         Execute = True
     End Function
 
-    Protected Overrides ReadOnly Property CommandTextName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return App.GetCommandText("TextCommandHelp")
+            Return Host.GetString("TextCommandHelp")
         End Get
     End Property
 

@@ -131,7 +131,7 @@ Friend Class HelpService
       If l_Help <> "" Then
          ' Opens the whole file through the "open" verb in a maximized window. Failures are shown
          ' to the user as a message.
-         FileHelper.OpenFile(a_Globals, l_Help, "open", "", ProcessWindowStyle.Maximized, Definitions.OpenOptions.Normal, Definitions.ErrorPolicy.ShowMessage)
+         FileHelper.StartProcess(a_Globals, l_Help, "open", "", ProcessWindowStyle.Maximized, Definitions.OpenOptions.Normal, Definitions.ErrorPolicy.ShowMessage)
       End If
 
    End Sub
@@ -156,7 +156,7 @@ Friend Class HelpService
             End If
          End If
       Catch ex As Exception
-         a_Globals.LogException(ex, "")
+         a_Globals.ShowException(ex, "")
       End Try
 
    End Sub

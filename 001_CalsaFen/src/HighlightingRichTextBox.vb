@@ -212,7 +212,7 @@ Friend Class HighlightingRichTextBox
         Catch ex As Exception
             ' Errors are logged and not rethrown, so a failed render leaves the previous
             ' content showing.
-            host.LogException(ex, "")
+            host.ShowException(ex, "")
         Finally
             If screenUpdating = Definitions.InsertScope.LockUpdate Then
                 ColumnSorting.SetRedraw(Me.Handle, Definitions.PaintState.Unlocked)
@@ -246,7 +246,7 @@ Friend Class HighlightingRichTextBox
                 End Select
             Case StyleItem.Keyword
                 Select Case host.Ide.ActiveDocumentKind
-                    Case CodeModelService.Css
+                    Case PageKindRequest.Css
                         element1 = "User Keywords"
                     Case Else
                         element1 = "Keyword"
@@ -259,7 +259,7 @@ Friend Class HighlightingRichTextBox
                 element1 = "Selected Text"
             Case StyleItem.Comment
                 Select Case host.Ide.ActiveDocumentKind
-                    Case CodeModelService.Css
+                    Case PageKindRequest.Css
                         element1 = "CSS Comment"
                     Case Else
                         element1 = "Comment"
@@ -661,15 +661,15 @@ Friend Class HighlightingRichTextBox
         If col = Color.Black And col <> defColor Then
             'Black stands for the default color
             col = defColor
-        ElseIf host.VsInfo.SupportsThemes Then
+        ElseIf host.ThemeManager.IsThemingEnabled Then
             'Theme background colors that stand for the default color
             Select Case col.ToArgb()
                 Case -14803426
-                    If host.VsInfo.IsDarkTheme = False Then
+                    If host.ThemeManager.IsDarkTheme = False Then
                         col = defColor
                     End If
                 Case -1
-                    If host.VsInfo.IsDarkTheme Then
+                    If host.ThemeManager.IsDarkTheme Then
                         col = defColor
                     End If
             End Select
@@ -718,7 +718,7 @@ Friend Class HighlightingRichTextBox
                 End Select
             End If
         Catch ex As Exception
-            host.LogException(ex, "")
+            host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -728,7 +728,7 @@ Friend Class HighlightingRichTextBox
             ' leaving the control.
             Render("", Definitions.InsertScope.LockUpdate, Definitions.CursorMode.Wait)
         Catch ex As Exception
-            host.LogException(ex, "")
+            host.ShowException(ex, "")
         End Try
     End Sub
 

@@ -11,11 +11,11 @@ Friend Interface IDocumentManager
     Function IsLoaded(node As RuleNode) As Boolean
     Sub Reset()
     Sub Activate(name As String)
-    Function Find(locator As AddInSupport.ItemLocator) As RuleNode
+    Function Find(locator As Definitions.RuleKind) As RuleNode
     ''' <summary>
     ''' Brackets are needed because Select is a Visual Basic keyword.
     ''' </summary>
-    Sub [Select](locator As AddInSupport.ItemLocator, flag As Boolean)
+    Sub [Select](locator As Definitions.RuleKind, flag As Boolean)
     Sub AddEntry(assembly As LoadedAssembly, name As String, flag As Boolean)
     Function GetCurrentName() As String
     Sub Refresh()

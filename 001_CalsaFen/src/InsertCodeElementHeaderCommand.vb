@@ -25,9 +25,9 @@ Friend Class InsertCodeElementHeaderCommand
 #Region "Method overrides from base class"
 
 
-    Protected Overrides ReadOnly Property GetCommandText() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Me.Context.Strings("TextCommandInsertCodeElementHeader")
+            Return Me.Host.GetString("TextCommandInsertCodeElementHeader")
         End Get
     End Property
 
@@ -59,9 +59,9 @@ Friend Class InsertCodeElementHeaderCommand
                     ' For these kinds the cursor must lie between the start of the declaration
                     ' and the end of the whole element; the header is tied to the declaration
                     ' the cursor is in.
-                    Case DeclarationKind.ClassType, DeclarationKind.StructureType, DeclarationKind.ModuleType, _
-                        DeclarationKind.InterfaceType, DeclarationKind.EnumType, DeclarationKind.EventMember, _
-                        DeclarationKind.PropertyMember, DeclarationKind.MethodMember
+                    Case DeclarationKind.Class, DeclarationKind.Structure, DeclarationKind.Module, _
+                        DeclarationKind.Interface, DeclarationKind.Enum, DeclarationKind.Event, _
+                        DeclarationKind.Property, DeclarationKind.Method
                         Dim endCodeElement, cursorPoint As EditPoint
                         Dim headerStartPoint As EditPoint = GetElementStart(activeCe)
                         endCodeElement = GetElementEnd(activeCe)
@@ -95,7 +95,7 @@ Friend Class InsertCodeElementHeaderCommand
             Else
                 cp = "(" & args.GetOriginalEditPoint().Line.ToString() & ", " & args.GetOriginalEditPoint().LineCharOffset.ToString() & ")"
             End If
-            Me.Context.ShowMessageBox(Me.Context.S("MsgCursorPositionDoesNotBelongToCodeElementDeclaration", cp), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Me.Host.ShowMessage(Me.Host.GetString("MsgCursorPositionDoesNotBelongToCodeElementDeclaration", cp), MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
         Return ok
     End Function
@@ -105,7 +105,7 @@ Friend Class InsertCodeElementHeaderCommand
     ''' </summary>
     ''' <remarks></remarks>
     Friend Shared Function GetElementEnd(ByVal activeCodeElement As CodeModelItem) As EditPoint
-        Dim result As EditPoint = activeCodeElement.GetEditPoint(BoundaryKind.EndPoint, ElementPart.Whole)
+        Dim result As EditPoint = activeCodeElement.GetEditPoint(Definitions.BoundaryKind.EndPoint, ElementPart.Whole)
         Return result
     End Function
 
@@ -114,7 +114,7 @@ Friend Class InsertCodeElementHeaderCommand
     ''' </summary>
     ''' <remarks></remarks>
     Friend Shared Function GetElementStart(ByVal activeCodeElement As CodeModelItem) As EditPoint
-        Dim result As EditPoint = activeCodeElement.GetEditPoint(BoundaryKind.StartPoint, ElementPart.Declaration)
+        Dim result As EditPoint = activeCodeElement.GetEditPoint(Definitions.BoundaryKind.StartPoint, ElementPart.Declaration)
         Return result
     End Function
 
@@ -127,7 +127,7 @@ Friend Class InsertCodeElementHeaderCommand
             items = Me.RetrieveTrackedCodeElements(args)
             If (items.Count <= 0) Then
                 Me.DisplayZeroCodeElementMessage(args)
-                If Me.Context.ShowForm(Me.Context, GetType(ConfigReader), Nothing, ReportMode.Default, Nothing, Nothing) = DialogResult.Cancel Then
+                If Me.Host.ShowOptions(Me.Host, GetType(ConfigReader), Nothing, ReportMode.Default, Nothing, Nothing) = DialogResult.Cancel Then
                     Exit Do
                 End If
             Else
@@ -166,25 +166,25 @@ Friend Class InsertCodeElementHeaderCommand
                 ' Do nothing
             Case HeaderKinds.File
                 ' File headers always go at the very start of the text document.
-                result = EditHelper.CreateStartEditPoint(Me.Context, args.GetDocument().GetTextDocument())
+                result = EditHelper.CreateStartEditPoint(Me.Host, args.GetDocument().GetTextDocument())
             Case Else
                 Dim activeCodeElement As CodeModelItem = args.FindActiveCodeElement()
                 If activeCodeElement IsNot Nothing Then
-                    Dim codeElementSettings As ConfigReader = Me.Context.Settings().GetSettings(Of ConfigReader)()
-                    Dim declarationFinal As Boolean = codeElementSettings.DeclarationIsFinal()
+                    Dim codeElementSettings As ConfigReader = Me.Host.OptionsManager.GetPage(Of ConfigReader)()
+                    Dim declarationFinal As Boolean = codeElementSettings.HeaderBelowDeclaration
                     Dim headerEndPoint As TextPoint
                     ' When the settings say the declaration is final and the element spans
                     ' several lines, the header goes at the start of the body instead of the
                     ' declaration.
-                    If declarationFinal AndAlso activeCodeElement.IsMultiLineRange(ErrorPolicy.Ignore) Then
-                        headerEndPoint = activeCodeElement.GetEditPoint(BoundaryKind.StartPoint, ElementPart.Body)
+                    If declarationFinal AndAlso activeCodeElement.IsMultiLineRange(Definitions.ErrorPolicy.Silent) Then
+                        headerEndPoint = activeCodeElement.GetEditPoint(Definitions.BoundaryKind.StartPoint, ElementPart.Body)
                     Else
-                        headerEndPoint = activeCodeElement.GetEditPoint(BoundaryKind.StartPoint, ElementPart.Declaration)
+                        headerEndPoint = activeCodeElement.GetEditPoint(Definitions.BoundaryKind.StartPoint, ElementPart.Declaration)
                     End If
                     If headerEndPoint IsNot Nothing Then
-                        result = EditHelper.CreateEditPoint(Me.Context, headerEndPoint)
+                        result = EditHelper.CreateEditPoint(Me.Host, headerEndPoint)
                         ' Moves the insertion point to the start of code on that position.
-                        EditHelper.MoveCursor(Me.Context, result, TextPart.StartOfCode)
+                        EditHelper.MoveCursor(Me.Host, result, TextPart.StartOfCode)
                     End If
                 End If
         End Select
@@ -197,47 +197,47 @@ Friend Class InsertCodeElementHeaderCommand
         ' Kinds without a case here, such as None, produce an empty string.
         Select Case kind
             Case HeaderKinds.File
-                result = host.CommonStrings("TextFile")
+                result = host.GetString("TextFile")
             Case HeaderKinds.ClassType
-                result = CodeModelItem.GetKindText(host, DeclarationKind.ClassType, ExecutionFlags.None, MemberRole.None)
+                result = CodeModelItem.GetKindText(host, DeclarationKind.Class, ExecutionFlags.None, MemberRole.None)
             Case HeaderKinds.StructureType
-                result = CodeModelItem.GetKindText(host, DeclarationKind.StructureType, ExecutionFlags.None, MemberRole.None)
+                result = CodeModelItem.GetKindText(host, DeclarationKind.Structure, ExecutionFlags.None, MemberRole.None)
             Case HeaderKinds.InterfaceType
-                result = CodeModelItem.GetKindText(host, DeclarationKind.InterfaceType, ExecutionFlags.None, MemberRole.None)
+                result = CodeModelItem.GetKindText(host, DeclarationKind.Interface, ExecutionFlags.None, MemberRole.None)
             Case HeaderKinds.EventMember
-                result = CodeModelItem.GetKindText(host, DeclarationKind.EventMember, ExecutionFlags.None, MemberRole.None)
+                result = CodeModelItem.GetKindText(host, DeclarationKind.Event, ExecutionFlags.None, MemberRole.None)
             Case HeaderKinds.EnumType
-                result = CodeModelItem.GetKindText(host, DeclarationKind.EnumType, ExecutionFlags.None, MemberRole.None)
+                result = CodeModelItem.GetKindText(host, DeclarationKind.Enum, ExecutionFlags.None, MemberRole.None)
             Case HeaderKinds.SubDelegate
                 result = CodeModelItem.GetDelegateTextKind(host, DelegateTextKind.SubDelegate)
             Case HeaderKinds.FunctionDelegate
                 result = CodeModelItem.GetDelegateTextKind(host, DelegateTextKind.FunctionDelegate)
             Case HeaderKinds.ModuleType
-                result = CodeModelItem.GetKindText(host, DeclarationKind.ModuleType, ExecutionFlags.None, MemberRole.None)
+                result = CodeModelItem.GetKindText(host, DeclarationKind.Module, ExecutionFlags.None, MemberRole.None)
             Case HeaderKinds.ExternalDeclaration
                 result = CodeModelItem.GetKindText(host, DeclarationKind.ExternalDeclaration, ExecutionFlags.None, MemberRole.None)
             Case HeaderKinds.Constant
-                result = host.Strings("TextCodeElementKindConstant")
+                result = host.GetString("TextCodeElementKindConstant")
             Case HeaderKinds.Field
-                result = host.Strings("TextCodeElementKindField")
+                result = host.GetString("TextCodeElementKindField")
             Case HeaderKinds.ReadWriteProperty
                 ' The access suffix is appended as fixed English text, not taken from the
                 ' string resources.
-                result = CodeModelItem.GetKindText(host, DeclarationKind.PropertyMember, ExecutionFlags.None, MemberRole.None) & " (Read-Write)"
+                result = CodeModelItem.GetKindText(host, DeclarationKind.Property, ExecutionFlags.None, MemberRole.None) & " (Read-Write)"
             Case HeaderKinds.ReadOnlyProperty
-                result = CodeModelItem.GetKindText(host, DeclarationKind.PropertyMember, ExecutionFlags.None, MemberRole.None) & " (Read-Only)"
+                result = CodeModelItem.GetKindText(host, DeclarationKind.Property, ExecutionFlags.None, MemberRole.None) & " (Read-Only)"
             Case HeaderKinds.WriteOnlyProperty
-                result = CodeModelItem.GetKindText(host, DeclarationKind.PropertyMember, ExecutionFlags.None, MemberRole.None) & " (Write-Only)"
+                result = CodeModelItem.GetKindText(host, DeclarationKind.Property, ExecutionFlags.None, MemberRole.None) & " (Write-Only)"
             Case HeaderKinds.ReadWriteIndexer
-                result = host.Strings("TextCodeElementKindIndexer") & " (Read-Write)"
+                result = host.GetString("TextCodeElementKindIndexer") & " (Read-Write)"
             Case HeaderKinds.ReadOnlyIndexer
-                result = host.Strings("TextCodeElementKindIndexer") & " (Read-Only)"
+                result = host.GetString("TextCodeElementKindIndexer") & " (Read-Only)"
             Case HeaderKinds.WriteOnlyIndexer
-                result = host.Strings("TextCodeElementKindIndexer") & " (Write-Only)"
+                result = host.GetString("TextCodeElementKindIndexer") & " (Write-Only)"
             Case HeaderKinds.Subroutine
-                result = CodeModelItem.GetMemberKindText(host, MemberRole.Subroutine, ExecutionFlags.None)
+                result = CodeModelItem.GetMemberKindText(host, MemberRole.Sub, ExecutionFlags.None)
             Case HeaderKinds.FunctionProcedure
-                result = CodeModelItem.GetMemberKindText(host, MemberRole.FunctionProcedure, ExecutionFlags.None)
+                result = CodeModelItem.GetMemberKindText(host, MemberRole.Function, ExecutionFlags.None)
         End Select
         Return result
     End Function
@@ -253,54 +253,54 @@ Friend Class InsertCodeElementHeaderCommand
             Select Case elementKind
 
                 ' These statements never get a header of their own.
-                Case DeclarationKind.ImportsStatement, DeclarationKind.InheritsStatement, _
+                Case DeclarationKind.ImportStatement, DeclarationKind.InheritsStatement, _
                     DeclarationKind.ImplementsStatement, DeclarationKind.AttributeBlock
                     result = HeaderKinds.None
 
                 ' A namespace block is treated like the file itself.
-                Case DeclarationKind.NamespaceBlock
+                Case DeclarationKind.Namespace
                     result = HeaderKinds.File
 
-                Case DeclarationKind.ClassType
+                Case DeclarationKind.Class
                     result = HeaderKinds.ClassType
 
-                Case DeclarationKind.StructureType
+                Case DeclarationKind.Structure
                     result = HeaderKinds.StructureType
 
-                Case DeclarationKind.EventMember
+                Case DeclarationKind.Event
                     result = HeaderKinds.EventMember
 
-                Case DeclarationKind.InterfaceType
+                Case DeclarationKind.Interface
                     result = HeaderKinds.InterfaceType
 
-                Case DeclarationKind.EnumType
+                Case DeclarationKind.Enum
                     result = HeaderKinds.EnumType
 
-                Case DeclarationKind.ModuleType
+                Case DeclarationKind.Module
                     result = HeaderKinds.ModuleType
 
                 Case DeclarationKind.ExternalDeclaration
                     result = HeaderKinds.ExternalDeclaration
 
-                Case DeclarationKind.DelegateType
+                Case DeclarationKind.Delegate
                     memberKind = activeCodeElement.GetMemberKind()
                     ' Only a Subroutine member kind gives a Sub delegate; every other member
                     ' kind is treated as a Function delegate.
-                    If memberKind = MemberRole.Subroutine Then
+                    If memberKind = MemberRole.Sub Then
                         result = HeaderKinds.SubDelegate
                     Else
                         result = HeaderKinds.FunctionDelegate
                     End If
 
-                Case DeclarationKind.Constant, DeclarationKind.ModuleConstant, DeclarationKind.StructureConstant
+                Case DeclarationKind.Constant, DeclarationKind.ModuleConstant, DeclarationKind.StructConstant
                     result = HeaderKinds.Constant
 
                 ' Any kind not matched below keeps the initial File result, so an unrecognized
                 ' element still gets a file header rather than None.
-                Case DeclarationKind.Field, DeclarationKind.ModuleField, DeclarationKind.StructureField
+                Case DeclarationKind.Field, DeclarationKind.ModuleField, DeclarationKind.StructField
                     result = HeaderKinds.Field
 
-                Case DeclarationKind.PropertyMember
+                Case DeclarationKind.Property
                     If activeCodeElement.IsNamedLikeParentType() Then
                         If activeCodeElement.IsWriteOnlyProperty() Then
                             result = HeaderKinds.WriteOnlyIndexer
@@ -319,18 +319,18 @@ Friend Class InsertCodeElementHeaderCommand
                         End If
                     End If
 
-                Case DeclarationKind.MethodMember
+                Case DeclarationKind.Method
                     memberKind = activeCodeElement.GetMemberKind()
                     Select Case memberKind
                         ' Event and property accessors belong to their event or property and
                         ' get no separate header.
-                        Case MemberRole.AddHandlerAccessor, MemberRole.RemoveHandlerAccessor, MemberRole.RaiseEventAccessor
+                        Case MemberRole.EventAdd, MemberRole.EventRemove, MemberRole.EventRaise
                             result = HeaderKinds.None
                         Case MemberRole.PropertyGet, MemberRole.PropertySet, MemberRole.PropertyLet
                             result = HeaderKinds.None
                         ' Constructors, destructors and Declare Sub statements share the
                         ' Subroutine header.
-                        Case MemberRole.Subroutine, MemberRole.Constructor, MemberRole.Destructor, MemberRole.DeclareSub
+                        Case MemberRole.Sub, MemberRole.Constructor, MemberRole.Destructor, MemberRole.DeclareSub
                             result = HeaderKinds.Subroutine
                         ' Any other member kind, including operators if reported here, gets
                         ' the Function header.
@@ -363,7 +363,7 @@ Friend Class InsertCodeElementHeaderCommand
         Dim result As List(Of TemplateInfo)
         Dim containingCodeElement As HeaderKinds = HeaderKinds.None
         containingCodeElement = Me.GetKindOf(args)
-        Dim elementsFilter As ConfigReader = Me.Context.Settings().GetSettings(Of ConfigReader)()
+        Dim elementsFilter As ConfigReader = Me.Host.OptionsManager.GetPage(Of ConfigReader)()
         ' Templates are filtered by both the header kind of the element at the cursor and the
         ' document language; the list may be empty.
         result = elementsFilter.RetrieveTemplates(containingCodeElement, args.GetLanguage())
@@ -373,7 +373,7 @@ Friend Class InsertCodeElementHeaderCommand
     ' Display the code element selection dialog and wait for the user to select a code element
     Private Function SelectCodeElement(ByVal tracedCodeElements As List(Of TemplateInfo), ByVal args As CodeMethod) As TemplateInfo
         Dim result As TemplateInfo = Nothing
-        Dim title As String = Me.Context.Strings("TextCodeElementHeaderSelection")
+        Dim title As String = Me.Host.GetString("TextCodeElementHeaderSelection")
         Dim elt As String = Me.GetNameOfContainingCodeElement(args)
         ' The title gets the element description only when one exists, for example ": Class
         ' (MyNamespace.MyClass)".
@@ -383,7 +383,7 @@ Friend Class InsertCodeElementHeaderCommand
         Using selectForm As New SelectionDialog
             ' The selection is written back into result; it stays Nothing unless the form sets
             ' it.
-            selectForm.Show(Of TemplateInfo)(Me.Context, GetType(ConfigReader), tracedCodeElements, _
+            selectForm.Show(Of TemplateInfo)(Me.Host, GetType(ConfigReader), tracedCodeElements, _
                 title, 30, 18, "Insert_Code_Element_Header", result)
         End Using
 
@@ -398,7 +398,7 @@ Friend Class InsertCodeElementHeaderCommand
         Dim kind As HeaderKinds = Me.GetKindOf(args)
         ' For a None or unnamed kind this is empty, but the full name is still appended when
         ' an element exists.
-        Dim result As String = GetKindName(Me.Context, kind)
+        Dim result As String = GetKindName(Me.Host, kind)
         Dim activeCodeElement As CodeModelItem = args.FindActiveCodeElement()
         If activeCodeElement IsNot Nothing Then
             ' The full name is appended in parentheses after the kind name.
@@ -411,15 +411,15 @@ Friend Class InsertCodeElementHeaderCommand
     Private Sub DisplayZeroCodeElementMessage(ByVal args As CodeMethod)
         ' The message names the language in its long display form, since templates are
         ' configured per language.
-        Dim settingsName As String = LanguageNameMap.GetDisplayName(Me.Context, args.GetLanguage(), DisplayScope.Long)
+        Dim settingsName As String = LanguageNameMap.GetDisplayName(Me.Host, args.GetLanguage(), DisplayScope.Long)
 
-        Dim strMessage As String = Me.Context.S("MsgNoCodeElementHeadersAvailable", settingsName)
+        Dim strMessage As String = Me.Host.GetString("MsgNoCodeElementHeadersAvailable", settingsName)
         Dim cet As String = Me.GetNameOfContainingCodeElement(args)
-        strMessage &= vbCrLf & vbCrLf & Me.Context.S("MsgContext", cet)
+        strMessage &= vbCrLf & vbCrLf & Me.Host.GetString("MsgContext", cet)
         ' The user is told the options window will follow; GetTemplate opens it right after
         ' this message.
-        strMessage &= vbCrLf & vbCrLf & Me.Context.Strings("MsgOptionsWindowWillBeOpenedNow")
-        Me.Context.ShowMessageBox(strMessage, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        strMessage &= vbCrLf & vbCrLf & Me.Host.GetString("MsgOptionsWindowWillBeOpenedNow")
+        Me.Host.ShowMessage(strMessage, MessageBoxButtons.OK, MessageBoxIcon.Warning)
     End Sub
 
 

@@ -23,7 +23,7 @@ Friend Class InsertHeadersCommand
         command.MatchMode = SearchOptions.Option1
         command.Includes = AddInSupport.CommandFlags2.Flag2 Or AddInSupport.CommandFlags2.Flag4
         command.Excludes = AddInSupport.CommandFlags2.Flag29
-        command.Mode = AddInSupport.AvailabilityKind.CodeWindow
+        command.Mode = Definitions.AvailabilityKind.CodeWindow
 
         command.Replacement = Me.Host.GetString("TextCommandInsertCodeElementHeaders")
     End Sub
@@ -32,9 +32,9 @@ Friend Class InsertHeadersCommand
         Return New InsertHeadersOptions(Me)
     End Function
 
-    Protected Overrides Sub ExecuteCommand(ByVal context As ContextualOperation, ByVal command As CodeCommand, ByVal reason As AddInSupport.ActivationReason, ByRef handled As Boolean)
+    Protected Overrides Sub ExecuteCommand(ByVal context As ContextualOperation, ByVal command As CodeCommand, ByVal reason As Definitions.ActivationReason, ByRef handled As Boolean)
         ' Get the "Keep modified document open" option
-        Dim oOptions As ConfigReader = Me.Host.Options.[Get](Of ConfigReader)()
+        Dim oOptions As ConfigReader = Me.Host.OptionsManager.GetPage(Of ConfigReader)()
         ' Cached in a field so each InsertCodeElemHeader call during the recursion reads the
         ' option without fetching the options again.
         _modifiedDocumentShouldBeLeftOpen = oOptions.KeepModifiedDocumentOpen
@@ -50,7 +50,7 @@ Friend Class InsertHeadersCommand
     ''' <param name="ePStartOfBody">The start of the body of the code</param>
     ''' <param name="designerHost">The designer host</param>
     ''' <remarks>The code is added only if it doesn't already exists.</remarks>
-    Protected Overrides Sub ExecuteOnRange(ByVal context As ContextualOperation, ByVal command As CodeCommand, ByVal codeElement As AssistantViewHandler, ByVal ePFirstNonWhiteSpaceCharOfStatement As EditPoint, ByVal ePStartOfBody As EditPoint, ByVal designerHost As IDesignerHost, ByRef handled As Boolean)
+    Protected Overrides Sub ExecuteOnRange(ByVal context As ContextualOperation, ByVal command As CodeCommand, ByVal codeElement As ProjectItemWrapper, ByVal ePFirstNonWhiteSpaceCharOfStatement As EditPoint, ByVal ePStartOfBody As EditPoint, ByVal designerHost As IDesignerHost, ByRef handled As Boolean)
         Dim fileCodeModelWasOpen As Boolean
 
         Try
@@ -64,7 +64,7 @@ Friend Class InsertHeadersCommand
 
             fileCodeModel = codeElement.Document
             myDUControl = DirectCast(command, InsertHeadersOptions)
-            commandCaption = StringHelpers.RemoveAccelerators(Me.Caption)
+            commandCaption = StringHelpers.RemoveAccelerators(Me.GetToolName())
 
             ' The flag records whether the document was already open and is passed back to
             ' CloseDocument at the end.
@@ -72,7 +72,7 @@ Friend Class InsertHeadersCommand
 
             ' Get current doc. header
             If (myDUControl.HeaderKinds And AddInSupport.HeaderKinds.Kind1) <> 0 Then
-                currentHeaderLines = EditHelper.CollectBlockLines(Me.Host, ePFirstNonWhiteSpaceCharOfStatement, codeElement.Language, AddInSupport.ElementQuery.Standard, AddInSupport.ClearMode.Standard, 1)
+                currentHeaderLines = EditHelper.CollectBlockLines(Me.Host, ePFirstNonWhiteSpaceCharOfStatement, codeElement.Language, Definitions.ElementQuery.Standard, Definitions.ClearMode.Standard, 1)
 
                 ' Now add the documentation if it doesn't already exist
                 If currentHeaderLines Is Nothing OrElse currentHeaderLines.Count = 0 Then
@@ -86,7 +86,7 @@ Friend Class InsertHeadersCommand
             ' including when it was skipped.
             If Not handled Then
                 ' Add the documentation below children
-                codeElements = codeElement.ChildElements
+                codeElements = codeElement.CodeElements
                 If codeElements IsNot Nothing Then
                     ' InsertOnMember returns False at the first failed insert, so handled True
                     ' means later elements got no header.
@@ -100,7 +100,7 @@ Friend Class InsertHeadersCommand
             ' Any exception ends the operation as handled and is reported through the host
             ' with an empty message.
             handled = True
-            Me.Host.HandleException(myEx, "")
+            Me.Host.ShowException(myEx, "")
         End Try
     End Sub
 
@@ -117,7 +117,7 @@ Friend Class InsertHeadersCommand
                 If result Then
                     ' Members are visited only when the parent step returned True, which
                     ' includes a skipped parent.
-                    Dim codeElements2 As List(Of CodeModelItem) = codeElement.GetChildren(AddInSupport.SearchScope.Standard, AddInSupport.ChildQuery.Members)
+                    Dim codeElements2 As List(Of CodeModelItem) = codeElement.GetChildren(AddInSupport.SearchScope.Standard, Definitions.ChildQuery.Members)
                     result = InsertOnMember(cm, codeElements2, kinds)
                 End If
                 If Not result Then
@@ -145,10 +145,10 @@ Friend Class InsertHeadersCommand
                 Dim currentHeaderLines As List(Of String)
                 ' The extended clear mode is used only when the document is kept open and the
                 ' element spans several lines.
-                If _modifiedDocumentShouldBeLeftOpen AndAlso codeElement.IsMultiLineRange(AddInSupport.ErrorPolicy.Standard) Then
-                    currentHeaderLines = codeElement.GetTextLines(AddInSupport.ElementQuery.Standard, AddInSupport.ClearMode.Extended, 1)
+                If _modifiedDocumentShouldBeLeftOpen AndAlso codeElement.IsMultiLineRange(Definitions.ErrorPolicy.Normal) Then
+                    currentHeaderLines = codeElement.GetTextLines(Definitions.ElementQuery.Standard, Definitions.ClearMode.Extended, 1)
                 Else
-                    currentHeaderLines = codeElement.GetTextLines(AddInSupport.ElementQuery.Standard, 1)
+                    currentHeaderLines = codeElement.GetTextLines(Definitions.ElementQuery.Standard, 1)
                 End If
 
                 If currentHeaderLines Is Nothing OrElse currentHeaderLines.Count = 0 Then
@@ -168,7 +168,7 @@ Friend Class InsertHeadersCommand
         Dim result As Boolean
         Dim header As CodeMethod = InsertCodeElementHeaderCommand.CreateArgs(cm, startLine)
 
-        result = Me.Host.TextEditorServices.Insert(header)
+        result = Me.Host.GetCommand(Of InsertCodeElementHeaderCommand)().InsertTemplate(header)
         Return result
     End Function
 
@@ -191,7 +191,7 @@ Friend Class InsertHeadersOptions
         MyBase.New(command, ResultCode.Succeeded, OptionFlags.Option8, DisplayMode.Default)
     End Sub
 
-    Protected Overrides Function CreatePropertyPage() As UserControl
+    Protected Overrides Function CreateOptionsControl() As UserControl
         Return New InsertHeadersPage()
     End Function
 

@@ -90,14 +90,14 @@ Friend Class InsertExpressionForm
     End Sub
 
     Private Sub FormInsertExpression_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
-        _Connect.DpiHelper.ResetPositionAndSize(ExpressionList)
-        _Connect.DpiHelper.ResetPositionAndSize(Me)
+        _Connect.ThemeManager.ResetPositionAndSize(ExpressionList)
+        _Connect.ThemeManager.ResetPositionAndSize(Me)
     End Sub
 
     Private Sub FormInsertExpression_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             FormLayout.ApplyHeaderLayout(ExplanationPanel, FeaturePicture, ExplanationLabel)
-            _Connect.DpiHelper.AutoScale(Me)
+            _Connect.ThemeManager.ThemeForm(Me)
 
             ' Must run before FillList: Prepare_ adds the third column for predefined variables,
             ' and AddLine only fills a sample subitem when that column already exists.
@@ -105,7 +105,7 @@ Friend Class InsertExpressionForm
 
             SetHlpFileName(_ExpressionType)
 
-            FeaturePicture.Image = _Connect.DpiHelper.GetImageSet(Definitions.ImageKind.Features32).GetImageList().Images(37)
+            FeaturePicture.Image = _Connect.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images(37)
 
             ' The user-defined kind gets no preselection, so OK stays disabled until a name is
             ' typed or a previous one is chosen.
@@ -118,7 +118,7 @@ Friend Class InsertExpressionForm
             ' Replay closes the dialog from Load by clicking OK. For a user-defined variable,
             ' _Section is the raw name, which OK wraps in $U[...]. For the other kinds, _Section
             ' is matched against the value column.
-            If _Connect.WindowsMode = Definitions.CommandDefinition.Recording Then
+            If _Connect.RunMode = Definitions.CommandDefinition.Recording Then
                 Select Case _ExpressionType
                     Case Definitions.ExpressionKind.UserDefinedVariable
                         VariableNameBox.Text = _Section
@@ -139,7 +139,7 @@ Friend Class InsertExpressionForm
         Catch ex As Exception
             ' Errors are shown rather than thrown, so the dialog still opens after a failed setup
             ' step.
-            _Connect.ShowError(ex, "")
+            _Connect.ShowException(ex, "")
         End Try
 
     End Sub
@@ -175,7 +175,7 @@ Friend Class InsertExpressionForm
             Case Definitions.ExpressionKind.Predefined_Variables
                 title = _Connect.GetString("TextInsertPredefinedVariable")
                 explanation = _Connect.GetString("TextInsertPredefinedVariableExplanation")
-                Me.ExpressionList.Columns.Add(_Connect.GetString2("TextExample"))
+                Me.ExpressionList.Columns.Add(_Connect.GetString("TextExample"))
 
             Case Definitions.ExpressionKind.UserDefinedVariable
                 title = _Connect.GetString("TextInsertUserDefinedVariable")
@@ -193,8 +193,8 @@ Friend Class InsertExpressionForm
         Me.Text = title
         Me.ExplanationLabel.Text = explanation
 
-        Me.ExpressionList.Columns(_ColumnIndexCode).Text = _Connect.GetString2("TextDescription")
-        Me.ExpressionList.Columns(_ColumnIndexDescription).Text = _Connect.GetString2("TextValue")
+        Me.ExpressionList.Columns(_ColumnIndexCode).Text = _Connect.GetString("TextDescription")
+        Me.ExpressionList.Columns(_ColumnIndexDescription).Text = _Connect.GetString("TextValue")
         Me.OkButton.Text = _Connect.GetString("TextOK")
         Me.CancelButton.Text = _Connect.GetString("TextCancel")
         ' Runs last, after every caption and column title has its final text.
@@ -339,125 +339,125 @@ Friend Class InsertExpressionForm
         If (variableExpressionType And Definitions.ConditionFlags.ModuleVariable) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
 
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ModuleName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ModuleFolder))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ModuleFullPath))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ModuleNameNoExtension))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ModuleName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ModuleFolder))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ModuleFullPath))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ModuleNameNoExtension))
         End If
         If (variableExpressionType And Definitions.ConditionFlags.ProjectItemVariable) <> 0 Then
 
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ProjectItemName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ProjectItemName))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.ClassVariable) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ClassName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ClassCanonicalName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ClassName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ClassCanonicalName))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.InterfaceVariable) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
 
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.GuidName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.GuidValue))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.TypeName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.GuidDashedValue))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.GuidNoDash))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.GuidBraces))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.GuidRegistryFormat))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.GuidName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.GuidValue))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.TypeName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.GuidDashedValue))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.GuidNoDash))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.GuidBraces))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.GuidRegistryFormat))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.CollectionOrEnumerator) <> 0 Then
 
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.TypeName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.CollectionClassName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.CollectionMethodName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.TypeName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.CollectionClassName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.CollectionMethodName))
         End If
         If (variableExpressionType And Definitions.ConditionFlags.[Enum]) <> 0 Then
 
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.TypeName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.EnumItemName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.EnumItemValue))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.TypeName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.EnumItemName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.EnumItemValue))
         End If
         If (variableExpressionType And Definitions.ConditionFlags.FunctionParamter) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.FunctionName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.FunctionReturnType))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.FunctionParameterName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.FunctionParameterType))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.FunctionParameterDataTypeValue))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.FunctionParameterDataTypeArgument))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.FunctionName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.FunctionReturnType))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.FunctionParameterName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.FunctionParameterType))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.FunctionParameterDataTypeValue))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.FunctionParameterDataTypeArgument))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.ProcedureVariable) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ProcedureName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ProcedureName))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.CalledSub) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.CalledSub))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.CalledArgumentName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.CalledSub))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.CalledArgumentName))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.CalledSubArguments) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.CalledArgumentName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.CalledArgumentDataType))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.CalledArgumentDataTypeValue))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.CalledArgumentName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.CalledArgumentDataType))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.CalledArgumentDataTypeValue))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.ControlVariable) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
 
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ControlName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ControlIndex))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.ControlAsParameter))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ControlName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ControlIndex))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ControlAsParameter))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.PropertyVariable) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.PropertyName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.PropertyType))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.PropertyDataTypeValue))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.PropertyName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.PropertyType))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.PropertyDataTypeValue))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.PropertyArgument) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.PropertyArgument))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.PropertyArgumentDataType))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.PropertyArgumentDataTypeArgument))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.PropertyDataTypeArgument))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.PropertyArgument))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.PropertyArgumentDataType))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.PropertyArgumentDataTypeArgument))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.PropertyDataTypeArgument))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.Member) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
             ' The member name row needs the Control flag as well as Member; the other member rows
             ' need only Member.
-            If (variableExpressionType And Definitions.ConditionFlags.Control) <> 0 Then AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.MemberName))
+            If (variableExpressionType And Definitions.ConditionFlags.Control) <> 0 Then AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.MemberName))
 
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.MemberNameNoPrefix))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.MemberNameNoPrefixWithCapitalLetter))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.MemberType))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.MemberDataTypeValue))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.MemberDataTypeArgument))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.MemberNameNoPrefix))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.MemberNameNoPrefixWithCapitalLetter))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.MemberType))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.MemberDataTypeValue))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.MemberDataTypeArgument))
         End If
 
         If (variableExpressionType And Definitions.ConditionFlags.[Event]) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.EventName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.EventArgumentName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.EventArgumentDataType))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.EventArgumentDataTypeValue))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.EventParentName))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.RaiseEventCode))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.HandlesEventCode))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.AddHandlerEventCode))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.WithEventsEventCode))
-            AddLine(_Connect.DollarUtils(Definitions.ExpressionItemId.RemoveHandlerEventCode))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.EventName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.EventArgumentName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.EventArgumentDataType))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.EventArgumentDataTypeValue))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.EventParentName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.RaiseEventCode))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.HandlesEventCode))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.AddHandlerEventCode))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.WithEventsEventCode))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.RemoveHandlerEventCode))
         End If
 
     End Sub
@@ -476,9 +476,9 @@ Friend Class InsertExpressionForm
     End Sub
 
     Private Sub AddLine(ByVal item As DocumentState)
-        ' Code fills column 0, Description the value column (the text returned), and Sample the
+        ' Description fills column 0, Name the value column (the text returned), and Sample the
         ' third column when present.
-        AddLine(item.Code, item.Description, item.Sample)
+        AddLine(item.Description, item.Name, item.Sample)
     End Sub
 
     ''' <summary>
@@ -500,7 +500,7 @@ Friend Class InsertExpressionForm
     End Sub
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
-        If Not KeyRouter.HandleMinSize(m, MinimumSize) Then
+        If Not KeyRouter.CalculateSizeOnResize(m, MinimumSize) Then
             MyBase.WndProc(m)
         End If
     End Sub
@@ -557,7 +557,7 @@ Friend Class InsertExpressionForm
             selected = True
         End If
 
-        _Connect.DpiHelper.Enable(OkButton, selected)
+        _Connect.ThemeManager.SetControlEnabled(OkButton, selected)
     End Sub
 
     Private Sub ButtonOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OkButton.Click
@@ -582,7 +582,7 @@ Friend Class InsertExpressionForm
             End If
 
         Catch ex As Exception
-            _Connect.ShowError(ex, "")
+            _Connect.ShowException(ex, "")
         End Try
     End Sub
 
@@ -598,9 +598,9 @@ Friend Class InsertExpressionForm
         ' For the list kinds the box is hidden, and OK follows the list selection only.
         If _ExpressionType = Definitions.ExpressionKind.UserDefinedVariable Then
             If VariableNameBox.Text <> "" Then
-                _Connect.DpiHelper.Enable(OkButton, True)
+                _Connect.ThemeManager.SetControlEnabled(OkButton, True)
             Else
-                _Connect.DpiHelper.Enable(OkButton, False)
+                _Connect.ThemeManager.SetControlEnabled(OkButton, False)
             End If
         End If
     End Sub

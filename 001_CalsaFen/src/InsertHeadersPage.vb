@@ -34,7 +34,7 @@ Partial Friend Class InsertHeadersPage
         SetupText()
 
         ' Setup "Keep modified document open" checkbox
-        Dim currentMode As DisplayMode = myDUControl.Display
+        Dim currentMode As DisplayMode = myDUControl.ModifiedDocumentAction
         ' The Display mode carries the keep-open flag: Default means checked, any other mode
         ' unchecked.
         If currentMode = DisplayMode.Default Then
@@ -53,7 +53,7 @@ Partial Friend Class InsertHeadersPage
         For Each currentOption In ElementList.Items
             ' An item is checked when its option shares a bit with the stored kinds; the rest
             ' keep their state as added.
-            If (myDUControl.HeaderKinds And currentOption.eOption) <> 0 Then
+            If (myDUControl.HeaderKinds And currentOption.LanguageElement) <> 0 Then
                 currentOption.Checked = True
             End If
         Next currentOption
@@ -63,7 +63,7 @@ Partial Friend Class InsertHeadersPage
     ''' Ends the page. Implements the options.
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub EndCancel(ByVal command As CodeCommand, ByRef Cancel As Boolean, ByRef pageId As String)
+    Private Sub EndCancel(ByVal command As CodeCommand, ByRef Cancel As Boolean, ByRef pageId As String) Implements ICommandHost.Apply
 
         ' Rebuilds the kinds from checked items only, so unchecking every item stores None and
         ' no element gets a header.
@@ -74,7 +74,7 @@ Partial Friend Class InsertHeadersPage
         Dim currentOption As ListViewHelper.ElementListItem
         For Each currentOption In ElementList.Items
             If (currentOption.Checked) Then
-                selectedKinds = selectedKinds Or currentOption.eOption
+                selectedKinds = selectedKinds Or currentOption.LanguageElement
             End If
         Next currentOption
 
@@ -85,9 +85,9 @@ Partial Friend Class InsertHeadersPage
         If (KeepOpenCheckBox.Checked) Then
             ' Checked maps to Default and unchecked to Compact, the reverse of the mapping in
             ' Setup.
-            myDUControl.Display = DisplayMode.Default
+            myDUControl.ModifiedDocumentAction = DisplayMode.Default
         Else
-            myDUControl.Display = DisplayMode.Compact
+            myDUControl.ModifiedDocumentAction = DisplayMode.Compact
         End If
     End Sub
 
@@ -112,7 +112,7 @@ Partial Friend Class InsertHeadersPage
 
     Private ReadOnly Property resImage() As Image Implements ICommandHost.Icon
         Get
-            Return (_oConnect.ImageManager.GetImageSet(AddInSupport.ImageKind.Commands).GetImageList().Images.Item(35))
+            Return (_oConnect.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images.Item(35))
         End Get
     End Property
 

@@ -139,8 +139,8 @@ Friend Class ItemMover
     ''' met à jour les textes liés aux tooltips des boutons
     ''' </summary>
     Friend Sub UpdateToolTips()
-        ToolTipper.SetToolTip(ButtonNodeHaut, Hote.n("TextMoveUp"))
-        ToolTipper.SetToolTip(ButtonNodeBas, Hote.n("TextMoveDown"))
+        ToolTipper.SetToolTip(ButtonNodeHaut, Hote.GetString("TextMoveUp"))
+        ToolTipper.SetToolTip(ButtonNodeBas, Hote.GetString("TextMoveDown"))
     End Sub
 
 #End Region
@@ -186,11 +186,11 @@ Friend Class ItemMover
     ''' </summary>
     Private Function lp_GetNiveauItem(ByVal e As ListViewItem) As Integer
         ' Levels come from leading spaces only in Indentation mode. Any other mode uses
-        ' KeyRouter.a.
+        ' ColumnSorting.GetIndentLevel.
         If ASBToujours = AddInSupport.ItemLevelMode.Indentation Then
             Return ListViewHelper.CountLeadingSpaces(e)
         Else
-            Return KeyRouter.a(e)
+            Return ColumnSorting.GetIndentLevel(e)
         End If
     End Function
 
@@ -331,7 +331,7 @@ Friend Class ItemMover
 
         Catch ex As Exception
             ' Failures are handed to Hote.a instead of reaching the click or key handler.
-            Hote.a(ex, "")
+            Hote.ShowException(ex, "")
         End Try
 
     End Sub
@@ -398,7 +398,7 @@ Friend Class ItemMover
             End If
 
         Catch ex As Exception
-            Hote.a(ex, "")
+            Hote.ShowException(ex, "")
         End Try
     End Sub
 
@@ -463,12 +463,12 @@ Friend Class ItemMover
         If Me._bouttonHListeDesactive Then
             Enable = False
         End If
-        Hote.b4().b(Button, Enable)
+        Hote.ThemeManager.SetControlEnabled(Button, Enable)
         ' Any button other than ButtonNodeHaut is treated as the down button.
         If Button Is Me.ButtonNodeHaut Then
             ' Image list layout: 0 and 1 are the up and down images used when disabled or when
             ' f() is False. 2 and 3 are used only for enabled buttons when f() is True.
-            If Hote.b4().f() Then
+            If Hote.ThemeManager.IsDarkTheme Then
                 If Enable Then
                     Button.ImageIndex = 2
                 Else
@@ -478,7 +478,7 @@ Friend Class ItemMover
                 Button.ImageIndex = 0
             End If
         Else
-            If Hote.b4().f() Then
+            If Hote.ThemeManager.IsDarkTheme Then
                 If Enable Then
                     Button.ImageIndex = 3
                 Else
@@ -587,7 +587,7 @@ Friend Class ItemMover
             End If
 
         Catch ex As Exception
-            Hote.a(ex, "")
+            Hote.ShowException(ex, "")
         End Try
 
     End Sub

@@ -4,7 +4,7 @@ Imports System.Xml
 ''' These two keys are in the same order as the values returned by IsEnabled.
 ''' </summary>
 <CategoryNames(New String() {"TextTypeName", "TextTag"})> _
-Friend Class ItemTypeTag
+Partial Friend Class ItemTypeTag
     Implements IItemProvider
 
     Private Const TypeTagElement As String = "TypeTag"
@@ -52,7 +52,7 @@ Friend Class ItemTypeTag
         End Get
     End Property
 
-    Private Function Level() As Integer Implements IExportable.Level
+    Private Function Level() As Integer
         Return Me.TypeCode
     End Function
 

@@ -47,7 +47,7 @@ Friend Class JSLanguageInfo
   ''' </summary>
   Friend Shared Sub InitializeLanguagesComboBox(ByVal context As AddInHost, ByVal comboBox As ComboBox)
     comboBox.Items.Clear()
-    comboBox.Items.Add(New JSLanguageInfo(context.GetLocalizedString("TextTheLanguageOfTheRegionalSettings"), Definitions.Language.RegionalSettings))
+    comboBox.Items.Add(New JSLanguageInfo(context.GetString("TextTheLanguageOfTheRegionalSettings"), Definitions.Language.RegionalSettings))
     comboBox.Items.Add(New JSLanguageInfo("English", Definitions.Language.English))
     comboBox.Items.Add(New JSLanguageInfo("Español", Definitions.Language.Spanish))
     comboBox.Items.Add(New JSLanguageInfo("Italiano", Definitions.Language.Italian))

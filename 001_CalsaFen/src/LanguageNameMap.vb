@@ -39,29 +39,29 @@ Friend Class LanguageNameMap
     ''' Uses DisplayScope.All, so Option1 shows its localized description here.
     ''' </summary>
     Public Overrides Function ToString() As String
-        Return GetDisplayName(mApp, FDI, Definitions.DisplayScope.All)
+        Return GetDisplayName(mApp, FDI, AddInSupport.DisplayScope.All)
     End Function
 
     ''' <summary>
     ''' Each case compares the whole value. A combination such as Option2 Or Option4 matches no case
     ''' and falls through to "Any".
     ''' </summary>
-    Friend Shared Function GetDisplayName(ByVal host As AddInHost, ByVal language As ExecutionFlags, ByVal scope As Definitions.DisplayScope) As String
+    Friend Shared Function GetDisplayName(ByVal host As AddInHost, ByVal language As ExecutionFlags, ByVal scope As AddInSupport.DisplayScope) As String
         Dim result As String
 
         Select Case language
             Case ExecutionFlags.Option1
                 ' Only DisplayScope.All gets the localized text. Other scopes get the fixed "Any",
                 ' which ParseLanguage maps back to Option1.
-                If scope = Definitions.DisplayScope.All Then
-                    result = host.StringTable.Item("TextLanguageAnyDescription")
+                If scope = AddInSupport.DisplayScope.All Then
+                    result = host.GetString("TextLanguageAnyDescription")
                 Else
                     result = ANY_DDI
                 End If
             Case ExecutionFlags.None
                 ' This localized text is not one of the constants, so ParseLanguage maps it to
                 ' Option1, not None.
-                result = host.StringTable.Item("TextLanguageOtherDescription")
+                result = host.GetString("TextLanguageOtherDescription")
             Case ExecutionFlags.Option2
                 result = VB_NET_DDI
             Case ExecutionFlags.Option4

@@ -130,10 +130,10 @@ Partial Friend Class LanguageSyntax
                 ' The SQL key name depends on the environment version. The VS2008 and VS2010
                 ' constants give "SQL Script", VS2012 gives "SQL", and any other version gives
                 ' "SQL Server Tools".
-                Select Case host.GetEnvironment().GetVersion()
-                    Case CodeModelService.VS2008, CodeModelService.VS2010
+                Select Case host.Ide().Version()
+                    Case PageKindRequest.VS2008, PageKindRequest.VS2010
                         result = "SQL Script"
-                    Case CodeModelService.VS2012
+                    Case PageKindRequest.VS2012
                         result = "SQL"
                     Case Else
                         result = "SQL Server Tools"
@@ -145,17 +145,17 @@ Partial Friend Class LanguageSyntax
             Case ExecutionFlags.Option1024
                 result = "XML"
             Case ExecutionFlags.Option2048
-                Select Case host.GetEnvironment().GetVersion()
+                Select Case host.Ide().Version()
                     ' Under the VS2008 version, Option2048 and Option4096 fall back to the "Plain
                     ' Text" settings key.
-                    Case CodeModelService.VS2008
+                    Case PageKindRequest.VS2008
                         result = "Plain Text"
                     Case Else
                         result = "XAML"
                 End Select
             Case ExecutionFlags.Option4096
-                Select Case host.GetEnvironment().GetVersion()
-                    Case CodeModelService.VS2008
+                Select Case host.Ide().Version()
+                    Case PageKindRequest.VS2008
                         result = "Plain Text"
                     Case Else
                         result = "XOML"
@@ -185,7 +185,7 @@ Partial Friend Class LanguageSyntax
             ' The display name is the registry key name under "<registry root>\Text Editor\" in
             ' HKEY_CURRENT_USER. For example, Option4 reads "<root>\Text Editor\CSharp". If the
             ' read fails, defaultValue is returned.
-            If languageName <> "" AndAlso Not RegistryHelper.TryReadValue(host, Microsoft.Win32.RegistryHive.CurrentUser, host.GetEnvironment().GetRegistryRoot() & "\Text Editor\" & languageName, valueName, Nothing, result) Then
+            If languageName <> "" AndAlso Not RegistryHelper.TryReadValue(host, Microsoft.Win32.RegistryHive.CurrentUser, host.Ide().RegistryRoot() & "\Text Editor\" & languageName, valueName, Nothing, result) Then
                 result = defaultValue
             End If
         End If
@@ -207,8 +207,8 @@ Partial Friend Class LanguageSyntax
                 result = candidate.CanHaveBody(Definitions.ErrorPolicy.Silent)
 
             Case ExecutionFlags.Option4
-                startPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, Definitions.ElementPart.Whole)
-                endPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, Definitions.ElementPart.Whole)
+                startPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
+                endPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
                 text = EditHelper.GetTextRange(host, startPoint, endPoint)
                 ' In Option4 an element has a body only when its whole text contains "{". An empty
                 ' range counts as no body.
@@ -583,7 +583,7 @@ Partial Friend Class LanguageSyntax
                         ' Only a non-attribute element in Option4 whose start point is followed by
                         ' "[" is scanned. Every other case returns a copy of containerStartPoint
                         ' unchanged, and Nothing when containerStartPoint is Nothing.
-                        If element.GetKind() <> Definitions.ElementKind2.Attribute AndAlso EditHelper.GetTextMoved(host, containerStartPoint, Definitions.EditAction.CharRight) = "[" Then
+                        If element.GetKind() <> AddInSupport.DeclarationKind.Attribute AndAlso EditHelper.GetTextMoved(host, containerStartPoint, Definitions.EditAction.CharRight) = "[" Then
                             searchStart = EditHelper.CreateEditPoint(host, containerStartPoint)
                             If searchStart IsNot Nothing Then
                                 ' Each pass works on the rest of one line only, because lineEnd is
@@ -593,7 +593,7 @@ Partial Friend Class LanguageSyntax
                                     lineEnd = EditHelper.CreateEditPoint(host, searchStart)
                                     EditHelper.MoveCursor(host, lineEnd, Definitions.EditAction.EndOfLine)
 
-                                    If Not EditHelper.FindPatternInRange(host, searchStart, lineEnd, "[", Definitions.FindOption.MatchInHiddenText Or Definitions.FindOption.MatchCase Or Definitions.FindOption.SkipComments, Definitions.CommentHandling.Ignore, Definitions.ContentFilter.CodeOnly, element.GetLanguage(), matchStart, matchEnd, Nothing, found) Then
+                                    If Not EditHelper.FindPatternInRange(host, searchStart, lineEnd, "[", AddInSupport.FindOption.MatchInHiddenText Or AddInSupport.FindOption.MatchCase Or AddInSupport.FindOption.SkipComments, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, element.GetLanguage(), matchStart, matchEnd, Nothing, found) Then
                                         Exit Do
                                     End If
                                     ' A "[" whose word reads "this" is treated as an indexer, not
@@ -606,7 +606,7 @@ Partial Friend Class LanguageSyntax
                                         ' If a "[" has no "]" on the same line, the scan stops and
                                         ' result stays at the container start. An attribute list
                                         ' that spans lines is therefore not skipped.
-                                        If Not EditHelper.FindPatternInRange(host, searchStart, lineEnd, "]", Definitions.FindOption.MatchInHiddenText Or Definitions.FindOption.MatchCase Or Definitions.FindOption.SkipComments, Definitions.CommentHandling.Ignore, Definitions.ContentFilter.CodeOnly, element.GetLanguage(), matchStart, matchEnd, Nothing, found) OrElse Not found Then
+                                        If Not EditHelper.FindPatternInRange(host, searchStart, lineEnd, "]", AddInSupport.FindOption.MatchInHiddenText Or AddInSupport.FindOption.MatchCase Or AddInSupport.FindOption.SkipComments, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, element.GetLanguage(), matchStart, matchEnd, Nothing, found) OrElse Not found Then
                                             Exit Do
                                         End If
                                         ' Step past the "]" so the next search for "[" starts
@@ -648,7 +648,7 @@ Partial Friend Class LanguageSyntax
         If containerEndPoint IsNot Nothing Then
             ' Language is fixed to Option4 here whatever the element is. Comments and strings are
             ' skipped, so a "{" inside a string literal is not taken as the opening brace.
-            If EditHelper.FindPatternInRange(host, containerStartPoint, containerEndPoint, "{", Definitions.FindOption.SkipComments Or Definitions.FindOption.SkipStrings, Definitions.CommentHandling.Ignore, Definitions.ContentFilter.CodeOnly, ExecutionFlags.Option4, matchStart, matchEnd, Nothing, found) Then
+            If EditHelper.FindPatternInRange(host, containerStartPoint, containerEndPoint, "{", AddInSupport.FindOption.SkipComments Or AddInSupport.FindOption.SkipStrings, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, ExecutionFlags.Option4, matchStart, matchEnd, Nothing, found) Then
                 If found Then
                     result = EditHelper.CreateEditPoint(host, matchStart)
                     text = EditHelper.GetLines(result, 1)
@@ -659,8 +659,8 @@ Partial Friend Class LanguageSyntax
                     ' found.
                     If text.StartsWith("{") Then
                         EditHelper.MoveCursor(host, result, Definitions.EditAction.NextLineStart)
-                    ElseIf EditHelper.GetTextMoved(host, result, Definitions.EditAction.NextCharacter) = " " Then
-                        EditHelper.MoveCursor(host, result, Definitions.EditAction.NextCharacter)
+                    ElseIf EditHelper.GetTextMoved(host, result, Definitions.EditAction.CharRight) = " " Then
+                        EditHelper.MoveCursor(host, result, Definitions.EditAction.CharRight)
                     End If
                 End If
             End If
@@ -677,8 +677,8 @@ Partial Friend Class LanguageSyntax
         Dim keywordStart As EditPoint = Nothing
         Dim result As Boolean = False
         Dim found As Boolean = False
-        Dim kind As Definitions.ElementKind2
-        Dim findOptions As Definitions.FindOption
+        Dim kind As AddInSupport.DeclarationKind
+        Dim findOptions As AddInSupport.FindOption
         Dim language As ExecutionFlags
         Dim searchPoint As EditPoint
         Dim fullName As String
@@ -695,8 +695,8 @@ Partial Friend Class LanguageSyntax
             If searchPoint IsNot Nothing Then
                 kind = element.GetKind()
                 Select Case kind
-                    Case Definitions.ElementKind2.ClassType, Definitions.ElementKind2.StructType, Definitions.ElementKind2.InterfaceType, _
-                         Definitions.ElementKind2.EnumType, Definitions.ElementKind2.ModuleType, Definitions.ElementKind2.DelegateType
+                    Case AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Structure, AddInSupport.DeclarationKind.Interface, _
+                         AddInSupport.DeclarationKind.Enum, AddInSupport.DeclarationKind.Module, AddInSupport.DeclarationKind.Delegate
                         language = element.GetLanguage()
                         Select Case language
                             Case ExecutionFlags.Option4, ExecutionFlags.Option8, ExecutionFlags.Option32, ExecutionFlags.Option16
@@ -705,8 +705,8 @@ Partial Friend Class LanguageSyntax
                                 ' and the fallback search below also starts there.
                                 signature = element.GetTypeSignature()
                                 If signature <> "" Then
-                                    findOptions = Definitions.FindOption.MatchInHiddenText Or Definitions.FindOption.MatchCase Or Definitions.FindOption.SkipComments
-                                    If EditHelper.FindPatternInRange(host, searchPoint, Nothing, signature, findOptions, Definitions.CommentHandling.Ignore, Definitions.ContentFilter.CodeOnly, element.GetLanguage(), keywordStart, keywordEnd, Nothing, found) Then
+                                    findOptions = AddInSupport.FindOption.MatchInHiddenText Or AddInSupport.FindOption.MatchCase Or AddInSupport.FindOption.SkipComments
+                                    If EditHelper.FindPatternInRange(host, searchPoint, Nothing, signature, findOptions, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, element.GetLanguage(), keywordStart, keywordEnd, Nothing, found) Then
                                         If found Then
                                             searchPoint = keywordEnd
                                         End If
@@ -714,10 +714,10 @@ Partial Friend Class LanguageSyntax
                                 End If
                         End Select
 
-                    Case Definitions.ElementKind2.Attribute
+                    Case AddInSupport.DeclarationKind.Attribute
                         fullName = element.FullName()
                         If fullName <> "" Then
-                            If EditHelper.FindPatternInRange(host, searchPoint, Nothing, fullName, Definitions.FindOption.MatchInHiddenText Or Definitions.FindOption.MatchCase Or Definitions.FindOption.SkipComments, Definitions.CommentHandling.Ignore, Definitions.ContentFilter.CodeOnly, element.GetLanguage(), matchStart, matchEnd, Nothing, found) Then
+                            If EditHelper.FindPatternInRange(host, searchPoint, Nothing, fullName, AddInSupport.FindOption.MatchInHiddenText Or AddInSupport.FindOption.MatchCase Or AddInSupport.FindOption.SkipComments, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, element.GetLanguage(), matchStart, matchEnd, Nothing, found) Then
                                 If found AndAlso matchStart IsNot Nothing And matchEnd IsNot Nothing Then
                                     nameStart = matchStart
                                     nameEnd = matchEnd
@@ -729,7 +729,7 @@ Partial Friend Class LanguageSyntax
                             ' dropping the last 9 characters.
                             If Not found AndAlso fullName.EndsWith("Attribute") Then
                                 fullName = fullName.Substring(0, fullName.Length - "Attribute".Length)
-                                If EditHelper.FindPatternInRange(host, searchPoint, Nothing, fullName, Definitions.FindOption.MatchInHiddenText Or Definitions.FindOption.MatchCase Or Definitions.FindOption.SkipComments, Definitions.CommentHandling.Ignore, Definitions.ContentFilter.CodeOnly, element.GetLanguage(), matchStart, matchEnd, Nothing, found) Then
+                                If EditHelper.FindPatternInRange(host, searchPoint, Nothing, fullName, AddInSupport.FindOption.MatchInHiddenText Or AddInSupport.FindOption.MatchCase Or AddInSupport.FindOption.SkipComments, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, element.GetLanguage(), matchStart, matchEnd, Nothing, found) Then
                                     If found AndAlso matchStart IsNot Nothing And matchEnd IsNot Nothing Then
                                         nameStart = matchStart
                                         nameEnd = matchEnd
@@ -743,10 +743,10 @@ Partial Friend Class LanguageSyntax
                 ' The simple name is the last resort for every kind. It also covers attributes
                 ' whose full name, with or without the suffix, was not found.
                 If Not result Then
-                    name = element.Name(Definitions.AttributeNameKind.Simple)
+                    name = element.Name(AddInSupport.AttributeNameKind.Simple)
                     If name <> "" Then
-                        findOptions = Definitions.FindOption.MatchInHiddenText Or Definitions.FindOption.MatchCase Or Definitions.FindOption.SkipComments
-                        If EditHelper.FindPatternInRange(host, searchPoint, Nothing, name, findOptions, Definitions.CommentHandling.Ignore, Definitions.ContentFilter.CodeOnly, element.GetLanguage(), matchStart, matchEnd, Nothing, found) Then
+                        findOptions = AddInSupport.FindOption.MatchInHiddenText Or AddInSupport.FindOption.MatchCase Or AddInSupport.FindOption.SkipComments
+                        If EditHelper.FindPatternInRange(host, searchPoint, Nothing, name, findOptions, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, element.GetLanguage(), matchStart, matchEnd, Nothing, found) Then
                             If found AndAlso matchStart IsNot Nothing And matchEnd IsNot Nothing Then
                                 nameStart = matchStart
                                 nameEnd = matchEnd
@@ -761,50 +761,50 @@ Partial Friend Class LanguageSyntax
         Return result
     End Function
 
-    Private Shared Function GetNameFromStartPoint(ByVal host As AddInHost, ByVal element As CodeModelItem, ByVal declarationKind As Definitions.DeclarationKind) As String
-        Dim kind As Definitions.ElementKind2
+    Private Shared Function GetNameFromStartPoint(ByVal host As AddInHost, ByVal element As CodeModelItem, ByVal declarationKind As AddInSupport.DeclarationKind) As String
+        Dim kind As AddInSupport.DeclarationKind
         Dim endPoint As EditPoint
         Dim startPoint As EditPoint
         Dim result As String = ""
 
         If element IsNot Nothing Then
-            startPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, Definitions.ElementPart.Header)
-            endPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, Definitions.ElementPart.Header)
+            startPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header)
+            endPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Header)
             If startPoint IsNot Nothing And endPoint IsNot Nothing Then
                 result = EditHelper.GetTextRange(host, startPoint, endPoint)
             End If
-            result = CodeModelItem.NormalizeDeclaration(element.Name(Definitions.AttributeNameKind.Simple), kind, result, element.GetLanguage(), declarationKind)
+            result = CodeModelItem.NormalizeDeclaration(element.Name(AddInSupport.AttributeNameKind.Simple), kind, result, element.GetLanguage(), declarationKind)
         End If
 
         Return result
     End Function
 
-    Private Shared Function GetNameFromFallbackPoint(ByVal host As AddInHost, ByVal element As CodeModelItem, ByVal declarationKind As Definitions.DeclarationKind) As String
-        Dim kind As Definitions.ElementKind2
+    Private Shared Function GetNameFromFallbackPoint(ByVal host As AddInHost, ByVal element As CodeModelItem, ByVal declarationKind As AddInSupport.DeclarationKind) As String
+        Dim kind As AddInSupport.DeclarationKind
         Dim endPoint As EditPoint = Nothing
         Dim startPoint As EditPoint
         Dim result As String = ""
 
         If element IsNot Nothing Then
-            startPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, Definitions.ElementPart.Header)
+            startPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header)
             If startPoint IsNot Nothing Then
                 kind = element.GetKind()
                 ' Fields have no body, so for them endPoint stays Nothing. The text is then empty,
                 ' and NormalizeDeclaration receives "".
-                If kind <> Definitions.ElementKind2.Field Then
-                    endPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, Definitions.ElementPart.Body)
+                If kind <> AddInSupport.DeclarationKind.Field Then
+                    endPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
                 End If
             End If
             If startPoint IsNot Nothing And endPoint IsNot Nothing Then
                 result = EditHelper.GetTextRange(host, startPoint, endPoint)
             End If
-            result = CodeModelItem.NormalizeDeclaration(element.Name(Definitions.AttributeNameKind.Simple), kind, result, element.GetLanguage(), declarationKind)
+            result = CodeModelItem.NormalizeDeclaration(element.Name(AddInSupport.AttributeNameKind.Simple), kind, result, element.GetLanguage(), declarationKind)
         End If
 
         Return result
     End Function
 
-    Friend Shared Function GetElementName(ByVal host As AddInHost, ByVal element As CodeModelItem, ByVal declarationKind As Definitions.DeclarationKind) As String
+    Friend Shared Function GetElementName(ByVal host As AddInHost, ByVal element As CodeModelItem, ByVal declarationKind As AddInSupport.DeclarationKind) As String
         Dim result As String = ""
 
         result = GetNameFromStartPoint(host, element, declarationKind)
@@ -1042,7 +1042,7 @@ Partial Friend Class LanguageSyntax
         Dim result As Boolean = False
         Dim found As Boolean
         Dim members As List(Of CodeModelItem)
-        Dim findOptions As Definitions.FindOption
+        Dim findOptions As AddInSupport.FindOption
         Dim language As ExecutionFlags
         Dim endPoint As EditPoint
         Dim member As CodeModelItem
@@ -1051,12 +1051,12 @@ Partial Friend Class LanguageSyntax
         Dim declaration As String
 
         ' Only methods that are not constructors are checked; every other element returns False.
-        If element IsNot Nothing AndAlso element.GetKind() = Definitions.ElementKind2.Method AndAlso element.GetMemberKind() <> Definitions.MemberKind.Constructor Then
+        If element IsNot Nothing AndAlso element.GetKind() = AddInSupport.DeclarationKind.Method AndAlso element.GetMemberKind() <> AddInSupport.MemberRole.Constructor Then
             language = element.GetLanguage()
-            name = element.Name(Definitions.AttributeNameKind.Simple)
+            name = element.Name(AddInSupport.AttributeNameKind.Simple)
             Select Case language
                 Case ExecutionFlags.Option2
-                    declaration = element.GetDeclarationText(Definitions.DeclarationKind.Complete)
+                    declaration = element.GetDeclarationText(AddInSupport.DeclarationKind.Complete)
                     ' In Option2 a declaration containing " Handles " counts as wired up without
                     ' any text search. The spaces on both sides keep it from matching inside an
                     ' identifier.
@@ -1070,7 +1070,7 @@ Partial Friend Class LanguageSyntax
                         If element.IsSharedMember() Then
                             container = element.GetParent()
                             If container IsNot Nothing Then
-                                usedObject = container.Name(Definitions.AttributeNameKind.Simple)
+                                usedObject = container.Name(AddInSupport.AttributeNameKind.Simple)
                             End If
                         Else
                             usedObject = "Me"
@@ -1099,18 +1099,18 @@ Partial Friend Class LanguageSyntax
                         members = New List(Of CodeModelItem)
                         members.Add(container)
                     End If
-                    findOptions = Definitions.FindOption.MatchCase Or Definitions.FindOption.RegularExpression Or Definitions.FindOption.SkipComments
+                    findOptions = AddInSupport.FindOption.MatchCase Or AddInSupport.FindOption.RegularExpression Or AddInSupport.FindOption.SkipComments
                     ' Hidden text is searched only for languages where IsCStyleLanguage is True.
                     ' That includes unknown language values, since that function defaults to True.
                     If IsCStyleLanguage(language) Then
-                        findOptions = findOptions Or Definitions.FindOption.MatchInHiddenText
+                        findOptions = findOptions Or AddInSupport.FindOption.MatchInHiddenText
                     End If
 
                     For Each member In members
                         found = False
-                        startPoint = member.GetEditPoint(Definitions.BoundaryKind.StartPoint, Definitions.ElementPart.Whole)
-                        endPoint = member.GetEditPoint(Definitions.BoundaryKind.EndPoint, Definitions.ElementPart.Whole)
-                        If EditHelper.FindPatternInRange(host, startPoint, endPoint, regularExpression, findOptions, Definitions.CommentHandling.Ignore, Definitions.ContentFilter.CodeOnly, language, startPointOfHandles, endPointOfHandles, Nothing, found) Then
+                        startPoint = member.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
+                        endPoint = member.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
+                        If EditHelper.FindPatternInRange(host, startPoint, endPoint, regularExpression, findOptions, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, language, startPointOfHandles, endPointOfHandles, Nothing, found) Then
                             If found Then
                                 result = True
                                 ' The first part with a match is enough, so the remaining parts

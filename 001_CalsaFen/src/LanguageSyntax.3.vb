@@ -1101,7 +1101,7 @@ Partial Friend Class LanguageSyntax
         Select Case nElementKind
             ' Only Option2 and Option4 have an imports keyword; Option8, Option32 and Option16
             ' fall through to "".
-            Case AddInSupport.DeclarationKind.Imports
+            Case AddInSupport.DeclarationKind.ImportStatement
                 Select Case nLanguage
                     Case ExecutionFlags.Option2
                         Return "Imports"
@@ -1383,20 +1383,20 @@ Partial Friend Class LanguageSyntax
     ''' <param name="nLanguage">The language</param>
     ''' <returns>The string</returns>
     ''' -----------------------------------------------------------------------------
-    Friend Shared Function ResolveContainerPrefix(ByVal nAccess As AddInSupport.ContainerKind, ByVal nLanguage As ExecutionFlags) As String
+    Friend Shared Function ResolveContainerPrefix(ByVal nAccess As AddInSupport.AccessLevel, ByVal nLanguage As ExecutionFlags) As String
 
         ' Each access level is handed to the matching modifier getter with OutputStyle.Standard.
         ' Any other ContainerKind yields "".
         Select Case nAccess
-            Case AddInSupport.ContainerKind.Private
+            Case AddInSupport.AccessLevel.PrivateAccess
                 Return GetPrivateModifier(nLanguage, AddInSupport.OutputStyle.Standard)
-            Case AddInSupport.ContainerKind.Friend
+            Case AddInSupport.AccessLevel.FriendAccess
                 Return GetInternalModifier(nLanguage, AddInSupport.OutputStyle.Standard)
-            Case AddInSupport.ContainerKind.ProtectedFriend
+            Case AddInSupport.AccessLevel.ProtectedFriendAccess
                 Return GetProtectedInternalModifier(nLanguage, AddInSupport.OutputStyle.Standard)
-            Case AddInSupport.ContainerKind.Public
+            Case AddInSupport.AccessLevel.PublicAccess
                 Return GetPublicModifier(nLanguage, AddInSupport.OutputStyle.Standard)
-            Case AddInSupport.ContainerKind.Protected
+            Case AddInSupport.AccessLevel.ProtectedAccess
                 Return GetProtectedModifier(nLanguage, AddInSupport.OutputStyle.Standard)
         End Select
 

@@ -189,12 +189,12 @@ Partial Friend Class LanguageSyntax
     ''' A method has no type clause and no result variable. The keyword from GetVoidKeyword stands
     ''' where a return type would go.
     ''' </summary>
-    Friend Shared Function BuildMethodText(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal language As ExecutionFlags, ByVal name As String, ByVal access As Definitions.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal parameters As String, ByVal implementation As Definitions.ImplementationKind) As String
+    Friend Shared Function BuildMethodText(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal language As ExecutionFlags, ByVal name As String, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal parameters As String, ByVal implementation As Definitions.ImplementationKind) As String
         Dim procedureEnd As String
         Dim result As String = ""
         Dim keyword As String = GetVoidKeyword(language)
         procedureEnd = GetProcedureEnd(language)
-        result = BuildMemberBody(host, settings, Definitions.MemberKind.Procedure, language, access, modifiers, keyword, name, parameters, "", "", "", "", isAbstract, procedureEnd, implementation)
+        result = BuildMemberBody(host, settings, AddInSupport.MemberRole.Procedure, language, access, modifiers, keyword, name, parameters, "", "", "", "", isAbstract, procedureEnd, implementation)
         Return result
     End Function
 
@@ -204,7 +204,7 @@ Partial Friend Class LanguageSyntax
     ''' method. For any other style lineEnd stays Nothing, and nothing is written where the line end
     ''' belongs.
     ''' </summary>
-    Private Shared Function BuildPropertyAccessor(ByVal host As AddInHost, ByVal settings As EditorSettingsForKindC, ByVal kind As AccessorKind, ByVal access As Definitions.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
+    Private Shared Function BuildPropertyAccessor(ByVal host As AddInHost, ByVal settings As EditorSettingsForKindC, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
         Dim builder As New StringBuilder(2000)
         Dim endKeyword As String, keyword As String
         Select Case kind
@@ -231,7 +231,7 @@ Partial Friend Class LanguageSyntax
             builder.Append(indent)
             ' Unspecified writes no modifier, so the accessor takes the access of the property
             ' itself.
-            If access <> Definitions.AccessLevel.Unspecified Then
+            If access <> AddInSupport.AccessLevel.NotSet Then
                 builder.Append(ResolveContainerPrefix(access, ExecutionFlags.Option2))
                 builder.Append(" ")
             End If
@@ -293,7 +293,7 @@ Partial Friend Class LanguageSyntax
     ''' "get; " with any access modifier in front, e.g. "private set; ", so the accessors share one
     ''' line inside the braces written by BuildMethodHeader.
     ''' </summary>
-    Private Shared Function BuildMethodAccessor(ByVal host As AddInHost, ByVal settings As EditorSettingsForKindD, ByVal kind As AccessorKind, ByVal access As Definitions.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
+    Private Shared Function BuildMethodAccessor(ByVal host As AddInHost, ByVal settings As EditorSettingsForKindD, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
         Dim keyword As String, indent As String, separator As String
         Dim builder As New StringBuilder(2000)
         Select Case kind
@@ -337,7 +337,7 @@ Partial Friend Class LanguageSyntax
             End Select
         Else
             builder.Append(indent)
-            If access <> Definitions.AccessLevel.Unspecified Then
+            If access <> AddInSupport.AccessLevel.NotSet Then
                 builder.Append(ResolveContainerPrefix(access, ExecutionFlags.Option4))
                 builder.Append(" ")
             End If
@@ -414,7 +414,7 @@ Partial Friend Class LanguageSyntax
     ''' Nothing when the property cannot be read or written, and the header builders treat Nothing
     ''' like "" and skip them.
     ''' </summary>
-    Friend Shared Function BuildPropertyText(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal language As ExecutionFlags, ByVal name As String, ByVal access As Definitions.AccessLevel, ByVal getAccess As Definitions.AccessLevel, ByVal setAccess As Definitions.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal typeName As String, ByVal fieldName As String, ByVal initialValue As String, ByVal parameters As String, ByVal canRead As Boolean, ByVal canWrite As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
+    Friend Shared Function BuildPropertyText(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal language As ExecutionFlags, ByVal name As String, ByVal access As AddInSupport.AccessLevel, ByVal getAccess As AddInSupport.AccessLevel, ByVal setAccess As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal typeName As String, ByVal fieldName As String, ByVal initialValue As String, ByVal parameters As String, ByVal canRead As Boolean, ByVal canWrite As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
         Dim methodSettings As EditorSettingsForKindD
         Dim propertySettings As EditorSettingsForKindC
         Dim indexName As String, getter As String, typeClause As String, keyword As String, setter As String
@@ -459,7 +459,7 @@ Partial Friend Class LanguageSyntax
                 ' parameter name. The name is the text after the first space of parameters: "int
                 ' index" with field "_items" gives "_items[index]".
                 If name = "this" Then
-                    indexName = StringHelpers.TextAfterFirst(parameters, " ", Definitions.SplitOptions.ReturnEmpty, StringComparison.InvariantCulture).Trim()
+                    indexName = StringHelpers.TextAfterFirst(parameters, " ", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture).Trim()
                     fieldName = fieldName & "[" & indexName & "]"
                 End If
                 If canRead Then
@@ -478,7 +478,7 @@ Partial Friend Class LanguageSyntax
     ''' name in the keyword slot, and typeClause is "". Other languages leave both as Nothing, which
     ''' BuildMemberBody skips as it would "".
     ''' </summary>
-    Friend Shared Function BuildFunctionText(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal language As ExecutionFlags, ByVal name As String, ByVal access As Definitions.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal resultVariable As String, ByVal returnType As String, ByVal initialValue As String, ByVal parameters As String, ByVal implementation As Definitions.ImplementationKind) As String
+    Friend Shared Function BuildFunctionText(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal language As ExecutionFlags, ByVal name As String, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal resultVariable As String, ByVal returnType As String, ByVal initialValue As String, ByVal parameters As String, ByVal implementation As Definitions.ImplementationKind) As String
         Dim functionEnd As String, typeClause As String, keyword As String
         Dim result As String = ""
         functionEnd = GetFunctionEnd(language)
@@ -490,7 +490,7 @@ Partial Friend Class LanguageSyntax
                 keyword = returnType
                 typeClause = ""
         End Select
-        result = BuildMemberBody(host, settings, Definitions.MemberKind.FunctionProcedure, language, access, modifiers, keyword, name, parameters, typeClause, resultVariable, returnType, initialValue, isAbstract, functionEnd, implementation)
+        result = BuildMemberBody(host, settings, AddInSupport.MemberRole.Function, language, access, modifiers, keyword, name, parameters, typeClause, resultVariable, returnType, initialValue, isAbstract, functionEnd, implementation)
         Return result
     End Function
 
@@ -536,7 +536,7 @@ Partial Friend Class LanguageSyntax
     ''' properties take a single line with no accessors and no End Property, e.g. "Public Property
     ''' Count As Integer" plus CRLF.
     ''' </summary>
-    Private Shared Function BuildPropertyHeader(ByVal host As AddInHost, ByVal access As Definitions.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
+    Private Shared Function BuildPropertyHeader(ByVal host As AddInHost, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
         Dim builder As New StringBuilder(2000)
         builder.Append(ResolveContainerPrefix(access, ExecutionFlags.Option2))
         If modifiers <> "" Then
@@ -585,7 +585,7 @@ Partial Friend Class LanguageSyntax
     ''' property keeps the braces on the header line: "public int Count { get; set; }" plus CRLF.
     ''' The closing "}" and its CRLF are always written.
     ''' </summary>
-    Private Shared Function BuildMethodHeader(ByVal host As AddInHost, ByVal access As Definitions.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
+    Private Shared Function BuildMethodHeader(ByVal host As AddInHost, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
         Dim builder As New StringBuilder(2000)
         builder.Append(ResolveContainerPrefix(access, ExecutionFlags.Option4))
         If modifiers <> "" Then
@@ -653,7 +653,7 @@ Partial Friend Class LanguageSyntax
     ''' header, opening brace, body, closing brace, then a blank line and endText. The braces and
     ''' endText are each skipped when empty, so either can be left out by returning "".
     ''' </summary>
-    Private Shared Function BuildMemberBody(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal kind As Definitions.MemberKind, ByVal language As ExecutionFlags, ByVal access As Definitions.AccessLevel, ByVal modifiers As String, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal resultVariable As String, ByVal returnType As String, ByVal initialValue As String, ByVal isAbstract As Boolean, ByVal endText As String, ByVal implementation As Definitions.ImplementationKind) As String
+    Private Shared Function BuildMemberBody(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal kind As AddInSupport.MemberRole, ByVal language As ExecutionFlags, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal resultVariable As String, ByVal returnType As String, ByVal initialValue As String, ByVal isAbstract As Boolean, ByVal endText As String, ByVal implementation As Definitions.ImplementationKind) As String
         Dim builder As New StringBuilder(2000)
         Dim blockStart As String, blockFinish As String
         Dim terminator As String = StatementTerminator(language)
@@ -688,20 +688,20 @@ Partial Friend Class LanguageSyntax
             End If
             builder.Append(vbCrLf)
             Select Case kind
-                Case Definitions.MemberKind.Procedure
+                Case AddInSupport.MemberRole.Procedure
                     If implementation = Definitions.ImplementationKind.ThrowException Then
-                        builder.Append(host.GetExpressionItems()(Definitions.ExpressionItemId.NotImplementedStatement).GetText())
+                        builder.Append(host.Placeholders()(Definitions.ExpressionItemId.NotImplementedStatement).Name)
                         builder.Append(vbCrLf)
                     Else
                         builder.Append(vbCrLf)
                     End If
-                Case Definitions.MemberKind.FunctionProcedure
+                Case AddInSupport.MemberRole.Function
                     ' Without a result variable, the body is one line: either the host's
                     ' not-implemented statement as supplied, with no indent added, or a blank
                     ' line.
                     If resultVariable = "" Then
                         If implementation = Definitions.ImplementationKind.ThrowException Then
-                            builder.Append(host.GetExpressionItems()(Definitions.ExpressionItemId.NotImplementedStatement).GetText())
+                            builder.Append(host.Placeholders()(Definitions.ExpressionItemId.NotImplementedStatement).Name)
                             builder.Append(vbCrLf)
                         Else
                             builder.Append(vbCrLf)
@@ -721,7 +721,7 @@ Partial Friend Class LanguageSyntax
                                 builder.Append(vbCrLf)
                                 builder.Append(vbCrLf)
                                 If implementation = Definitions.ImplementationKind.ThrowException Then
-                                    builder.Append(indent & host.GetExpressionItems()(Definitions.ExpressionItemId.NotImplementedStatement).GetText() & vbCrLf)
+                                    builder.Append(indent & host.Placeholders()(Definitions.ExpressionItemId.NotImplementedStatement).Name & vbCrLf)
                                 Else
                                     builder.Append(vbCrLf)
                                 End If
@@ -735,7 +735,7 @@ Partial Friend Class LanguageSyntax
                                 builder.Append(";" & vbCrLf)
                                 builder.Append(vbCrLf)
                                 If implementation = Definitions.ImplementationKind.ThrowException Then
-                                    builder.Append(indent & host.GetExpressionItems()(Definitions.ExpressionItemId.NotImplementedStatement).GetText() & vbCrLf)
+                                    builder.Append(indent & host.Placeholders()(Definitions.ExpressionItemId.NotImplementedStatement).Name & vbCrLf)
                                 Else
                                     builder.Append(vbCrLf)
                                 End If

@@ -1,6 +1,5 @@
 Partial Friend Class LanguageSyntax
 
-    Private Const ForeachKeyword As String = "foreach"
     Private Const ForKeyword As String = "for"
     Private Const PipeOperator As String = "|"
     Private Const OpenBracket2 As String = "["
@@ -180,8 +179,8 @@ Partial Friend Class LanguageSyntax
 
         ' For the Vb and CSharp code model services only the explicit marker counts. The
         ' implicit rules below apply to any other service.
-        Select Case host.GetEnvironment().GetCodeModelService()
-            Case CodeModelService.Vb, CodeModelService.CSharp
+        Select Case host.Ide().ActiveDocumentKind()
+            Case PageKindRequest.Vb, PageKindRequest.CSharp
                 Return False
         End Select
 
@@ -405,8 +404,8 @@ Partial Friend Class LanguageSyntax
                 If mode = Definitions.SearchMode.Detailed Then
                     symbol = resolver.ResolveType(typeName, role, method.GetContext(), parent, point, Definitions.ErrorPolicy.Parameters)
                     If symbol IsNot Nothing Then
-                        resolvedType = symbol.GetTypeName()
-                        nameSource = symbol.GetNameSource()
+                        resolvedType = symbol.FullName
+                        nameSource = symbol.Kind
                     End If
                 Else
                     resolvedType = ""
@@ -424,11 +423,11 @@ Partial Friend Class LanguageSyntax
                 'stock all infos
                 If name <> "" Then
 
-                    Dim kind As Definitions.ElementKind2
+                    Dim kind As AddInSupport.DeclarationKind
                     If isConst Then
-                        kind = Definitions.ElementKind2.Constant
+                        kind = AddInSupport.DeclarationKind.Constant
                     Else
-                        kind = Definitions.ElementKind2.Field
+                        kind = AddInSupport.DeclarationKind.Field
                     End If
 
                     ' The resolved symbol is stored as the get or the set symbol according to
@@ -440,7 +439,7 @@ Partial Friend Class LanguageSyntax
                             setSymbol = symbol
                     End Select
 
-                    Dim declaration As CodeModelItem = New CodeModelItem(host, name, kind, Definitions.AccessLevel.Class_Element, method, startLine, endLine, getSymbol, setSymbol, resolvedType, typeName, arrayKind, 0, nameSource, text, isConst, method.GetContext())
+                    Dim declaration As CodeModelItem = New CodeModelItem(host, name, kind, AddInSupport.AccessLevel.Class_Element, method, startLine, endLine, getSymbol, setSymbol, resolvedType, typeName, arrayKind, 0, nameSource, text, isConst, method.GetContext())
 
                     results.Add(declaration)
 
@@ -678,7 +677,7 @@ Partial Friend Class LanguageSyntax
                 If mode = Definitions.SearchMode.Detailed Then
                     symbol = resolver.ResolveType(typeName, role, method.GetContext(), parent, point, Definitions.ErrorPolicy.Parameters)
                     If symbol IsNot Nothing Then
-                        resolvedType = symbol.GetTypeName()
+                        resolvedType = symbol.FullName
                     End If
                 Else
                     resolvedType = ""
@@ -691,11 +690,11 @@ Partial Friend Class LanguageSyntax
                 'stock all infos
                 If name <> "" Then
 
-                    Dim kind As Definitions.ElementKind2
+                    Dim kind As AddInSupport.DeclarationKind
                     If isConst Then
-                        kind = Definitions.ElementKind2.Constant
+                        kind = AddInSupport.DeclarationKind.Constant
                     Else
-                        kind = Definitions.ElementKind2.Field
+                        kind = AddInSupport.DeclarationKind.Field
                     End If
 
                     Select Case role
@@ -706,7 +705,7 @@ Partial Friend Class LanguageSyntax
                     End Select
 
                     ' Unlike the C# path, the name source here is always Nothing.
-                    Dim declaration As CodeModelItem = New CodeModelItem(host, name, kind, Definitions.AccessLevel.Class_Element, method, startLine, endLine, getSymbol, setSymbol, resolvedType, typeName, arrayKind, 0, Definitions.NameSource.[Nothing], text, isConst, method.GetContext())
+                    Dim declaration As CodeModelItem = New CodeModelItem(host, name, kind, AddInSupport.AccessLevel.Class_Element, method, startLine, endLine, getSymbol, setSymbol, resolvedType, typeName, arrayKind, 0, Definitions.NameSource.[Nothing], text, isConst, method.GetContext())
 
                     results.Add(declaration)
 
@@ -747,14 +746,14 @@ Partial Friend Class LanguageSyntax
 
         ' Only a Method element with an enclosing type is searched. Otherwise the returned
         ' list is empty, never Nothing.
-        If method IsNot Nothing AndAlso method.GetKind() = Definitions.ElementKind2.Method Then
+        If method IsNot Nothing AndAlso method.GetKind() = AddInSupport.DeclarationKind.Method Then
 
             parent = method.FindEnclosingType()
 
             If parent IsNot Nothing Then
 
-                startPoint = method.GetEditPoint(Definitions.BoundaryKind.Start, Definitions.ElementPart.IncludeLeadingWhiteSpaceAsInner)
-                endPoint = method.GetEditPoint(Definitions.BoundaryKind.End_, Definitions.ElementPart.IncludeLeadingWhiteSpaceAsInner)
+                startPoint = method.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.IncludeLeadingWhiteSpaceAsInner)
+                endPoint = method.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.IncludeLeadingWhiteSpaceAsInner)
 
                 If startPoint IsNot Nothing And endPoint IsNot Nothing Then
 
@@ -780,7 +779,7 @@ Partial Friend Class LanguageSyntax
 
                             If found Then Exit Do
 
-                            If Not EditHelper.MoveCursor(host, startPoint, Definitions.EditAction.NextLine) Then Exit Do
+                            If Not EditHelper.MoveCursor(host, startPoint, Definitions.EditAction.LineDown) Then Exit Do
 
                         Loop
                     End If
@@ -961,7 +960,7 @@ Partial Friend Class LanguageSyntax
                 If language = ExecutionFlags.Option2 Then
                     'join the continued lines
                     Do While text.EndsWith(" _")
-                        If Not EditHelper.MoveCursor(host, point, Definitions.EditAction.NextLine) Then
+                        If Not EditHelper.MoveCursor(host, point, Definitions.EditAction.LineDown) Then
                             Exit Do
                         End If
                         nextText = EditHelper.GetLines(point, 1)

@@ -26,9 +26,9 @@ Partial Friend Class LanguageSyntax
                     ' the start point. The next unmatched "With" above it belongs to that block,
                     ' so it is skipped rather than used.
                     Dim nbOfUnresolvedEndWith As Integer = 0
-                    Dim codeElement As CodeModelItem = EditHelper.FindMethodAtPoint(applicationObject, startPoint, Definitions.ErrorPolicy.Ignore, Definitions.ElementKind.Procedure, Definitions.LookupMode3.Normal)
+                    Dim codeElement As CodeModelItem = EditHelper.FindMethodAtPoint(applicationObject, startPoint, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Procedure, Definitions.LookupMode3.Normal)
                     If Not codeElement Is Nothing Then
-                        Dim point As EnvDTE.TextPoint = codeElement.GetEditPoint(Definitions.BoundaryKind.Start, Definitions.ElementPart.Header)
+                        Dim point As EnvDTE.TextPoint = codeElement.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header)
                         If Not point Is Nothing Then
                             ' Stop at the start of the current element
                             Do While point.Line <= line.Line
@@ -165,12 +165,12 @@ Partial Friend Class LanguageSyntax
                     Case ExecutionFlags.Option2
                         BuildSelectBlock &= "Case " & sCaseValue & vbNewLine
                         ' Append default return value
-                        If i = 0 Then BuildSelectBlock &= applicationObject.Options()(Definitions.ExpressionItemId.DefaultReturnValue).SingleValue()
+                        If i = 0 Then BuildSelectBlock &= applicationObject.Placeholders()(Definitions.ExpressionItemId.DefaultReturnValue).Name
                         BuildSelectBlock &= vbNewLine
                     Case ExecutionFlags.Option4
                         BuildSelectBlock &= "case " & sCaseValue & ":" & vbNewLine
                         ' Append default return value
-                        If i = 0 Then BuildSelectBlock &= applicationObject.Options()(Definitions.ExpressionItemId.DefaultReturnValue).SingleValue()
+                        If i = 0 Then BuildSelectBlock &= applicationObject.Placeholders()(Definitions.ExpressionItemId.DefaultReturnValue).Name
                         BuildSelectBlock &= vbNewLine
                         ' Each C-style case ends with its own break, so the generated cases never
                         ' fall through into the next one.
@@ -179,14 +179,14 @@ Partial Friend Class LanguageSyntax
                     Case ExecutionFlags.Option8
                         BuildSelectBlock &= "case " & sCaseValue & ":" & vbNewLine
                         ' Append default return value
-                        If i = 0 Then BuildSelectBlock &= applicationObject.Options()(Definitions.ExpressionItemId.DefaultReturnValue).SingleValue()
+                        If i = 0 Then BuildSelectBlock &= applicationObject.Placeholders()(Definitions.ExpressionItemId.DefaultReturnValue).Name
                         BuildSelectBlock &= vbNewLine
                         BuildSelectBlock &= "break;" & vbNewLine
                         BuildSelectBlock &= vbNewLine
                     Case ExecutionFlags.Option32, ExecutionFlags.Option16
                         BuildSelectBlock &= "case " & sCaseValue & ":" & vbNewLine
                         ' Append default return value
-                        If i = 0 Then BuildSelectBlock &= applicationObject.Options()(Definitions.ExpressionItemId.DefaultReturnValue).SingleValue()
+                        If i = 0 Then BuildSelectBlock &= applicationObject.Placeholders()(Definitions.ExpressionItemId.DefaultReturnValue).Name
                         BuildSelectBlock &= vbNewLine
                         BuildSelectBlock &= "break;" & vbNewLine
                         BuildSelectBlock &= vbNewLine
@@ -431,19 +431,19 @@ Partial Friend Class LanguageSyntax
         End Select
     End Function
 
-    Friend Shared Function GetKindKeyword(lang As ExecutionFlags, member As Definitions.MemberKind) As String
+    Friend Shared Function GetKindKeyword(lang As ExecutionFlags, member As AddInSupport.MemberRole) As String
         ' Member kinds other than the five accessor kinds listed here return "".
         GetKindKeyword = ""
         Select Case member
-            Case Definitions.MemberKind.PropertyGet
+            Case AddInSupport.MemberRole.PropertyGet
                 GetKindKeyword = GetKeyword(lang)
-            Case Definitions.MemberKind.PropertySet
+            Case AddInSupport.MemberRole.PropertySet
                 GetKindKeyword = SetKeyword(lang)
-            Case Definitions.MemberKind.EventAdd
+            Case AddInSupport.MemberRole.EventAdd
                 GetKindKeyword = AddHandlerKeyword(lang)
-            Case Definitions.MemberKind.EventRemove
+            Case AddInSupport.MemberRole.EventRemove
                 GetKindKeyword = RemoveHandlerKeyword2(lang)
-            Case Definitions.MemberKind.EventRaise
+            Case AddInSupport.MemberRole.EventRaise
                 GetKindKeyword = RaiseEventKeyword2(lang)
         End Select
     End Function
@@ -631,18 +631,18 @@ Partial Friend Class LanguageSyntax
         End Select
     End Function
 
-    Friend Shared Function GetImageIndex(applicationObject As AddInHost, element As CodeModelItem) As Definitions.GlyphKind
+    Friend Shared Function GetImageIndex(applicationObject As AddInHost, element As CodeModelItem) As AddInSupport.GlyphKind
         ' A Nothing element yields Unknown and is logged with an empty name. The
         ' ApplicationException is only handed to Log, never thrown, so the caller still receives
         ' Unknown.
-        GetImageIndex = Definitions.GlyphKind.Unknown
+        GetImageIndex = AddInSupport.GlyphKind.Unknown
         If Not element Is Nothing Then
             GetImageIndex = GetImageIndex(applicationObject, element.GetLanguage(), element.GetKind(), element.GetAccessLevel(), element.GetMemberKind())
         End If
-        If GetImageIndex = Definitions.GlyphKind.Unknown Then
+        If GetImageIndex = AddInSupport.GlyphKind.Unknown Then
             Dim elementName As String = ""
             If Not element Is Nothing Then elementName = element.FullName()
-            applicationObject.Log(New ApplicationException("ImageIndex not returned for code element " & elementName), "")
+            applicationObject.ShowException(New ApplicationException("ImageIndex not returned for code element " & elementName), "")
         End If
     End Function
 

@@ -54,256 +54,256 @@ Partial Friend Class LanguageSyntax
     ''' not matched explicitly falls back to that kind's private glyph.
     ''' </summary>
     Friend Shared Function ResolveModifier(ByVal Host As AddInHost, ByVal eLanguage As ExecutionFlags, _
-                                           ByVal eKind As Definitions.ElementKind2, _
-                                           ByVal eAccess As Definitions.AccessLevel, _
-                                           ByVal eMemberKind As Definitions.MemberKind) As Definitions.GlyphKind
-        Dim eGlyph As Definitions.GlyphKind = Definitions.GlyphKind.None
+                                           ByVal eKind As AddInSupport.DeclarationKind, _
+                                           ByVal eAccess As AddInSupport.AccessLevel, _
+                                           ByVal eMemberKind As AddInSupport.MemberRole) As AddInSupport.GlyphKind
+        Dim eGlyph As AddInSupport.GlyphKind = AddInSupport.GlyphKind.None
 
         Select Case eKind
-            Case Definitions.ElementKind2.NamespaceBlock
-                eGlyph = Definitions.GlyphKind.NamespaceGlyph
+            Case AddInSupport.DeclarationKind.Namespace
+                eGlyph = AddInSupport.GlyphKind.Namespace
 
-            Case Definitions.ElementKind2.ImportStatement
-                eGlyph = Definitions.GlyphKind.ImportGlyph
+            Case AddInSupport.DeclarationKind.ImportStatement
+                eGlyph = AddInSupport.GlyphKind.ImportGlyph
 
-            Case Definitions.ElementKind2.Field
+            Case AddInSupport.DeclarationKind.Field
                 Select Case eAccess
-                    Case Definitions.AccessLevel.PublicAccess
-                        eGlyph = Definitions.GlyphKind.FieldPublic
-                    Case Definitions.AccessLevel.ProtectedAccess
-                        eGlyph = Definitions.GlyphKind.FieldProtected
-                    Case Definitions.AccessLevel.PrivateAccess
-                        eGlyph = Definitions.GlyphKind.FieldPrivate
+                    Case AddInSupport.AccessLevel.PublicAccess
+                        eGlyph = AddInSupport.GlyphKind.FieldPublic
+                    Case AddInSupport.AccessLevel.ProtectedAccess
+                        eGlyph = AddInSupport.GlyphKind.FieldProtected
+                    Case AddInSupport.AccessLevel.PrivateAccess
+                        eGlyph = AddInSupport.GlyphKind.FieldPrivate
                     ' ProtectedFriend shares the Friend glyph and has no icon of its own. The
                     ' language only chooses between the Friend and Internal variants: Option2 gets
                     ' Friend and every other language gets Internal. The same pattern repeats for
                     ' the kinds below.
-                    Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                    Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                         If eLanguage = ExecutionFlags.Option2 Then
-                            eGlyph = Definitions.GlyphKind.FieldFriend
+                            eGlyph = AddInSupport.GlyphKind.FieldFriend
                         Else
-                            eGlyph = Definitions.GlyphKind.FieldInternal
+                            eGlyph = AddInSupport.GlyphKind.FieldInternal
                         End If
                     Case Else
-                        eGlyph = Definitions.GlyphKind.FieldPrivate
+                        eGlyph = AddInSupport.GlyphKind.FieldPrivate
                 End Select
 
-            Case Definitions.ElementKind2.InterfaceType
+            Case AddInSupport.DeclarationKind.Interface
                 Select Case eAccess
-                    Case Definitions.AccessLevel.PublicAccess
-                        eGlyph = Definitions.GlyphKind.InterfacePublic
-                    Case Definitions.AccessLevel.ProtectedAccess
-                        eGlyph = Definitions.GlyphKind.InterfaceProtected
-                    Case Definitions.AccessLevel.PrivateAccess
-                        eGlyph = Definitions.GlyphKind.InterfacePrivate
-                    Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                    Case AddInSupport.AccessLevel.PublicAccess
+                        eGlyph = AddInSupport.GlyphKind.InterfacePublic
+                    Case AddInSupport.AccessLevel.ProtectedAccess
+                        eGlyph = AddInSupport.GlyphKind.InterfaceProtected
+                    Case AddInSupport.AccessLevel.PrivateAccess
+                        eGlyph = AddInSupport.GlyphKind.InterfacePrivate
+                    Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                         If eLanguage = ExecutionFlags.Option2 Then
-                            eGlyph = Definitions.GlyphKind.InterfaceFriend
+                            eGlyph = AddInSupport.GlyphKind.InterfaceFriend
                         Else
-                            eGlyph = Definitions.GlyphKind.InterfaceInternal
+                            eGlyph = AddInSupport.GlyphKind.InterfaceInternal
                         End If
                     Case Else
-                        eGlyph = Definitions.GlyphKind.InterfacePrivate
+                        eGlyph = AddInSupport.GlyphKind.InterfacePrivate
                 End Select
 
             ' Modules have no public, protected or private icons. Only Friend and ProtectedFriend
             ' get ModuleFriend, and every other access, including public, gets ModuleGlyph. Unlike
             ' the other kinds, language plays no part here.
-            Case Definitions.ElementKind2.ModuleType
+            Case AddInSupport.DeclarationKind.Module
                 Select Case eAccess
-                    Case Definitions.AccessLevel.PrivateAccess
-                        eGlyph = Definitions.GlyphKind.ModuleGlyph
-                    Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
-                        eGlyph = Definitions.GlyphKind.ModuleFriend
+                    Case AddInSupport.AccessLevel.PrivateAccess
+                        eGlyph = AddInSupport.GlyphKind.Module
+                    Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
+                        eGlyph = AddInSupport.GlyphKind.ModuleFriend
                     Case Else
-                        eGlyph = Definitions.GlyphKind.ModuleGlyph
+                        eGlyph = AddInSupport.GlyphKind.Module
                 End Select
 
-            Case Definitions.ElementKind2.ClassType
+            Case AddInSupport.DeclarationKind.Class
                 Select Case eAccess
-                    Case Definitions.AccessLevel.PublicAccess
-                        eGlyph = Definitions.GlyphKind.ClassPublic
-                    Case Definitions.AccessLevel.ProtectedAccess
-                        eGlyph = Definitions.GlyphKind.ClassProtected
-                    Case Definitions.AccessLevel.PrivateAccess
-                        eGlyph = Definitions.GlyphKind.ClassPrivate
-                    Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                    Case AddInSupport.AccessLevel.PublicAccess
+                        eGlyph = AddInSupport.GlyphKind.ClassPublic
+                    Case AddInSupport.AccessLevel.ProtectedAccess
+                        eGlyph = AddInSupport.GlyphKind.ClassProtected
+                    Case AddInSupport.AccessLevel.PrivateAccess
+                        eGlyph = AddInSupport.GlyphKind.ClassPrivate
+                    Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                         If eLanguage = ExecutionFlags.Option2 Then
-                            eGlyph = Definitions.GlyphKind.ClassFriend
+                            eGlyph = AddInSupport.GlyphKind.ClassFriend
                         Else
-                            eGlyph = Definitions.GlyphKind.ClassInternal
+                            eGlyph = AddInSupport.GlyphKind.ClassInternal
                         End If
                     Case Else
-                        eGlyph = Definitions.GlyphKind.ClassPrivate
+                        eGlyph = AddInSupport.GlyphKind.ClassPrivate
                 End Select
 
-            Case Definitions.ElementKind2.Method
+            Case AddInSupport.DeclarationKind.Method
                 ' Operators are methods told apart only by eMemberKind. Any other member kind,
                 ' including the default value, uses the method glyphs.
-                If eMemberKind = Definitions.MemberKind.UserOperator Then
+                If eMemberKind = AddInSupport.MemberRole.Operator Then
                     Select Case eAccess
-                        Case Definitions.AccessLevel.PublicAccess
-                            eGlyph = Definitions.GlyphKind.OperatorPublic
-                        Case Definitions.AccessLevel.ProtectedAccess
-                            eGlyph = Definitions.GlyphKind.OperatorProtected
-                        Case Definitions.AccessLevel.PrivateAccess
-                            eGlyph = Definitions.GlyphKind.OperatorPrivate
-                        Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                        Case AddInSupport.AccessLevel.PublicAccess
+                            eGlyph = AddInSupport.GlyphKind.OperatorPublic
+                        Case AddInSupport.AccessLevel.ProtectedAccess
+                            eGlyph = AddInSupport.GlyphKind.OperatorProtected
+                        Case AddInSupport.AccessLevel.PrivateAccess
+                            eGlyph = AddInSupport.GlyphKind.OperatorPrivate
+                        Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                             If eLanguage = ExecutionFlags.Option2 Then
-                                eGlyph = Definitions.GlyphKind.OperatorFriend
+                                eGlyph = AddInSupport.GlyphKind.OperatorFriend
                             Else
-                                eGlyph = Definitions.GlyphKind.OperatorInternal
+                                eGlyph = AddInSupport.GlyphKind.OperatorInternal
                             End If
                         Case Else
-                            eGlyph = Definitions.GlyphKind.OperatorPrivate
+                            eGlyph = AddInSupport.GlyphKind.OperatorPrivate
                     End Select
                 Else
                     Select Case eAccess
-                        Case Definitions.AccessLevel.PublicAccess
-                            eGlyph = Definitions.GlyphKind.MethodPublic
-                        Case Definitions.AccessLevel.ProtectedAccess
-                            eGlyph = Definitions.GlyphKind.MethodProtected
-                        Case Definitions.AccessLevel.PrivateAccess
-                            eGlyph = Definitions.GlyphKind.MethodPrivate
-                        Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                        Case AddInSupport.AccessLevel.PublicAccess
+                            eGlyph = AddInSupport.GlyphKind.MethodPublic
+                        Case AddInSupport.AccessLevel.ProtectedAccess
+                            eGlyph = AddInSupport.GlyphKind.MethodProtected
+                        Case AddInSupport.AccessLevel.PrivateAccess
+                            eGlyph = AddInSupport.GlyphKind.MethodPrivate
+                        Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                             If eLanguage = ExecutionFlags.Option2 Then
-                                eGlyph = Definitions.GlyphKind.MethodFriend
+                                eGlyph = AddInSupport.GlyphKind.MethodFriend
                             Else
-                                eGlyph = Definitions.GlyphKind.MethodInternal
+                                eGlyph = AddInSupport.GlyphKind.MethodInternal
                             End If
                         Case Else
-                            eGlyph = Definitions.GlyphKind.MethodPrivate
+                            eGlyph = AddInSupport.GlyphKind.MethodPrivate
                     End Select
                 End If
 
-            Case Definitions.ElementKind2.Constant
+            Case AddInSupport.DeclarationKind.Constant
                 Select Case eAccess
-                    Case Definitions.AccessLevel.PublicAccess
-                        eGlyph = Definitions.GlyphKind.ConstantPublic
-                    Case Definitions.AccessLevel.ProtectedAccess
-                        eGlyph = Definitions.GlyphKind.ConstantProtected
-                    Case Definitions.AccessLevel.PrivateAccess
-                        eGlyph = Definitions.GlyphKind.ConstantPrivate
-                    Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                    Case AddInSupport.AccessLevel.PublicAccess
+                        eGlyph = AddInSupport.GlyphKind.ConstantPublic
+                    Case AddInSupport.AccessLevel.ProtectedAccess
+                        eGlyph = AddInSupport.GlyphKind.ConstantProtected
+                    Case AddInSupport.AccessLevel.PrivateAccess
+                        eGlyph = AddInSupport.GlyphKind.ConstantPrivate
+                    Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                         If eLanguage = ExecutionFlags.Option2 Then
-                            eGlyph = Definitions.GlyphKind.ConstantFriend
+                            eGlyph = AddInSupport.GlyphKind.ConstantFriend
                         Else
-                            eGlyph = Definitions.GlyphKind.ConstantInternal
+                            eGlyph = AddInSupport.GlyphKind.ConstantInternal
                         End If
                     Case Else
-                        eGlyph = Definitions.GlyphKind.ConstantPrivate
+                        eGlyph = AddInSupport.GlyphKind.ConstantPrivate
                 End Select
 
-            Case Definitions.ElementKind2.StructureType
+            Case AddInSupport.DeclarationKind.Structure
                 Select Case eAccess
-                    Case Definitions.AccessLevel.PublicAccess
-                        eGlyph = Definitions.GlyphKind.StructurePublic
-                    Case Definitions.AccessLevel.ProtectedAccess
-                        eGlyph = Definitions.GlyphKind.StructureProtected
-                    Case Definitions.AccessLevel.PrivateAccess
-                        eGlyph = Definitions.GlyphKind.StructurePrivate
-                    Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                    Case AddInSupport.AccessLevel.PublicAccess
+                        eGlyph = AddInSupport.GlyphKind.StructurePublic
+                    Case AddInSupport.AccessLevel.ProtectedAccess
+                        eGlyph = AddInSupport.GlyphKind.StructureProtected
+                    Case AddInSupport.AccessLevel.PrivateAccess
+                        eGlyph = AddInSupport.GlyphKind.StructurePrivate
+                    Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                         If eLanguage = ExecutionFlags.Option2 Then
-                            eGlyph = Definitions.GlyphKind.StructureFriend
+                            eGlyph = AddInSupport.GlyphKind.StructureFriend
                         Else
-                            eGlyph = Definitions.GlyphKind.StructureInternal
+                            eGlyph = AddInSupport.GlyphKind.StructureInternal
                         End If
                     Case Else
-                        eGlyph = Definitions.GlyphKind.StructurePrivate
+                        eGlyph = AddInSupport.GlyphKind.StructurePrivate
                 End Select
 
             ' Access is ignored for locals. Outside Option2 a local shows the private property
             ' glyph.
-            Case Definitions.ElementKind2.LocalVariable
+            Case AddInSupport.DeclarationKind.LocalVariable
                 If eLanguage = ExecutionFlags.Option2 Then
-                    eGlyph = Definitions.GlyphKind.LocalVariableGlyph
+                    eGlyph = AddInSupport.GlyphKind.LocalVariable
                 Else
-                    eGlyph = Definitions.GlyphKind.PropertyPrivate
+                    eGlyph = AddInSupport.GlyphKind.PropertyPrivate
                 End If
 
             ' Getters, setters and indexers share the property glyphs. An accessor passed with its
             ' own access level shows that level on the property icon.
-            Case Definitions.ElementKind2.PropertyMember, Definitions.ElementKind2.PropertyGetter, _
-                 Definitions.ElementKind2.PropertySetter, Definitions.ElementKind2.Indexer
+            Case AddInSupport.DeclarationKind.Property, AddInSupport.DeclarationKind.PropertyGetter, _
+                 AddInSupport.DeclarationKind.PropertySetter, AddInSupport.DeclarationKind.Indexer
                 Select Case eAccess
-                    Case Definitions.AccessLevel.PublicAccess
-                        eGlyph = Definitions.GlyphKind.PropertyPublic
-                    Case Definitions.AccessLevel.ProtectedAccess
-                        eGlyph = Definitions.GlyphKind.PropertyProtected
-                    Case Definitions.AccessLevel.PrivateAccess
-                        eGlyph = Definitions.GlyphKind.PropertyPrivate
-                    Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                    Case AddInSupport.AccessLevel.PublicAccess
+                        eGlyph = AddInSupport.GlyphKind.PropertyPublic
+                    Case AddInSupport.AccessLevel.ProtectedAccess
+                        eGlyph = AddInSupport.GlyphKind.PropertyProtected
+                    Case AddInSupport.AccessLevel.PrivateAccess
+                        eGlyph = AddInSupport.GlyphKind.PropertyPrivate
+                    Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                         If eLanguage = ExecutionFlags.Option2 Then
-                            eGlyph = Definitions.GlyphKind.PropertyFriend
+                            eGlyph = AddInSupport.GlyphKind.PropertyFriend
                         Else
-                            eGlyph = Definitions.GlyphKind.PropertyInternal
+                            eGlyph = AddInSupport.GlyphKind.PropertyInternal
                         End If
                     Case Else
-                        eGlyph = Definitions.GlyphKind.PropertyPrivate
+                        eGlyph = AddInSupport.GlyphKind.PropertyPrivate
                 End Select
 
             ' Add, remove and raise accessors share the event glyphs in the same way.
-            Case Definitions.ElementKind2.EventMember, Definitions.ElementKind2.EventAddAccessor, _
-                 Definitions.ElementKind2.EventRemoveAccessor, Definitions.ElementKind2.EventRaiseAccessor
+            Case AddInSupport.DeclarationKind.Event, AddInSupport.DeclarationKind.EventAddElement, _
+                 AddInSupport.DeclarationKind.EventRemoveElement, AddInSupport.DeclarationKind.EventRaiseElement
                 Select Case eAccess
-                    Case Definitions.AccessLevel.PublicAccess
-                        eGlyph = Definitions.GlyphKind.EventPublic
-                    Case Definitions.AccessLevel.ProtectedAccess
-                        eGlyph = Definitions.GlyphKind.EventProtected
-                    Case Definitions.AccessLevel.PrivateAccess
-                        eGlyph = Definitions.GlyphKind.EventPrivate
-                    Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                    Case AddInSupport.AccessLevel.PublicAccess
+                        eGlyph = AddInSupport.GlyphKind.EventPublic
+                    Case AddInSupport.AccessLevel.ProtectedAccess
+                        eGlyph = AddInSupport.GlyphKind.EventProtected
+                    Case AddInSupport.AccessLevel.PrivateAccess
+                        eGlyph = AddInSupport.GlyphKind.EventPrivate
+                    Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                         If eLanguage = ExecutionFlags.Option2 Then
-                            eGlyph = Definitions.GlyphKind.EventFriend
+                            eGlyph = AddInSupport.GlyphKind.EventFriend
                         Else
-                            eGlyph = Definitions.GlyphKind.EventInternal
+                            eGlyph = AddInSupport.GlyphKind.EventInternal
                         End If
                     Case Else
-                        eGlyph = Definitions.GlyphKind.EventPrivate
+                        eGlyph = AddInSupport.GlyphKind.EventPrivate
                 End Select
 
-            Case Definitions.ElementKind2.EnumType
+            Case AddInSupport.DeclarationKind.Enum
                 Select Case eAccess
-                    Case Definitions.AccessLevel.PublicAccess
-                        eGlyph = Definitions.GlyphKind.EnumPublic
-                    Case Definitions.AccessLevel.ProtectedAccess
-                        eGlyph = Definitions.GlyphKind.EnumProtected
-                    Case Definitions.AccessLevel.PrivateAccess
-                        eGlyph = Definitions.GlyphKind.EnumPrivate
-                    Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                    Case AddInSupport.AccessLevel.PublicAccess
+                        eGlyph = AddInSupport.GlyphKind.EnumPublic
+                    Case AddInSupport.AccessLevel.ProtectedAccess
+                        eGlyph = AddInSupport.GlyphKind.EnumProtected
+                    Case AddInSupport.AccessLevel.PrivateAccess
+                        eGlyph = AddInSupport.GlyphKind.EnumPrivate
+                    Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                         If eLanguage = ExecutionFlags.Option2 Then
-                            eGlyph = Definitions.GlyphKind.EnumFriend
+                            eGlyph = AddInSupport.GlyphKind.EnumFriend
                         Else
-                            eGlyph = Definitions.GlyphKind.EnumInternal
+                            eGlyph = AddInSupport.GlyphKind.EnumInternal
                         End If
                     Case Else
-                        eGlyph = Definitions.GlyphKind.EnumPrivate
+                        eGlyph = AddInSupport.GlyphKind.EnumPrivate
                 End Select
 
-            Case Definitions.ElementKind2.DelegateType
+            Case AddInSupport.DeclarationKind.Delegate
                 Select Case eAccess
-                    Case Definitions.AccessLevel.PublicAccess
-                        eGlyph = Definitions.GlyphKind.DelegatePublic
-                    Case Definitions.AccessLevel.ProtectedAccess
-                        eGlyph = Definitions.GlyphKind.DelegateProtected
-                    Case Definitions.AccessLevel.PrivateAccess
-                        eGlyph = Definitions.GlyphKind.DelegatePrivate
-                    Case Definitions.AccessLevel.FriendAccess, Definitions.AccessLevel.ProtectedFriendAccess
+                    Case AddInSupport.AccessLevel.PublicAccess
+                        eGlyph = AddInSupport.GlyphKind.DelegatePublic
+                    Case AddInSupport.AccessLevel.ProtectedAccess
+                        eGlyph = AddInSupport.GlyphKind.DelegateProtected
+                    Case AddInSupport.AccessLevel.PrivateAccess
+                        eGlyph = AddInSupport.GlyphKind.DelegatePrivate
+                    Case AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                         If eLanguage = ExecutionFlags.Option2 Then
-                            eGlyph = Definitions.GlyphKind.DelegateFriend
+                            eGlyph = AddInSupport.GlyphKind.DelegateFriend
                         Else
-                            eGlyph = Definitions.GlyphKind.DelegateInternal
+                            eGlyph = AddInSupport.GlyphKind.DelegateInternal
                         End If
                     Case Else
-                        eGlyph = Definitions.GlyphKind.DelegatePrivate
+                        eGlyph = AddInSupport.GlyphKind.DelegatePrivate
                 End Select
 
             ' Enum members and parameters get one glyph regardless of access or language.
-            Case Definitions.ElementKind2.EnumMember
-                eGlyph = Definitions.GlyphKind.EnumMemberGlyph
+            Case AddInSupport.DeclarationKind.EnumMember
+                eGlyph = AddInSupport.GlyphKind.EnumItem
 
-            Case Definitions.ElementKind2.Parameter
-                eGlyph = Definitions.GlyphKind.ParameterGlyph
+            Case AddInSupport.DeclarationKind.Parameter
+                eGlyph = AddInSupport.GlyphKind.Parameter
 
         End Select
 

@@ -30,7 +30,6 @@ Partial Friend Class LanguageSyntax
    Private Const CloseBracket As String = "]"
    Private Const VbAssemblyInfoFile As String = "assemblyinfo.vb"
    Private Const CatchKeyword As String = "Catch"
-   Private Const ForEachKeyword As String = "For Each"
    ''' <summary>
    ''' """" is a one-character string holding a double quote, because VB doubles a quote inside a
    ''' literal.
@@ -107,7 +106,6 @@ Partial Friend Class LanguageSyntax
    Private Const WriteOnlyKeyword As String = "WriteOnly"
    Private Const ReturnKeyword As String = "Return"
    Private Const GetKeyword2 As String = "Get"
-   Private Const EndGetKeyword As String = "End Get"
    Private Const SetKeyword2 As String = "Set"
    Private Const EndSetKeyword2 As String = "End Set"
    Private Const AddHandlerKeyword2 As String = "AddHandler"
@@ -714,7 +712,7 @@ Partial Friend Class LanguageSyntax
                      intPos = StringHelpers.IndexOfWord(rest, "As")
                      If intPos >= 0 Then
                         result = rest.Substring(intPos + "As".Length).Trim()
-                        result = StringHelpers.TextBeforeFirst(result, "=", AddInSupport.NotFoundBehavior.ReturnAll, StringComparison.InvariantCulture)  ' remove default value
+                        result = StringHelpers.TextBeforeFirst(result, "=", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)  ' remove default value
                         result = result.Trim()
                      End If
                   End If
@@ -744,7 +742,7 @@ Partial Friend Class LanguageSyntax
                            ' in rest.
                            typeName = StringHelpers.ReplaceLastBetween(typeName, "<", ">", "")
                            If typeName <> "" Then
-                              typeName = StringHelpers.TextAfterLast(typeName, ".", AddInSupport.NotFoundBehavior.ReturnAll, StringComparison.InvariantCulture)
+                              typeName = StringHelpers.TextAfterLast(typeName, ".", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
                               If typeName <> "" Then
                                  intPos = rest.IndexOf(typeName)
                                  ' intPos > 0 keeps the Substring(intPos - 1, 1) check inside
@@ -798,7 +796,7 @@ Partial Friend Class LanguageSyntax
       Dim found As Boolean
       Dim matchEnd As EditPoint = Nothing, matchStart As EditPoint = Nothing
       Dim sv1 As String = Nothing, sv2 As String = Nothing
-      Dim flags As AddInSupport.ParseFlags
+      Dim flags As AddInSupport.FindOption
       Dim pattern As String, line1 As String
       Dim res As String = ""
 
@@ -808,10 +806,10 @@ Partial Friend Class LanguageSyntax
       If pattern <> "" Then
          ' Whole-word matching keeps identifiers that contain "catch" from being hits. VB ignores
          ' case, so MatchCase is added only when IsCStyleLanguage is true.
-         flags = AddInSupport.ParseFlags.MatchWholeWord
+         flags = AddInSupport.FindOption.MatchWholeWord
 
          If IsCStyleLanguage(language) Then
-            flags = flags Or AddInSupport.ParseFlags.MatchCase
+            flags = flags Or AddInSupport.FindOption.MatchCase
          End If
 
          Do
@@ -820,7 +818,7 @@ Partial Friend Class LanguageSyntax
 
             ' Comments and strings are skipped, so a catch inside either is ignored. The loop
             ' stops with "" when the search fails or finds nothing.
-            If Not EditHelper.FindPatternInRange(host, startPoint, endPoint, pattern, flags, AddInSupport.ScanStep.SkipComments, AddInSupport.ScanMode.SkipStrings, language, matchStart, matchEnd, ranges, found) Then Exit Do
+            If Not EditHelper.FindPatternInRange(host, startPoint, endPoint, pattern, flags, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, language, matchStart, matchEnd, ranges, found) Then Exit Do
             If Not found Then Exit Do
 
             line1 = EditHelper.GetTextMoved(host, matchEnd, AddInSupport.TextPart.PointToLineEnd)
@@ -845,7 +843,7 @@ Partial Friend Class LanguageSyntax
                   line1 = line1.Trim(" "c, ChrW(9))
                   ' The second word may end the line, so the whole text is kept when no space
                   ' follows. Any further words, such as a VB When filter, are ignored.
-                  line6 = StringHelpers.TextBeforeFirst(line1, " ", AddInSupport.NotFoundBehavior.ReturnAll, StringComparison.InvariantCulture)
+                  line6 = StringHelpers.TextBeforeFirst(line1, " ", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
                   If line6 <> "" Then
                      ' VB: "Catch ex As Exception", C-style: "catch (Exception ex)"
                      Select Case language
@@ -876,7 +874,7 @@ Partial Friend Class LanguageSyntax
       Dim found As Boolean
       Dim matchEnd As EditPoint = Nothing, matchStart As EditPoint = Nothing
       Dim variableName As String = Nothing, typeName As String = Nothing
-      Dim flags As AddInSupport.ParseFlags
+      Dim flags As AddInSupport.FindOption
       Dim pattern As String, line1 As String
       Dim res As String = ""
 
@@ -884,18 +882,18 @@ Partial Friend Class LanguageSyntax
       pattern = GetForEachStatement(language)
 
       If pattern <> "" Then
-         flags = AddInSupport.ParseFlags.MatchWholeWord
+         flags = AddInSupport.FindOption.MatchWholeWord
 
          ' VB ignores case, so MatchCase is added only for C-style languages. Whole-word matching
          ' applies to all.
          If IsCStyleLanguage(language) Then
-            flags = flags Or AddInSupport.ParseFlags.MatchCase
+            flags = flags Or AddInSupport.FindOption.MatchCase
          End If
 
          Do
             Dim ranges As TextRanges = Nothing
 
-            If Not EditHelper.FindPatternInRange(host, startPoint, endPoint, pattern, flags, AddInSupport.ScanStep.SkipComments, AddInSupport.ScanMode.SkipStrings, language, matchStart, matchEnd, ranges, found) Then Exit Do
+            If Not EditHelper.FindPatternInRange(host, startPoint, endPoint, pattern, flags, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, language, matchStart, matchEnd, ranges, found) Then Exit Do
             If Not found Then Exit Do
 
             line1 = EditHelper.GetTextMoved(host, matchEnd, AddInSupport.TextPart.PointToLineEnd)

@@ -27,7 +27,7 @@ Friend MustInherit Class LineNumberingCommandBase
 #End Region
 
 
-    Protected MustOverride Function ApplyToRange(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint) As Boolean
+    Protected MustOverride Function ApplyToRange(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint) As Boolean
 
 
     Protected WriteOnly Property SetNextLineNumber() As Integer
@@ -39,7 +39,7 @@ Friend MustInherit Class LineNumberingCommandBase
 
 #Region "Overriden methods"
 
-    Protected Overrides Sub ExecuteCommand(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal reason As AddInSupport.ActivationReason, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteCommand(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal reason As Definitions.ActivationReason, ByRef cancel As Boolean)
 
         If operation IsNot Nothing Then
 
@@ -50,9 +50,9 @@ Friend MustInherit Class LineNumberingCommandBase
             _increment = state.Increment
 
             If state.ExcludeGenerated Then
-                MyBase.TargetSetting = AddInSupport.AvailabilityKind.ExcludeGenerated
+                MyBase.TargetSetting = Definitions.AvailabilityKind.ExcludeGenerated
             Else
-                MyBase.TargetSetting = AddInSupport.AvailabilityKind.All
+                MyBase.TargetSetting = Definitions.AvailabilityKind.All
             End If
 
         End If
@@ -90,16 +90,16 @@ Friend MustInherit Class LineNumberingCommandBase
     ''' Opens the document only if it is not already open, and CloseDocument uses wasOpen so it
     ''' leaves open a document the user already had open.
     ''' </summary>
-    Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal item As AssistantViewHandler, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal designerHost As IDesignerHost, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal designerHost As IDesignerHost, ByRef cancel As Boolean)
 
         Dim wasOpen As Boolean
 
         If item IsNot Nothing Then
 
-            Dim elements As List(Of CodeModelItem) = item.CodeItems
+            Dim elements As List(Of CodeModelItem) = item.CodeElements
 
             If elements IsNot Nothing Then
-                EditHelper.OpenDocumentIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.CommandCaption), wasOpen)
+                EditHelper.OpenDocumentIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.GetToolName()), wasOpen)
                 cancel = Not ProcessItems(operation, command, elements)
                 EditHelper.CloseDocument(Me.Host, wasOpen)
             End If
@@ -113,14 +113,14 @@ Friend MustInherit Class LineNumberingCommandBase
     ''' A selection numbers only the innermost method around startPoint, and always starts counting
     ''' at the step value. If no method encloses startPoint, cancel is set.
     ''' </summary>
-    Protected Overrides Sub ExecuteOnSelection(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal item As AssistantViewHandler, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnSelection(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByRef cancel As Boolean)
 
         Dim result As Boolean = False
         Dim wasOpen As Boolean
         Dim state As LineNumberingState
         Dim element As CodeModelItem
 
-        element = CodeModelItem.FindElementInDocument(Me.Host, startPoint, AddInSupport.ErrorPolicy.Report, AddInSupport.ElementKind.Innermost, AddInSupport.SearchScope.All, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.MethodKind})
+        element = CodeModelItem.FindElementInDocument(Me.Host, startPoint, Definitions.ErrorPolicy.ShowMessage, Definitions.ElementKind.Innermost, AddInSupport.SearchScope.All, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Method})
 
         If element IsNot Nothing Then
 
@@ -129,7 +129,7 @@ Friend MustInherit Class LineNumberingCommandBase
                 SetNextLineNumber = state.Increment
             End If
 
-            EditHelper.OpenDocumentIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.CommandCaption), wasOpen)
+            EditHelper.OpenDocumentIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.GetToolName()), wasOpen)
             result = ProcessElement(operation, command, element)
             EditHelper.CloseDocument(Me.Host, wasOpen)
 
@@ -149,7 +149,7 @@ Friend MustInherit Class LineNumberingCommandBase
     ''' members. Events and properties give all members, so their accessors are numbered.
     ''' Single-line members are skipped. The first failure stops the walk and is returned.
     ''' </summary>
-    Private Function ProcessItems(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal elements As List(Of CodeModelItem)) As Boolean
+    Private Function ProcessItems(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal elements As List(Of CodeModelItem)) As Boolean
 
         Dim result As Boolean = True
 
@@ -159,26 +159,26 @@ Friend MustInherit Class LineNumberingCommandBase
 
                 Select Case element.GetKind()
 
-                    Case AddInSupport.DeclarationKind.NamespaceKind, _
-                         AddInSupport.DeclarationKind.ClassKind, _
-                         AddInSupport.DeclarationKind.ModuleKind, _
-                         AddInSupport.DeclarationKind.StructureKind
+                    Case AddInSupport.DeclarationKind.Namespace, _
+                         AddInSupport.DeclarationKind.Class, _
+                         AddInSupport.DeclarationKind.Module, _
+                         AddInSupport.DeclarationKind.Structure
 
-                        result = ProcessItems(operation, command, element.GetChildren(AddInSupport.SearchScope.Direct, AddInSupport.ChildQuery.Members))
+                        result = ProcessItems(operation, command, element.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.Members))
 
-                    Case AddInSupport.DeclarationKind.EventKind
+                    Case AddInSupport.DeclarationKind.Event
 
-                        result = ProcessItems(operation, command, element.GetChildren(AddInSupport.SearchScope.All, AddInSupport.ChildQuery.Members))
+                        result = ProcessItems(operation, command, element.GetChildren(AddInSupport.SearchScope.All, Definitions.ChildQuery.Members))
 
-                    Case AddInSupport.DeclarationKind.PropertyKind
+                    Case AddInSupport.DeclarationKind.Property
 
-                        If element.IsMultiLineRange(AddInSupport.ErrorPolicy.Ignore) Then
-                            result = ProcessItems(operation, command, element.GetChildren(AddInSupport.SearchScope.All, AddInSupport.ChildQuery.Members))
+                        If element.IsMultiLineRange(Definitions.ErrorPolicy.Silent) Then
+                            result = ProcessItems(operation, command, element.GetChildren(AddInSupport.SearchScope.All, Definitions.ChildQuery.Members))
                         End If
 
-                    Case AddInSupport.DeclarationKind.MethodKind
+                    Case AddInSupport.DeclarationKind.Method
 
-                        If element.IsMultiLineRange(AddInSupport.ErrorPolicy.Ignore) Then
+                        If element.IsMultiLineRange(Definitions.ErrorPolicy.Silent) Then
                             result = ProcessElement(operation, command, element)
                         End If
 
@@ -200,15 +200,15 @@ Friend MustInherit Class LineNumberingCommandBase
     ''' Both body points are moved to the start of their lines before the subclass action, so labels
     ''' go in at column 0.
     ''' </summary>
-    Private Function ProcessElement(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal element As CodeModelItem) As Boolean
+    Private Function ProcessElement(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal element As CodeModelItem) As Boolean
 
         Dim result As Boolean = False
 
         If element IsNot Nothing Then
 
             Dim endPoint As EditPoint
-            Dim startPoint As EditPoint = element.GetEditPoint(AddInSupport.BoundaryKind.Start, AddInSupport.ElementPart.Body)
-            endPoint = element.GetEditPoint(AddInSupport.BoundaryKind.Finish, AddInSupport.ElementPart.Body)
+            Dim startPoint As EditPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
+            endPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Body)
 
             If Not startPoint Is Nothing And Not endPoint Is Nothing Then
 
@@ -243,7 +243,7 @@ Friend MustInherit Class LineNumberingCommandBase
 
             ' Comments and literals are included in the search, so a matching text anywhere in the
             ' range counts as an existing label.
-            If EditHelper.FindPatternInRange(Me.Host, startPoint, endPoint, _lineNumberPattern, AddInSupport.ParseFlags.RegularExpression, AddInSupport.ScanStep.Include, AddInSupport.ScanMode.Include, ExecutionFlags.Option2, matchStart, matchEnd, ranges, found) Then
+            If EditHelper.FindPatternInRange(Me.Host, startPoint, endPoint, _lineNumberPattern, AddInSupport.FindOption.RegularExpression, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.None, ExecutionFlags.Option2, matchStart, matchEnd, ranges, found) Then
                 result = found
             End If
 
@@ -388,10 +388,10 @@ Friend MustInherit Class LineNumberingCommandBase
 
         Dim result As String
 
-        Select Case Me.Host.GetFilterMode()
-            Case AddInSupport.FilterMode.LegacyRegex
+        Select Case Me.Host.FilterMode
+            Case Definitions.FilterMode.LegacyRegex
                 result = "^:z\:"
-            Case AddInSupport.FilterMode.DotNetRegex
+            Case Definitions.FilterMode.DotNetRegex
                 result = "^\d+\:"
         End Select
 
@@ -480,12 +480,12 @@ Friend Class AddLineNumbersCommand
 
     Protected Overrides Function ResolveElement() As ContextualOperation
 
-        Return New LineNumberingState(Me, AddInSupport.ResourceProvider.Default)
+        Return New LineNumberingState(Me, Definitions.ResourceProvider.Default)
 
     End Function
 
 
-    Protected Overrides Sub ExecuteOnItem(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal project As ProjectInfo, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnItem(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal project As ProjectInfo, ByRef cancel As Boolean)
 
         Dim state As LineNumberingState = DirectCast(operation, LineNumberingState)
 
@@ -497,7 +497,7 @@ Friend Class AddLineNumbersCommand
     End Sub
 
 
-    Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal item As AssistantViewHandler, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal designerHost As IDesignerHost, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal designerHost As IDesignerHost, ByRef cancel As Boolean)
 
         Dim state As LineNumberingState = DirectCast(operation, LineNumberingState)
 
@@ -511,14 +511,14 @@ Friend Class AddLineNumbersCommand
     End Sub
 
 
-    Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CommandResult
+    Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CodeCommand
 
-        Return New LineNumberingCommandButton(Me, "Add_Remove_Line_Numbers", Me.Host.UserInterface.GetImageStrip(AddInSupport.ImageKind.Commands).ImageList.Images(44))
+        Return New LineNumberingCommandButton(Me, "Add_Remove_Line_Numbers", Me.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images(44))
 
     End Function
 
 
-    Protected Overrides Function ApplyToRange(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint) As Boolean
+    Protected Overrides Function ApplyToRange(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint) As Boolean
 
         Dim result As Boolean
         Dim state As LineNumberingState = DirectCast(operation, LineNumberingState)
@@ -558,14 +558,14 @@ Friend Class RemoveLineNumbersCommand
     End Sub
 
 
-    Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CommandResult
+    Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CodeCommand
 
-        Return New LineNumberingCommandButton(Me, "Add_Remove_Line_Numbers", Me.Host.UserInterface.GetImageStrip(AddInSupport.ImageKind.Commands).ImageList.Images(45))
+        Return New LineNumberingCommandButton(Me, "Add_Remove_Line_Numbers", Me.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images(45))
 
     End Function
 
 
-    Protected Overrides Function ApplyToRange(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint) As Boolean
+    Protected Overrides Function ApplyToRange(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint) As Boolean
 
         Dim result As Boolean = ApplyAction(startPoint, endPoint, LineNumberAction.Remove)
         Return result
@@ -620,7 +620,7 @@ Friend MustInherit Class LineJoiningCommandBase
                 ' A comment line breaks any run. The next run starts on the following line.
                 If LanguageSyntax.IsCommentLine(language, textLine) Then
 
-                    If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.NextLine) Then
+                    If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.LineDown) Then
                         Exit Do
                     End If
 
@@ -630,7 +630,7 @@ Friend MustInherit Class LineJoiningCommandBase
 
                     processedText = AddString(processedText, textLine, nextLinePrefix)
 
-                    If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.NextLine) Then
+                    If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.LineDown) Then
                         Exit Do
                     End If
 
@@ -641,14 +641,14 @@ Friend MustInherit Class LineJoiningCommandBase
                         processedText = AddString(processedText, textLine, nextLinePrefix)
                         result = EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.EndOfLine)
                         If result Then
-                            result = EditHelper.ReplaceTextBetween(Me.Host, matchStartPoint, currentPoint, processedText, AddInSupport.ReplaceFlags.None)
+                            result = EditHelper.ReplaceTextBetween(Me.Host, matchStartPoint, currentPoint, processedText, Definitions.ReplaceFlags.None)
                         End If
                         processedText = ""
                     End If
 
                     If result Then
 
-                        If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.NextLine) Then
+                        If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.LineDown) Then
                             Exit Do
                         End If
 
@@ -672,21 +672,21 @@ Friend MustInherit Class LineJoiningCommandBase
     End Function
 
 
-    Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal item As AssistantViewHandler, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal designerHost As IDesignerHost, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal designerHost As IDesignerHost, ByRef cancel As Boolean)
 
         JoinSelection(operation, command, item, startPoint, endPoint, cancel)
 
     End Sub
 
 
-    Protected Overrides Sub ExecuteOnSelection(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal item As AssistantViewHandler, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnSelection(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByRef cancel As Boolean)
 
         JoinSelection(operation, command, item, startPoint, endPoint, cancel)
 
     End Sub
 
 
-    Private Sub JoinSelection(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal item As AssistantViewHandler, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByRef cancel As Boolean)
+    Private Sub JoinSelection(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByRef cancel As Boolean)
 
         Dim result As Boolean = False
         Dim wasOpen As Boolean
@@ -702,14 +702,14 @@ Friend MustInherit Class LineJoiningCommandBase
 
             If result Then
                 Dim settings As TextEditorSettings = TextEditorSettings.Create(Me.Host, item.Language)
-                EditHelper.OpenDocumentIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.CommandCaption), wasOpen)
+                EditHelper.OpenDocumentIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.GetToolName()), wasOpen)
                 result = JoinRange(startPoint, endPoint, operation, item.Language, settings)
                 EditHelper.CloseDocument(Me.Host, wasOpen)
             End If
 
             ' Interactive runs select the joined range again afterwards.
-            If result AndAlso command.Kind = AddInSupport.CommandKind.Interactive Then
-                EditHelper.SelectRange(Me.Host, item.Document, startPoint.Line, startPoint.LineCharOffset, endPoint.Line, endPoint.LineCharOffset, AddInSupport.FieldState.Highlight)
+            If result AndAlso command.Kind = Definitions.CommandKind.Interactive Then
+                EditHelper.SelectRange(Me.Host, item.Document, startPoint.Line, startPoint.LineCharOffset, endPoint.Line, endPoint.LineCharOffset, Definitions.FieldState.Highlight)
             End If
 
         End If
@@ -775,15 +775,15 @@ Friend NotInheritable Class CombineLinesCommand
         settings.MatchMode = SearchOptions.Option1
         settings.Includes = AddInSupport.CommandFlags2.CodeWindow Or AddInSupport.CommandFlags2.Selection
         settings.Excludes = AddInSupport.CommandFlags2.None
-        settings.Mode = AddInSupport.AvailabilityKind.ExcludeGenerated
+        settings.Mode = Definitions.AvailabilityKind.ExcludeGenerated
         settings.Replacement = Me.Host.GetString("TextCommandCombineLines")
 
     End Sub
 
 
-    Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CommandResult
+    Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CodeCommand
 
-        Return New LineJoiningCommandButton(Me, "Combine_Lines", Me.Host.UserInterface.GetImageStrip(AddInSupport.ImageKind.Commands).ImageList.Images(43))
+        Return New LineJoiningCommandButton(Me, "Combine_Lines", Me.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images(43))
 
     End Function
 

@@ -23,36 +23,36 @@ Friend Class LineNumberingOptionsPage
     End Sub
 
 
-    Private Sub Cancel() Implements IOptionsPage.Cancel
+    Private Sub Cancel() Implements IOptionsPage.DisposePage
     End Sub
 
 
-    Private ReadOnly Property Key() As String Implements IOptionsPage.Key
+    Private ReadOnly Property Key() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Line_Numbering_Options"
         End Get
     End Property
 
 
-    Private ReadOnly Property HelpText() As String Implements IOptionsPage.HelpText
+    Private ReadOnly Property HelpText() As String Implements IOptionsPage.Description
         Get
             Return _host.GetString("TextLineNumberingAdminOptionsExplanation")
         End Get
     End Property
 
 
-    Private ReadOnly Property Conditions(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.Conditions
+    Private ReadOnly Property Conditions(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
-            Return AddInSupport.ConditionTypes.LineNumbering
+            Return Definitions.ConditionTypes.LineNumbering
         End Get
     End Property
 
 
     Private Sub LoadComboBoxes()
 
-        ResetCounterComboBox.Items.Add(_host.GetText("TextProject"))
-        ResetCounterComboBox.Items.Add(_host.GetText("TextFile"))
-        ResetCounterComboBox.Items.Add(_host.GetText("TextMethod"))
+        ResetCounterComboBox.Items.Add(_host.GetString("TextProject"))
+        ResetCounterComboBox.Items.Add(_host.GetString("TextFile"))
+        ResetCounterComboBox.Items.Add(_host.GetString("TextMethod"))
         ' Project is the selection kept when the stored ResetLevel matches none of the cases
         ' below.
         ResetCounterComboBox.SelectedIndex = IndexProject
@@ -93,7 +93,7 @@ Friend Class LineNumberingOptionsPage
             ' Only the Administrator edition raises Maximum to fit a stored step. In other
             ' editions a stored step above Maximum makes the Value setter throw, the error is
             ' swallowed, and the control keeps its previous value.
-            If _host.GetEdition() = AddInSupport.CommandDefinition.Administrator AndAlso state.Increment > LineIncrementUpDown.Maximum Then
+            If _host.RunMode = Definitions.CommandDefinition.Administrator AndAlso state.Increment > LineIncrementUpDown.Maximum Then
                 LineIncrementUpDown.Maximum = state.Increment
             End If
 
@@ -110,10 +110,10 @@ Friend Class LineNumberingOptionsPage
     End Sub
 
 
-    Private Sub SetEnabled(ByVal enabled As Boolean) Implements IOptionsPage.SetEnabled
+    Private Sub SetEnabled(ByVal enabled As Boolean) Implements IOptionsPage.SetReadOnly
 
         If _host IsNot Nothing Then
-            _host.UserInterface.SetReadOnly(Me.Controls, Not enabled)
+            _host.ThemeManager.SetControlsEnabled(Me.Controls, Not enabled)
         End If
 
     End Sub
@@ -158,11 +158,11 @@ Friend Class LineNumberingOptionsPage
     End Sub
 
 
-    Private Sub FillPages(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.FillPages
+    Private Sub FillPages(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
 
-    Private Sub Activate(ByVal sender As Object) Implements IOptionsPage.Activate
+    Private Sub Activate(ByVal sender As Object) Implements IOptionsPage.Navigate
     End Sub
 
 End Class

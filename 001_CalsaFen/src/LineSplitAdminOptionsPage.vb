@@ -37,29 +37,29 @@ Friend Class LineSplitAdminOptionsPage
 #End Region
 
 #Region "IOptionsPage Interface"
-    Private Sub IOptionsPage_Initialize() Implements IOptionsPage.Initialize
+    Private Sub IOptionsPage_Initialize() Implements IOptionsPage.DisposePage
 
     End Sub
 
-    Private ReadOnly Property IOptionsPage_Category() As String Implements IOptionsPage.Category
+    Private ReadOnly Property IOptionsPage_Category() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Line_Splitting_Options"
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_Help() As String Implements IOptionsPage.Help
+    Private ReadOnly Property IOptionsPage_Help() As String Implements IOptionsPage.Description
         Get
             Return m_optionsManager.GetString("TextLineSplittingAdminOptionsExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_PageSize(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.PageSize
+    Private ReadOnly Property IOptionsPage_PageSize(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
-            Return AddInSupport.ConditionTypes.Always
+            Return Definitions.ConditionTypes.Always
         End Get
     End Property
 
-    Private Sub IOptionsPage_AssignAddinOptions(ByVal page As OptionsPageBase) Implements IOptionsPage.AssignAddinOptions
+    Private Sub IOptionsPage_AssignAddinOptions(ByVal page As OptionsPageBase) Implements IOptionsPage.LoadOptions
 
         Dim options = CType(page, LineSplitOptions)
 
@@ -77,16 +77,16 @@ Friend Class LineSplitAdminOptionsPage
 
     End Sub
 
-    Private Sub IOptionsPage_DisplayOptions(ByVal readOnlyState As Boolean) Implements IOptionsPage.DisplayOptions
+    Private Sub IOptionsPage_DisplayOptions(ByVal readOnlyState As Boolean) Implements IOptionsPage.SetReadOnly
 
         ' Before AssignAddinOptions has run there is no host, so the controls are left as they
         ' are.
         If m_optionsManager IsNot Nothing Then
-            m_optionsManager.UserInterface.EnableControls(Me.Controls, Not readOnlyState)
+            m_optionsManager.ThemeManager.SetControlsEnabled(Me.Controls, Not readOnlyState)
         End If
     End Sub
 
-    Private Sub IOptionsPage_EnsureOptions(ByVal page As OptionsPageBase, ByRef isValid As Boolean, ByRef control As String) Implements IOptionsPage.EnsureOptions
+    Private Sub IOptionsPage_EnsureOptions(ByVal page As OptionsPageBase, ByRef isValid As Boolean, ByRef control As String) Implements IOptionsPage.SaveOptions
 
         Dim options = CType(page, LineSplitOptions)
 
@@ -96,11 +96,11 @@ Friend Class LineSplitAdminOptionsPage
 
     End Sub
 
-    Private Sub IOptionsPage_RefreshData(ByVal pages As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.RefreshData
+    Private Sub IOptionsPage_RefreshData(ByVal pages As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
 
     End Sub
 
-    Private Sub IOptionsPage_UpdateSite(ByVal site As Object) Implements IOptionsPage.UpdateSite
+    Private Sub IOptionsPage_UpdateSite(ByVal site As Object) Implements IOptionsPage.Navigate
 
     End Sub
 

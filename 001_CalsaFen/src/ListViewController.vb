@@ -57,7 +57,7 @@ Friend Class ListViewController
                     End If
             End Select
         Catch ex As Exception
-            p_ElementHost.a(ex, "")
+            p_ElementHost.ShowException(ex, "")
         End Try
     End Sub
 
@@ -72,7 +72,7 @@ Friend Class ListViewController
                 RaiseEvent ItemActivated(o_Item)
             End If
         Catch ex As Exception
-            p_ElementHost.a(ex, "")
+            p_ElementHost.ShowException(ex, "")
         End Try
     End Sub
 
@@ -84,7 +84,7 @@ Friend Class ListViewController
                 p_MemberContextMenu.QueryItemStates()
             End If
         Catch ex As Exception
-            p_ElementHost.a(ex, "")
+            p_ElementHost.ShowException(ex, "")
         End Try
     End Sub
 
@@ -105,7 +105,7 @@ Friend Class ListViewController
                 End If
             End If
         Catch ex As Exception
-            p_ElementHost.a(ex, "")
+            p_ElementHost.ShowException(ex, "")
         End Try
     End Sub
 

@@ -2,7 +2,7 @@
 ''' Shared helpers for ListView controls; the private constructor keeps the class from being
 ''' instantiated.
 ''' </summary>
-Friend Class ListViewHelper
+Partial Friend Class ListViewHelper
 
     Private Sub New()
     End Sub
@@ -94,8 +94,8 @@ Friend Class ListViewHelper
         For Each i As ListViewItem In lstv.Items
             With i
                 ' Item text is trimmed and then indented by 3 spaces per level from
-                ' ColumnSorting.GetLevel. Level 2 gives 6 leading spaces.
-                sb.Append(" "c, 3 * ColumnSorting.GetLevel(i))
+                ' ColumnSorting.GetIndentLevel. Level 2 gives 6 leading spaces.
+                sb.Append(" "c, 3 * ColumnSorting.GetIndentLevel(i))
                 sb.Append(.Text.Trim())
                 For j As Integer = 1 To lastIndex
                     sb.Append(ControlChars.Tab & .SubItems(j).Text)
@@ -261,7 +261,7 @@ Friend Class ListViewHelper
                 End If
             End If
         Catch ex As Exception
-            application.ShowError(ex, "")
+            application.ShowException(ex, "")
         Finally
             If updateMode = Definitions.UpdateMode2.Internal Then
                 lstv.EndUpdate()

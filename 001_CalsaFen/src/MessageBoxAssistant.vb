@@ -20,8 +20,8 @@ Friend Class MessageBoxAssistant
     Private _options As MessageBoxOptions
 
     Friend Sub New(ByVal app As AddInHost)
-        MyBase.New(app, "MessageBoxAssistant", 116, Definitions.CommandFlags2.RequiresCodeWindow Or _
-                       Definitions.CommandFlags2.RequiresEditable, Definitions.CommandFlags2.ShowsDialog, SearchOptions.Option1, Definitions.CommandCategory.General)
+        MyBase.New(app, "MessageBoxAssistant", 116, AddInSupport.CommandFlags2.RequireActiveTextWindow Or _
+                       AddInSupport.CommandFlags2.RequiresEditable, AddInSupport.CommandFlags2.ShowsDialog, SearchOptions.Option1, AddInSupport.CommandCategory.General)
     End Sub
 
     ''' <summary>
@@ -47,7 +47,7 @@ Friend Class MessageBoxAssistant
         Dim res As Boolean = False
 
         ' When no active document is found, no dialog opens and the command returns False.
-        Dim prework As DocumentWrapper = DocumentFactory.GetActiveDocument(Host, Definitions.ElementSource.ActiveDocument, ExecutionFlags.Option1, Definitions.ErrorPolicy.ShowMessage)
+        Dim prework As DocumentWrapper = DocumentFactory.GetDocument(Host, Definitions.ElementSource.ActiveDocument, ExecutionFlags.Option1, Definitions.ErrorPolicy.ShowMessage)
         If Not prework Is Nothing Then
             ' The Using block disposes the form once Initialize has returned the dialog result.
             Using displayForm As New MessageBoxDialog
@@ -64,7 +64,7 @@ Friend Class MessageBoxAssistant
         Return res
     End Function
 
-    Protected Overrides ReadOnly Property GetName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
             Return Host.GetString("TextCommandMessageBoxAssistant")
         End Get

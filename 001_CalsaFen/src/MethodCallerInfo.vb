@@ -11,7 +11,7 @@ Friend Class MethodCallersResult
     Private mCallers As List(Of CallerItem)
     Private mIsExactMatch As Boolean
     Private mTargetNames As String
-    Private mCallerFlags As AddInSupport.ParseFlags
+    Private mCallerFlags As AddInSupport.FindOption
 
     ''' <summary>
     ''' The arguments are positional. Callers must keep this order, because several of them
@@ -19,9 +19,9 @@ Friend Class MethodCallersResult
     ''' </summary>
     Friend Sub New(ByVal command As MethodCallersCommand, _
             ByVal state As AddInSupport.ActivationState, _
-            ByVal kind As AddInSupport.CommandKind, _
+            ByVal kind As Definitions.CommandKind, _
             ByVal projects As List(Of ProjectInfo), _
-            ByVal items As List(Of AssistantViewHandler), _
+            ByVal items As List(Of ProjectItemWrapper), _
             ByVal targetElement As CodeModelItem, _
             ByVal methodName As String, _
             ByVal callers As List(Of CallerItem), _
@@ -80,7 +80,7 @@ Friend Class MethodCallersResult
         End Get
     End Property
 
-    Friend ReadOnly Property CallerFlags() As AddInSupport.ParseFlags
+    Friend ReadOnly Property CallerFlags() As AddInSupport.FindOption
         Get
             Return mCallerFlags
         End Get
@@ -90,7 +90,7 @@ Friend Class MethodCallersResult
 
 #Region "Properties - Protected"
 
-    Protected Overrides ReadOnly Property GetDescription() As String
+    Friend Overrides ReadOnly Property Details() As String
         Get
             Dim name As String = mMethodName
             Dim description As String = Me.Host.GetString("TextCallsToMethod") & " '" & name & "'"
@@ -122,7 +122,7 @@ Friend Class MethodCallersResult
         Dim displayText As String
 
         If mCallers IsNot Nothing Then
-            mCallerFlags = AddInSupport.ParseFlags.WholeWord Or AddInSupport.ParseFlags.CodeOnly
+            mCallerFlags = AddInSupport.FindOption.MatchWholeWord Or AddInSupport.FindOption.CodeOnly
             If mCallers.Count = 1 Then
                 caller = mCallers(0)
                 mTargetNames = caller.DisplayText
@@ -135,7 +135,7 @@ Friend Class MethodCallersResult
                     If Not names.ContainsKey(displayText) Then
                         names.Add(displayText, displayText)
 
-                        mCallerFlags = mCallerFlags Or AddInSupport.ParseFlags.MultipleNames
+                        mCallerFlags = mCallerFlags Or AddInSupport.FindOption.MultipleNames
 
                         ' mTargetNames starts as Nothing, which compares equal to "", so no
                         ' "|" is put before the first name.
@@ -215,8 +215,8 @@ Friend MustInherit Class SymbolNodeBase
     Private mSourceName As String
 
     Friend Sub New(ByVal item As ReviewItem, ByVal title As String)
-        MyBase.New(item.Host, title, AddInSupport.ResourceProvider.Main, item.Settings, item.Project, item.Language, AddInSupport.OptionsCategory.Symbols)
-        mSourceName = item.SourceName
+        MyBase.New(item.Host, title, Definitions.ResourceProvider.Main, item.Title, item.TitleKey, item.ImageIndex, AddInSupport.OptionsCategory.Symbols)
+        mSourceName = item.Key
     End Sub
 
 #Region "Properties - Protected"
@@ -224,7 +224,7 @@ Friend MustInherit Class SymbolNodeBase
     ''' <summary>
     ''' Always False for this base.
     ''' </summary>
-    Protected Overrides ReadOnly Property IsTerminal() As Boolean
+    Protected Overrides ReadOnly Property IsEnabled() As Boolean
         Get
             Return False
         End Get

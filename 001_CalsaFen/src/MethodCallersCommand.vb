@@ -21,14 +21,14 @@ Friend NotInheritable Class MethodCallersCommand
         settings.Excludes = AddInSupport.CommandFlags2.None
         settings.Label = "ViewMethodCallersResults"
         settings.TargetType = GetType(ShowCodeElementsOption)
-        settings.Flags = AddInSupport.FlagGroup.CodeEditor Or AddInSupport.FlagGroup.ContextMenu
+        settings.Flags = Definitions.FlagGroup.CodeEditor Or Definitions.FlagGroup.ContextMenu
         settings.Replacement = Me.Host.GetString("TextCommandMethodCallers")
     End Sub
 
     ''' <summary>
     ''' Returns Nothing when the cursor is not inside a type or not inside one of its members.
     ''' </summary>
-    Protected Overrides Function CreateSelectionResult(ByVal context As ContextualOperation) As CommandResult
+    Protected Overrides Function CreateSelectionResult(ByVal context As ContextualOperation) As CodeCommand
         Dim typeElement As CodeModelItem
         Dim result As MethodCallersResult = Nothing
         Dim memberElement As CodeModelItem
@@ -36,17 +36,17 @@ Friend NotInheritable Class MethodCallersCommand
         ' so the command can start from an interface member.
         Dim kinds(3) As AddInSupport.DeclarationKind
 
-        kinds(0) = AddInSupport.DeclarationKind.ClassElement
-        kinds(1) = AddInSupport.DeclarationKind.ModuleElement
-        kinds(2) = AddInSupport.DeclarationKind.StructElement
-        kinds(3) = AddInSupport.DeclarationKind.InterfaceElement
+        kinds(0) = AddInSupport.DeclarationKind.Class
+        kinds(1) = AddInSupport.DeclarationKind.Module
+        kinds(2) = AddInSupport.DeclarationKind.Structure
+        kinds(3) = AddInSupport.DeclarationKind.Interface
 
-        typeElement = CodeModelItem.FindElementAt(Me.Host, Me.Language, AddInSupport.ErrorPolicy.Silent, AddInSupport.ElementKind.Whole, AddInSupport.SearchScope.All, kinds)
+        typeElement = CodeModelItem.FindElementAt(Me.Host, Me.Scope, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Whole, AddInSupport.SearchScope.All, kinds)
 
         If typeElement IsNot Nothing Then
             ' The innermost member wins, so a cursor inside a nested declaration targets that
             ' declaration.
-            memberElement = EditHelper.FindMethodForDocument(Me.Host, Me.Language, AddInSupport.ErrorPolicy.Silent, AddInSupport.ElementKind.Whole, AddInSupport.LookupMode3.Innermost)
+            memberElement = EditHelper.FindMethodForDocument(Me.Host, Me.Scope, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Whole, Definitions.LookupMode3.Innermost)
 
             If memberElement IsNot Nothing Then
                 result = BuildCallersResult(typeElement, memberElement)
@@ -60,8 +60,8 @@ Friend NotInheritable Class MethodCallersCommand
     ''' The designer host is not needed and is ignored.
     ''' </summary>
     Protected Overrides Sub QueryStatusWithHost(ByVal context As ContextualOperation, _
-            ByVal result As CommandResult, _
-            ByVal item As AssistantViewHandler, _
+            ByVal result As CodeCommand, _
+            ByVal item As ProjectItemWrapper, _
             ByVal startPoint As EditPoint, _
             ByVal endPoint As EditPoint, _
             ByVal designerHost As IDesignerHost, _
@@ -71,13 +71,13 @@ Friend NotInheritable Class MethodCallersCommand
     End Sub
 
     Protected Overrides Sub QueryStatus(ByVal context As ContextualOperation, _
-            ByVal result As CommandResult, _
-            ByVal item As AssistantViewHandler, _
+            ByVal result As CodeCommand, _
+            ByVal item As ProjectItemWrapper, _
             ByVal startPoint As EditPoint, _
             ByVal endPoint As EditPoint, _
             ByRef handled As Boolean)
 
-        Dim flags As AddInSupport.ParseFlags
+        Dim flags As AddInSupport.FindOption
         ' The cast throws InvalidCastException unless the result was built by
         ' CreateSelectionResult.
         Dim callersResult As MethodCallersResult = DirectCast(result, MethodCallersResult)
@@ -86,12 +86,12 @@ Friend NotInheritable Class MethodCallersCommand
         ' C-style languages are case-sensitive, so only there must the case match. Basic names
         ' match in any case, which agrees with ResolveUnqualified.
         If LanguageSyntax.IsCStyleLanguage(item.Language) Then
-            flags = flags Or AddInSupport.ParseFlags.MatchCase
+            flags = flags Or AddInSupport.FindOption.MatchCase
         End If
 
         ' handled is the inverse of what RunSearch returns.
         handled = Not RunSearch(startPoint, endPoint, item, context, callersResult, callersResult.TargetNames, flags, _
-            AddInSupport.ScanStep.Line, AddInSupport.ScanMode.Code)
+            AddInSupport.CommentHandling.Line, AddInSupport.ContentFilter.SkipStrings)
     End Sub
 
     ''' <summary>
@@ -100,19 +100,19 @@ Friend NotInheritable Class MethodCallersCommand
     ''' message and visibility are then left untouched.
     ''' </summary>
     Protected Overrides Function TryResolveExpression(ByVal context As ContextualOperation, _
-            ByVal result As CommandResult, _
-            ByVal item As AssistantViewHandler, _
+            ByVal result As CodeCommand, _
+            ByVal item As ProjectItemWrapper, _
             ByVal startPoint As EditPoint, _
             ByVal endPoint As EditPoint, _
             ByVal pattern As String, _
-            ByVal flags As AddInSupport.ParseFlags, _
-            ByVal scanStep As AddInSupport.ScanStep, _
-            ByVal scanMode As AddInSupport.ScanMode, _
+            ByVal flags As AddInSupport.FindOption, _
+            ByVal scanStep As AddInSupport.CommentHandling, _
+            ByVal scanMode As AddInSupport.ContentFilter, _
             ByVal matchedText As String, _
             ByVal replacementText As String, _
             ByVal element As CodeModelItem, _
             ByRef message As String, _
-            ByRef visibility As AddInSupport.CommandVisibility) As Boolean
+            ByRef visibility As Definitions.CommandVisibility) As Boolean
 
         Dim found As Boolean = False
         Dim status As ResolveStatus = ResolveStatus.None
@@ -131,26 +131,26 @@ Friend NotInheritable Class MethodCallersCommand
             Dim textBefore As String
             Dim kinds(2) As AddInSupport.DeclarationKind
 
-            kinds(0) = AddInSupport.DeclarationKind.ClassElement
-            kinds(1) = AddInSupport.DeclarationKind.StructElement
-            kinds(2) = AddInSupport.DeclarationKind.ModuleElement
+            kinds(0) = AddInSupport.DeclarationKind.Class
+            kinds(1) = AddInSupport.DeclarationKind.Structure
+            kinds(2) = AddInSupport.DeclarationKind.Module
 
             ' Interfaces are left out here, so a match inside an interface declaration finds
             ' no type and is skipped.
-            typeElement = CodeModelItem.FindElementInDocument(Me.Host, startPoint, AddInSupport.ErrorPolicy.Normal, AddInSupport.ElementKind.Whole, AddInSupport.SearchScope.All, kinds)
+            typeElement = CodeModelItem.FindElementInDocument(Me.Host, startPoint, Definitions.ErrorPolicy.Normal, Definitions.ElementKind.Whole, AddInSupport.SearchScope.All, kinds)
 
             If typeElement IsNot Nothing Then
                 Dim methodKinds(0) As AddInSupport.DeclarationKind
-                methodKinds(0) = AddInSupport.DeclarationKind.MethodElement
+                methodKinds(0) = AddInSupport.DeclarationKind.Method
 
                 ' methodElement is Nothing outside a method body. IsValidLocation accepts that
                 ' case only on an assignment line.
-                methodElement = CodeModelItem.FindElementInDocument(Me.Host, startPoint, AddInSupport.ErrorPolicy.Normal, AddInSupport.ElementKind.Whole, AddInSupport.SearchScope.All, methodKinds)
+                methodElement = CodeModelItem.FindElementInDocument(Me.Host, startPoint, Definitions.ErrorPolicy.Normal, Definitions.ElementKind.Whole, AddInSupport.SearchScope.All, methodKinds)
 
                 If IsValidLocation(callersResult.TargetKind, item, typeElement, methodElement, startPoint) Then
                     ' Event matches are accepted at any valid location without resolving a
                     ' qualifier.
-                    If callersResult.TargetKind = AddInSupport.MemberRole.EventMember Then
+                    If callersResult.TargetKind = AddInSupport.MemberRole.Event Then
                         status = ResolveStatus.Found
 
                     ElseIf Not LanguageSyntax.EndsInOpenTypeClause(Me.Host, item.Language, startPoint) Then
@@ -178,7 +178,7 @@ Friend NotInheritable Class MethodCallersCommand
                             qualifiedName = qualifier & "." & memberName
                         End If
 
-                        Me.ShowStatus(Me.Host.GetFormattedString("TextResolvingExpressionAtLine", New String() {qualifiedName, startPoint.Line.ToString()}))
+                        Me.SetStatusText(Me.Host.GetString("TextResolvingExpressionAtLine", New String() {qualifiedName, startPoint.Line.ToString()}))
 
                         ' Adds the text up to the next separator. If the line goes on with
                         ' ".Value)", the full expression is qualifiedName & ".Value".
@@ -190,19 +190,19 @@ Friend NotInheritable Class MethodCallersCommand
                     Select Case status
                         Case ResolveStatus.Found
                             AppendFoundText(replacementText, message)
-                            visibility = AddInSupport.CommandVisibility.Normal
+                            visibility = Definitions.CommandVisibility.Normal
                             found = True
                         Case ResolveStatus.Unresolved
                             ' fullExpression is always set here, because only the ResolveCall
                             ' path can give Unresolved.
-                            message = Me.Host.GetFormattedString("TextUnableToResolveExpression", New String() {fullExpression, callersResult.MethodName})
-                            visibility = AddInSupport.CommandVisibility.Warning
+                            message = Me.Host.GetString("TextUnableToResolveExpression", New String() {fullExpression, callersResult.MethodName})
+                            visibility = Definitions.CommandVisibility.Warning
                             found = True
                     End Select
 
                     ' Clears the status text. This also runs on the event path, where no
                     ' status text was shown.
-                    Me.ShowStatus("")
+                    Me.SetStatusText("")
                 End If
             End If
         End If
@@ -224,17 +224,17 @@ Friend NotInheritable Class MethodCallersCommand
         Dim callers As List(Of CallerItem)
         Dim parts As List(Of CodeModelItem)
         Dim projects As List(Of ProjectInfo) = Nothing
-        Dim items As List(Of AssistantViewHandler) = Nothing
+        Dim items As List(Of ProjectItemWrapper) = Nothing
         Dim scope As CallerScope
-        Dim kind As AddInSupport.CommandKind
+        Dim kind As Definitions.CommandKind
         Dim role As AddInSupport.MemberRole
         Dim state As AddInSupport.ActivationState
         Dim result As MethodCallersResult = Nothing
         Dim parentElement As CodeModelItem
         Dim partElement As CodeModelItem
-        Dim partItem As AssistantViewHandler
+        Dim partItem As ProjectItemWrapper
         Dim project As ProjectInfo
-        Dim item As AssistantViewHandler
+        Dim item As ProjectItemWrapper
         Dim targetElement As CodeModelItem = Nothing
 
         If typeElement IsNot Nothing AndAlso memberElement IsNot Nothing Then
@@ -247,11 +247,11 @@ Friend NotInheritable Class MethodCallersCommand
                         ' With the cursor in a Get or Set accessor, the search targets the
                         ' property itself. If there is no parent, the accessor role stays and
                         ' GetCallers rejects it.
-                        Case AddInSupport.MemberRole.GetAccessor, AddInSupport.MemberRole.SetAccessor
+                        Case AddInSupport.MemberRole.PropertyGet, AddInSupport.MemberRole.PropertySet
                             parentElement = memberElement.GetParent()
                             If parentElement IsNot Nothing Then
                                 memberElement = parentElement
-                                role = AddInSupport.MemberRole.PropertyMember
+                                role = AddInSupport.MemberRole.Property
                             End If
                     End Select
 
@@ -262,23 +262,23 @@ Friend NotInheritable Class MethodCallersCommand
                             ' Searches the current project and the projects FindChildProjects
                             ' returns for the same flags as the command scope.
                             Case CallerScope.Direct
-                                kind = AddInSupport.CommandKind.Projects
+                                kind = Definitions.CommandKind.Projects
                                 projects = project.FindChildProjects(ExecutionFlags.Option2 Or ExecutionFlags.Option4)
                                 projects.Add(project)
                             Case CallerScope.Implementations
-                                kind = AddInSupport.CommandKind.Projects
+                                kind = Definitions.CommandKind.Projects
                                 projects = New List(Of ProjectInfo)
                                 projects.Add(project)
                             ' Searches only the files of the type itself. With more than one
                             ' partial part, all part files are searched; if parts is Nothing,
                             ' items stays empty and only the current file is used.
                             Case CallerScope.Overrides
-                                items = New List(Of AssistantViewHandler)
-                                kind = AddInSupport.CommandKind.CurrentFile
+                                items = New List(Of ProjectItemWrapper)
+                                kind = Definitions.CommandKind.CurrentFile
                                 parts = typeElement.GetPartialClassParts()
                                 If parts IsNot Nothing Then
                                     If parts.Count > 1 Then
-                                        kind = AddInSupport.CommandKind.PartialFiles
+                                        kind = Definitions.CommandKind.PartialFiles
                                     End If
                                     For Each partElement In parts
                                         partItem = partElement.GetContext()
@@ -290,7 +290,7 @@ Friend NotInheritable Class MethodCallersCommand
                                 targetElement = typeElement
                         End Select
 
-                        If typeElement.GetKind() = AddInSupport.DeclarationKind.ModuleElement Then
+                        If typeElement.GetKind() = AddInSupport.DeclarationKind.Module Then
                             isModule = True
                         Else
                             isModule = False
@@ -299,7 +299,7 @@ Friend NotInheritable Class MethodCallersCommand
                         ' The results come to the foreground only when the host shows them
                         ' separately.
                         state = AddInSupport.ActivationState.Background
-                        If Me.Host.ResultsMode = AddInSupport.CommandDefinition.Separate Then
+                        If Me.Host.RunMode = Definitions.CommandDefinition.Separate Then
                             state = AddInSupport.ActivationState.Foreground
                         End If
 
@@ -321,7 +321,7 @@ Friend NotInheritable Class MethodCallersCommand
     ''' search for. An empty list means the member kind was rejected.
     ''' </summary>
     Private Function GetCallers(ByVal project As ProjectInfo, _
-            ByVal item As AssistantViewHandler, _
+            ByVal item As ProjectItemWrapper, _
             ByVal typeElement As CodeModelItem, _
             ByVal memberElement As CodeModelItem) As List(Of CallerItem)
 
@@ -336,7 +336,7 @@ Friend NotInheritable Class MethodCallersCommand
         Dim memberName As String
 
         Select Case role
-            Case AddInSupport.MemberRole.EventMember
+            Case AddInSupport.MemberRole.Event
                 prefix = LanguageSyntax.GetNewModifier(ExecutionFlags.Option4)
                 typeName = typeElement.FullName
                 ' Adds one entry for each dotted suffix of the type name. "A.B.Form1" gives
@@ -351,20 +351,20 @@ Friend NotInheritable Class MethodCallersCommand
                     End If
                 Loop
 
-            Case AddInSupport.MemberRole.SubProcedure, AddInSupport.MemberRole.FunctionProcedure
+            Case AddInSupport.MemberRole.Sub, AddInSupport.MemberRole.Function
                 memberName = memberElement.Name(AddInSupport.AttributeNameKind.ShortName)
                 caller = New CallerItem(typeElement.FullName, memberName, AddInSupport.CallerItemKind.Declared)
                 callers.Add(caller)
                 AddInheritedCallers(callers, project, item, typeElement, memberElement, itemLanguage)
 
-            Case AddInSupport.MemberRole.PropertyMember
+            Case AddInSupport.MemberRole.Property
                 ' Indexers and default properties are rejected with a message, so the list
                 ' stays empty.
                 If itemLanguage = ExecutionFlags.Option4 AndAlso memberElement.IsNamedLikeParentType() Then
-                    Me.Host.ShowMessage(Me.Host.GetFormattedString("MsgMethodKindNotValidForMethodCallers", New String() {"Indexer"}), _
+                    Me.Host.ShowMessage(Me.Host.GetString("MsgMethodKindNotValidForMethodCallers", New String() {"Indexer"}), _
                         MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 ElseIf itemLanguage = ExecutionFlags.Option2 AndAlso memberElement.HasSpecifierKeyword() Then
-                    Me.Host.ShowMessage(Me.Host.GetFormattedString("MsgMethodKindNotValidForMethodCallers", New String() {"Default Property"}), _
+                    Me.Host.ShowMessage(Me.Host.GetString("MsgMethodKindNotValidForMethodCallers", New String() {"Default Property"}), _
                         MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Else
                     memberName = memberElement.Name(AddInSupport.AttributeNameKind.ShortName)
@@ -375,8 +375,8 @@ Friend NotInheritable Class MethodCallersCommand
 
             ' Any other member kind is rejected with a message naming its kind.
             Case Else
-                kindText = CodeModelItem.GetKindText(Me.Host, AddInSupport.DeclarationKind.MethodElement, ExecutionFlags.None, role)
-                Me.Host.ShowMessage(Me.Host.GetFormattedString("MsgMethodKindNotValidForMethodCallers", New String() {kindText}), _
+                kindText = CodeModelItem.GetKindText(Me.Host, AddInSupport.DeclarationKind.Method, ExecutionFlags.None, role)
+                Me.Host.ShowMessage(Me.Host.GetString("MsgMethodKindNotValidForMethodCallers", New String() {kindText}), _
                     MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Select
 
@@ -389,7 +389,7 @@ Friend NotInheritable Class MethodCallersCommand
     ''' </summary>
     Private Sub AddInheritedCallers(ByVal callers As List(Of CallerItem), _
             ByVal project As ProjectInfo, _
-            ByVal item As AssistantViewHandler, _
+            ByVal item As ProjectItemWrapper, _
             ByVal typeElement As CodeModelItem, _
             ByVal memberElement As CodeModelItem, _
             ByVal itemLanguage As ExecutionFlags)
@@ -412,21 +412,21 @@ Friend NotInheritable Class MethodCallersCommand
         If LanguageSyntax.IsBasicOnly(itemLanguage) Then
             implementedNames = memberElement.GetParameterNames()
             If implementedNames IsNot Nothing Then
-                declarationPoint = memberElement.FindDeclarationStart(AddInSupport.ElementKind.Whole)
+                declarationPoint = memberElement.FindDeclarationStart(Definitions.ElementKind.Whole)
                 For Each implementedName In implementedNames
                     displayName = StringHelpers.RemoveQualifierBefore(implementedName, itemLanguage)
                     interfaceName = StringHelpers.TextBeforeLast(implementedName, ".", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
-                    resolver = Me.GetResolver(project)
-                    resolved = resolver.ResolveType(interfaceName, AddInSupport.DeclarationRole.TypeName, item, typeElement, declarationPoint, AddInSupport.ErrorPolicy.Silent)
+                    resolver = Me.GetResultFor(project)
+                    resolved = resolver.ResolveType(interfaceName, Definitions.DeclarationRole.TypeName, item, typeElement, declarationPoint, Definitions.ErrorPolicy.Silent)
                     If resolved IsNot Nothing Then
-                        caller = New CallerItem(resolved.TypeName, displayName, AddInSupport.CallerItemKind.Implemented)
+                        caller = New CallerItem(resolved.FullName, displayName, AddInSupport.CallerItemKind.Implemented)
                         callers.Add(caller)
                     End If
                 Next
             End If
         Else
             ' Only the type's immediate interfaces are examined.
-            interfaces = typeElement.GetInterfaceMembers(AddInSupport.ChildQuery.Immediate)
+            interfaces = typeElement.GetInterfaceMembers(Definitions.ChildQuery.Immediate)
             If interfaces IsNot Nothing Then
                 For Each interfaceElement In interfaces
                     ' An explicit implementation is named after its interface. "IRunner.Run"
@@ -440,7 +440,7 @@ Friend NotInheritable Class MethodCallersCommand
                     Else
                         ' Otherwise the interface must declare a child with the same name and
                         ' the same kind.
-                        children = interfaceElement.GetChildren(AddInSupport.SearchScope.All, AddInSupport.ChildQuery.Immediate)
+                        children = interfaceElement.GetChildren(AddInSupport.SearchScope.All, Definitions.ChildQuery.Immediate)
                         If children IsNot Nothing Then
                             If CodeModelItem.FindByNameAndKind(children, memberElement.Name(AddInSupport.AttributeNameKind.ShortName), _
                                     New AddInSupport.DeclarationKind() {memberElement.GetKind()}) IsNot Nothing Then
@@ -458,13 +458,13 @@ Friend NotInheritable Class MethodCallersCommand
     ''' Public, Friend and Protected Friend map to Direct, Private maps to Overrides, and any
     ''' other access level maps to Implementations.
     ''' </summary>
-    Private Function GetCallerScope(ByVal access As AddInSupport.ContainerKind) As CallerScope
+    Private Function GetCallerScope(ByVal access As AddInSupport.AccessLevel) As CallerScope
         Dim scope As CallerScope
 
         Select Case access
-            Case AddInSupport.ContainerKind.PublicAccess, AddInSupport.ContainerKind.FriendAccess, AddInSupport.ContainerKind.ProtectedFriendAccess
+            Case AddInSupport.AccessLevel.PublicAccess, AddInSupport.AccessLevel.FriendAccess, AddInSupport.AccessLevel.ProtectedFriendAccess
                 scope = CallerScope.Direct
-            Case AddInSupport.ContainerKind.PrivateAccess
+            Case AddInSupport.AccessLevel.PrivateAccess
                 scope = CallerScope.Overrides
             Case Else
                 scope = CallerScope.Implementations
@@ -514,7 +514,7 @@ Friend NotInheritable Class MethodCallersCommand
     ''' qualifier. If only the qualified name or the whole expression resolves, the match names
     ''' something else and gives None. Only when nothing resolves is it Unresolved.
     ''' </summary>
-    Private Function ResolveCall(ByVal item As AssistantViewHandler, _
+    Private Function ResolveCall(ByVal item As ProjectItemWrapper, _
             ByVal typeElement As CodeModelItem, _
             ByVal methodElement As CodeModelItem, _
             ByVal memberName As String, _
@@ -537,19 +537,19 @@ Friend NotInheritable Class MethodCallersCommand
                     status = ResolveByImports(item, callersResult)
                 End If
             Else
-                Dim resolver As SymbolResolver = Me.GetResolver(item.Project)
+                Dim resolver As SymbolResolver = Me.GetResultFor(item.Project)
                 Dim symbol As ResolvedSymbol = resolver.ResolveSymbol(qualifier, item, typeElement, methodElement, startPoint)
                 If symbol IsNot Nothing Then
                     ' A symbol with no code element is compared by type name text only.
-                    If symbol.Element Is Nothing Then
-                        status = ResolveByTypeName(symbol.TypeName, callersResult, memberName)
+                    If symbol.CodeItem Is Nothing Then
+                        status = ResolveByTypeName(symbol.FullName, callersResult, memberName)
                     Else
                         ' A qualifier that resolves to something other than a type leaves the
                         ' status None.
-                        Select Case symbol.Element.GetKind()
-                            Case AddInSupport.DeclarationKind.ClassElement, AddInSupport.DeclarationKind.StructElement, _
-                                    AddInSupport.DeclarationKind.InterfaceElement, AddInSupport.DeclarationKind.ModuleElement
-                                status = ResolveUnqualified(item.Language, symbol.Element, callersResult, memberName)
+                        Select Case symbol.CodeItem.GetKind()
+                            Case AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Structure, _
+                                    AddInSupport.DeclarationKind.Interface, AddInSupport.DeclarationKind.Module
+                                status = ResolveUnqualified(item.Language, symbol.CodeItem, callersResult, memberName)
                         End Select
                     End If
                 Else
@@ -575,7 +575,7 @@ Friend NotInheritable Class MethodCallersCommand
     ''' A bare name counts as found when the file, or failing that the project, imports one of
     ''' the callers' types. This only applies to type members in managed languages.
     ''' </summary>
-    Private Function ResolveByImports(ByVal item As AssistantViewHandler, ByVal callersResult As MethodCallersResult) As ResolveStatus
+    Private Function ResolveByImports(ByVal item As ProjectItemWrapper, ByVal callersResult As MethodCallersResult) As ResolveStatus
         Dim status As ResolveStatus = ResolveStatus.None
 
         If callersResult IsNot Nothing AndAlso item IsNot Nothing AndAlso callersResult.IsTypeMember AndAlso _
@@ -658,7 +658,7 @@ Friend NotInheritable Class MethodCallersCommand
     ''' on an assignment line.
     ''' </summary>
     Private Function IsValidLocation(ByVal role As AddInSupport.MemberRole, _
-            ByVal item As AssistantViewHandler, _
+            ByVal item As ProjectItemWrapper, _
             ByVal typeElement As CodeModelItem, _
             ByVal methodElement As CodeModelItem, _
             ByVal point As EditPoint) As Boolean
@@ -667,7 +667,7 @@ Friend NotInheritable Class MethodCallersCommand
 
         If EditHelper.IsWithinElement(methodElement, point) Then
             valid = True
-        ElseIf role = AddInSupport.MemberRole.EventMember Then
+        ElseIf role = AddInSupport.MemberRole.Event Then
             valid = True
         ElseIf methodElement Is Nothing AndAlso EditHelper.IsAssignmentLine(Me.Host, typeElement, point) Then
             valid = True
@@ -691,7 +691,7 @@ Friend NotInheritable Class MethodCallersCommand
                     Exit Do
                 End If
                 Select Case parentElement.GetKind()
-                    Case AddInSupport.DeclarationKind.ClassElement, AddInSupport.DeclarationKind.StructElement, AddInSupport.DeclarationKind.ModuleElement
+                    Case AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Structure, AddInSupport.DeclarationKind.Module
                         If parentElement.FullName = typeName Then
                             found = True
                             Exit Do
@@ -727,19 +727,19 @@ Friend NotInheritable Class MethodCallersCommand
                 Dim baseType As CodeModelItem
                 Dim member As CodeModelItem
 
-                If role = AddInSupport.MemberRole.PropertyMember Then
-                    kind = AddInSupport.DeclarationKind.PropertyElement
+                If role = AddInSupport.MemberRole.Property Then
+                    kind = AddInSupport.DeclarationKind.Property
                 Else
-                    kind = AddInSupport.DeclarationKind.MethodElement
+                    kind = AddInSupport.DeclarationKind.Method
                 End If
 
-                member = CodeModelItem.FindByNameAndKind(typeElement.GetChildren(AddInSupport.SearchScope.All, AddInSupport.ChildQuery.Inherited), _
+                member = CodeModelItem.FindByNameAndKind(typeElement.GetChildren(AddInSupport.SearchScope.All, Definitions.ChildQuery.Inherited), _
                     memberName, New AddInSupport.DeclarationKind() {kind})
 
                 If member IsNot Nothing Then
                     status = ResolveStatus.None
                 Else
-                    baseTypes = typeElement.GetBaseTypes(AddInSupport.ChildQuery.Immediate)
+                    baseTypes = typeElement.GetBaseTypes(Definitions.ChildQuery.Immediate)
                     If baseTypes IsNot Nothing Then
                         For Each baseType In baseTypes
                             If ResolveInType(baseType, typeName, memberName, role, isTypeMember) = ResolveStatus.Found Then
@@ -762,13 +762,13 @@ Friend NotInheritable Class MethodCallersCommand
     ''' </summary>
     Private Function GetTextBefore(ByVal point As EditPoint) As String
         Dim index As Integer
-        Dim text As String = EditHelper.GetTextMoved(Me.Host, point, AddInSupport.TextPart.LineStart)
+        Dim text As String = EditHelper.GetTextMoved(Me.Host, point, AddInSupport.TextPart.StartOfLine)
 
         If text <> "" Then
             Dim separators As Char() = New Char() {ControlChars.Tab, " "c, "!"c, "#"c, "$"c, "%"c, "&"c, "'"c, "("c, "*"c, ","c, "+"c, _
                 "-"c, "/"c, ":"c, ";"c, "="c, "?"c, "@"c, "["c, "\"c, ">"c, "<"c, "{"c}
 
-            index = EditHelper.IndexOfUnnested(text, AddInSupport.SearchDirection.Backward, separators)
+            index = EditHelper.IndexOfUnnested(text, Definitions.SearchDirection.Backward, separators)
             If index <> -1 Then
                 text = text.Substring(index + 1)
             End If
@@ -784,13 +784,13 @@ Friend NotInheritable Class MethodCallersCommand
     ''' </summary>
     Private Function GetTextAfter(ByVal point As EditPoint) As String
         Dim index As Integer
-        Dim text As String = EditHelper.GetTextMoved(Me.Host, point, AddInSupport.TextPart.LineEnd)
+        Dim text As String = EditHelper.GetTextMoved(Me.Host, point, AddInSupport.TextPart.EndOfLine)
 
         If text <> "" Then
             Dim separators As Char() = New Char() {ControlChars.Tab, " "c, "!"c, "#"c, "$"c, "%"c, "&"c, "'"c, "("c, ")"c, "*"c, ","c, "+"c, _
                 "-"c, "/"c, ":"c, ";"c, "="c, "?"c, "@"c, "["c, "]"c, "\"c, ">"c, "<"c, "{"c, "}"c}
 
-            index = EditHelper.IndexOfUnnested(text, AddInSupport.SearchDirection.Forward, separators)
+            index = EditHelper.IndexOfUnnested(text, Definitions.SearchDirection.Forward, separators)
             If index = 0 Then
                 text = ""
             ElseIf index > 0 Then

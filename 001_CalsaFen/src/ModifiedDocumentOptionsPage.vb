@@ -38,7 +38,7 @@ Partial Friend Class ModifiedDocumentOptionsPage
     ''' Writes back only Default or Compact, leaving cancel and message untouched. Any other
     ''' action read in Connect is saved as Compact.
     ''' </summary>
-    Friend Sub ApplySettings(ByVal command As CodeCommand, ByRef cancel As Boolean, ByRef message As String)
+    Friend Sub ApplySettings(ByVal command As CodeCommand, ByRef cancel As Boolean, ByRef message As String) Implements ICommandHost.Apply
         If Me.KeepOpenCheckBox.Checked Then
             command.ModifiedDocumentAction = DisplayMode.Default
         Else
@@ -60,7 +60,7 @@ Partial Friend Class ModifiedDocumentOptionsPage
     ''' </summary>
     Private ReadOnly Property Caption() As String Implements ICommandHost.Caption
         Get
-            Return mHost.GetText("TextSelectOperationScopeAndEnableUndo")
+            Return mHost.GetString("TextSelectOperationScopeAndEnableUndo")
         End Get
     End Property
 

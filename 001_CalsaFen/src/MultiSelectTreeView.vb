@@ -65,7 +65,7 @@ Friend Class MultiSelectTreeView
             ' Evenement d'actualisation de la liste
             Dim e As AddInSupport.SelectionChangeKind = AddInSupport.SelectionChangeKind.Code
             ' Raised on every assignment, even when nothing changed.
-            If Hote.bg() = AddInSupport.RefreshMode.Full Then
+            If Hote.RefreshMode = AddInSupport.RefreshMode.Full Then
                 e = AddInSupport.SelectionChangeKind.Full
             End If
             RaiseEvent SelectionChanged(Me, e)
@@ -159,7 +159,7 @@ Friend Class MultiSelectTreeView
             Me._Choisir(n, e.Button, AddInSupport.SelectionChangeKind.Mouse)
 
         Catch ex As Exception
-            Hote.a(ex, "")
+            Hote.ShowException(ex, "")
         End Try
 
     End Sub
@@ -420,7 +420,7 @@ Friend Class MultiSelectTreeView
                 n1.Collapse()
             Next
         Catch ex As Exception
-            Hote.a(ex, "")
+            Hote.ShowException(ex, "")
         Finally
             Me.EndUpdate()
             Cursor.Current = Cursors.Default
@@ -455,7 +455,7 @@ Friend Class MultiSelectTreeView
                 n1.Expand()
             Next
         Catch ex As Exception
-            Hote.a(ex, "")
+            Hote.ShowException(ex, "")
         Finally
             Me.EndUpdate()
             Cursor.Current = Cursors.Default

@@ -16,13 +16,13 @@ Partial Friend Class MultiTreeResultPane
     ''' The tree the last LoadTreeData call filled. It stays the same when the user switches tabs,
     ''' so it can differ from mCurrentResult.
     ''' </summary>
-    Private mLoadedResult As ResultTree
+    Private mLoadedResult As ResultTreeView
 
     ''' <summary>
     ''' The tree in the selected tab. It follows tab selection and is Nothing when no tab is
     ''' selected or after a tab is closed.
     ''' </summary>
-    Private mCurrentResult As ResultTree
+    Private mCurrentResult As ResultTreeView
 
 #Region "Constructor for Windows Form Designer"
 
@@ -43,7 +43,7 @@ Partial Friend Class MultiTreeResultPane
         Return Me.ResultTabs
     End Function
 
-    Protected NotOverridable Overrides Sub UpdateResultsMessage(ByVal treeView As ResultTree)
+    Protected NotOverridable Overrides Sub UpdateResultsMessage(ByVal treeView As ResultTreeView)
         ' Messages from trees in other tabs are ignored, so only the selected tab updates the
         ' message.
         If Not treeView Is Nothing AndAlso treeView Is Me.CurrentResult Then
@@ -54,11 +54,11 @@ Partial Friend Class MultiTreeResultPane
     ''' <summary>
     ''' The selected tab's tree, which may differ from the one returned by GetMainTree.
     ''' </summary>
-    Protected NotOverridable Overrides Function GetTreeView() As ResultTree
+    Protected NotOverridable Overrides Function GetTreeView() As ResultTreeView
         Return Me.CurrentResult
     End Function
 
-    Protected NotOverridable Overrides Function GetMainTree() As ResultTree
+    Protected NotOverridable Overrides Function GetMainTree() As ResultTreeView
         Return LoadedResult
     End Function
 
@@ -66,22 +66,22 @@ Partial Friend Class MultiTreeResultPane
         MyBase.RegisterCommands()
 
         ' "Close other tabs" goes in the first group and "Close tab" in the last.
-        HostWindow().ResultPaneCommandBar().Add( _
+        ResultsWindow().Commands.AddCommand( _
                                             CloseOtherTabsCommandId, _
                                             "TextCloseOtherTabs", _
                                             6, _
-                                            CheckState3.Unchecked, _
-                                            CommandGroup.First, _
-                                            CommandFlags.CaptionInMenus Or CommandFlags.FaceOrCaption, _
-                                            CommandCategory.General)
-        HostWindow().ResultPaneCommandBar().Add( _
+                                            Definitions.CheckState3.Unchecked, _
+                                            Definitions.CommandGroup.First, _
+                                            Definitions.CommandFlags.CaptionInMenus Or Definitions.CommandFlags.FaceOrCaption, _
+                                            AddInSupport.CommandCategory.General)
+        ResultsWindow().Commands.AddCommand( _
                                             CloseTabCommandId, _
                                             "TextCloseTab", _
                                             5, _
-                                            CheckState3.Unchecked, _
-                                            CommandGroup.Last, _
-                                            CommandFlags.CaptionInMenus Or CommandFlags.FaceOrCaption, _
-                                            CommandCategory.General)
+                                            Definitions.CheckState3.Unchecked, _
+                                            Definitions.CommandGroup.Last, _
+                                            Definitions.CommandFlags.CaptionInMenus Or Definitions.CommandFlags.FaceOrCaption, _
+                                            AddInSupport.CommandCategory.General)
     End Sub
 
 #End Region
@@ -108,22 +108,22 @@ Partial Friend Class MultiTreeResultPane
         End If
     End Sub
 
-    Protected Overrides Sub LoadTreeData(ByVal operation As ContextualOperation, ByVal command As CommandBase2, ByVal reason As ActivationReason)
-        Dim tree As ResultTree
+    Protected Overrides Sub LoadTreeData(ByVal operation As ContextualOperation, ByVal command As CommandBase2, ByVal reason As Definitions.ActivationReason)
+        Dim tree As ResultTreeView
         Dim tab As TabPage
-        Dim state As ActivationState
+        Dim state As AddInSupport.ActivationState
 
         ' No current tree always means a new tab. A filtered list always reuses the current tab.
         ' Otherwise the command decides.
         tree = Me.CurrentResult
         If tree Is Nothing Then
-            state = ActivationState.NewTab
-        ElseIf reason = ActivationReason.UseFilteredTreeList Then
-            state = ActivationState.ReplaceCurrentResults
+            state = AddInSupport.ActivationState.NewTab
+        ElseIf reason = Definitions.ActivationReason.UseFilteredTreeList Then
+            state = AddInSupport.ActivationState.ReplaceCurrentResults
         Else
             state = command.DocumentInfo()
         End If
-        If state = ActivationState.NewTab Then
+        If state = AddInSupport.ActivationState.NewTab Then
             ' Create a new tab and a new tree
             tree = CreateTreeView()
             If Not tree Is Nothing Then
@@ -131,10 +131,10 @@ Partial Friend Class MultiTreeResultPane
                 tab = New TabPage()
 
                 ' Add the new tab to the tab control
-                AddIn().UIHelper().AddControl(ResultTabs, tab)
+                Connect().ThemeManager.AddThemedControl(ResultTabs, tab)
 
                 ' Add the tree to the tab
-                AddIn().UIHelper().AddControl(tab, tree)
+                Connect().ThemeManager.AddThemedControl(tab, tree)
 
                 ' Display the tab
                 ResultTabs.SelectedTab = tab
@@ -158,7 +158,7 @@ Partial Friend Class MultiTreeResultPane
             End If
         Else
             ' Reuse the same tab
-            tree.Clear()
+            tree.ClearResults()
         End If
 
         ' Both trees point to the new tree, so ExistsNotSameTree is False right after a load.
@@ -166,7 +166,7 @@ Partial Friend Class MultiTreeResultPane
 
         LoadedResult = tree
 
-        tree.SetOperation(operation)
+        tree.SetContext(operation)
         tree.SetCommand(command)
 
         ' This runs after the tree is in the selected tab, so FindResultForTab can find it for the
@@ -222,7 +222,7 @@ Partial Friend Class MultiTreeResultPane
     End Sub
 
     Protected Overrides Sub DetachAllResults()
-        Dim treeViewControl As ResultTree
+        Dim treeViewControl As ResultTreeView
         Dim tabPage As TabPage
 
         ' Every tab's tree gets the image list, not only the selected one.
@@ -247,15 +247,15 @@ Partial Friend Class MultiTreeResultPane
         Next
     End Sub
 
-    Protected Overrides Sub ResetTree()
-        Dim treeViewControl As ResultTree
+    Protected Overrides Sub ClearResults()
+        Dim treeViewControl As ResultTreeView
         Dim tabPage As TabPage
 
         ' Trees are cleared but their tabs stay open.
         For Each tabPage In ResultTabs.TabPages
             treeViewControl = FindResultForTab(tabPage)
             If Not treeViewControl Is Nothing Then
-                treeViewControl.Clear()
+                treeViewControl.ClearResults()
             End If
         Next
     End Sub
@@ -325,17 +325,17 @@ Partial Friend Class MultiTreeResultPane
 
 #Region "Properties Methods"
 
-    Friend Property CurrentResult() As ResultTree
+    Friend Property CurrentResult() As ResultTreeView
         Get
             Return mCurrentResult
         End Get
-        Set(ByVal value As ResultTree)
+        Set(ByVal value As ResultTreeView)
             mCurrentResult = value
         End Set
     End Property
 
     ' Find the tree in the specified tab control
-    Friend Function FindResultForTab(ByVal tabPage As TabPage) As ResultTree
+    Friend Function FindResultForTab(ByVal tabPage As TabPage) As ResultTreeView
         Dim control As Control
 
         Try
@@ -343,22 +343,22 @@ Partial Friend Class MultiTreeResultPane
                 For Each control In tabPage.Controls
                     If TypeOf control Is TreeView Then
                         ' The first TreeView child is taken as the tab's tree. If it is not a
-                        ' ResultTree, the cast throws, the error is displayed and the result is
+                        ' ResultTreeView, the cast throws, the error is displayed and the result is
                         ' Nothing. The result is also Nothing when there is no tab or no tree.
-                        Return CType(control, ResultTree)
+                        Return CType(control, ResultTreeView)
                     End If
                 Next
             End If
         Catch ex As Exception
-            AddIn().DisplayException(ex, "")
+            Connect().ShowException(ex, "")
         End Try
     End Function
 
-    Private Property LoadedResult() As ResultTree
+    Private Property LoadedResult() As ResultTreeView
         Get
             Return mLoadedResult
         End Get
-        Set(ByVal value As ResultTree)
+        Set(ByVal value As ResultTreeView)
             mLoadedResult = value
         End Set
     End Property
@@ -370,8 +370,8 @@ Partial Friend Class MultiTreeResultPane
     ''' last loaded. When either is Nothing the function falls through and returns False.
     ''' </summary>
     Private Function ExistsNotSameTree() As Boolean
-        Dim current As ResultTree
-        Dim target As ResultTree
+        Dim current As ResultTreeView
+        Dim target As ResultTreeView
 
         current = LoadedResult
         target = Me.CurrentResult
@@ -383,7 +383,7 @@ Partial Friend Class MultiTreeResultPane
 
     ' Delete the specified tab page and its tree
     Private Sub DeleteTab(ByVal tabPage As TabPage)
-        Dim tree As ResultTree
+        Dim tree As ResultTreeView
         Dim i As Integer
 
         Try
@@ -413,7 +413,7 @@ Partial Friend Class MultiTreeResultPane
                 SetTabToolTipText(tabPage)
             Next
         Catch ex As Exception
-            AddIn().DisplayException(ex, "")
+            Connect().ShowException(ex, "")
         End Try
     End Sub
 
@@ -424,7 +424,7 @@ Partial Friend Class MultiTreeResultPane
                 tabPage.Text = CStr(index)
             End If
         Catch ex As Exception
-            AddIn().DisplayException(ex, "")
+            Connect().ShowException(ex, "")
         End Try
     End Sub
 
@@ -434,9 +434,9 @@ Partial Friend Class MultiTreeResultPane
         Dim selectedTab As TabPage
         Dim tabPage As TabPage
 
-        ' Nothing is closed while IsStartingTree is True. Otherwise focus returns to the member
+        ' Nothing is closed while IsBusy is True. Otherwise focus returns to the member
         ' list afterwards.
-        If Not IsStartingTree() Then
+        If Not IsBusy() Then
             If ResultTabs.TabPages.Count > 0 Then
                 selectedTab = ResultTabs.SelectedTab
 
@@ -447,16 +447,16 @@ Partial Friend Class MultiTreeResultPane
                 Next
             End If
 
-            HostWindow().SetFocusOnMemberList()
+            ResultsWindow().SetFocusOnMemberList()
         End If
     End Sub
 
     Private Sub btnCloseTab_Click()
         Dim tabPage As TabPage
 
-        ' Closing tabs is skipped while IsStartingTree is True. The current tree is cleared even
+        ' Closing tabs is skipped while IsBusy is True. The current tree is cleared even
         ' when no tab is selected.
-        If Not IsStartingTree() Then
+        If Not IsBusy() Then
             ' Tell the tab class there is no current tree
             Me.CurrentResult = Nothing
 
@@ -480,7 +480,7 @@ Partial Friend Class MultiTreeResultPane
 
     ' Set the tooltip to display information to the user
     Private Sub SetTabToolTipText(ByVal tabPage As TabPage)
-        Dim tree As ResultTree
+        Dim tree As ResultTreeView
 
         tree = FindResultForTab(tabPage)
         If Not tree Is Nothing Then
@@ -490,7 +490,7 @@ Partial Friend Class MultiTreeResultPane
 
     ' Draw the header of the control
     Private Sub ResultTabs_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles ResultTabs.DrawItem
-        AddIn().UIHelper().DrawTabControl(ResultTabs, e)
+        Connect().ThemeManager.DrawTabItem(ResultTabs, e)
     End Sub
 
     Private Sub ResultTabs_MouseUp(ByVal sender As Object, ByVal ev As System.Windows.Forms.MouseEventArgs) Handles ResultTabs.MouseUp
@@ -498,7 +498,7 @@ Partial Friend Class MultiTreeResultPane
         Dim index As Int32
 
         Try
-            If Not IsStartingTree() AndAlso ev.Button = Windows.Forms.MouseButtons.Right Then
+            If Not IsBusy() AndAlso ev.Button = Windows.Forms.MouseButtons.Right Then
                 pointClicked = New Point(ev.X, ev.Y)
                 ' A right-click first selects the tab under the pointer, so the menu commands act
                 ' on that tab.
@@ -510,15 +510,15 @@ Partial Friend Class MultiTreeResultPane
                 End If
 
                 ' Display the contextual menu
-                HostWindow().RaiseOnShowContextMenu(ResultTabs.PointToScreen(pointClicked))
+                ResultsWindow().ShowContextMenu(ResultTabs.PointToScreen(pointClicked))
             End If
         Catch ex As Exception
-            AddIn().DisplayException(ex, "")
+            Connect().ShowException(ex, "")
         End Try
     End Sub
 
     Private Sub ResultTabs_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ResultTabs.SelectedIndexChanged
-        Dim newTree As ResultTree, currentTree As ResultTree
+        Dim newTree As ResultTreeView, currentTree As ResultTreeView
         Dim selectedTab As TabPage = Nothing
 
         Try
@@ -542,7 +542,7 @@ Partial Friend Class MultiTreeResultPane
                 currentTree = LoadedResult
                 If Not newTree Is Nothing Then
                     ' Restore the proper current node
-                    If Not IsStartingTree() Then
+                    If Not IsBusy() Then
                         ShowSelectedNodeInfo(newTree)
 
                     ElseIf newTree Is currentTree Then
@@ -556,15 +556,15 @@ Partial Friend Class MultiTreeResultPane
 
             ' Focus goes back to the member list after every selection change, including when no
             ' tab is left.
-            HostWindow().SetFocusOnMemberList()
+            ResultsWindow().SetFocusOnMemberList()
         Catch ex As Exception
-            AddIn().DisplayException(ex, "")
+            Connect().ShowException(ex, "")
         End Try
     End Sub
 
     Private Sub ResultTabs_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ResultTabs.MouseWheel
         Try
-            Dim tree As ResultTree
+            Dim tree As ResultTreeView
 
             ' Give the focus to the tree of the current tab
             tree = Me.CurrentResult
@@ -573,7 +573,7 @@ Partial Friend Class MultiTreeResultPane
                 tree.Focus()
             End If
         Catch ex As Exception
-            AddIn().DisplayException(ex, "")
+            Connect().ShowException(ex, "")
         End Try
     End Sub
 

@@ -28,16 +28,16 @@ Friend Class MultiValueEditor
         pDialogEx = dialog
 
         ' Setup main editor
-        Me.CollectionEditorWithToolbarMultipleValues.Initialize(pDialogEx, _
+        Me.CollectionEditorWithToolbarMultipleValues.DisplayCollection(pDialogEx, _
                                                        ExecutionFlags.Option1, _
                                                        Nothing, controlName, _
-                                                       pDialogEx.GetControlCaption("TextValue"), _
-                                                       pDialogEx.GetLocalizedText("TextValueEditorExplanation"), _
+                                                       pDialogEx.GetString("TextValue"), _
+                                                       pDialogEx.GetString("TextValueEditorExplanation"), _
                                                        GetType(PropertyValue), "Values", "Values", _
                                                        Definitions.EditorStyle.List, Nothing, _
                                                        Definitions.ConditionTypes.Text, Nothing, _
                                                        GetType(ValueEditor), Nothing, Nothing, _
-                                                       AddressOf PropertyValue.Create)
+                                                       AddressOf PropertyValue.CreateFromXml)
 
 
         ' Setup controls state and behavior
@@ -69,18 +69,18 @@ Friend Class MultiValueEditor
             If (Not metadata.MultipleValues Is Nothing) AndAlso (metadata.MultipleValues.Count > 0) Then
                 ' Multiple values
                 Me.RadioButtonTheseValues.Checked = True
-                Me.CollectionEditorWithToolbarMultipleValues.SetSource(metadata.MultipleValues)
+                Me.CollectionEditorWithToolbarMultipleValues.FillCollectionTreeview(metadata.MultipleValues)
             Else
                 ' Single value
                 Me.RadioButtonThisValue.Checked = True
                 Dim value As Object
                 Dim object1 As PropertyValue = metadata.SingleValue
                 If (Not object1 Is Nothing) Then
-                    value = object1.GetDisplayValue
+                    value = object1.Text
                     If (Not value Is Nothing) Then
                         ' If the display value is Nothing, or ThisValue was already checked so no
                         ' CheckedChanged fired, the text box keeps its previous text.
-                        DocumentationBinder.ShowText(pDialogEx, Me.TextBoxThisValue, value.ToString, pInsertButtonHandler)
+                        DocumentationBinder.SetText(pDialogEx, Me.TextBoxThisValue, value.ToString, pInsertButtonHandler)
                     End If
                 End If
             End If
@@ -88,11 +88,11 @@ Friend Class MultiValueEditor
 
         ' Set controls state and behavior
         If (mode = Definitions.EditMode.Browse) Then
-            pDialogEx.CaptionHandler.SetControlState(Me.RadioButtonThisValue, False)
-            pDialogEx.CaptionHandler.SetControlState(Me.TextBoxThisValue, False)
-            pDialogEx.CaptionHandler.SetControlState(Me.RadioButtonTheseValues, False)
-            pDialogEx.CaptionHandler.SetControlState(Me.CollectionEditorWithToolbarMultipleValues, False)
-            pDialogEx.CaptionHandler.SetControlState(Me.ButtonInsert, False)
+            pDialogEx.ThemeManager.SetControlEnabled(Me.RadioButtonThisValue, False)
+            pDialogEx.ThemeManager.SetControlEnabled(Me.TextBoxThisValue, False)
+            pDialogEx.ThemeManager.SetControlEnabled(Me.RadioButtonTheseValues, False)
+            pDialogEx.ThemeManager.SetControlEnabled(Me.CollectionEditorWithToolbarMultipleValues, False)
+            pDialogEx.ThemeManager.SetControlEnabled(Me.ButtonInsert, False)
         End If
 
         Return success
@@ -122,8 +122,8 @@ Friend Class MultiValueEditor
 
     Friend Sub RefreshLabels()
         ' Update controls
-        FormLayout.SetCaption(Me.RadioButtonThisValue, pDialogEx.GetLocalizedText("TextThisValue"))
-        FormLayout.SetCaption(Me.RadioButtonTheseValues, pDialogEx.GetLocalizedText("TextAnyOfTheseValues"))
+        FormLayout.SetCaption(Me.RadioButtonThisValue, pDialogEx.GetString("TextThisValue"))
+        FormLayout.SetCaption(Me.RadioButtonTheseValues, pDialogEx.GetString("TextAnyOfTheseValues"))
         pInsertButtonHandler.UpdateTexts()
     End Sub
 
@@ -151,7 +151,7 @@ Friend Class MultiValueEditor
     ''' </summary>
     Friend Sub ResetValue()
         Me.RadioButtonThisValue.Checked = True
-        Me.CollectionEditorWithToolbarMultipleValues.ClearItems()
+        Me.CollectionEditorWithToolbarMultipleValues.ClearTree()
     End Sub
 
     ''' <summary>
@@ -161,18 +161,18 @@ Friend Class MultiValueEditor
     Friend Function CommitItem(ByVal metadata As PropertyValueSet) As Boolean
         Dim success As Boolean = True
         If (Me.RadioButtonThisValue.Checked) Then
-            metadata.SingleValue.SetValue(Me.TextBoxThisValue.Text)
-            metadata.SingleValue.SetDisplayValue(Me.TextBoxThisValue.Text)
+            metadata.SingleValue.Value = Me.TextBoxThisValue.Text
+            metadata.SingleValue.Text = Me.TextBoxThisValue.Text
 
         Else
             ' we have to copy collection from collection editor
-            Me.CollectionEditorWithToolbarMultipleValues.CopyCollectionItems(metadata.MultipleValues, Definitions.ItemRemoval.None)
+            Me.CollectionEditorWithToolbarMultipleValues.FilterCollectionItems(metadata.MultipleValues, Definitions.ItemRemoval.None)
         End If
         Return success
     End Function
 
     Friend Sub ClearValues()
-        Me.CollectionEditorWithToolbarMultipleValues.ClearControls()
+        Me.CollectionEditorWithToolbarMultipleValues.ClearCollection()
         pInsertButtonHandler.Reset()
     End Sub
 
@@ -191,16 +191,16 @@ Friend Class MultiValueEditor
 
         If (Not pDialogEx Is Nothing) Then
             ' this value control state
-            pDialogEx.CaptionHandler.SetControlState(Me.TextBoxThisValue, checked)
-            pDialogEx.CaptionHandler.SetControlState(Me.ButtonInsert, checked)
+            pDialogEx.ThemeManager.SetControlEnabled(Me.TextBoxThisValue, checked)
+            pDialogEx.ThemeManager.SetControlEnabled(Me.ButtonInsert, checked)
         End If
     End Sub
 
     Private Sub UpdateUseTheseValuesControlState(ByVal checked As Boolean)
         If (Not checked) Then
-            Me.CollectionEditorWithToolbarMultipleValues.ClearItems()
+            Me.CollectionEditorWithToolbarMultipleValues.ClearTree()
         End If
-        Me.CollectionEditorWithToolbarMultipleValues.UpdateControlsState(checked)
+        Me.CollectionEditorWithToolbarMultipleValues.ShowNewSimpleItemDialog(checked)
 
     End Sub
 
@@ -216,19 +216,19 @@ Friend Class MultiValueEditor
     ''' The builder is handed back through the ByRef argument. Both stored flag sets are applied to
     ''' every new builder.
     ''' </summary>
-    Private Sub CollectionEditorWithToolbarMultipleValues_CollectionEditorNeeded(ByVal Sender As Object, ByVal e As Definitions.PropertySpecEventArgs, ByRef builder As Object) Handles CollectionEditorWithToolbarMultipleValues.CollectionEditorNeeded
+    Private Sub CollectionEditorWithToolbarMultipleValues_CollectionEditorNeeded(ByVal Sender As Object, ByVal e As Definitions.PropertySpecEventArgs, ByRef builder As Object) Handles CollectionEditorWithToolbarMultipleValues.ItemAction
         Dim newBuilder As DocumentationBinder.DocumentationBuilder = New DocumentationBinder.DocumentationBuilder
-        newBuilder.SetFlags(pLinkControlVisibility)
-        newBuilder.SetFlags(pValueType)
+        newBuilder.Add(pLinkControlVisibility)
+        newBuilder.Add(pValueType)
         builder = newBuilder
     End Sub
 
     ''' <summary>
     ''' Keeps the Insert button's builder in step with the current flags.
     ''' </summary>
-    Private Sub pInsertButtonHandler_Changed(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles pInsertButtonHandler.Changed
-        builder.SetFlags(pLinkControlVisibility)
-        builder.SetFlags(pValueType)
+    Private Sub pInsertButtonHandler_Changed(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles pInsertButtonHandler.Populating
+        builder.Add(pLinkControlVisibility)
+        builder.Add(pValueType)
     End Sub
 
 #End Region

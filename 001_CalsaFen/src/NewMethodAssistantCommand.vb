@@ -15,12 +15,12 @@ Friend Class NewMethodAssistantCommand
     ''' The _last fields keep the last accepted choices for the life of this command instance.
     ''' Before any run they hold these defaults.
     ''' </summary>
-    Private _lastReturnKind As AddInSupport.ContainerKind = AddInSupport.ContainerKind.Void
+    Private _lastReturnKind As AddInSupport.AccessLevel = AddInSupport.AccessLevel.Void
     Private _lastScope As AddInSupport.MemberRole = AddInSupport.MemberRole.Method
-    Private _lastModifier As AddInSupport.BodyStyle = AddInSupport.BodyStyle.Default
-    Private _lastVisibility As AddInSupport.AccessFlags = AddInSupport.AccessFlags.Default
+    Private _lastModifier As Definitions.BodyStyle = Definitions.BodyStyle.Default
+    Private _lastVisibility As Definitions.AccessFlags = Definitions.AccessFlags.Default
     Private _lastTemplate As String
-    Private _lastPlacement As AddInSupport.NameSource = AddInSupport.NameSource.Automatic
+    Private _lastPlacement As Definitions.NameSource = Definitions.NameSource.Automatic
     Private _lastPrefix As String
     Private _lastSuffix As String
 
@@ -40,7 +40,7 @@ Friend Class NewMethodAssistantCommand
         Dim result As Boolean = False
         ' For any other command source, Execute reuses what SetSettings supplied. If nothing was
         ' supplied, it returns False without showing the dialog.
-        If Me.Host().CommandSource() = AddInSupport.CommandDefinition.Default Then
+        If Me.Host().CommandSource() = Definitions.CommandDefinition.Default Then
             _settings = CreateContext(ExecutionFlags.Option2 Or ExecutionFlags.Option4)
             If _settings IsNot Nothing Then
                 Dim selection As EnvDTE.TextSelection = EditHelper.GetSelection(Me.Host(), _settings._document)

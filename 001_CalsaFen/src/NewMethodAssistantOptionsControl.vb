@@ -29,7 +29,7 @@ Friend Class NewMethodAssistantOptionsControl
     ''' <summary>
     ''' The binders are created in LoadSettings. Before that, this does nothing.
     ''' </summary>
-    Private Sub RefreshAll() Implements IOptionsPage.RefreshAll
+    Private Sub RefreshAll() Implements IOptionsPage.DisposePage
         If Me.FieldInsertButtonAssistant IsNot Nothing Then
             Me.FieldInsertButtonAssistant.RefreshState()
         End If
@@ -43,21 +43,21 @@ Friend Class NewMethodAssistantOptionsControl
 
 #Region "IOptionsPage"
 
-    Private ReadOnly Property PageName() As String Implements IOptionsPage.PageName
+    Private ReadOnly Property PageName() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "New_Method_Property_Assistant_Options"
         End Get
     End Property
 
-    Private ReadOnly Property Explanation() As String Implements IOptionsPage.Explanation
+    Private ReadOnly Property Explanation() As String Implements IOptionsPage.Description
         Get
             Return theApplication.GetString("TextNewMethodAssistantOptionsExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property PageUsage(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.PageUsage
+    Private ReadOnly Property PageUsage(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
-            Return AddInSupport.ConditionTypes.Used
+            Return Definitions.ConditionTypes.Used
         End Get
     End Property
 
@@ -72,7 +72,7 @@ Friend Class NewMethodAssistantOptionsControl
         End If
     End Function
 
-    Private Sub LoadSettings(ByVal page As OptionsPageBase) Implements IOptionsPage.LoadSettings
+    Private Sub LoadSettings(ByVal page As OptionsPageBase) Implements IOptionsPage.LoadOptions
 
         'Retrieve objects
         Dim propertyPage As NewMethodAssistantOptionsBase = CType(page, NewMethodAssistantOptionsBase)
@@ -101,7 +101,7 @@ Friend Class NewMethodAssistantOptionsControl
 
         ' Examples and insert buttons
         myExampleNewMethodEditor = PrepareTabPage(Me.NewMethodTabPage, Me.NewMethodExampleLabel)
-        ' The binders must exist before SetLanguage, which calls ApplyLanguage on each of them.
+        ' The binders must exist before SetLanguage, which calls UpdateTexts on each of them.
         ResultVariableInsertButtonAssistant = New DocumentationBinder(Me, theApplication, "InsertButtonResultVariable" & stringLanguage, Me.ResultVariableTextBox, Me.ResultVariableInsertButton)
         myExampleNewPropertyEditor = PrepareTabPage(Me.NewPropertyTabPage, Me.NewPropertyExampleLabel)
         FieldInsertButtonAssistant = New DocumentationBinder(Me, theApplication, "InsertButtonField" & stringLanguage, Me.FieldNomenclatureTextBox, Me.FieldInsertButton)
@@ -115,10 +115,10 @@ Friend Class NewMethodAssistantOptionsControl
         ' would render a preview before the other fields hold their stored values. SetPages
         ' renders the previews once theApplication has been set here.
         myEventHandlerInUse = True
-        DocumentationBinder.AssignText(theApplication, Me.ResultVariableTextBox, propertyPage.ResultVariableName, Me.ResultVariableInsertButtonAssistant)
+        DocumentationBinder.SetText(theApplication, Me.ResultVariableTextBox, propertyPage.ResultVariableName, Me.ResultVariableInsertButtonAssistant)
         Me.FieldAbovePropertyCheckBox.Checked = propertyPage.DeclareFieldAboveProperty
-        DocumentationBinder.AssignText(theApplication, Me.FieldNomenclatureTextBox, propertyPage.PropertyFieldPrefix, Me.FieldInsertButtonAssistant)
-        DocumentationBinder.AssignText(theApplication, Me.ValueParameterTextBox, propertyPage.PropertyValueParameterName, Me.ValueParameterInsertButtonAssistant)
+        DocumentationBinder.SetText(theApplication, Me.FieldNomenclatureTextBox, propertyPage.PropertyFieldPrefix, Me.FieldInsertButtonAssistant)
+        DocumentationBinder.SetText(theApplication, Me.ValueParameterTextBox, propertyPage.PropertyValueParameterName, Me.ValueParameterInsertButtonAssistant)
         myEventHandlerInUse = False
 
     End Sub
@@ -129,7 +129,7 @@ Friend Class NewMethodAssistantOptionsControl
     ''' </summary>
     Private Function PrepareTabPage(ByVal myTabPage As TabPage, ByVal labelExample As Label) As HighlightingRichTextBox
         'Initialize position and content
-        Dim myCodeEditor As New HighlightingRichTextBox(theApplication, theLanguage, AddInSupport.EditMode.Example)
+        Dim myCodeEditor As New HighlightingRichTextBox(theApplication, theLanguage, Definitions.EditMode.Example)
         With myCodeEditor
             .Left = labelExample.Left
             .Top = labelExample.Bottom
@@ -154,9 +154,9 @@ Friend Class NewMethodAssistantOptionsControl
     ''' Makes every control read-only when disabled. Does nothing before LoadSettings has set
     ''' theApplication.
     ''' </summary>
-    Private Sub SetEnabled(ByVal value As Boolean) Implements IOptionsPage.SetEnabled
+    Private Sub SetEnabled(ByVal value As Boolean) Implements IOptionsPage.SetReadOnly
         If theApplication IsNot Nothing Then
-            theApplication.ThemeManager().SetReadOnly(Me.Controls, Not value)
+            theApplication.ThemeManager.SetControlsEnabled(Me.Controls, Not value)
         End If
     End Sub
 
@@ -166,7 +166,7 @@ Friend Class NewMethodAssistantOptionsControl
         Me.ResultVariableTextBox.Left = Me.ResultVariableLabel.Right
         ' The box stretches from the end of its label to 10 pixels short of the insert button.
         Me.ResultVariableTextBox.Width = Me.ResultVariableInsertButton.Left - Me.ResultVariableTextBox.Left - 10
-        Me.ResultVariableInsertButtonAssistant.ApplyLanguage()
+        Me.ResultVariableInsertButtonAssistant.UpdateTexts()
         FormLayout.SetLocalizedCaption(theApplication, Me.NewMethodExampleLabel, "TextExample")
         Me.NewPropertyTabPage.Text = theApplication.GetString("TextNewProperty")
         FormLayout.SetLocalizedCaption(theApplication, Me.FieldAbovePropertyCheckBox, "TextFieldDeclarationAbovePropertyDeclaration")
@@ -186,8 +186,8 @@ Friend Class NewMethodAssistantOptionsControl
         ' Both boxes get the same width, so the rows end at the same place. The designer puts both
         ' insert buttons at x = 322.
         Me.ValueParameterTextBox.Width = Me.FieldNomenclatureTextBox.Width
-        Me.FieldInsertButtonAssistant.ApplyLanguage()
-        Me.ValueParameterInsertButtonAssistant.ApplyLanguage()
+        Me.FieldInsertButtonAssistant.UpdateTexts()
+        Me.ValueParameterInsertButtonAssistant.UpdateTexts()
         FormLayout.SetLocalizedCaption(theApplication, Me.NewPropertyExampleLabel, "TextExample")
     End Sub
 
@@ -195,7 +195,7 @@ Friend Class NewMethodAssistantOptionsControl
     ''' For C#, the hidden value parameter box still holds the text LoadSettings put in it, so that
     ''' text is written back unchanged.
     ''' </summary>
-    Private Sub SaveSettings(ByVal page As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveSettings
+    Private Sub SaveSettings(ByVal page As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
         'Retrieve objects
         Dim myPropertyPage As NewMethodAssistantOptionsBase = CType(page, NewMethodAssistantOptionsBase)
 
@@ -212,7 +212,7 @@ Friend Class NewMethodAssistantOptionsControl
         CodeUpdateNewProperty()
     End Sub
 
-    Private Sub SetPages(ByVal values As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPages
+    Private Sub SetPages(ByVal values As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
 
         'Store data
         myOptionsPages = values
@@ -227,7 +227,7 @@ Friend Class NewMethodAssistantOptionsControl
 
     End Sub
 
-    Private Sub Notify(ByVal sender As Object) Implements IOptionsPage.Notify
+    Private Sub Notify(ByVal sender As Object) Implements IOptionsPage.Navigate
     End Sub
 
     Private Sub FieldNomenclatureTextBox_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FieldNomenclatureTextBox.TextChanged
@@ -265,22 +265,22 @@ Friend Class NewMethodAssistantOptionsControl
             End If
 
             'Variable type
-            Dim int32Keyword As String = theApplication.TypeCatalog().FindType("System.Int32").GetKeyword(theLanguage)
+            Dim int32Keyword As String = theApplication.GetStringResourceTables().FindByFullName("System.Int32").GetValue(theLanguage)
             ' The Int32 tag is passed in so that a template using type tags resolves in the
             ' preview.
-            Dim int32Tag As String = tagsEditor.GetTag("System.Int32", AddInSupport.NameSource.TypeName, Nothing)
+            Dim int32Tag As String = tagsEditor.GetTypeTag("System.Int32", Definitions.NameSource.TypeName, Nothing)
 
             'Variable name 
             Dim variableName As String = theApplication.ApplyLocalNomenclature(Me.ResultVariableTextBox.Text, "GetBalance", int32Tag)
 
             ' Example function with the result variable
             Dim editorSettings As TextEditorSettings = TextEditorSettings.Create(theApplication, theLanguage)
-            Dim functionText As String = LanguageSyntax.BuildFunctionText(theApplication, editorSettings, theLanguage, "GetBalance", AddInSupport.ContainerKind.Public, "", False, _
-                                variableName, int32Keyword, "0", "", AddInSupport.ImplementationKind.None)
-            myExampleNewMethodEditor.RenderText(functionText, Nothing, "", AddInSupport.CursorMode.None, AddInSupport.InsertScope.All)
+            Dim functionText As String = LanguageSyntax.BuildFunctionText(theApplication, editorSettings, theLanguage, "GetBalance", AddInSupport.AccessLevel.PublicAccess, "", False, _
+                                variableName, int32Keyword, "0", "", Definitions.ImplementationKind.None)
+            myExampleNewMethodEditor.RenderText(functionText, Nothing, "", Definitions.CursorMode.None, Definitions.InsertScope.All)
 
         Catch ex As Exception
-            theApplication.ShowError(ex, "")
+            theApplication.ShowException(ex, "")
         End Try
 
     End Sub
@@ -300,8 +300,8 @@ Friend Class NewMethodAssistantOptionsControl
             End If
 
             'Variable type
-            Dim int32Keyword As String = theApplication.TypeCatalog().FindType("System.Int32").GetKeyword(theLanguage)
-            Dim int32Tag As String = tagsEditor.GetTag("System.Int32", AddInSupport.NameSource.TypeName, Nothing)
+            Dim int32Keyword As String = theApplication.GetStringResourceTables().FindByFullName("System.Int32").GetValue(theLanguage)
+            Dim int32Tag As String = tagsEditor.GetTypeTag("System.Int32", Definitions.NameSource.TypeName, Nothing)
 
             'Parameter names
             Dim parameterNameWithFirstName As String = theApplication.ApplyParameterNomenclature(Me.ValueParameterTextBox.Text, "FirstName", int32Tag)
@@ -317,10 +317,10 @@ Friend Class NewMethodAssistantOptionsControl
 
             ' Property declarations
             Dim editorSettings As TextEditorSettings = TextEditorSettings.Create(theApplication, theLanguage)
-            Dim propertyFirstName As String = LanguageSyntax.BuildPropertyText(theApplication, editorSettings, theLanguage, "FirstName", AddInSupport.ContainerKind.Public, AddInSupport.ContainerKind.Unspecified, AddInSupport.ContainerKind.Unspecified, "", False, _
-                        int32Keyword, fieldNameWithFirstName, "", "", True, True, AddInSupport.BodyStyle.Standard, parameterNameWithFirstName)
-            Dim propertyLastName As String = LanguageSyntax.BuildPropertyText(theApplication, editorSettings, theLanguage, "LastName", AddInSupport.ContainerKind.Public, AddInSupport.ContainerKind.Unspecified, AddInSupport.ContainerKind.Unspecified, "", False, _
-                        int32Keyword, fieldNameWithLastName, "", "", True, True, AddInSupport.BodyStyle.Standard, parameterNameWithLastName)
+            Dim propertyFirstName As String = LanguageSyntax.BuildPropertyText(theApplication, editorSettings, theLanguage, "FirstName", AddInSupport.AccessLevel.PublicAccess, AddInSupport.AccessLevel.NotSet, AddInSupport.AccessLevel.NotSet, "", False, _
+                        int32Keyword, fieldNameWithFirstName, "", "", True, True, Definitions.BodyStyle.Standard, parameterNameWithFirstName)
+            Dim propertyLastName As String = LanguageSyntax.BuildPropertyText(theApplication, editorSettings, theLanguage, "LastName", AddInSupport.AccessLevel.PublicAccess, AddInSupport.AccessLevel.NotSet, AddInSupport.AccessLevel.NotSet, "", False, _
+                        int32Keyword, fieldNameWithLastName, "", "", True, True, Definitions.BodyStyle.Standard, parameterNameWithLastName)
 
             Dim declarationString As String
             ' Checked: field, property, field, property. Unchecked: both fields first, then both
@@ -338,10 +338,10 @@ Friend Class NewMethodAssistantOptionsControl
             End If
 
             ' Show example of properties
-            myExampleNewPropertyEditor.RenderText(declarationString, Nothing, "", AddInSupport.CursorMode.None, AddInSupport.InsertScope.All)
+            myExampleNewPropertyEditor.RenderText(declarationString, Nothing, "", Definitions.CursorMode.None, Definitions.InsertScope.All)
 
         Catch ex As Exception
-            theApplication.ShowError(ex, "")
+            theApplication.ShowException(ex, "")
         End Try
 
     End Sub
@@ -359,13 +359,13 @@ Friend Class NewMethodAssistantOptionsControl
         Dim typeTagsPage As IOptionsPage = GetOptionsPage(Of TypeTagsOptionsPage)()
         Dim tagsEditor As TypeTagsEditor
         If typeTagsPage Is Nothing Then
-            tagsEditor = theApplication.OptionsStore().GetOptions(Of TypeTagsEditor)()
+            tagsEditor = theApplication.OptionsManager.GetPage(Of TypeTagsEditor)()
         Else
 
-            tagsEditor = New TypeTagsEditor(theApplication, AddInSupport.ResourceProvider.Default)
+            tagsEditor = New TypeTagsEditor(theApplication, Definitions.ResourceProvider.Default)
             ' Copies the page's current values into a fresh editor, leaving the stored options
             ' untouched.
-            typeTagsPage.SaveSettings(tagsEditor, cancel, errorMessage)
+            typeTagsPage.SaveOptions(tagsEditor, cancel, errorMessage)
 
             ' When the page rejects its values, Nothing is returned so that callers skip the
             ' preview, and the page's message is shown.
@@ -397,27 +397,27 @@ Friend Class NewMethodAssistantOptionsControl
     ''' Field and value parameter templates name members, so member name conditions and type tags
     ''' are offered.
     ''' </summary>
-    Private Sub FieldInsertButtonAssistant_Building(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles FieldInsertButtonAssistant.Building
-        builder.Add(AddInSupport.ConditionFlags.MemberNames)
-        builder.Add(AddInSupport.EditFlags.TypeTags)
+    Private Sub FieldInsertButtonAssistant_Building(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles FieldInsertButtonAssistant.Populating
+        builder.Add(Definitions.ConditionFlags.MemberNames)
+        builder.Add(Definitions.EditFlags.TypeTags)
     End Sub
 
     ''' <summary>
     ''' The result variable is a local, so local name conditions are offered instead of member
     ''' names.
     ''' </summary>
-    Private Sub ResultVariableInsertButtonAssistant_Building(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles ResultVariableInsertButtonAssistant.Building
-        builder.Add(AddInSupport.ConditionFlags.LocalNames)
-        builder.Add(AddInSupport.EditFlags.TypeTags)
+    Private Sub ResultVariableInsertButtonAssistant_Building(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles ResultVariableInsertButtonAssistant.Populating
+        builder.Add(Definitions.ConditionFlags.LocalNames)
+        builder.Add(Definitions.EditFlags.TypeTags)
     End Sub
 
-    Private Sub ValueParameterInsertButtonAssistant_Building(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles ValueParameterInsertButtonAssistant.Building
-        builder.Add(AddInSupport.ConditionFlags.MemberNames)
-        builder.Add(AddInSupport.EditFlags.TypeTags)
+    Private Sub ValueParameterInsertButtonAssistant_Building(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles ValueParameterInsertButtonAssistant.Populating
+        builder.Add(Definitions.ConditionFlags.MemberNames)
+        builder.Add(Definitions.EditFlags.TypeTags)
     End Sub
 
     Private Sub OptionsTabControl_DrawItem(ByVal sender As Object, ByVal e As DrawItemEventArgs) Handles OptionsTabControl.DrawItem
-        theApplication.ThemeManager().DrawTab(Me.OptionsTabControl, e)
+        theApplication.ThemeManager.DrawTabItem(Me.OptionsTabControl, e)
     End Sub
 
     ''' <summary>
@@ -425,8 +425,8 @@ Friend Class NewMethodAssistantOptionsControl
     ''' </summary>
     Private Sub OptionsTabControl_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles OptionsTabControl.SelectedIndexChanged
         If theApplication IsNot Nothing Then
-            theApplication.ThemeManager().ApplyTheme(myExampleNewMethodEditor)
-            theApplication.ThemeManager().ApplyTheme(myExampleNewPropertyEditor)
+            theApplication.ThemeManager.RefreshScrollBars(myExampleNewMethodEditor)
+            theApplication.ThemeManager.RefreshScrollBars(myExampleNewPropertyEditor)
         End If
     End Sub
 End Class

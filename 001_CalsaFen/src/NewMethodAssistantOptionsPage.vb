@@ -7,7 +7,7 @@ Partial Friend Class NewMethodAssistantOptionsPage
     ''' </summary>
     Private _host As AddInHost
 
-    Private Sub ActivatePage() Implements IOptionsPage.ActivatePage
+    Private Sub ActivatePage() Implements IOptionsPage.DisposePage
     End Sub
 
     Private ReadOnly Property HelpKeyword() As String Implements IOptionsPage.HelpKeyword
@@ -16,25 +16,25 @@ Partial Friend Class NewMethodAssistantOptionsPage
         End Get
     End Property
 
-    Private ReadOnly Property Explanation() As String Implements IOptionsPage.Explanation
+    Private ReadOnly Property Explanation() As String Implements IOptionsPage.Description
         Get
-            Return _host.GetText("TextNewMethodAssistantOptionsExplanation")
+            Return _host.GetString("TextNewMethodAssistantOptionsExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property PageCondition(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.PageCondition
+    Private ReadOnly Property PageCondition(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
-            Return AddInSupport.ConditionTypes.NewMethodAssistantOptions
+            Return Definitions.ConditionTypes.NewMethodAssistantOptions
         End Get
     End Property
 
-    Private Sub Initialize(ByVal page As OptionsPageBase) Implements IOptionsPage.Initialize
+    Private Sub Initialize(ByVal page As OptionsPageBase) Implements IOptionsPage.LoadOptions
         ' The cast throws if the page passed in is not a NewMethodAssistantPage.
         Dim assistantPage As NewMethodAssistantPage = CType(page, NewMethodAssistantPage)
         _host = assistantPage.Host()
         ' The image list is assigned before ImageIndex so that the index picks from the small
         ' images.
-        Me.TypeTagsButton.ImageList = _host.ImageProvider().GetImages(AddInSupport.ImageKind.Small).ImageList()
+        Me.TypeTagsButton.ImageList = _host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
         Me.TypeTagsButton.ImageIndex = 16
         ' Captions are set only after _host is assigned, because LocalizeControls reads text
         ' through it.
@@ -49,13 +49,13 @@ Partial Friend Class NewMethodAssistantOptionsPage
         FormLayout.SetLocalizedCaption(_host, Me.TypeTagsButton, "TextTypeTags")
     End Sub
 
-    Private Sub ValidatePage(ByVal page As OptionsPageBase, ByRef isValid As Boolean, ByRef message As String) Implements IOptionsPage.ValidatePage
+    Private Sub ValidatePage(ByVal page As OptionsPageBase, ByRef isValid As Boolean, ByRef message As String) Implements IOptionsPage.SaveOptions
     End Sub
 
-    Private Sub SetPages(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPages
+    Private Sub SetPages(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub ApplySettings(ByVal value As Object) Implements IOptionsPage.ApplySettings
+    Private Sub ApplySettings(ByVal value As Object) Implements IOptionsPage.Navigate
     End Sub
 
     ''' <summary>
@@ -65,18 +65,18 @@ Partial Friend Class NewMethodAssistantOptionsPage
     Private Sub TypeTagsButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles TypeTagsButton.Click
         Try
             Dim hostForm As HostForm = CType(Me.FindForm(), HostForm)
-            hostForm.ShowPage(Of TypeTagsEditor)()
+            hostForm.SelectPage(Of TypeTagsEditor)()
         Catch ex As Exception
-            _host.HandleException(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 
     Private Sub PageContextButton_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
             Dim hostForm As HostForm = CType(Me.FindForm(), HostForm)
-            hostForm.ShowPage(Of PageContext)()
+            hostForm.SelectPage(Of PageContext)()
         Catch ex As Exception
-            _host.HandleException(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 

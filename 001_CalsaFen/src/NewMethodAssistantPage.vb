@@ -9,7 +9,7 @@ Friend Class NewMethodAssistantPage
     Private myVisualBasicOptions As VbNetNewMethodAssistantOptions
     Private myCSharpOptions As CSharpNewMethodAssistantOptions
 
-    Friend Sub New(ByVal host As AddInHost, ByVal provider As AddInSupport.ResourceProvider)
+    Friend Sub New(ByVal host As AddInHost, ByVal provider As Definitions.ResourceProvider)
 
         MyBase.New(host, PageKey, provider, "", "TextCommandNewMethodAssistant", 23, AddInSupport.OptionsCategory.Personal)
 
@@ -37,19 +37,19 @@ Friend Class NewMethodAssistantPage
         Return Nothing
     End Function
 
-    Protected Overrides Function CreateUserControl() As System.Windows.Forms.UserControl
+    Protected Overrides Function CreateOptionsControl() As System.Windows.Forms.UserControl
         Return New NewMethodAssistantOptionsPage
     End Function
 
 
-    Protected Overrides Sub LoadXml(ByVal node As System.Xml.XmlNode)
+    Protected Overrides Sub LoadSettings(ByVal node As System.Xml.XmlNode)
 
     End Sub
 
-    Protected Overrides Sub SaveXml(ByVal writer As System.Xml.XmlTextWriter)
+    Protected Overrides Sub SaveSettings(ByVal writer As System.Xml.XmlTextWriter)
     End Sub
 
-    Protected Overrides ReadOnly Property ShowsPageHeader() As Boolean
+    Protected Overrides ReadOnly Property IsEnabled() As Boolean
         Get
             Return False
         End Get

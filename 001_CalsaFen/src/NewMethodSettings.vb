@@ -13,17 +13,17 @@ Friend Class NewMethodSettings
     Friend _selectedText As String
     Friend _scope As AddInSupport.MemberRole = AddInSupport.MemberRole.Method
     Friend _access As AddInSupport.ConversionMode = AddInSupport.ConversionMode.None
-    Friend _modifier As AddInSupport.BodyStyle = AddInSupport.BodyStyle.Default
+    Friend _modifier As Definitions.BodyStyle = Definitions.BodyStyle.Default
     Friend _summary As String
-    Friend _returnKind As AddInSupport.ContainerKind = AddInSupport.ContainerKind.None
-    Friend _parameterKind As AddInSupport.ContainerKind = AddInSupport.ContainerKind.None
-    Friend _fieldKind As AddInSupport.ContainerKind = AddInSupport.ContainerKind.None
+    Friend _returnKind As AddInSupport.AccessLevel = AddInSupport.AccessLevel.NotSet
+    Friend _parameterKind As AddInSupport.AccessLevel = AddInSupport.AccessLevel.NotSet
+    Friend _fieldKind As AddInSupport.AccessLevel = AddInSupport.AccessLevel.NotSet
     Friend _name As String
-    Friend _visibility As AddInSupport.AccessFlags = AddInSupport.AccessFlags.Default
-    Friend _placement As AddInSupport.NameSource = AddInSupport.NameSource.Automatic
+    Friend _visibility As Definitions.AccessFlags = Definitions.AccessFlags.Default
+    Friend _placement As Definitions.NameSource = Definitions.NameSource.Automatic
     Friend _prefix As String
     Friend _suffix As String
-    Friend _region As AddInSupport.ArrayKind
+    Friend _region As Definitions.ArrayKind
     Friend _template As String
 
 End Class

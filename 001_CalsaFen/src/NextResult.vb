@@ -11,7 +11,7 @@ Friend Class NextResultCommand
     Friend Sub New(ByVal addIn As AddInHost)
         ' Shown only on the window menu with no context flag. It differs from
         ' PreviousResultCommand only in name, numbers, direction and caption.
-        MyBase.New(addIn, "NextResult", 135, Definitions.CommandFlags2.MenuWindow, Definitions.CommandFlags2.None, SearchOptions.Option1 Or SearchOptions.Option2, Definitions.CommandCategory.General)
+        MyBase.New(addIn, "NextResult", 135, AddInSupport.CommandFlags2.MenuWindow, AddInSupport.CommandFlags2.None, SearchOptions.Option1 Or SearchOptions.Option2, AddInSupport.CommandCategory.General)
     End Sub
 
     ''' <summary>
@@ -23,7 +23,7 @@ Friend Class NextResultCommand
         ' Success means a find manager was present and Find was called. It doesn't mean a result
         ' was found.
         If Host.FindManager() IsNot Nothing Then
-            Host.FindManager.Find(Definitions.NodeDirection.Next)
+            Host.FindManager.Find(Definitions.NodeDirection.Forward)
             success = True
         End If
 
@@ -33,9 +33,9 @@ Friend Class NextResultCommand
     ''' <summary>
     ''' The default text for the command.
     ''' </summary>
-    Protected Overrides ReadOnly Property GetCommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Host.GetText("TextCommandNextResult")
+            Return Host.GetString("TextCommandNextResult")
         End Get
 
     End Property
@@ -53,7 +53,7 @@ Friend Class PreviousResultCommand
     ''' Constructor
     ''' </summary>
     Friend Sub New(ByVal addIn As AddInHost)
-        MyBase.New(addIn, "PreviousResult", 136, Definitions.CommandFlags2.MenuWindow, Definitions.CommandFlags2.None, SearchOptions.Option1 Or SearchOptions.Option2, Definitions.CommandCategory.General)
+        MyBase.New(addIn, "PreviousResult", 136, AddInSupport.CommandFlags2.MenuWindow, AddInSupport.CommandFlags2.None, SearchOptions.Option1 Or SearchOptions.Option2, AddInSupport.CommandCategory.General)
     End Sub
 
     ''' <summary>
@@ -64,7 +64,7 @@ Friend Class PreviousResultCommand
 
         ' Returns False when no find manager exists, the same as NextResultCommand.
         If Host.FindManager() IsNot Nothing Then
-            Host.FindManager.Find(Definitions.NodeDirection.Previous)
+            Host.FindManager.Find(Definitions.NodeDirection.Backward)
             success = True
         End If
 
@@ -74,9 +74,9 @@ Friend Class PreviousResultCommand
     ''' <summary>
     ''' The default text for the command.
     ''' </summary>
-    Protected Overrides ReadOnly Property GetCommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Host.GetText("TextCommandPreviousResult")
+            Return Host.GetString("TextCommandPreviousResult")
         End Get
     End Property
 

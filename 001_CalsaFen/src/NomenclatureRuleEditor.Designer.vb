@@ -1,6 +1,6 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class NomenclatureRuleEditor
-    Inherits BaseDocumentDesigner
+    Inherits RuleEditor
 
     Private components As System.ComponentModel.IContainer = Nothing
 

@@ -8,7 +8,7 @@ Friend Class NomenclatureRuleEditor
     ''' The editor page is created on Load, not in the constructor.
     ''' </summary>
     Private Sub NomenclatureRuleEditor_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        SetEditorControl(New NomenclatureRuleEditorPage)
+        SetControl(New NomenclatureRuleEditorPage)
     End Sub
 
 End Class

@@ -18,7 +18,7 @@ Friend Class NomenclatureRuleEditorPage
 
     ''' <summary>
     ''' One binder per prefix or suffix text box, each tied to its insert button. They are created
-    ''' in LoadRules, so LoadLabels and Close must not run before it.
+    ''' in LoadRules, so UpdateTexts and Close must not run before it.
     ''' </summary>
     Private WithEvents contextPrefix1 As DocumentationBinder
     Private WithEvents contextPrefix2 As DocumentationBinder
@@ -65,8 +65,8 @@ Friend Class NomenclatureRuleEditorPage
         Dim conditionRuleTypes As New List(Of PropertyItem)
         ' The condition panel can test only two properties: Name as text and NameLength as an
         ' integer.
-        conditionRuleTypes.Add(New PropertyItem("Name", "", "", Definitions.PropertyKind.String, Nothing, Definitions.ItemAccess.Common, "TextNone"))
-        conditionRuleTypes.Add(New PropertyItem("NameLength", "", "", Definitions.PropertyKind.Int, Nothing, Definitions.ItemAccess.Common, "TextNone"))
+        conditionRuleTypes.Add(New PropertyItem("Name", "", "", AddInSupport.PropertyKind.String, Nothing, Definitions.ItemAccess.Common, "TextNone"))
+        conditionRuleTypes.Add(New PropertyItem("NameLength", "", "", AddInSupport.PropertyKind.Int32, Nothing, Definitions.ItemAccess.Common, "TextNone"))
         ConditionPanel.ApplyCondition(Nothing, isReadonlyValue, conditionRuleTypes)
 
         ' Setting Checked raises CheckedChanged on both radios while they are still enabled. The
@@ -79,7 +79,7 @@ Friend Class NomenclatureRuleEditorPage
             DocumentationBinder.SetText(context, Prefix2TextBox, aRule.Prefix2, contextPrefix2)
             ' If the stored case is not in the combo, result becomes False, as ShowMessage is
             ' passed as the lookup error mode.
-            result = ComboBoxHelper2.SelectByObjectValue(context, CaseComboBox, NameCaseLabel.Text, aRule.Level, Definitions.CommandBarLookupError.ShowMessage)
+            result = ComboBoxHelper2.SelectByObjectValue(context, CaseComboBox, NameCaseLabel.Text, aRule.CaseStyle, Definitions.CommandBarLookupError.ShowMessage)
             DocumentationBinder.SetText(context, Suffix1TextBox, aRule.Suffix1, contextSuffix1)
             DocumentationBinder.SetText(context, Suffix2TextBox, aRule.Suffix2, contextSuffix2)
 
@@ -93,10 +93,10 @@ Friend Class NomenclatureRuleEditorPage
         ' This runs after the radios are set, because their CheckedChanged handlers enable panels
         ' again. Disabling first would be undone.
         If isReadonlyValue Then
-            context.LanguageManager.EnableControl(PrefixSuffixCaseRadio, False)
-            context.LanguageManager.EnableControls(PrefixSuffixPanel.Controls, False)
-            context.LanguageManager.EnableControl(NameConditionRadio, False)
-            context.LanguageManager.EnableControls(ConditionPanel.Controls, False)
+            context.ThemeManager.SetControlEnabled(PrefixSuffixCaseRadio, False)
+            context.ThemeManager.SetControlsEnabled(PrefixSuffixPanel.Controls, False)
+            context.ThemeManager.SetControlEnabled(NameConditionRadio, False)
+            context.ThemeManager.SetControlsEnabled(ConditionPanel.Controls, False)
         End If
 
         ' UpdateExample does nothing while this flag is False. The text changes made above leave
@@ -122,10 +122,10 @@ Friend Class NomenclatureRuleEditorPage
 
         FormLayout.SetLocalizedCaption(context, NameConditionRadio, "TextNameConditionRule")
 
-        contextPrefix1.LoadLabels()
-        contextPrefix2.LoadLabels()
-        contextSuffix1.LoadLabels()
-        contextSuffix2.LoadLabels()
+        contextPrefix1.UpdateTexts()
+        contextPrefix2.UpdateTexts()
+        contextSuffix1.UpdateTexts()
+        contextSuffix2.UpdateTexts()
     End Sub
 
     Private Sub WriteLanguageCode(ByVal languageCode As String) Implements IDocumentManager.Activate
@@ -136,7 +136,7 @@ Friend Class NomenclatureRuleEditorPage
     End Function
 
     ''' <summary>
-    ''' Releases the four binders made in LoadRules. LoadLabels would use disposed binders after
+    ''' Releases the four binders made in LoadRules. UpdateTexts would use disposed binders after
     ''' this.
     ''' </summary>
     Private Sub Close() Implements IDocumentManager.Refresh
@@ -237,9 +237,9 @@ Friend Class NomenclatureRuleEditorPage
 
     ''' <summary>
     ''' Replaces one insert variable with a sample value so the example reads like a real name.
-    ''' Inside this function, context is the ElementKind parameter, not the page's AddInHost field.
+    ''' Inside this function, context is the TypeTagsEditor parameter, not the page's AddInHost field.
     ''' </summary>
-    Private Function replaceInsertVariable(ByVal text As String, ByVal hashtableValue As DocumentState, ByVal context As ElementKind, ByVal optionsContext As DictionaryContext) As String
+    Private Function replaceInsertVariable(ByVal text As String, ByVal hashtableValue As DocumentState, ByVal context As TypeTagsEditor, ByVal optionsContext As ComponentTagsEditor) As String
         Dim result As String = text
 
         If text <> "" Then
@@ -248,9 +248,9 @@ Friend Class NomenclatureRuleEditorPage
                     Dim value As String = ""
                     ' The first entry's prefix is used. If the list is empty or that prefix is
                     ' empty, "btn" is used instead.
-                    If optionsContext.OptionsMethod.Count > 0 Then
-                        Dim level0 As TokenMatch = optionsContext.OptionsMethod(0)
-                        value = level0.Prefix
+                    If optionsContext.Tags.Count > 0 Then
+                        Dim level0 As ItemTypeTag = optionsContext.Tags(0)
+                        value = level0.Tag
                     End If
                     If value = "" Then value = "btn"
                     result = result.Replace(hashtableValue.Name, value)
@@ -259,7 +259,7 @@ Friend Class NomenclatureRuleEditorPage
 
                 Case Definitions.ExpressionItemId.VariablePrefix
                     Dim value As String
-                    value = context.camelCase
+                    value = context.ClassTypeTag
                     If value = "" Then value = "obj"
                     result = result.Replace(hashtableValue.Name, value)
 
@@ -284,11 +284,11 @@ Friend Class NomenclatureRuleEditorPage
         If text <> "" Then
             result = text
 
-            Dim kindContext As ElementKind
-            kindContext = context.Services.GetService(Of ElementKind)()
-            Dim optionsContext As DictionaryContext
-            optionsContext = context.Services.GetService(Of DictionaryContext)()
-            For Each hashtableValue As DocumentState In context.InsertVariables.Values
+            Dim kindContext As TypeTagsEditor
+            kindContext = context.OptionsManager.GetPage(Of TypeTagsEditor)()
+            Dim optionsContext As ComponentTagsEditor
+            optionsContext = context.OptionsManager.GetPage(Of ComponentTagsEditor)()
+            For Each hashtableValue As DocumentState In context.Placeholders.Values
                 ' Only IDE-level variables that occur in the text are replaced. Each replacement
                 ' works on the output of the one before it.
                 If hashtableValue.Level = Definitions.DeclarationKind2.Ide AndAlso result.IndexOf(hashtableValue.Name) <> -1 Then
@@ -303,18 +303,18 @@ Friend Class NomenclatureRuleEditorPage
     ''' <summary>
     ''' Any case style not listed gives an empty example.
     ''' </summary>
-    Private Function GetCaseExample(ByVal nameCase As Definitions.CaseStyle) As String
+    Private Function GetCaseExample(ByVal nameCase As AddInSupport.CaseStyle) As String
         Dim result As String = ""
 
         Select Case nameCase
-            Case Definitions.CaseStyle.CamelCase
-                result = context.str("TextCamelCaseExample")
-            Case Definitions.CaseStyle.PascalCase
-                result = context.str("TextPascalCaseExample")
-            Case Definitions.CaseStyle.UpperCase
-                result = context.str("TextUpperCaseExample")
-            Case Definitions.CaseStyle.LowerCase
-                result = context.str("TextLowerCaseExample")
+            Case AddInSupport.CaseStyle.CamelCase
+                result = context.GetString("TextCamelCaseExample")
+            Case AddInSupport.CaseStyle.PascalCase
+                result = context.GetString("TextPascalCaseExample")
+            Case AddInSupport.CaseStyle.UpperCase
+                result = context.GetString("TextUpperCaseExample")
+            Case AddInSupport.CaseStyle.LowerCase
+                result = context.GetString("TextLowerCaseExample")
         End Select
 
         Return result
@@ -327,7 +327,7 @@ Friend Class NomenclatureRuleEditorPage
             Dim value As NameValuePair
             value = CaseComboBox.SelectedItem
 
-            Dim aNameCase As Definitions.CaseStyle
+            Dim aNameCase As AddInSupport.CaseStyle
             aNameCase = value.Value
             result = GetCaseExample(aNameCase)
         End If
@@ -348,7 +348,7 @@ Friend Class NomenclatureRuleEditorPage
             example += replaceInsertVariables(Suffix1TextBox.Text)
             example += replaceInsertVariables(Suffix2TextBox.Text)
 
-            ExampleLabel.Text = context.str("TextExample") + " " + example
+            ExampleLabel.Text = context.GetString("TextExample") + " " + example
         End If
     End Sub
 
@@ -385,7 +385,7 @@ Friend Class NomenclatureRuleEditorPage
         End If
 
         If context Is Nothing = False Then
-            context.LanguageManager.EnableControls(PrefixSuffixPanel.Controls, value)
+            context.ThemeManager.SetControlsEnabled(PrefixSuffixPanel.Controls, value)
         End If
     End Sub
 
@@ -398,7 +398,7 @@ Friend Class NomenclatureRuleEditorPage
         End If
 
         If context Is Nothing = False Then
-            context.LanguageManager.EnableControls(ConditionPanel.Controls, value)
+            context.ThemeManager.SetControlsEnabled(ConditionPanel.Controls, value)
         End If
     End Sub
 
@@ -409,15 +409,15 @@ Friend Class NomenclatureRuleEditorPage
     Private Sub InitComboBoxNameCase()
         CaseComboBox.Items.Clear()
 
-        AddItemToComboBoxNameCase(Definitions.CaseStyle.PascalCase)
-        AddItemToComboBoxNameCase(Definitions.CaseStyle.CamelCase)
-        AddItemToComboBoxNameCase(Definitions.CaseStyle.UpperCase)
-        AddItemToComboBoxNameCase(Definitions.CaseStyle.LowerCase)
+        AddItemToComboBoxNameCase(AddInSupport.CaseStyle.PascalCase)
+        AddItemToComboBoxNameCase(AddInSupport.CaseStyle.CamelCase)
+        AddItemToComboBoxNameCase(AddInSupport.CaseStyle.UpperCase)
+        AddItemToComboBoxNameCase(AddInSupport.CaseStyle.LowerCase)
 
         CaseComboBox.SelectedIndex = 0
     End Sub
 
-    Private Sub AddItemToComboBoxNameCase(ByVal case_ As Definitions.CaseStyle)
+    Private Sub AddItemToComboBoxNameCase(ByVal case_ As AddInSupport.CaseStyle)
         ' Name
         Dim example As String
         example = GetCaseExample(case_)

@@ -14,39 +14,39 @@ Friend Class NomenclatureRulesOptionsPage
     ''' Only the rules editor is applied here; the acronyms text is written back only in
     ''' SaveOptions.
     ''' </summary>
-    Private Sub IOptionsPage_ApplyChanges() Implements IOptionsPage.ApplyChanges
-        RulesEditor.ApplyChanges()
+    Private Sub IOptionsPage_ApplyChanges() Implements IOptionsPage.DisposePage
+        RulesEditor.ClearCollection()
     End Sub
 
-    Private ReadOnly Property Key() As String Implements IOptionsPage.Key
+    Private ReadOnly Property Key() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Nomenclature_Rules_Review_Options"
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_Name() As String Implements IOptionsPage.Name
+    Private ReadOnly Property IOptionsPage_Name() As String Implements IOptionsPage.Description
         Get
             Return _host.GetString("TextNomenclatureRulesReviewExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property IconImage(ByVal request As PageKindRequest) As AddInSupport.ConditionTypes Implements IOptionsPage.IconImage
+    Private ReadOnly Property IconImage(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
-            Return AddInSupport.ConditionTypes.eCustomOptions11
+            Return Definitions.ConditionTypes.eCustomOptions11
         End Get
     End Property
 
     Private Sub IOptionsPage_LoadOptions(ByVal Options As OptionsPageBase) Implements IOptionsPage.LoadOptions
         Dim opt As PageContext = CType(Options, PageContext)
         ' The host is set only here, so Enable does nothing until options have been loaded.
-        _host = opt.LanguagePack
+        _host = opt.Host
 
         ' Strings
-        NomenclatureGroup.Text = _host.GetCaption("TextNomenclature")
-        TypeTagsButton.ImageList = _host.ImageManager.CommandBarImages(AddInSupport.ImageKind.Large).ImageList
+        NomenclatureGroup.Text = _host.GetString("TextNomenclature")
+        TypeTagsButton.ImageList = _host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
         TypeTagsButton.ImageIndex = 16
         FormLayout.SetLocalizedCaption(_host, TypeTagsButton, "TextTypeTags")
-        ComponentTagsButton.ImageList = _host.ImageManager.CommandBarImages(AddInSupport.ImageKind.Large).ImageList
+        ComponentTagsButton.ImageList = _host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
         ComponentTagsButton.ImageIndex = 17
         FormLayout.SetLocalizedCaption(_host, ComponentTagsButton, "TextControlTags")
 
@@ -63,27 +63,27 @@ Friend Class NomenclatureRulesOptionsPage
         RulesGroup.Text = _host.GetString("TextNomenclatureRules")
         AllowedAcronymsLabel.Text = _host.GetString("TextAllowedAcronyms")
 
-        RulesEditor.Initialize(opt.LanguagePack, ExecutionFlags.Option1, CType(Me, IOptionsPage), "FormNomenclatureRule", _
+        RulesEditor.DisplayCollection(opt.Host, ExecutionFlags.Option1, CType(Me, IOptionsPage), "FormNomenclatureRule", _
             _host.GetString("TextNomenclatureRule"), _host.GetString("TextRuleExplanation"), GetType(NomenclatureRule), _
-            "NomenclatureRules", "NomenclatureRules", AddInSupport.EditorStyle.Vertical, CType(opt.NomenclatureRules, IList), AddInSupport.ConditionTypes.eCustomOptions11, _
-            _host.ImageManager.CommandBarImages(AddInSupport.ImageKind.Large).ImageList, GetType(NomenclatureRuleEditor), GetType(RuleEditorType), _
-            GetType(RuleEditorType), New CollectionEditorControl.NodeItemFactory(AddressOf NomenclatureRule.Create))
+            "NomenclatureRules", "NomenclatureRules", Definitions.EditorStyle.List, CType(opt.Rules, IList), Definitions.ConditionTypes.eCustomOptions11, _
+            _host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList, GetType(NomenclatureRuleEditor), GetType(FileFilterControl), _
+            GetType(FileFilterControl), New CollectionEditorControl.NodeItemFactory(AddressOf NomenclatureRule.Create))
 
         FormLayout.SetLocalizedCaption(_host, AllowedAcronymsLabel, "TextAllowedAcronymsCommaSeparatedList")
         AllowedAcronymsBox.Text = opt.AllowedAcronyms
     End Sub
 
-    Private Sub IOptionsPage_Enable(ByVal Enable As Boolean) Implements IOptionsPage.Enable
+    Private Sub IOptionsPage_Enable(ByVal Enable As Boolean) Implements IOptionsPage.SetReadOnly
         If _host Is Nothing Then
             Return
         End If
 
-        _host.ImageManager.Disable(NomenclatureGroup, Not Enable)
+        _host.ThemeManager.SetControlEnabled(NomenclatureGroup, Not Enable)
 
-        RulesEditor.Enable(Not Enable)
+        RulesEditor.ShowNewSimpleItemDialog(Not Enable)
 
-        _host.ImageManager.Disable(AllowedAcronymsLabel, Not Enable)
-        _host.ImageManager.Disable(AllowedAcronymsBox, Not Enable)
+        _host.ThemeManager.SetControlEnabled(AllowedAcronymsLabel, Not Enable)
+        _host.ThemeManager.SetControlEnabled(AllowedAcronymsBox, Not Enable)
     End Sub
 
     Private Sub IOptionsPage_SaveOptions(ByVal Options As OptionsPageBase, ByRef EndOfEdit As Boolean, ByRef ErrorMessage As String) _
@@ -91,16 +91,16 @@ Friend Class NomenclatureRulesOptionsPage
         Dim opt As PageContext = CType(Options, PageContext)
 
         ' Writes back into the same list that LoadOptions handed to the editor.
-        RulesEditor.SaveValues(CType(opt.NomenclatureRules, IList), AddInSupport.ItemRemoval.eOK)
+        RulesEditor.FilterCollectionItems(CType(opt.Rules, IList), Definitions.ItemRemoval.eOK)
         ' Stored as raw text, with no splitting or checking, so an empty box saves an empty
         ' string.
         opt.AllowedAcronyms = AllowedAcronymsBox.Text
     End Sub
 
-    Private Sub IOptionsPage_UpdateValues(ByVal Tokens As Dictionary(Of String, PageHost)) Implements IOptionsPage.UpdateValues
+    Private Sub IOptionsPage_UpdateValues(ByVal Tokens As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub IOptionsPage_UpdateControls(ByVal Value As Object) Implements IOptionsPage.UpdateControls
+    Private Sub IOptionsPage_UpdateControls(ByVal Value As Object) Implements IOptionsPage.Navigate
     End Sub
 
 #End Region
@@ -122,18 +122,18 @@ Friend Class NomenclatureRulesOptionsPage
         Try
             ' A failed cast or editor error is logged rather than escaping the click handler.
             Dim form As HostForm = CType(FindForm(), HostForm)
-            form.ShowEditor(Of TypeTagsEditor)()
+            form.SelectPage(Of TypeTagsEditor)()
         Catch ex As Exception
-            _host.LogError(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 
     Private Sub ComponentTagsButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ComponentTagsButton.Click
         Try
             Dim form As HostForm = CType(FindForm(), HostForm)
-            form.ShowEditor(Of ComponentTagsEditor)()
+            form.SelectPage(Of ComponentTagsEditor)()
         Catch ex As Exception
-            _host.LogError(ex, "")
+            _host.ShowException(ex, "")
         End Try
     End Sub
 

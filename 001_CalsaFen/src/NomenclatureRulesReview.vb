@@ -18,7 +18,7 @@ Friend MustInherit Class NomenclatureRule
     ''' Returns False only to stop the whole review; every caller turns False into cancel.
     ''' record is Nothing unless IsEnabled returned True.
     ''' </summary>
-    Protected MustOverride Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As AddInSupport.ItemLocator, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As AssistantViewHandler, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
+    Protected MustOverride Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As Definitions.RuleKind, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
 
     Protected Sub New(ByVal host As AddInHost)
         MyBase.New(host, RuleNodeName)
@@ -32,7 +32,7 @@ Friend MustInherit Class NomenclatureRule
     ''' Tries the "Name" property first, then Properties.Item("Name").Value. Returns "" rather
     ''' than Nothing when neither lookup yields a value.
     ''' </summary>
-    Protected Function GetName(ByVal locator As AddInSupport.ItemLocator, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As AssistantViewHandler, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As String
+    Protected Function GetName(ByVal locator As Definitions.RuleKind, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As String
         Dim value As Object = Me.GetRuleValue(locator, "Name", "", AddInSupport.PropertyKind.Text, solution, name1, name2, project, name3, name4, configuration, reference, projectItem, designer, control, codeItem)
         If value Is Nothing Then
             value = Me.GetRuleValue(locator, "Properties.Item(""Name"").Value", "", AddInSupport.PropertyKind.Text, solution, name1, name2, project, name3, name4, configuration, reference, projectItem, designer, control, codeItem)
@@ -48,7 +48,7 @@ Friend MustInherit Class NomenclatureRule
 
     ''' <summary>
     ''' Returns what IsEnabled returns, that is, True when the rule's values contain variables.
-    ''' HasViolation stops at the first rule for which this is True.
+    ''' UsesExtendedReview stops at the first rule for which this is True.
     ''' </summary>
     Friend Function IsViolated() As Boolean
         Dim result As Boolean = Me.IsEnabled()
@@ -64,8 +64,8 @@ Friend MustInherit Class NomenclatureRule
     ''' must not be Nothing whenever control or codeItem is given, because its Language and
     ''' Project are read.
     ''' </summary>
-    Private Function CreateRecord(ByVal review As NomenclatureRulesReview, ByVal typeTags As TypeTagsEditor, ByVal componentTags As ComponentTagsEditor, ByVal projectItem As AssistantViewHandler, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As ParsedRecord
-        Dim access As AddInSupport.AccessKind
+    Private Function CreateRecord(ByVal review As NomenclatureRulesReview, ByVal typeTags As TypeTagsEditor, ByVal componentTags As ComponentTagsEditor, ByVal projectItem As ProjectItemWrapper, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As ParsedRecord
+        Dim access As Definitions.AccessKind
         Dim baseType As Type
         Dim parent As CodeModelItem
         Dim record As New ParsedRecord()
@@ -75,15 +75,15 @@ Friend MustInherit Class NomenclatureRule
             ' The designer root is asked for its name and type as Root, other components as
             ' Member, so the same control type can yield different parts.
             If control.IsDesignerRoot() Then
-                access = AddInSupport.AccessKind.Root
+                access = Definitions.AccessKind.Root
             Else
-                access = AddInSupport.AccessKind.Member
+                access = Definitions.AccessKind.Member
             End If
             record.Part1 = control.GetNameOrDefault(projectItem.Language, access, componentTags)
             record.Part2 = control.GetTypeName(projectItem.Language, access)
             symbol = New ResolvedSymbol(control.ComponentType)
         ElseIf codeItem IsNot Nothing Then
-            symbol = codeItem.GetOrCreateMember(review.Connect.MemberCache, AddInSupport.DeclarationRole.Declaration)
+            symbol = codeItem.GetOrCreateMember(review.Operation.ElementCache, Definitions.DeclarationRole.Declaration)
             parent = codeItem.GetParent()
             If parent IsNot Nothing Then
                 record.Part6 = StringHelpers.RemoveQualifierBefore(parent.FullName, projectItem.Language)
@@ -91,10 +91,10 @@ Friend MustInherit Class NomenclatureRule
         End If
 
         If symbol IsNot Nothing Then
-            record.Part3 = typeTags.GetTags(symbol, componentTags, projectItem.Project, review.Connect.MemberCache)
+            record.Part3 = typeTags.GetTags(symbol, componentTags, projectItem.Project, review.Operation.ElementCache)
             record.Part4 = StringHelpers.RemoveQualifierBefore(symbol.FullName, projectItem.Language)
-            If symbol.ResolvedType IsNot Nothing Then
-                baseType = symbol.ResolvedType.BaseType
+            If symbol.SymbolType IsNot Nothing Then
+                baseType = symbol.SymbolType.BaseType
                 ' Part5 stays unset when the type has no base type, as for Object.
                 If baseType IsNot Nothing Then
                     record.Part5 = StringHelpers.RemoveQualifierBefore(baseType.FullName, projectItem.Language)
@@ -109,7 +109,7 @@ Friend MustInherit Class NomenclatureRule
     ''' does not apply never stops the review. The record is built only when IsEnabled is True;
     ''' otherwise Evaluate receives Nothing.
     ''' </summary>
-    Friend Function Validate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal typeTags As TypeTagsEditor, ByVal componentTags As ComponentTagsEditor, ByVal locator As AddInSupport.ItemLocator, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As AssistantViewHandler, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
+    Friend Function Validate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal typeTags As TypeTagsEditor, ByVal componentTags As ComponentTagsEditor, ByVal locator As Definitions.RuleKind, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
         Dim result As Boolean = True
         Dim record As ParsedRecord = Nothing
 
@@ -182,14 +182,14 @@ Friend Class NameLengthRule
     ''' For "NameLength", the name "btnOk" is compared as 5. A failed condition is reported with
     ''' the rule title only.
     ''' </summary>
-    Protected Overrides Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As AddInSupport.ItemLocator, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As AssistantViewHandler, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
+    Protected Overrides Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As Definitions.RuleKind, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
         Dim result As Boolean = True
         Dim actualName As String = GetName(locator, solution, name1, name2, project, name3, name4, configuration, reference, projectItem, designer, control, codeItem)
         Dim description As String
         Dim conditionResult As ParseResult = Nothing
 
         If actualName IsNot Nothing Then
-            Select Case _condition.Subject
+            Select Case _condition.PropertyName
                 Case NameValue
                     conditionResult = EvaluateNameCondition(actualName, record)
                 Case NameLengthValue
@@ -221,19 +221,19 @@ Friend Class NameLengthRule
         If values.MultipleValues.Count > 0 Then
             expanded = New PropertyValueSet(Me.GetHost())
             For Each value As PropertyValue In values.MultipleValues
-                If PropertyValue.HasVariables(value) Then
+                If PropertyValue.ContainsVariables(value) Then
                     text = Me.GetHost().ExpandVariables(value.Value.ToString(), record, AddInSupport.EscapeMode.None)
                     newValue = New PropertyValue(Me.GetHost())
-                    newValue.SetValue(text)
+                    newValue.Value = text
                 Else
                     newValue = value
                 End If
                 expanded.MultipleValues.Add(newValue)
             Next
-        ElseIf PropertyValue.HasVariables(values.SingleValue) Then
+        ElseIf PropertyValue.ContainsVariables(values.SingleValue) Then
             text = Me.GetHost().ExpandVariables(values.SingleValue.Value.ToString(), record, AddInSupport.EscapeMode.None)
             expanded = New PropertyValueSet(Me.GetHost())
-            expanded.SingleValue.SetValue(text)
+            expanded.SingleValue.Value = text
         Else
             expanded = values
         End If
@@ -251,13 +251,13 @@ Friend Class NameLengthRule
 
         If values.MultipleValues.Count > 0 Then
             For Each value As PropertyValue In values.MultipleValues
-                result = PropertyValue.HasVariables(value)
+                result = PropertyValue.ContainsVariables(value)
                 If result Then
                     Exit For
                 End If
             Next
         Else
-            result = PropertyValue.HasVariables(values.SingleValue)
+            result = PropertyValue.ContainsVariables(values.SingleValue)
         End If
         Return result
     End Function
@@ -338,13 +338,13 @@ Friend Class AffixCaseRule
         Dim result As String = Nothing
         Select Case style
             Case AddInSupport.CaseStyle.CamelCase
-                result = host.GetText("TextCamelCase")
+                result = host.GetString("TextCamelCase")
             Case AddInSupport.CaseStyle.PascalCase
-                result = host.GetText("TextPascalCase")
+                result = host.GetString("TextPascalCase")
             Case AddInSupport.CaseStyle.UpperCase
-                result = host.GetText("TextUpperCase")
+                result = host.GetString("TextUpperCase")
             Case AddInSupport.CaseStyle.LowerCase
-                result = host.GetText("TextLowerCase")
+                result = host.GetString("TextLowerCase")
         End Select
         Return result
     End Function
@@ -370,7 +370,7 @@ Friend Class AffixCaseRule
         OptionsPageBase.WriteValue(writer, Suffix2Key, Me.Suffix2)
     End Sub
 
-    Protected Overrides Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As AddInSupport.ItemLocator, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As AssistantViewHandler, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
+    Protected Overrides Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As Definitions.RuleKind, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
         Dim result As Boolean = True
         Dim message As String
         Dim actualName As String = Me.GetName(locator, solution, name1, name2, project, name3, name4, configuration, reference, projectItem, designer, control, codeItem)
@@ -427,7 +427,7 @@ Friend Class AffixCaseRule
         ' Prefix1.Prefix2[case]name.Suffix1.Suffix2
         If actualName <> "" Then
 
-            host = review.Connect.Application
+            host = review.Host
 
             ' Prefix1
             Dim affix As String = host.ExpandVariables(Me.Prefix1, record, AddInSupport.EscapeMode.None)
@@ -438,7 +438,7 @@ Friend Class AffixCaseRule
                 ' StartsWith and EndsWith with a single string argument are case-sensitive and
                 ' use the current culture, so a prefix "M" does not match "m".
                 If actualName.StartsWith(affix) = False Then
-                    result = Me.GetHost().FormatText("MsgNameWithWrongPrefix", New String() {tempName, affix})
+                    result = Me.GetHost().GetString("MsgNameWithWrongPrefix", New String() {tempName, affix})
                 Else
                     actualName = actualName.Substring(affix.Length)
                 End If
@@ -451,7 +451,7 @@ Friend Class AffixCaseRule
                 affix = host.ExpandVariables(Me.Prefix2, record, AddInSupport.EscapeMode.None)
                 If affix <> "" Then
                     If actualName.StartsWith(affix) = False Then
-                        result = Me.GetHost().FormatText("MsgNameWithWrongPrefix", New String() {tempName, affix})
+                        result = Me.GetHost().GetString("MsgNameWithWrongPrefix", New String() {tempName, affix})
                     Else
                         actualName = actualName.Substring(affix.Length)
                     End If
@@ -464,7 +464,7 @@ Friend Class AffixCaseRule
                 affix = host.ExpandVariables(Me.Suffix2, record, AddInSupport.EscapeMode.None)
                 If affix <> "" Then
                     If actualName.EndsWith(affix) = False Then
-                        result = Me.GetHost().FormatText("MsgNameWithWrongSuffix", New String() {tempName, affix})
+                        result = Me.GetHost().GetString("MsgNameWithWrongSuffix", New String() {tempName, affix})
                     Else
                         actualName = actualName.Substring(0, actualName.Length - affix.Length)
                     End If
@@ -476,7 +476,7 @@ Friend Class AffixCaseRule
                 affix = host.ExpandVariables(Me.Suffix1, record, AddInSupport.EscapeMode.None)
                 If affix <> "" Then
                     If actualName.EndsWith(affix) = False Then
-                        result = Me.GetHost().FormatText("MsgNameWithWrongSuffix", New String() {tempName, affix})
+                        result = Me.GetHost().GetString("MsgNameWithWrongSuffix", New String() {tempName, affix})
                     Else
                         ' Overlapping affixes can leave an empty core. With Prefix1 "m" and
                         ' Suffix1 "s", the name "ms" reduces to "", and CheckName reports
@@ -593,7 +593,7 @@ Friend Class AffixCaseRule
             End Select
 
             If moreDetails <> "TextNone" Then
-                result = Me.GetHost().FormatText("MsgNameWithWrongCase", New String() {friendlyName, Me.GetHost().GetText(moreDetails)})
+                result = Me.GetHost().GetString("MsgNameWithWrongCase", New String() {friendlyName, Me.GetHost().GetString(moreDetails)})
             End If
         End If
 
@@ -618,11 +618,11 @@ Friend Class NomenclatureRulesReview
     Private _typeTagsEditor As TypeTagsEditor
     Private _componentTagsEditor As ComponentTagsEditor
 
-    Protected Overrides Sub ConfigureDefinition(ByVal definition As ReviewDefinition)
+    Protected Overrides Sub ConfigureRule(ByVal definition As RuleBuilder)
         definition.SetName(CommandName)
-        definition.SetTextKey("TextNomenclatureRulesReview")
-        definition.SetScopes(ScopeFlags.Scope2 Or ScopeFlags.Scope4)
-        definition.SetSortOrder(41)
+        definition.SetTitleKey("TextNomenclatureRulesReview")
+        definition.SetScope(ScopeFlags.Scope2 Or ScopeFlags.Scope4)
+        definition.SetImageIndex(41)
     End Sub
 
     Protected Overrides Function CreateContext() As SymbolNodeBase
@@ -634,15 +634,15 @@ Friend Class NomenclatureRulesReview
         Return GetType(NomenclatureRuleEditor)
     End Function
 
-    Protected Overrides Function ReviewCategory() As AddInSupport.ConditionTypes
-        Return AddInSupport.ConditionTypes.Nomenclature
+    Protected Overrides Function ReviewCategory() As Definitions.ConditionTypes
+        Return Definitions.ConditionTypes.Nomenclature
     End Function
 
     ''' <summary>
     ''' page must be a PageContext, or the cast throws. All rules in the context are checked,
     ''' active or not.
     ''' </summary>
-    Friend Overrides Function HasViolation(ByVal page As OptionsPageBase) As Boolean
+    Friend Overrides Function UsesExtendedReview(ByVal page As OptionsPageBase) As Boolean
         Dim result As Boolean = False
         Dim rule As NomenclatureRule
         Dim context As PageContext = CType(CObj(page), PageContext)
@@ -661,12 +661,12 @@ Friend Class NomenclatureRulesReview
     ''' later check reads, so this must run before them. Active rules are rebuilt on every run,
     ''' so a rule switched off is skipped on the next run.
     ''' </summary>
-    Protected Overrides Sub RunRules(ByVal page As OptionsPageBase, ByRef cancel As Boolean)
+    Protected Overrides Sub BeginSession(ByVal page As OptionsPageBase, ByRef cancel As Boolean)
         Dim rule As NomenclatureRule
         Dim context As PageContext = CType(CObj(page), PageContext)
 
-        _host = Me.Connect.Application
-        _solution = _host.Solution
+        _host = Me.Host
+        _solution = _host.SolutionManager
 
         ' Build the list of active rules
         _activeRules.Clear()
@@ -676,15 +676,15 @@ Friend Class NomenclatureRulesReview
             End If
         Next
 
-        _typeTagsEditor = Me.Connect.Application.Services.GetService(Of TypeTagsEditor)()
-        _componentTagsEditor = Me.Connect.Application.Services.GetService(Of ComponentTagsEditor)()
+        _typeTagsEditor = Me.Host.OptionsManager.GetPage(Of TypeTagsEditor)()
+        _componentTagsEditor = Me.Host.OptionsManager.GetPage(Of ComponentTagsEditor)()
     End Sub
 
     ''' <summary>
     ''' The solution is checked before the projects, and a failure on the solution skips the
     ''' projects.
     ''' </summary>
-    Protected Overrides Sub CheckNames(ByVal page As OptionsPageBase, ByVal projects As List(Of ProjectInfo), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckProjectNames(ByVal page As OptionsPageBase, ByVal projects As List(Of ProjectInfo), ByRef cancel As Boolean)
         Dim result As Boolean = True
         Dim context As PageContext = CType(CObj(page), PageContext)
 
@@ -707,7 +707,7 @@ Friend Class NomenclatureRulesReview
                         ' Each locator fills its own name slot: name1 for
                         ' SolutionConfiguration, name2 for SolutionPlatform, name3 for
                         ' ProjectConfiguration and name4 for ProjectPlatform.
-                        cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.SolutionConfiguration, _solution, name, "", Nothing, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                        cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.SolutionBuildConfigurationName, _solution, name, "", Nothing, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                         ' cancel is overwritten for every rule, so a passing rule sets it back
                         ' to False.
                         If cancel Then
@@ -728,7 +728,7 @@ Friend Class NomenclatureRulesReview
                 If _activeRules IsNot Nothing Then
                     For Each rule As NomenclatureRule In _activeRules
                         ' Solution platform names go in the name2 slot.
-                        cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.SolutionPlatform, _solution, "", name, Nothing, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                        cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.SolutionBuildPlatformName, _solution, "", name, Nothing, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                         If cancel Then
                             Exit For
                         End If
@@ -744,7 +744,7 @@ Friend Class NomenclatureRulesReview
     Protected Overrides Sub CheckSubjectItems(ByVal page As OptionsPageBase, ByVal project As ProjectInfo, ByVal references As List(Of ReferenceInfo), ByRef cancel As Boolean)
         If project IsNot Nothing AndAlso _activeRules IsNot Nothing Then
             For Each rule As NomenclatureRule In _activeRules
-                cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.References, _solution, "", "", project, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.ProjectReferences, _solution, "", "", project, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                 If cancel Then
                     Return
                 End If
@@ -759,7 +759,7 @@ Friend Class NomenclatureRulesReview
                     For Each rule As NomenclatureRule In _activeRules
                         ' Project configuration names go in the name3 slot, together with
                         ' their project.
-                        cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.ProjectConfiguration, _solution, "", "", project, name, "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                        cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.ProjectConfiguration, _solution, "", "", project, name, "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                         If cancel Then
                             Exit For
                         End If
@@ -778,7 +778,7 @@ Friend Class NomenclatureRulesReview
                 For Each rule As NomenclatureRule In _activeRules
                     ' Project platform names go in the name4 slot, together with their
                     ' project.
-                    cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.ProjectPlatform, _solution, "", "", project, "", name, Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                    cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.ProjectBuildPlatformName, _solution, "", "", project, "", name, Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                     If cancel Then
                         Exit For
                     End If
@@ -790,14 +790,14 @@ Friend Class NomenclatureRulesReview
         Next
     End Sub
 
-    Protected Overrides Sub CheckProjectItems(ByVal page As OptionsPageBase, ByVal projectItem As AssistantViewHandler, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckProjectItems(ByVal page As OptionsPageBase, ByVal projectItem As ProjectItemWrapper, ByRef cancel As Boolean)
         Dim project As ProjectInfo
 
         If projectItem IsNot Nothing Then
             project = projectItem.Project
             If project IsNot Nothing AndAlso _activeRules IsNot Nothing Then
                 For Each rule As NomenclatureRule In _activeRules
-                    cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.ProjectItem, _solution, "", "", project, "", "", Nothing, Nothing, projectItem, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                    cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.ProjectItem, _solution, "", "", project, "", "", Nothing, Nothing, projectItem, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                     If cancel Then
                         Return
                     End If
@@ -806,14 +806,14 @@ Friend Class NomenclatureRulesReview
         End If
     End Sub
 
-    Protected Overrides Sub CheckProjectConfigs(ByVal page As OptionsPageBase, ByVal projectItem As AssistantViewHandler, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckItemPath(ByVal page As OptionsPageBase, ByVal projectItem As ProjectItemWrapper, ByRef cancel As Boolean)
         Dim project As ProjectInfo
 
         If projectItem IsNot Nothing Then
             project = projectItem.Project
             If project IsNot Nothing AndAlso _activeRules IsNot Nothing Then
                 For Each rule As NomenclatureRule In _activeRules
-                    cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.File, _solution, "", "", project, "", "", Nothing, Nothing, projectItem, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                    cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.File, _solution, "", "", project, "", "", Nothing, Nothing, projectItem, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                     If cancel Then
                         Return
                     End If
@@ -822,7 +822,7 @@ Friend Class NomenclatureRulesReview
         End If
     End Sub
 
-    Protected Overrides Sub CheckElementFilter(ByVal page As OptionsPageBase, ByVal projectItem As AssistantViewHandler, ByVal designer As DesignerContext, ByVal components As NamedItemList, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckElementFilter(ByVal page As OptionsPageBase, ByVal projectItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal components As NamedItemList, ByRef cancel As Boolean)
         Dim project As ProjectInfo
         Dim root As ControlWrapper
 
@@ -834,7 +834,7 @@ Friend Class NomenclatureRulesReview
                 ' with Scope2.
                 If root IsNot Nothing AndAlso root.IsForm() AndAlso _activeRules IsNot Nothing Then
                     For Each rule As NomenclatureRule In _activeRules
-                        cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.Form, _solution, "", "", project, "", "", Nothing, Nothing, projectItem, ScopeFlags.Scope2, designer, root, Nothing)
+                        cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.Form, _solution, "", "", project, "", "", Nothing, Nothing, projectItem, ScopeFlags.Scope2, designer, root, Nothing)
                         If cancel Then
                             Return
                         End If
@@ -844,14 +844,14 @@ Friend Class NomenclatureRulesReview
         End If
     End Sub
 
-    Protected Overrides Sub CheckElementCode(ByVal page As OptionsPageBase, ByVal projectItem As AssistantViewHandler, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckControl(ByVal page As OptionsPageBase, ByVal projectItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByRef cancel As Boolean)
         Dim project As ProjectInfo
 
         If control IsNot Nothing AndAlso projectItem IsNot Nothing Then
             project = projectItem.Project
             If project IsNot Nothing AndAlso _activeRules IsNot Nothing Then
                 For Each rule As NomenclatureRule In _activeRules
-                    cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.Control, _solution, "", "", project, "", "", Nothing, Nothing, projectItem, ScopeFlags.Scope2, designer, control, Nothing)
+                    cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.Control, _solution, "", "", project, "", "", Nothing, Nothing, projectItem, ScopeFlags.Scope2, designer, control, Nothing)
                     If cancel Then
                         Return
                     End If
@@ -860,9 +860,9 @@ Friend Class NomenclatureRulesReview
         End If
     End Sub
 
-    Protected Overrides Sub CheckMemberPair(ByVal page As OptionsPageBase, ByVal projectItem As AssistantViewHandler, ByVal member As CodeModelItem, ByVal other As CodeModelItem, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckElement(ByVal page As OptionsPageBase, ByVal projectItem As ProjectItemWrapper, ByVal member As CodeModelItem, ByVal other As CodeModelItem, ByRef cancel As Boolean)
         Dim kind As AddInSupport.DeclarationKind
-        Dim locator As AddInSupport.ItemLocator
+        Dim locator As Definitions.RuleKind
         Dim project As ProjectInfo
 
         ' Property accessors, constructors, destructors and event handlers are skipped. The
@@ -890,7 +890,7 @@ Friend Class NomenclatureRulesReview
 
         If _activeRules IsNot Nothing AndAlso _activeRules IsNot Nothing Then
             For Each rule As NomenclatureRule In _activeRules
-                result = rule.Validate(Me, context, _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.Solution, _solution, "", "", Nothing, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                result = rule.Validate(Me, context, _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.Solution, _solution, "", "", Nothing, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                 If Not result Then
                     Exit For
                 End If
@@ -908,7 +908,7 @@ Friend Class NomenclatureRulesReview
             For Each project As ProjectInfo In projects
                 If _activeRules IsNot Nothing Then
                     For Each rule As NomenclatureRule In _activeRules
-                        result = rule.Validate(Me, context, _typeTagsEditor, _componentTagsEditor, AddInSupport.ItemLocator.Project, _solution, "", "", project, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                        result = rule.Validate(Me, context, _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.Project, _solution, "", "", project, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                         If Not result Then
                             Exit For
                         End If
@@ -931,7 +931,7 @@ Friend Class NomenclatureRulesReview
         Dim result As Boolean = True
 
         Select Case member.GetKind()
-            Case AddInSupport.DeclarationKind.Function
+            Case AddInSupport.DeclarationKind.Method
                 Select Case member.GetMemberKind()
                     Case AddInSupport.MemberRole.PropertyGet, AddInSupport.MemberRole.PropertySet, AddInSupport.MemberRole.PropertyLet
                         result = False

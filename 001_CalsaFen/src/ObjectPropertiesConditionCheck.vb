@@ -8,7 +8,7 @@ Friend Class ObjectPropertiesConditionCheck
 
 #Region "Private variables"
     Private Const ConditionNodeName As String = "ObjectPropertiesCondition"
-    Private condition As ConditionRecord
+    Private condition As ItemCondition
 #End Region
 
 #Region "Properties"
@@ -16,7 +16,7 @@ Friend Class ObjectPropertiesConditionCheck
     ''' Returns the condition record, not a Boolean. Shadows hides the base member by name, so code
     ''' holding a ProgrammingRuleBase reference does not reach this property.
     ''' </summary>
-    Friend Shadows ReadOnly Property IsEnabled() As ConditionRecord
+    Friend Shadows ReadOnly Property IsEnabled() As ItemCondition
         Get
             Return condition
         End Get
@@ -27,7 +27,7 @@ Friend Class ObjectPropertiesConditionCheck
     Friend Sub New(ByVal vsHelper As AddInHost)
         MyBase.New(vsHelper)
 
-        Me.condition = New ConditionRecord(vsHelper)
+        Me.condition = New ItemCondition(vsHelper)
     End Sub
 #End Region
 
@@ -60,7 +60,7 @@ Friend Class ObjectPropertiesConditionCheck
                 ' The rule's own display title becomes the description of the reported violation.
                 objectPropertiesConditionDescription = Me.GetDisplayTitle()
 
-                result = AddResultNode(DirectCast(review, ReviewRunContext), kind, projectName, projectItemFullName, project, solutionFullName, _
+                result = AddResultNode(DirectCast(review, ReviewItem), kind, projectName, projectItemFullName, project, solutionFullName, _
                     platform, selectedProjectItem, selectedCodeElement, _
                     changeSet, selectedLine, selectedFunction, selectedRegion, evaluation.Text, evaluation.Code, _
                     objectPropertiesConditionDescription)
@@ -76,12 +76,12 @@ Friend Class ObjectPropertiesConditionCheck
         ' Reads the element that WriteTo writes, so ConditionNodeName must stay the same on both
         ' sides. If the element is missing, Nothing is passed on.
         Dim selectedNode As System.Xml.XmlNode = node.SelectSingleNode(ConditionNodeName)
-        Me.IsEnabled.c(selectedNode)
+        Me.IsEnabled.LoadFromXml(selectedNode)
     End Sub
 
     Protected Overrides Sub WriteTo(ByVal xml As System.Xml.XmlTextWriter)
-        OptionsPageBase.a(xml, ProgrammingRuleBase.TypeAttributeName, "1")
-        Me.IsEnabled.a(xml, ConditionNodeName)
+        OptionsPageBase.WriteValue(xml, ProgrammingRuleBase.TypeAttributeName, "1")
+        Me.IsEnabled.SaveToXml(xml, ConditionNodeName)
     End Sub
 #End Region
 

@@ -24,14 +24,14 @@ Friend Class OpenBuildOutputFolderCommand
         Catch ex As Exception
             ' Exceptions are reported through the host. If earlier projects had opened, result can
             ' still be True here.
-            Me.Host().HandleException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
         Return result
     End Function
 
-    Protected Overrides ReadOnly Property GetCaption() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Me.Host().GetText("TextCommandOpenBuildOutputFolder")
+            Return Me.Host().GetString("TextCommandOpenBuildOutputFolder")
         End Get
     End Property
 
@@ -41,9 +41,9 @@ Friend Class OpenBuildOutputFolderCommand
         ' An empty output directory shows a folder-not-found message and returns False, which ends
         ' the loop in Execute.
         If folder <> "" Then
-            result = AssemblyInfo.OpenInExplorer(Me.Host(), folder, AddInSupport.LinkTarget.OpenFolder)
+            result = FileHelper.OpenInExplorer(Me.Host(), folder, AddInSupport.LinkTarget.OpenFolder)
         Else
-            Me.Host().ShowMessage(Me.Host().FormatMessage("MsgFolderNotFound", New String() {""""""}), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+            Me.Host().ShowMessage(Me.Host().GetString("MsgFolderNotFound", New String() {""""""}), MessageBoxButtons.OK, MessageBoxIcon.Hand)
         End If
         Return result
     End Function

@@ -16,19 +16,19 @@ Friend Class OpenFolderOnDiskCommand
         Return result
     End Function
 
-    Private Function OpenFolder(ByVal item As AssistantViewHandler, ByVal items As List(Of AssistantViewHandler), ByVal path As String) As Boolean
+    Private Function OpenFolder(ByVal item As ProjectItemWrapper, ByVal items As List(Of ProjectItemWrapper), ByVal path As String) As Boolean
         Dim result As Boolean = False
         ' An item with no path on disk gives False with no message, unlike the build output
         ' command.
         If path <> "" Then
-            result = AssemblyInfo.OpenInExplorer(Me.Host(), path, AddInSupport.LinkTarget.SelectFile)
+            result = FileHelper.OpenInExplorer(Me.Host(), path, AddInSupport.LinkTarget.SelectFile)
         End If
         Return result
     End Function
 
-    Protected Overrides ReadOnly Property GetCaption() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Me.Host().GetText("TextCommandOpenFolderOnDisk")
+            Return Me.Host().GetString("TextCommandOpenFolderOnDisk")
         End Get
     End Property
 

@@ -15,13 +15,13 @@ Partial Class OperationScopeSelector
     ''' The selection dialogs work on these lists. ApplyScope passes them to the command by
     ''' reference, so ResetSelection swaps in new lists instead of clearing them.
     ''' </summary>
-    Dim m_selectedProjectItems As List(Of AssistantViewHandler) = New List(Of AssistantViewHandler)
+    Dim m_selectedProjectItems As List(Of ProjectItemWrapper) = New List(Of ProjectItemWrapper)
     Dim m_selectedProjects As List(Of ProjectInfo) = New List(Of ProjectInfo)
 
     '*******************************************************************************
     'Purpose:  Connect the control to an operation
     '*******************************************************************************
-    Friend Sub Connect(ByVal operation As CodeOperationBase, ByVal page As OptionsPageBase, ByVal command As CommandResult) Implements ICommandHost.Connect
+    Friend Sub Connect(ByVal operation As CodeOperationBase, ByVal page As OptionsPageBase, ByVal command As CodeCommand) Implements ICommandHost.Connect
         ' A Nothing operation leaves the control unconnected and untouched.
         If operation IsNot Nothing Then
             m_host = operation.Host
@@ -52,12 +52,12 @@ Partial Class OperationScopeSelector
                 ButtonProjects.PerformClick()
             Case AddInSupport.OperationScope.CurrentFile
                 RadioCurrentFile.Checked = True
-            ' The value must be an AssistantViewHandler. It replaces the whole selection before
+            ' The value must be an ProjectItemWrapper. It replaces the whole selection before
             ' the files dialog opens.
             Case AddInSupport.OperationScope.SelectedFiles
                 RadioFiles.Checked = True
                 m_selectedProjectItems.Clear()
-                m_selectedProjectItems.Add(CType(value, AssistantViewHandler))
+                m_selectedProjectItems.Add(CType(value, ProjectItemWrapper))
                 ButtonFiles.PerformClick()
             Case AddInSupport.OperationScope.OpenFiles
                 RadioOpenFiles.Checked = True
@@ -74,20 +74,20 @@ Partial Class OperationScopeSelector
         End Select
     End Sub
 
-    Private Sub SelectInitialScope(ByVal command As CommandResult)
+    Private Sub SelectInitialScope(ByVal command As CodeCommand)
         Dim codeElement As CodeModelItem
         Dim project As ProjectInfo
-        Dim projectItem As AssistantViewHandler
+        Dim projectItem As ProjectItemWrapper
 
-        Select Case command.ScopeKind
-            Case AddInSupport.CommandKind.CurrentClass
+        Select Case command.Kind
+            Case Definitions.CommandKind.CurrentClass
                 RadioCurrentClass.Checked = True
-            Case AddInSupport.CommandKind.CurrentMethod
+            Case Definitions.CommandKind.CurrentMethod
                 RadioCurrentMethod.Checked = True
-            Case AddInSupport.CommandKind.Projects
+            Case Definitions.CommandKind.Projects
                 ' Only a command raised from Solution Explorer carries projects to preselect. From
                 ' anywhere else the current project is used.
-                If m_host.CommandSource = AddInSupport.CommandDefinition.SolutionExplorer Then
+                If m_host.CommandSource = Definitions.CommandDefinition.SolutionExplorer Then
                     RadioProjects.Checked = True
                     m_selectedProjects.Clear()
                     For Each project In command.Projects
@@ -97,19 +97,19 @@ Partial Class OperationScopeSelector
                 Else
                     RadioCurrentProject.Checked = True
                 End If
-            Case AddInSupport.CommandKind.Files
+            Case Definitions.CommandKind.Files
                 ' Current file is the default. It is overridden when the command comes from
                 ' Solution Explorer with its file selection.
                 RadioCurrentFile.Checked = True
-                If m_host.CommandSource = AddInSupport.CommandDefinition.SolutionExplorer Then
+                If m_host.CommandSource = Definitions.CommandDefinition.SolutionExplorer Then
                     RadioFiles.Checked = True
                     m_selectedProjectItems.Clear()
-                    For Each projectItem In command.ProjectItems
+                    For Each projectItem In command.Items
                         m_selectedProjectItems.Add(projectItem)
                     Next
                     ButtonFiles.PerformClick()
                 End If
-            Case AddInSupport.CommandKind.SelectedText
+            Case Definitions.CommandKind.SelectedText
                 RadioSelectedText.Checked = True
             Case Else
                 RadioSolution.Checked = True
@@ -117,7 +117,7 @@ Partial Class OperationScopeSelector
                 ' method is found at the current position, that scope is preselected. The lookup
                 ' is silent so opening the panel never shows a message box.
                 If (command.Options And OptionFlags.Option2) <> 0 Then
-                    codeElement = GetCurrentMethod(AddInSupport.ErrorPolicy.Silent)
+                    codeElement = GetCurrentMethod(Definitions.ErrorPolicy.Silent)
                     If codeElement IsNot Nothing Then
                         RadioCurrentMethod.Checked = True
                     End If
@@ -129,19 +129,19 @@ Partial Class OperationScopeSelector
     'Purpose:  Get the current project
     'Outputs:  a ProjectInfo or Nothing if no project found
     '*******************************************************************************
-    Private Function GetCurrentProject(ByVal errorPolicy As AddInSupport.ErrorPolicy) As ProjectInfo
+    Private Function GetCurrentProject(ByVal errorPolicy As Definitions.ErrorPolicy) As ProjectInfo
         ' Returns Nothing in three cases: no active document, an unsupported project (reported
         ' only under ShowMessage), or a project not enabled for the operation's scope, which is
         ' never reported.
-        Dim document As DocumentWrapper = DocumentFactory.GetDocument(m_host, AddInSupport.ElementSource.ActiveDocument, ExecutionFlags.Option1, errorPolicy)
+        Dim document As DocumentWrapper = DocumentFactory.GetDocument(m_host, Definitions.ElementSource.ActiveDocument, ExecutionFlags.Option1, errorPolicy)
         Dim project As ProjectInfo
         Dim result As ProjectInfo = Nothing
 
         If document IsNot Nothing Then
             project = document.GetProject()
             If project Is Nothing Then
-                If errorPolicy = AddInSupport.ErrorPolicy.ShowMessage Then
-                    m_host.ShowMessageBox(m_host.GetLocalizedString("MsgProjectNotSupported"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                If errorPolicy = Definitions.ErrorPolicy.ShowMessage Then
+                    m_host.ShowMessage(m_host.GetString("MsgProjectNotSupported"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
             ElseIf project.IsEnabledFor(m_operation.Scope) Then
                 result = project
@@ -151,41 +151,41 @@ Partial Class OperationScopeSelector
         Return result
     End Function
 
-    Private Function GetCurrentProjectItem(ByVal errorPolicy As AddInSupport.ErrorPolicy) As AssistantViewHandler
+    Private Function GetCurrentProjectItem(ByVal errorPolicy As Definitions.ErrorPolicy) As ProjectItemWrapper
         ' Sources are tried in a fixed order: Solution Explorer, active designer, active code
         ' window, active document. Each source needs its own ScopeFlags bit in the operation's
         ' ActionFlags. The first three tries are always silent, so only the last one can show a
         ' message.
-        Dim projectItem As AssistantViewHandler = FindProjectItem(AddInSupport.ElementSource.SolutionExplorer, m_operation.Scope, m_operation.ActionFlags, ScopeFlags.Scope2, AddInSupport.ErrorPolicy.Silent)
+        Dim projectItem As ProjectItemWrapper = FindProjectItem(Definitions.ElementSource.SolutionExplorer, m_operation.Scope, m_operation.ActionFlags, ScopeFlags.Scope2, Definitions.ErrorPolicy.Silent)
         If projectItem Is Nothing Then
-            projectItem = FindProjectItem(AddInSupport.ElementSource.ActiveDesigner, m_operation.Scope, m_operation.ActionFlags, ScopeFlags.Scope4, AddInSupport.ErrorPolicy.Silent)
+            projectItem = FindProjectItem(Definitions.ElementSource.ActiveDesigner, m_operation.Scope, m_operation.ActionFlags, ScopeFlags.Scope4, Definitions.ErrorPolicy.Silent)
         End If
         If projectItem Is Nothing Then
-            projectItem = FindProjectItem(AddInSupport.ElementSource.ActiveCodeWindow, m_operation.Scope, m_operation.ActionFlags, ScopeFlags.Scope8, AddInSupport.ErrorPolicy.Silent)
+            projectItem = FindProjectItem(Definitions.ElementSource.ActiveCodeWindow, m_operation.Scope, m_operation.ActionFlags, ScopeFlags.Scope8, Definitions.ErrorPolicy.Silent)
         End If
         If projectItem Is Nothing Then
-            projectItem = FindProjectItem(AddInSupport.ElementSource.ActiveDocument, m_operation.Scope, m_operation.ActionFlags, ScopeFlags.Scope1, errorPolicy)
+            projectItem = FindProjectItem(Definitions.ElementSource.ActiveDocument, m_operation.Scope, m_operation.ActionFlags, ScopeFlags.Scope1, errorPolicy)
         End If
 
-        Dim result As AssistantViewHandler = Nothing
+        Dim result As ProjectItemWrapper = Nothing
         If projectItem IsNot Nothing Then
             ' The file must also pass the operation's support check. Quiet keeps the check itself
             ' from reporting; the message below appears only under ShowMessage.
-            If projectItem.IsSupported(m_operation.ActionFlags, m_operation.TargetSetting, AddInSupport.FileOptions.Quiet) Then
+            If projectItem.MatchesScope(m_operation.ActionFlags, m_operation.TargetSetting, Definitions.FileOptions.Silent) Then
                 result = projectItem
-            ElseIf errorPolicy = AddInSupport.ErrorPolicy.ShowMessage Then
-                m_host.ShowMessageBox(m_host.GetLocalizedString("MsgFileNotSupported"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            ElseIf errorPolicy = Definitions.ErrorPolicy.ShowMessage Then
+                m_host.ShowMessage(m_host.GetString("MsgFileNotSupported"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         End If
 
         Return result
     End Function
 
-    Private Function HasSelectedText(ByVal errorPolicy As AddInSupport.ErrorPolicy) As Boolean
+    Private Function HasSelectedText(ByVal errorPolicy As Definitions.ErrorPolicy) As Boolean
         Dim result As Boolean = False
         ' True means only that the active code window yields a selection object; the selected text
         ' itself is not examined.
-        Dim document As DocumentWrapper = DocumentFactory.GetDocument(m_host, AddInSupport.ElementSource.ActiveCodeWindow, ExecutionFlags.Option1, errorPolicy)
+        Dim document As DocumentWrapper = DocumentFactory.GetDocument(m_host, Definitions.ElementSource.ActiveCodeWindow, ExecutionFlags.Option1, errorPolicy)
 
         If document IsNot Nothing Then
             Dim selection As EnvDTE.TextSelection = EditHelper.GetSelection(m_host, document)
@@ -197,46 +197,46 @@ Partial Class OperationScopeSelector
         Return result
     End Function
 
-    Private Function GetCurrentClass(ByVal errorPolicy As AddInSupport.ErrorPolicy) As CodeModelItem
+    Private Function GetCurrentClass(ByVal errorPolicy As Definitions.ErrorPolicy) As CodeModelItem
         Dim result As CodeModelItem
 
         ' Finds the class, module or struct that contains the current position.
-        result = CodeModelItem.FindElementAt(m_host, m_operation.Scope, errorPolicy, AddInSupport.ElementKind.Any, AddInSupport.SearchScope.Containing, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Module, AddInSupport.DeclarationKind.Struct})
+        result = CodeModelItem.FindElementAt(m_host, m_operation.Scope, errorPolicy, Definitions.ElementKind.Any, AddInSupport.SearchScope.Containing, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Module, AddInSupport.DeclarationKind.Structure})
 
         Return result
     End Function
 
-    Private Function GetCurrentMethod(ByVal errorPolicy As AddInSupport.ErrorPolicy) As CodeModelItem
+    Private Function GetCurrentMethod(ByVal errorPolicy As Definitions.ErrorPolicy) As CodeModelItem
         Dim result As CodeModelItem
 
         ' This first lookup is always silent. errorPolicy applies only to the fallback below, so
         ' at most one message is shown.
-        result = CodeModelItem.FindElementAt(m_host, m_operation.Scope, AddInSupport.ErrorPolicy.Silent, AddInSupport.ElementKind.Any, AddInSupport.SearchScope.Containing, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Method})
+        result = CodeModelItem.FindElementAt(m_host, m_operation.Scope, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Any, AddInSupport.SearchScope.Containing, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Method})
         If result Is Nothing Then
-            result = EditHelper.FindMethodForDocument(m_host, m_operation.Scope, errorPolicy, AddInSupport.ElementKind.Any, AddInSupport.LookupMode3.Enclosing)
+            result = EditHelper.FindMethodForDocument(m_host, m_operation.Scope, errorPolicy, Definitions.ElementKind.Any, Definitions.LookupMode3.Enclosing)
         End If
 
         Return result
     End Function
 
-    Private Sub Disconnect(ByVal operation As CodeOperationBase, ByVal page As OptionsPageBase, ByVal command As CommandResult) Implements ICommandHost.Disconnect
+    Private Sub Disconnect(ByVal operation As CodeOperationBase, ByVal page As OptionsPageBase, ByVal command As CodeCommand) Implements ICommandHost.Disconnect
     End Sub
 
     '*******************************************************************************
     'Purpose:  Store the selected scope in the command
     '*******************************************************************************
-    Friend Sub ApplyScope(ByVal command As CommandResult, ByRef cancel As Boolean, ByRef message As String)
-        Dim projectItems As List(Of AssistantViewHandler)
+    Friend Sub ApplyScope(ByVal command As CodeCommand, ByRef cancel As Boolean, ByRef message As String) Implements ICommandHost.Apply
+        Dim projectItems As List(Of ProjectItemWrapper)
         Dim classParts As List(Of CodeModelItem)
         Dim projects As List(Of ProjectInfo) = New List(Of ProjectInfo)
-        projectItems = New List(Of AssistantViewHandler)
-        Dim kind As AddInSupport.CommandKind = AddInSupport.CommandKind.Solution
+        projectItems = New List(Of ProjectItemWrapper)
+        Dim kind As Definitions.CommandKind = Definitions.CommandKind.Solution
         Dim classElement As CodeModelItem
         Dim methodElement As CodeModelItem
         Dim project As ProjectInfo
-        Dim projectItem As AssistantViewHandler
+        Dim projectItem As ProjectItemWrapper
         Dim part As CodeModelItem
-        Dim partItem As AssistantViewHandler
+        Dim partItem As ProjectItemWrapper
         Dim codeElement As CodeModelItem = Nothing
         Dim fileNamePattern As String = ""
 
@@ -244,48 +244,48 @@ Partial Class OperationScopeSelector
         ' and report to the user themselves. cancel is only ever set to True here, so a caller
         ' passing True gets no scope stored.
         If RadioSolution.Checked Then
-            kind = AddInSupport.CommandKind.Solution
+            kind = Definitions.CommandKind.Solution
         ElseIf RadioCurrentProject.Checked Then
-            project = Me.GetCurrentProject(AddInSupport.ErrorPolicy.ShowMessage)
+            project = Me.GetCurrentProject(Definitions.ErrorPolicy.ShowMessage)
             If project Is Nothing Then
                 cancel = True
                 message = ""
             Else
-                kind = AddInSupport.CommandKind.Projects
+                kind = Definitions.CommandKind.Projects
                 projects.Add(project)
             End If
         ElseIf RadioProjects.Checked Then
-            kind = AddInSupport.CommandKind.Projects
+            kind = Definitions.CommandKind.Projects
             ' The stored list itself is passed on, not a copy.
             projects = m_selectedProjects
         ElseIf RadioFiles.Checked Then
-            kind = AddInSupport.CommandKind.Files
+            kind = Definitions.CommandKind.Files
             projectItems = m_selectedProjectItems
         ElseIf RadioOpenFiles.Checked Then
-            kind = AddInSupport.CommandKind.Files
+            kind = Definitions.CommandKind.Files
             AddOpenFiles(projectItems)
         ElseIf RadioFilesMatchingRegEx.Checked Then
             ' A pattern is stored as a solution-wide scope. fileNamePattern stays empty for every
             ' other choice.
-            kind = AddInSupport.CommandKind.Solution
+            kind = Definitions.CommandKind.Solution
             fileNamePattern = TextFileNamePattern.Text
         Else
             ' Current file, class, method and selected text all need the current project item.
             ' Without one the command is cancelled before the specific choice is checked.
-            projectItem = Me.GetCurrentProjectItem(AddInSupport.ErrorPolicy.ShowMessage)
+            projectItem = Me.GetCurrentProjectItem(Definitions.ErrorPolicy.ShowMessage)
             If projectItem Is Nothing Then
                 cancel = True
                 message = ""
             ElseIf RadioCurrentFile.Checked Then
-                kind = AddInSupport.CommandKind.Files
+                kind = Definitions.CommandKind.Files
                 projectItems.Add(projectItem)
             ElseIf RadioCurrentClass.Checked Then
-                classElement = GetCurrentClass(AddInSupport.ErrorPolicy.ShowMessage)
+                classElement = GetCurrentClass(Definitions.ErrorPolicy.ShowMessage)
                 If classElement Is Nothing Then
                     cancel = True
                     message = ""
                 Else
-                    kind = AddInSupport.CommandKind.CurrentClass
+                    kind = Definitions.CommandKind.CurrentClass
                     projectItems.Add(projectItem)
                     classParts = classElement.GetPartialClassParts()
                     If classParts IsNot Nothing Then
@@ -294,7 +294,7 @@ Partial Class OperationScopeSelector
                         ' items, and the current item added above is dropped. With one part or
                         ' none, the kind stays CurrentClass.
                         If classParts.Count > 1 Then
-                            kind = AddInSupport.CommandKind.Files
+                            kind = Definitions.CommandKind.Files
                             projectItems.Clear()
                         End If
                         For Each part In classParts
@@ -309,28 +309,28 @@ Partial Class OperationScopeSelector
                     codeElement = classElement
                 End If
             ElseIf RadioCurrentMethod.Checked Then
-                methodElement = GetCurrentMethod(AddInSupport.ErrorPolicy.ShowMessage)
+                methodElement = GetCurrentMethod(Definitions.ErrorPolicy.ShowMessage)
                 If methodElement Is Nothing Then
                     cancel = True
                     message = ""
                 Else
-                    kind = AddInSupport.CommandKind.CurrentMethod
+                    kind = Definitions.CommandKind.CurrentMethod
                     projectItems.Add(projectItem)
                     codeElement = methodElement
                 End If
             ElseIf RadioSelectedText.Checked Then
-                If Not Me.HasSelectedText(AddInSupport.ErrorPolicy.ShowMessage) Then
+                If Not Me.HasSelectedText(Definitions.ErrorPolicy.ShowMessage) Then
                     cancel = True
                     message = ""
                 Else
-                    kind = AddInSupport.CommandKind.SelectedText
+                    kind = Definitions.CommandKind.SelectedText
                     projectItems.Add(projectItem)
                 End If
             End If
         End If
 
         If Not cancel Then
-            command.SetScope(kind, fileNamePattern, projects, projectItems, codeElement)
+            command.SetTarget(kind, fileNamePattern, projects, projectItems, codeElement)
         End If
     End Sub
 
@@ -338,7 +338,7 @@ Partial Class OperationScopeSelector
         ' New lists rather than Clear, so lists already handed to a command through ApplyScope
         ' keep their contents.
         m_selectedProjects = New List(Of ProjectInfo)
-        m_selectedProjectItems = New List(Of AssistantViewHandler)
+        m_selectedProjectItems = New List(Of ProjectItemWrapper)
     End Sub
 
     '*******************************************************************************
@@ -348,52 +348,52 @@ Partial Class OperationScopeSelector
         Dim classElement As CodeModelItem
         Dim methodElement As CodeModelItem
         Dim project As ProjectInfo
-        Dim projectItem As AssistantViewHandler
-        Dim caption As String = m_host.GetLocalizedString("TextOperationScopeCurrentProject")
+        Dim projectItem As ProjectItemWrapper
+        Dim caption As String = m_host.GetString("TextOperationScopeCurrentProject")
 
         ' Every lookup here is silent so refreshing captions never shows a message box. A found
         ' item's name follows in parentheses: a project named Core adds " (Core)" to the caption
         ' text.
-        project = Me.GetCurrentProject(AddInSupport.ErrorPolicy.Silent)
+        project = Me.GetCurrentProject(Definitions.ErrorPolicy.Silent)
         If project IsNot Nothing Then
             caption = caption & " (" & project.ProjectName & ")"
         End If
         FormLayout.SetCaption(RadioCurrentProject, caption)
 
-        caption = m_host.GetLocalizedString("TextOperationScopeCurrentFile")
-        projectItem = Me.GetCurrentProjectItem(AddInSupport.ErrorPolicy.Silent)
+        caption = m_host.GetString("TextOperationScopeCurrentFile")
+        projectItem = Me.GetCurrentProjectItem(Definitions.ErrorPolicy.Silent)
         If projectItem IsNot Nothing Then
             caption = caption & " (" & projectItem.FileName & ")"
         End If
         FormLayout.SetCaption(RadioCurrentFile, caption)
 
-        caption = m_host.GetLocalizedString("TextOperationScopeCurrentClassOrModuleOrStruct")
-        classElement = GetCurrentClass(AddInSupport.ErrorPolicy.Silent)
+        caption = m_host.GetString("TextOperationScopeCurrentClassOrModuleOrStruct")
+        classElement = GetCurrentClass(Definitions.ErrorPolicy.Silent)
         If classElement IsNot Nothing Then
-            caption = caption & " (" & classElement.Name(AddInSupport.AttributeNameKind.Short) & ")"
+            caption = caption & " (" & classElement.Name(AddInSupport.AttributeNameKind.ShortName) & ")"
         End If
         FormLayout.SetCaption(RadioCurrentClass, caption)
 
-        caption = m_host.GetLocalizedString("TextOperationScopeCurrentMethod")
-        methodElement = GetCurrentMethod(AddInSupport.ErrorPolicy.Silent)
+        caption = m_host.GetString("TextOperationScopeCurrentMethod")
+        methodElement = GetCurrentMethod(Definitions.ErrorPolicy.Silent)
         If methodElement IsNot Nothing Then
-            caption = caption & " (" & methodElement.Name(AddInSupport.AttributeNameKind.Short) & ")"
+            caption = caption & " (" & methodElement.Name(AddInSupport.AttributeNameKind.ShortName) & ")"
         End If
         FormLayout.SetCaption(RadioCurrentMethod, caption)
     End Sub
 
-    Private Sub AddOpenFiles(ByVal projectItems As List(Of AssistantViewHandler))
+    Private Sub AddOpenFiles(ByVal projectItems As List(Of ProjectItemWrapper))
         ' Appends to the caller's list. Documents without a project item or failing the support
         ' check are skipped, and a Nothing document list adds nothing.
         Dim documents As List(Of DocumentWrapper) = DocumentFactory.GetOpenDocuments(m_host)
         Dim document As DocumentWrapper
-        Dim projectItem As AssistantViewHandler
+        Dim projectItem As ProjectItemWrapper
 
         If documents IsNot Nothing Then
             For Each document In documents
                 projectItem = document.GetProjectItem()
                 If projectItem IsNot Nothing Then
-                    If projectItem.IsSupported(m_operation.ActionFlags, m_operation.TargetSetting, AddInSupport.FileOptions.Quiet) Then
+                    If projectItem.MatchesScope(m_operation.ActionFlags, m_operation.TargetSetting, Definitions.FileOptions.Silent) Then
                         projectItems.Add(projectItem)
                     End If
                 End If
@@ -408,19 +408,19 @@ Partial Class OperationScopeSelector
         ' Option4 gates selected text, Option2 the current method, Option1 the current class and
         ' Option8 all four file choices. Solution and project choices are never disabled here.
         If (options And OptionFlags.Option4) = 0 Then
-            m_host.ControlHelper.SetEnabled(RadioSelectedText, False)
+            m_host.ThemeManager.SetControlEnabled(RadioSelectedText, False)
         End If
         If (options And OptionFlags.Option2) = 0 Then
-            m_host.ControlHelper.SetEnabled(RadioCurrentMethod, False)
+            m_host.ThemeManager.SetControlEnabled(RadioCurrentMethod, False)
         End If
         If (options And OptionFlags.Option1) = 0 Then
-            m_host.ControlHelper.SetEnabled(RadioCurrentClass, False)
+            m_host.ThemeManager.SetControlEnabled(RadioCurrentClass, False)
         End If
         If (options And OptionFlags.Option8) = 0 Then
-            m_host.ControlHelper.SetEnabled(RadioCurrentFile, False)
-            m_host.ControlHelper.SetEnabled(RadioFiles, False)
-            m_host.ControlHelper.SetEnabled(RadioOpenFiles, False)
-            m_host.ControlHelper.SetEnabled(RadioFilesMatchingRegEx, False)
+            m_host.ThemeManager.SetControlEnabled(RadioCurrentFile, False)
+            m_host.ThemeManager.SetControlEnabled(RadioFiles, False)
+            m_host.ThemeManager.SetControlEnabled(RadioOpenFiles, False)
+            m_host.ThemeManager.SetControlEnabled(RadioFilesMatchingRegEx, False)
         End If
 
         ' These calls must follow the top-to-bottom layout. Each enabled choice sets the height to
@@ -464,9 +464,9 @@ Partial Class OperationScopeSelector
         End Get
     End Property
 
-    Private Function FindProjectItem(ByVal source As AddInSupport.ElementSource, ByVal scope As ExecutionFlags, ByVal actionFlags As ScopeFlags, ByVal requiredFlag As ScopeFlags, ByVal errorPolicy As AddInSupport.ErrorPolicy) As AssistantViewHandler
+    Private Function FindProjectItem(ByVal source As Definitions.ElementSource, ByVal scope As ExecutionFlags, ByVal actionFlags As ScopeFlags, ByVal requiredFlag As ScopeFlags, ByVal errorPolicy As Definitions.ErrorPolicy) As ProjectItemWrapper
         Dim document As DocumentWrapper
-        Dim result As AssistantViewHandler = Nothing
+        Dim result As ProjectItemWrapper = Nothing
 
         document = DocumentFactory.GetDocument(m_host, source, scope, errorPolicy)
         If document IsNot Nothing Then
@@ -475,8 +475,8 @@ Partial Class OperationScopeSelector
             ' under the same policy.
             If (actionFlags And requiredFlag) = requiredFlag Then
                 result = document.GetProjectItem()
-            ElseIf errorPolicy = AddInSupport.ErrorPolicy.ShowMessage Then
-                m_host.ShowMessageBox(m_host.GetLocalizedString("MsgFileNotSupported"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            ElseIf errorPolicy = Definitions.ErrorPolicy.ShowMessage Then
+                m_host.ShowMessage(m_host.GetString("MsgFileNotSupported"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         End If
 
@@ -511,7 +511,7 @@ Partial Class OperationScopeSelector
                 dialog.ShowSelection(Me.FindForm(), m_host, m_operation, m_selectedProjectItems)
             End Using
         Catch ex As Exception
-            m_host.HandleException(ex, "")
+            m_host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -523,7 +523,7 @@ Partial Class OperationScopeSelector
             dialog.ShowSelection(Me.FindForm(), m_host, m_operation, m_selectedProjects)
             dialog.Dispose()
         Catch ex As Exception
-            m_host.HandleException(ex, "")
+            m_host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -533,7 +533,7 @@ Partial Class OperationScopeSelector
             ' extra click.
             RadioFilesMatchingRegEx.Checked = True
         Catch ex As Exception
-            m_host.HandleException(ex, "")
+            m_host.ShowException(ex, "")
         End Try
     End Sub
 End Class

@@ -9,7 +9,7 @@ Friend Class OperationSettings
     ''' </summary>
     Private mScope As ExecutionFlags = ExecutionFlags.None
     Private mKinds As ScopeFlags = 0
-    Private mMode As AddInSupport.AvailabilityKind = AddInSupport.AvailabilityKind.Always
+    Private mMode As Definitions.AvailabilityKind = Definitions.AvailabilityKind.All
     Private mPattern As String = ""
     Private mReplacement As String = ""
     Private mIndex As Integer = -1
@@ -17,7 +17,7 @@ Friend Class OperationSettings
     Private mIncludes As AddInSupport.CommandFlags2 = AddInSupport.CommandFlags2.None
     Private mExcludes As AddInSupport.CommandFlags2 = AddInSupport.CommandFlags2.None
     Private mLabel As String = ""
-    Private mFlags As AddInSupport.FlagGroup = AddInSupport.FlagGroup.Visible Or AddInSupport.FlagGroup.Enabled Or AddInSupport.FlagGroup.Checked
+    Private mFlags As Definitions.FlagGroup = Definitions.FlagGroup.Visible Or Definitions.FlagGroup.Enabled Or Definitions.FlagGroup.Checked
     ''' <summary>
     ''' TargetType has no default and stays Nothing until set.
     ''' </summary>
@@ -95,11 +95,11 @@ Friend Class OperationSettings
         End Set
     End Property
 
-    Friend Property Flags() As AddInSupport.FlagGroup
+    Friend Property Flags() As Definitions.FlagGroup
         Get
             Return mFlags
         End Get
-        Set(ByVal value As AddInSupport.FlagGroup)
+        Set(ByVal value As Definitions.FlagGroup)
             mFlags = value
         End Set
     End Property
@@ -113,11 +113,11 @@ Friend Class OperationSettings
         End Set
     End Property
 
-    Friend Property Mode() As AddInSupport.AvailabilityKind
+    Friend Property Mode() As Definitions.AvailabilityKind
         Get
             Return mMode
         End Get
-        Set(ByVal value As AddInSupport.AvailabilityKind)
+        Set(ByVal value As Definitions.AvailabilityKind)
             mMode = value
         End Set
     End Property

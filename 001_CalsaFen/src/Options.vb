@@ -37,19 +37,19 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
     Private m_resultVariableNomenclature As String
 
     Friend Sub New(ByVal addin As AddInHost, ByVal xmlRoot As String, ByVal config As Definitions.ResourceProvider, ByVal codeElementKind As ExecutionFlags, ByVal id As Integer)
-        MyBase.New(addin, xmlRoot, config, "", "TextNone", id, Definitions.OptionsCategory.Assistants)
+        MyBase.New(addin, xmlRoot, config, "", "TextNone", id, AddInSupport.OptionsCategory.Assistants)
 
         m_codeElementKind = codeElementKind
         m_propertyValueParameterNomenclature = LanguageSyntax.ValueKeyword(codeElementKind)
         ' The default prefix is an underscore plus the company initials, so initials "AB" give
         ' "_AB".
-        m_propertyFieldNomenclature = "_" & addin.GetThisCompany()(Definitions.ExpressionItemId.Initials).GetValue()
+        m_propertyFieldNomenclature = "_" & addin.Placeholders()(Definitions.ExpressionItemId.Initials).GetValue()
         m_resultVariableNomenclature = "result"
     End Sub
 
-    Friend Overrides ReadOnly Property DefaultName() As String
+    Friend Overrides ReadOnly Property Title() As String
         Get
-            Return LanguageNameMap.GetDisplayName(Me.Host, m_codeElementKind, Definitions.DisplayScope.Default)
+            Return LanguageNameMap.GetDisplayName(Me.Host, m_codeElementKind, AddInSupport.DisplayScope.Default)
         End Get
     End Property
 
@@ -57,7 +57,7 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
         Return New NewMethodAssistantOptionsControl()
     End Function
 
-    Protected Overrides Sub LoadFromXml(ByVal xmlElement As System.Xml.XmlNode)
+    Protected Overrides Sub LoadSettings(ByVal xmlElement As System.Xml.XmlNode)
         ' Each read passes the current value, which the constructor set, as the third argument.
         m_fieldDeclarationAbovePropertyDeclaration = OptionsPageBase.ReadValue(xmlElement, XML_FIELD_DECLARATION_ABOVE_PROPERTY_DECLARATION, m_fieldDeclarationAbovePropertyDeclaration)
         m_propertyValueParameterNomenclature = OptionsPageBase.ReadValue(xmlElement, XML_PROPERTY_VALUE_PARAMETER_NOMENCLATURE, m_propertyValueParameterNomenclature)
@@ -68,7 +68,7 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
         m_resultVariableNomenclature = OptionsPageBase.ReadValue(xmlElement, XML_RESULT_VARIABLE_NOMENCLATURE, m_resultVariableNomenclature)
     End Sub
 
-    Protected Overrides Sub SaveToXml(ByVal writer As System.Xml.XmlTextWriter)
+    Protected Overrides Sub SaveSettings(ByVal writer As System.Xml.XmlTextWriter)
         ' These element names must match the ones read in LoadFromXml, or saved settings will not
         ' load back.
         OptionsPageBase.WriteValue(writer, XML_FIELD_DECLARATION_ABOVE_PROPERTY_DECLARATION, m_fieldDeclarationAbovePropertyDeclaration)
@@ -77,7 +77,7 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
         OptionsPageBase.WriteValue(writer, XML_RESULT_VARIABLE_NOMENCLATURE, m_resultVariableNomenclature)
     End Sub
 
-    Protected Overrides ReadOnly Property IsAvailable() As Boolean
+    Protected Overrides ReadOnly Property IsEnabled() As Boolean
         Get
             Return False
         End Get
@@ -93,7 +93,7 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
         Get
             ' Getters call Read before returning the field, but setters do not, so only reading a
             ' setting triggers it.
-            Me.Read()
+            Me.EnsureLoaded()
             Return m_fieldDeclarationAbovePropertyDeclaration
         End Get
         Set(ByVal declareFieldsAbove As Boolean)
@@ -103,7 +103,7 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
 
     Friend Property PropertyValueParameterName() As String
         Get
-            Me.Read()
+            Me.EnsureLoaded()
             Return m_propertyValueParameterNomenclature
         End Get
         Set(ByVal nomenclature As String)
@@ -113,7 +113,7 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
 
     Friend Property PropertyFieldPrefix() As String
         Get
-            Me.Read()
+            Me.EnsureLoaded()
             Return m_propertyFieldNomenclature
         End Get
         Set(ByVal nomenclature As String)
@@ -123,7 +123,7 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
 
     Friend Property ResultVariableName() As String
         Get
-            Me.Read()
+            Me.EnsureLoaded()
             Return m_resultVariableNomenclature
         End Get
         Set(ByVal nomenclature As String)

@@ -32,10 +32,10 @@ Friend Class OptionsTabPage
     Friend Sub RefreshLayout()
         ' Call SetContext first, because this uses _appObject. The text box is moved after the
         ' caption is set, so its Left follows the label's final Right.
-        FormLayout.SetCaption(Me.LinkLabelLocation, Me._appObject.GetText("TextLocation"))
+        FormLayout.SetCaption(Me.LinkLabelLocation, Me._appObject.GetString("TextLocation"))
         Me.TextBoxLocation.Left = Me.LinkLabelLocation.Right + 4
         If _readonlyVisible Then
-            FormLayout.SetCaption(Me.CheckBoxReadOnly, Me._appObject.GetText("TextReadOnly"))
+            FormLayout.SetCaption(Me.CheckBoxReadOnly, Me._appObject.GetString("TextReadOnly"))
             ' The check box is right-aligned and the text box stops 10 px before it. Example:
             ' width 744 and check box 80 give Left 664; with the text box at Left 69, its width is
             ' 664 - 10 - 69 = 585.
@@ -49,10 +49,10 @@ Friend Class OptionsTabPage
     ' Open the file with the default editor
     Private Sub LinkLabelLocation_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabelLocation.LinkClicked
         Try
-            FileHelper.OpenDefaultEditor(Me._appObject, Me.TextBoxLocation.Text, Definitions.LinkTarget.File)
+            FileHelper.OpenDefaultEditor(Me._appObject, Me.TextBoxLocation.Text, AddInSupport.LinkTarget.File)
         Catch ex As Exception
             ' A failure to open the file is logged and not rethrown out of the click handler.
-            Me._appObject.LogException(ex, "")
+            Me._appObject.ShowException(ex, "")
         End Try
     End Sub
 
@@ -63,7 +63,7 @@ Friend Class OptionsTabPage
                 RaiseEvent ReadOnlyChanged(CheckBoxReadOnly.Checked)
             End If
         Catch ex As Exception
-            Me._appObject.LogException(ex, "")
+            Me._appObject.ShowException(ex, "")
         End Try
     End Sub
 

@@ -30,10 +30,10 @@ Friend Class OptionsUpgrade
             Dim ddResult As DialogResult
             ' Unattended runs cannot show a dialog, so the import proceeds as if the user had
             ' answered Yes.
-            If Me._host.StartMode = CommandDefinition.Unattended Then
+            If Me._host.RunMode = Definitions.CommandDefinition.Unattended Then
                 ddResult = DialogResult.Yes
             Else
-                ddResult = Me._host.ShowMessage(Me._host.GetResourceString("MsgImportOldOptions"), MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                ddResult = Me._host.ShowMessage(Me._host.GetString("MsgImportOldOptions"), MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             End If
             If ddResult = DialogResult.Yes Then
                 Me.ImportOldOptions()
@@ -95,7 +95,7 @@ Friend Class OptionsUpgrade
 
         pathPersonal = Me.GetPersonalOptionsFile()
         ' Check personal
-        If AssemblyInfo.IsValidOptionsFile(Me._host, pathPersonal, FileOptions.English) Then
+        If FileHelper.IsValidOptionsFile(Me._host, pathPersonal, Definitions.FileOptions.English) Then
             update = True
         End If
 
@@ -105,20 +105,20 @@ Friend Class OptionsUpgrade
     Private Sub ImportOldOptions()
         Dim pathPersonal As String
         Dim pathCorporate As String
-        Dim fileFormat As FileOptions
+        Dim fileFormat As Definitions.FileOptions
 
         ' Get the format of the options files (either regional settings or English)
-        If Me._host.StartMode = CommandDefinition.Unattended Then
-            fileFormat = FileOptions.English
+        If Me._host.RunMode = Definitions.CommandDefinition.Unattended Then
+            fileFormat = Definitions.FileOptions.English
         Else
-            fileFormat = FileOptions.RegionalSettings
+            fileFormat = Definitions.FileOptions.RegionalSettings
         End If
 
         ' Check personal file
         pathPersonal = Me.GetPersonalOptionsFile()
         ' Personal options are imported first, because the corporate path is read from the
         ' personal file. An invalid personal file stops the whole import.
-        If AssemblyInfo.IsValidOptionsFile(Me._host, pathPersonal, fileFormat) Then
+        If FileHelper.IsValidOptionsFile(Me._host, pathPersonal, fileFormat) Then
             Me.ImportPersonalOptions(pathPersonal)
         Else
             Exit Sub
@@ -129,7 +129,7 @@ Friend Class OptionsUpgrade
         ' An empty path means no corporate file is configured. Personal options have already been
         ' imported at this point.
         If pathCorporate = "" Then Exit Sub
-        If AssemblyInfo.IsValidOptionsFile(Me._host, pathCorporate, fileFormat) Then
+        If FileHelper.IsValidOptionsFile(Me._host, pathCorporate, fileFormat) Then
             Me.ImportCorporateOptions(pathCorporate)
         Else
             Exit Sub
@@ -232,7 +232,7 @@ Friend Class OptionsUpgrade
         With Me._host.OptionsManager.GetPage(Of FavoriteItemsSettings)()
             .Reset()
             If Not xmlNode Is Nothing Then
-                .CloseWindowWhenSelectingItem = Me.ReadBoolean(xmlNode, "CloseWindowWhenSelectingItem")
+                .CloseWindowWhenSelectingFavoriteItem = Me.ReadBoolean(xmlNode, "CloseWindowWhenSelectingItem")
             End If
         End With
 
@@ -432,9 +432,9 @@ Friend Class OptionsUpgrade
         nomenclatureOptions.Reset()
         If Not xmlNode Is Nothing Then
             ' Name markers
-            nomenclatureOptions.EnumPrefix = Me.ReadLanguageText(xmlNode, "Enum")
+            nomenclatureOptions.EnumTypeTag = Me.ReadLanguageText(xmlNode, "Enum")
             ' Keywords
-            For Each resourceTable As StringResourceTable In Me._host.ResourceTables
+            For Each resourceTable As StringResourceTable In Me._host.GetStringResourceTables()
                 Me.AddTypeTag(xmlNode, nomenclatureOptions, resourceTable.FullName)
             Next
         End If
@@ -442,7 +442,7 @@ Friend Class OptionsUpgrade
 
     Private Sub ImportFormDefaultProperties(ByVal xmlNode As XmlNode)
         Dim xmlNodes As XmlNodeList
-        Dim propertyValue As DefaultPropertyValue
+        Dim propertyValue As FormDefaultPropertyItem
         Dim xmlNodeProperty As XmlNode
 
         With Me._host.OptionsManager.GetPage(Of FormDefaultPropertiesOptions)()
@@ -451,7 +451,7 @@ Friend Class OptionsUpgrade
                 xmlNodes = Me.SelectChildNodes(xmlNode, "Properties", "Property")
                 If Not xmlNodes Is Nothing Then
                     For Each xmlNodeProperty In xmlNodes
-                        propertyValue = New DefaultPropertyValue()
+                        propertyValue = New FormDefaultPropertyItem()
                         propertyValue.Name = Me.ReadString(xmlNodeProperty, "Name")
                         propertyValue.Value = Me.ReadString(xmlNodeProperty, "Value")
                         .Properties.Add(propertyValue)
@@ -482,15 +482,15 @@ Friend Class OptionsUpgrade
             ' Unknown modifier text leaves the access that Reset set.
             Select Case strModifier
                 Case "None"
-                    componentOptions.DefaultAccess = ContainerKind.None
+                    componentOptions.DefaultAccess = AccessLevel.NotSet
                 Case "Private"
-                    componentOptions.DefaultAccess = ContainerKind.Private
+                    componentOptions.DefaultAccess = AccessLevel.PrivateAccess
                 Case "Friend"
-                    componentOptions.DefaultAccess = ContainerKind.Friend
+                    componentOptions.DefaultAccess = AccessLevel.FriendAccess
                 Case "Protected"
-                    componentOptions.DefaultAccess = ContainerKind.Protected
+                    componentOptions.DefaultAccess = AccessLevel.ProtectedAccess
                 Case "Public"
-                    componentOptions.DefaultAccess = ContainerKind.Public
+                    componentOptions.DefaultAccess = AccessLevel.PublicAccess
             End Select
 
             xmlNodes = Me.SelectChildNodes(xmlNode, "Properties", "Property")
@@ -579,7 +579,7 @@ Friend Class OptionsUpgrade
                         snippet.ExpansionKeyword = Me.ReadString(xmlNodeItem, "ExpansionKeyword")
                         snippet.Notes = ""
                         snippet.Text = Me.ReplaceOldTokens(Me.ReadString(xmlNodeItem, "Text"))
-                        DirectCast(snippet, IDataItem).SetValue(folder)
+                        DirectCast(snippet, IDataItem).SetValue = folder
                         .Templates.Add(snippet)
                     Next
                 End If
@@ -657,8 +657,8 @@ Friend Class OptionsUpgrade
         With Me._host.OptionsManager.GetPage(Of LineNumberingState)()
             .Reset()
             If Not xmlNode Is Nothing Then
-                .LineIncrement = Me.ReadInteger(xmlNode, "LineIncrement")
-                .ExcludeAutoGeneratedFiles = Me.ReadBoolean(xmlNode, "ExcludeAutoGeneratedFiles")
+                .Increment = Me.ReadInteger(xmlNode, "LineIncrement")
+                .ExcludeGenerated = Me.ReadBoolean(xmlNode, "ExcludeAutoGeneratedFiles")
                 ' Line number reset level
                 Dim lineCounterResetLevel As String
                 lineCounterResetLevel = Me.ReadString(xmlNode, "LineCounterResetLevel")
@@ -680,7 +680,7 @@ Friend Class OptionsUpgrade
             .Reset()
             If Not xmlNode Is Nothing Then
                 ' Process to launch after creation
-                .ProcessToLaunchAfterCreation = Me.ReadString(xmlNode, "ProcessToLaunchAfterCreation")
+                .ExecFilePath = Me.ReadString(xmlNode, "ProcessToLaunchAfterCreation")
                 ' Encoding
                 Dim encoding As String
                 encoding = Me.ReadString(xmlNode, "Encoding")
@@ -688,11 +688,11 @@ Friend Class OptionsUpgrade
                     Case "Default"
                         ' Encoding.Default on .NET Framework is the ANSI code page of the machine
                         ' running the import, so the stored name depends on that machine.
-                        .EncodingName = System.Text.Encoding.Default.WebName
+                        .Encoding = System.Text.Encoding.Default.WebName
                     Case "Unicode"
-                        .EncodingName = System.Text.Encoding.Unicode.WebName
+                        .Encoding = System.Text.Encoding.Unicode.WebName
                     Case "UTF8"
-                        .EncodingName = System.Text.Encoding.UTF8.WebName
+                        .Encoding = System.Text.Encoding.UTF8.WebName
                 End Select
             End If
         End With
@@ -729,14 +729,14 @@ Friend Class OptionsUpgrade
 
 #Region " Text conversion "
 
-    Private Function ConvertWildcards(ByVal pattern As String, ByVal flags As ParseFlags) As String
+    Private Function ConvertWildcards(ByVal pattern As String, ByVal flags As FindOption) As String
 
         Dim xx As String
         xx = pattern
 
         ' This runs only when the Wildcards flag is set. "?" becomes ".+" and "*" becomes ".*", so
         ' "Msg*Box" becomes "Msg.*Box". No other character is escaped.
-        If (flags And ParseFlags.Wildcards) <> 0 Then
+        If (flags And FindOption.Wildcards) <> 0 Then
             ' Wildcards to regular expression
             xx = xx.Replace("?", ".+")
             xx = xx.Replace("*", ".*")
@@ -827,7 +827,7 @@ Friend Class OptionsUpgrade
                     result = Integer.Parse(value)
                 End If
             Catch ex As Exception
-                Me._host.ReportException(New ApplicationException("The value " + value + " of the setting " + innerNodeName + " of the options file does not seem to have integer format: " + Chr(13) + Chr(10) + Chr(13) + Chr(10) + ex.Message), "")
+                Me._host.ShowException(New ApplicationException("The value " + value + " of the setting " + innerNodeName + " of the options file does not seem to have integer format: " + Chr(13) + Chr(10) + Chr(13) + Chr(10) + ex.Message), "")
             End Try
         End If
 
@@ -1140,7 +1140,7 @@ Friend Class OptionsUpgrade
             tag.AssemblyName = ""
             tag.TypeName = innerNodeName
             tag.Tag = regularExpression
-            ruleConfiguration.Tags.Add(tag)
+            ruleConfiguration.TypeTags.Add(tag)
         End If
     End Sub
 
@@ -1221,11 +1221,11 @@ Friend Class OptionsUpgrade
             Dim languageName As String
             languageGuid = RuleNode.GetLanguageGuid(language)
             languageName = RuleNode.GetLanguageName(language)
-            Me.AddCondition(rule, ItemLocator.File, "Language", "FileCodeModel.Language", PropertyKind.Choice, CountOperatorKind.IsOneOf, languageName, languageGuid)
+            Me.AddCondition(rule, Definitions.RuleKind.File, "Language", "FileCodeModel.Language", PropertyKind.Choice, CountOperatorKind.OperatorOneOfSelectedValues, languageName, languageGuid)
         End If
     End Sub
 
-    Private Sub AddMethodKindCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal xmlNode As XmlNode, ByVal level As ItemLocator)
+    Private Sub AddMethodKindCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal xmlNode As XmlNode, ByVal level As Definitions.RuleKind)
 
         ' Add method kind
         Dim roles As List(Of MemberRole)
@@ -1233,7 +1233,7 @@ Friend Class OptionsUpgrade
         Dim item As MemberRole
         Dim methodKinds As New List(Of PropertyValue)
         ' A method-kind condition applies only to Member-level rules.
-        If level = ItemLocator.Member Then
+        If level = Definitions.RuleKind.Member Then
             roles = Me.ReadMemberRoles(xmlNode)
             For Each item In roles
                 methodKindValue = New PropertyValue(Me._host)
@@ -1241,7 +1241,7 @@ Friend Class OptionsUpgrade
                 methodKindValue.Text = CodeModelItem.GetMemberKindText(Me._host, item, ExecutionFlags.Option1)
                 methodKinds.Add(methodKindValue)
             Next
-            Me.AddCondition(rule, ItemLocator.Member, "MethodKind", "MethodKind", PropertyKind.Choice, CountOperatorKind.IsOneOf, methodKinds)
+            Me.AddCondition(rule, Definitions.RuleKind.Member, "MethodKind", "MethodKind", PropertyKind.Choice, CountOperatorKind.OperatorOneOfSelectedValues, methodKinds)
         End If
 
     End Sub
@@ -1252,40 +1252,40 @@ Friend Class OptionsUpgrade
         ' Other subtype values add no file-type condition, so the rule applies to every file name.
         Select Case fileType
             Case "Code"
-                Me.AddCondition(rule, ItemLocator.File, "(Name)", "Name", PropertyKind.Text, CountOperatorKind.EndsWith, New String() {".vb", ".cs"})
+                Me.AddCondition(rule, Definitions.RuleKind.File, "(Name)", "Name", PropertyKind.Text, CountOperatorKind.OperatorEndingWith, New String() {".vb", ".cs"})
             Case "HTML"
-                Me.AddCondition(rule, ItemLocator.File, "(Name)", "Name", PropertyKind.Text, CountOperatorKind.EndsWith, New String() {".aspx", ".asmx", ".ascx", ".htm", ".html"})
+                Me.AddCondition(rule, Definitions.RuleKind.File, "(Name)", "Name", PropertyKind.Text, CountOperatorKind.OperatorEndingWith, New String() {".aspx", ".asmx", ".ascx", ".htm", ".html"})
             Case "Text"
-                Me.AddCondition(rule, ItemLocator.File, "(Name)", "Name", PropertyKind.Text, CountOperatorKind.EndsWith, New String() {".txt"})
+                Me.AddCondition(rule, Definitions.RuleKind.File, "(Name)", "Name", PropertyKind.Text, CountOperatorKind.OperatorEndingWith, New String() {".txt"})
         End Select
     End Sub
 
-    Private Sub AddNameCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal xmlNode As XmlNode, ByVal level As ItemLocator)
+    Private Sub AddNameCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal xmlNode As XmlNode, ByVal level As Definitions.RuleKind)
         Dim value As String
         value = Me.ReadString(xmlNode, "NameMatching")
         ' An empty pattern adds no name condition, since Matches against an empty pattern would
         ' constrain nothing useful.
         If value <> "" Then
-            Me.AddCondition(rule, level, "(Name)", "Name", PropertyKind.Text, CountOperatorKind.Matches, value, value)
+            Me.AddCondition(rule, level, "(Name)", "Name", PropertyKind.Text, CountOperatorKind.OperatorMatching, value, value)
         End If
     End Sub
 
     Private Sub SetTextCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal xmlNode As XmlNode, ByVal reviewKind As TextReviewKind)
-        Dim findOptions As ParseFlags
+        Dim findOptions As FindOption
         Dim matchOperator As CountOperatorKind
 
-        rule.Condition.PropertyDisplayName = "Code"
-        rule.Condition.PropertyName = "Code"
+        rule.IsEnabled.DisplayName = "Code"
+        rule.IsEnabled.PropertyName = "Code"
 
         ' Contains text
-        rule.Condition.PropertyKind = PropertyKind.Text
+        rule.IsEnabled.PropertyKind = PropertyKind.Text
 
         ' Options
         findOptions = Me.ReadFindOptions(xmlNode)
 
         ' Rule
         matchOperator = Me.GetTextOperator(xmlNode, reviewKind, findOptions)
-        rule.Condition.MatchOperator = matchOperator
+        rule.IsEnabled.ComparisonOperator = matchOperator
 
         ' Text
         Dim text As String
@@ -1294,15 +1294,15 @@ Friend Class OptionsUpgrade
         ' the renaming cannot disturb the converted pattern.
         text = Me.ConvertWildcards(text, findOptions)
         text = Me.ReplaceOldTokens(text)
-        rule.Condition.Values.SingleValue.Value = text
-        rule.Condition.Values.SingleValue.Text = text
+        rule.IsEnabled.Values.SingleValue.Value = text
+        rule.IsEnabled.Values.SingleValue.Text = text
     End Sub
 
-    Private Sub AddTextReviewRule(ByVal choices As List(Of ProgrammingRuleBase), ByVal xmlNode As XmlNode, ByVal level As ItemLocator, ByVal reviewKind As TextReviewKind)
+    Private Sub AddTextReviewRule(ByVal choices As List(Of ProgrammingRuleBase), ByVal xmlNode As XmlNode, ByVal level As Definitions.RuleKind, ByVal reviewKind As TextReviewKind)
         Dim rule As ObjectPropertiesConditionCheck
         rule = New ObjectPropertiesConditionCheck(Me._host)
 
-        rule.IsEnabled = Me.ReadBoolean(xmlNode, "Active")
+        DirectCast(rule, RuleNode).IsEnabled(Me.ReadBoolean(xmlNode, "Active"))
 
         rule.SetId("")
 
@@ -1341,28 +1341,28 @@ Friend Class OptionsUpgrade
         choices.Add(rule)
     End Sub
 
-    Private Function ReadFindOptions(ByVal xmlNode As XmlNode) As ParseFlags
-        Dim options As ParseFlags
+    Private Function ReadFindOptions(ByVal xmlNode As XmlNode) As FindOption
+        Dim options As FindOption
         Dim textReviewOptions As EnvDTE.vsFindOptions
         Dim value As Integer
 
-        options = ParseFlags.None
-        ' ReadInteger returns 0 for a missing or unparsable value, which yields ParseFlags.None.
+        options = FindOption.None
+        ' ReadInteger returns 0 for a missing or unparsable value, which yields FindOption.None.
         ' Only the four vsFindOptions bits tested below are carried over.
         value = Me.ReadInteger(xmlNode, "Options")
         Try
             textReviewOptions = CType(value, EnvDTE.vsFindOptions)
             If (textReviewOptions And EnvDTE.vsFindOptions.vsFindOptionsMatchCase) <> 0 Then
-                options = options Or ParseFlags.MatchCase
+                options = options Or FindOption.MatchCase
             End If
             If (textReviewOptions And EnvDTE.vsFindOptions.vsFindOptionsMatchWholeWord) <> 0 Then
-                options = options Or ParseFlags.MatchWholeWord
+                options = options Or FindOption.MatchWholeWord
             End If
             If (textReviewOptions And EnvDTE.vsFindOptions.vsFindOptionsWildcards) <> 0 Then
-                options = options Or ParseFlags.Wildcards
+                options = options Or FindOption.Wildcards
             End If
             If (textReviewOptions And EnvDTE.vsFindOptions.vsFindOptionsRegularExpression) <> 0 Then
-                options = options Or ParseFlags.RegularExpression
+                options = options Or FindOption.RegularExpression
             End If
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then
@@ -1373,7 +1373,7 @@ Friend Class OptionsUpgrade
         Return options
     End Function
 
-    Private Function GetTextOperator(ByVal xmlNode As XmlNode, ByVal reviewKind As TextReviewKind, ByVal options As ParseFlags) As CountOperatorKind
+    Private Function GetTextOperator(ByVal xmlNode As XmlNode, ByVal reviewKind As TextReviewKind, ByVal options As FindOption) As CountOperatorKind
         Dim ruleId As CountOperatorKind
         Select Case reviewKind
             ' Wildcard text has already been turned into a regular expression, so wildcard and
@@ -1381,20 +1381,20 @@ Friend Class OptionsUpgrade
             ' operators that skip string literals.
             Case TextReviewKind.Forbidden
                 ' Forbidden text
-                If (options And ParseFlags.Wildcards) <> 0 Then
-                    ruleId = CountOperatorKind.NotMatches
-                ElseIf (options And ParseFlags.RegularExpression) <> 0 Then
-                    ruleId = CountOperatorKind.NotMatches
+                If (options And FindOption.Wildcards) <> 0 Then
+                    ruleId = CountOperatorKind.OperatorNotMatching
+                ElseIf (options And FindOption.RegularExpression) <> 0 Then
+                    ruleId = CountOperatorKind.OperatorNotMatching
                 Else
                     ' match everywhere except in strings
                     ruleId = CountOperatorKind.NotMatchesOutsideStrings
                 End If
             Case TextReviewKind.Mandatory
                 ' Mandatory text
-                If (options And ParseFlags.Wildcards) <> 0 Then
-                    ruleId = CountOperatorKind.Matches
-                ElseIf (options And ParseFlags.RegularExpression) <> 0 Then
-                    ruleId = CountOperatorKind.Matches
+                If (options And FindOption.Wildcards) <> 0 Then
+                    ruleId = CountOperatorKind.OperatorMatching
+                ElseIf (options And FindOption.RegularExpression) <> 0 Then
+                    ruleId = CountOperatorKind.OperatorMatching
                 Else
                     ' match everywhere except in strings
                     ruleId = CountOperatorKind.MatchesOutsideStrings
@@ -1405,11 +1405,11 @@ Friend Class OptionsUpgrade
     End Function
 
     Private Sub ImportTextReview(ByVal options As ReviewContext, ByVal xmlNode As XmlNode, ByVal reviewKind As TextReviewKind)
-        Dim levels As List(Of ItemLocator)
+        Dim levels As List(Of Definitions.RuleKind)
         Dim session As ReviewSession
         Dim review As ReviewQualityCommand
         Dim id As String
-        Dim level As ItemLocator
+        Dim level As Definitions.RuleKind
         If Not xmlNode Is Nothing Then
             ' Text reviews store ReviewBeforeBuild as a "1" flag, unlike the Yes/No/Ask text read
             ' by ImportReviewBeforeBuild. Any flagged text review turns on the shared
@@ -1476,8 +1476,8 @@ Friend Class OptionsUpgrade
         Return levels
     End Function
 
-    Private Function ReadLevels(ByVal xmlNode As XmlNode) As List(Of ItemLocator)
-        Dim levels As New List(Of ItemLocator)
+    Private Function ReadLevels(ByVal xmlNode As XmlNode) As List(Of Definitions.RuleKind)
+        Dim levels As New List(Of Definitions.RuleKind)
         Dim value As Integer
         Dim level As String
 
@@ -1488,30 +1488,30 @@ Friend Class OptionsUpgrade
         Select Case level
 
             Case "File"
-                levels.Add(ItemLocator.File)
+                levels.Add(Definitions.RuleKind.File)
             Case "Class"
                 ' There is one level per set bit: 1 Public, 2 Friend, 4 Protected, 8 Private. For
                 ' example, 5 gives ClassPublic and ClassProtected.
                 value = Me.ReadInteger(xmlNode, "ClassSubLevel")
                 If (value And 1) <> 0 Then
-                    levels.Add(ItemLocator.ClassPublic)
+                    levels.Add(Definitions.RuleKind.ClassPublic)
                 End If
                 If (value And 2) <> 0 Then
-                    levels.Add(ItemLocator.ClassFriend)
+                    levels.Add(Definitions.RuleKind.ClassFriend)
                 End If
                 If (value And 4) <> 0 Then
-                    levels.Add(ItemLocator.ClassProtected)
+                    levels.Add(Definitions.RuleKind.ClassProtected)
                 End If
                 If (value And 8) <> 0 Then
-                    levels.Add(ItemLocator.ClassPrivate)
+                    levels.Add(Definitions.RuleKind.ClassPrivate)
                 End If
             Case "PropertyOrProcedure"
                 value = Me.ReadInteger(xmlNode, "PropertyProcedureSubLevel")
                 If (value And 1) <> 0 Then
-                    levels.Add(ItemLocator.Namespace)
+                    levels.Add(Definitions.RuleKind.Namespace)
                 End If
                 If (value And 128) <> 0 Then
-                    levels.Add(ItemLocator.CodeRegion)
+                    levels.Add(Definitions.RuleKind.CodeRegion)
                 End If
                 ' Bit values 2 through 4096, except 128, are member kinds. Any one of them adds a
                 ' single Member level, and ReadMemberRoles later decodes which kinds that level
@@ -1529,14 +1529,14 @@ Friend Class OptionsUpgrade
                     ((value And 1024) <> 0) Or _
                     ((value And 2048) <> 0) _
                     Then
-                    levels.Add(ItemLocator.Member)
+                    levels.Add(Definitions.RuleKind.Member)
                 End If
         End Select
 
         Return levels
     End Function
 
-    Private Sub AddCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal level As ItemLocator, ByVal displayName As String, ByVal propertyName As String, ByVal kind As PropertyKind, ByVal matchOperator As CountOperatorKind, ByVal value As String, ByVal itemValue As Object)
+    Private Sub AddCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal level As Definitions.RuleKind, ByVal displayName As String, ByVal propertyName As String, ByVal kind As PropertyKind, ByVal matchOperator As CountOperatorKind, ByVal value As String, ByVal itemValue As Object)
         Dim items As New List(Of PropertyValue)
         Dim item As PropertyValue
         item = New PropertyValue(Me._host)
@@ -1546,7 +1546,7 @@ Friend Class OptionsUpgrade
         Me.AddCondition(rule, level, displayName, propertyName, kind, matchOperator, items)
     End Sub
 
-    Private Sub AddCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal level As ItemLocator, ByVal displayName As String, ByVal propertyName As String, ByVal kind As PropertyKind, ByVal matchOperator As CountOperatorKind, ByVal values() As String)
+    Private Sub AddCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal level As Definitions.RuleKind, ByVal displayName As String, ByVal propertyName As String, ByVal kind As PropertyKind, ByVal matchOperator As CountOperatorKind, ByVal values() As String)
         Dim items As New List(Of PropertyValue)
         Dim item As PropertyValue
 
@@ -1560,28 +1560,28 @@ Friend Class OptionsUpgrade
         Me.AddCondition(rule, level, displayName, propertyName, kind, matchOperator, items)
     End Sub
 
-    Private Sub AddCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal level As ItemLocator, ByVal displayName As String, ByVal propertyName As String, ByVal kind As PropertyKind, ByVal matchOperator As CountOperatorKind, ByVal items As List(Of PropertyValue))
-        Dim condition As PropertyCondition
+    Private Sub AddCondition(ByVal rule As ObjectPropertiesConditionCheck, ByVal level As Definitions.RuleKind, ByVal displayName As String, ByVal propertyName As String, ByVal kind As PropertyKind, ByVal matchOperator As CountOperatorKind, ByVal items As List(Of PropertyValue))
+        Dim condition As WhenCondition
         Dim item As PropertyValue
-        condition = New PropertyCondition(Me._host)
-        condition.Level = level
-        condition.PropertyDisplayName = displayName
+        condition = New WhenCondition(Me._host)
+        condition.Kind = level
+        condition.DisplayName = displayName
         condition.PropertyName = propertyName
         condition.PropertyKind = kind
-        condition.MatchOperator = matchOperator
+        condition.ComparisonOperator = matchOperator
 
         ' Several values always go to the value list. A single value goes to the list only for set
         ' operators, and to SingleValue otherwise. Case Else reads item 0, so items must not be
         ' empty unless the operator is a set operator.
         If items.Count > 1 Then
             For Each item In items
-                condition.Values.Items.Add(item)
+                condition.Values.MultipleValues.Add(item)
             Next
         Else
             Select Case matchOperator
-                Case CountOperatorKind.IsOneOf, CountOperatorKind.IsNotOneOf, CountOperatorKind.ContainsAny, CountOperatorKind.ContainsNone
+                Case CountOperatorKind.OperatorOneOfSelectedValues, CountOperatorKind.OperatorNotInSelectedValues, CountOperatorKind.OperatorOneOrMoreOfSelectedValues, CountOperatorKind.OperatorNoneOfSelectedValues
                     For Each item In items
-                        condition.Values.Items.Add(item)
+                        condition.Values.MultipleValues.Add(item)
                     Next
                 Case Else
                     item = items.Item(0)
@@ -1590,7 +1590,7 @@ Friend Class OptionsUpgrade
             End Select
         End If
 
-        rule.Conditions.Add(condition)
+        rule.Order().Add(condition)
     End Sub
 #End Region
 
@@ -1637,82 +1637,82 @@ Friend Class OptionsUpgrade
             For i = 1 To SortPriorities.KindCount
 
                 If priorities.Priority(SortPriorities.PriorityKindNamespace) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Namespace, ContainerKind.None, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Namespace, AccessLevel.NotSet, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindClass) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Class, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Class, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindModule) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Module, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Module, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindStructure) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Structure, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Structure, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindInterface) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Interface, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Interface, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindDelegate) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Delegate, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Delegate, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindEnum) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Enum, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Enum, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindEvent) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Event, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Event, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindProperty) = i Then
                     ' A single property rank covers both properties and indexers, so both are
                     ' added at the same position.
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Property, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Indexer, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Property, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Indexer, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindFunction) = i Then
                     ' Function means a method that returns a value. C# has no Declare statement,
                     ' so NotExtern alone separates it from the extern methods. Visual Basic also
                     ' excludes Declare methods and adds module containers, since only Visual Basic
                     ' has modules.
                     If language = ExecutionFlags.Option4 Then
-                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue Or ChildContextKind.NotExtern, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue Or ChildContextKind.NotExtern, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType Or ChildContextKind.ccfNotExtern, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType Or ChildContextKind.ccfNotExtern, SortingCriteria.None)
                         ' Interface methods cannot be extern or Declare, so only the return-value
                         ' context is given for them.
-                        Me.AddSortElements(list, priorities, DeclarationKind.Interface, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Interface, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType, SortingCriteria.None)
                     ElseIf language = ExecutionFlags.Option2 Then
-                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue Or ChildContextKind.NotExtern Or ChildContextKind.NotDeclare, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue Or ChildContextKind.NotExtern Or ChildContextKind.NotDeclare, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Interface, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Module, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue Or ChildContextKind.NotExtern Or ChildContextKind.NotDeclare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType Or ChildContextKind.ccfNotExtern Or ChildContextKind.ccfNotDeclare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType Or ChildContextKind.ccfNotExtern Or ChildContextKind.ccfNotDeclare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Interface, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Module, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType Or ChildContextKind.ccfNotExtern Or ChildContextKind.ccfNotDeclare, SortingCriteria.None)
                     End If
                 ElseIf priorities.Priority(SortPriorities.PriorityKindSub) = i Then
                     If language = ExecutionFlags.Option4 Then
-                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing Or ChildContextKind.NotExtern, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing Or ChildContextKind.NotExtern, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Interface, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType Or ChildContextKind.ccfNotExtern, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType Or ChildContextKind.ccfNotExtern, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Interface, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType, SortingCriteria.None)
                     ElseIf language = ExecutionFlags.Option2 Then
-                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing Or ChildContextKind.NotExtern Or ChildContextKind.NotDeclare, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing Or ChildContextKind.NotExtern Or ChildContextKind.NotDeclare, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Interface, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Module, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing Or ChildContextKind.NotExtern Or ChildContextKind.NotDeclare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType Or ChildContextKind.ccfNotExtern Or ChildContextKind.ccfNotDeclare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType Or ChildContextKind.ccfNotExtern Or ChildContextKind.ccfNotDeclare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Interface, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Module, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType Or ChildContextKind.ccfNotExtern Or ChildContextKind.ccfNotDeclare, SortingCriteria.None)
                     End If
                 ElseIf priorities.Priority(SortPriorities.PriorityKindDeclareFunction) = i Then
                     ' Declare functions and subs get no interface entry, because an interface
                     ' cannot hold extern or Declare methods.
                     If language = ExecutionFlags.Option4 Then
-                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue Or ChildContextKind.Extern, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue Or ChildContextKind.Extern, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType Or ChildContextKind.ccfExtern, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType Or ChildContextKind.ccfExtern, SortingCriteria.None)
                     ElseIf language = ExecutionFlags.Option2 Then
-                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue Or ChildContextKind.Extern Or ChildContextKind.Declare, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue Or ChildContextKind.Extern Or ChildContextKind.Declare, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Module, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsValue Or ChildContextKind.Extern Or ChildContextKind.Declare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType Or ChildContextKind.ccfExtern Or ChildContextKind.ccfDeclare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType Or ChildContextKind.ccfExtern Or ChildContextKind.ccfDeclare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Module, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithReturnType Or ChildContextKind.ccfExtern Or ChildContextKind.ccfDeclare, SortingCriteria.None)
                     End If
                 ElseIf priorities.Priority(SortPriorities.PriorityKindDeclareSub) = i Then
                     If language = ExecutionFlags.Option4 Then
-                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing Or ChildContextKind.Extern, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing Or ChildContextKind.Extern, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType Or ChildContextKind.ccfExtern, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType Or ChildContextKind.ccfExtern, SortingCriteria.None)
                     ElseIf language = ExecutionFlags.Option2 Then
-                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing Or ChildContextKind.Extern Or ChildContextKind.Declare, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing Or ChildContextKind.Extern Or ChildContextKind.Declare, SortingCriteria.None)
-                        Me.AddSortElements(list, priorities, DeclarationKind.Module, CodeElementKind.Method, ContainerKind.All, ChildContextKind.ReturnsNothing Or ChildContextKind.Extern Or ChildContextKind.Declare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Class, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType Or ChildContextKind.ccfExtern Or ChildContextKind.ccfDeclare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Structure, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType Or ChildContextKind.ccfExtern Or ChildContextKind.ccfDeclare, SortingCriteria.None)
+                        Me.AddSortElements(list, priorities, DeclarationKind.Module, CodeElementKind.Method, AccessLevel.NoModifier, ChildContextKind.ccfMethodWithoutReturnType Or ChildContextKind.ccfExtern Or ChildContextKind.ccfDeclare, SortingCriteria.None)
                     End If
                 ElseIf priorities.Priority(SortPriorities.PriorityKindConstructor) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Constructor, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Constructor, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindOperator) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Operator, ContainerKind.None, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Operator, AccessLevel.NotSet, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindConstant) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Constant, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Constant, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 ElseIf priorities.Priority(SortPriorities.PriorityKindVariable) = i Then
-                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Variable, ContainerKind.All, ChildContextKind.Any, SortingCriteria.None)
+                    Me.AddSortElementsForAllContainers(list, priorities, CodeElementKind.Variable, AccessLevel.NoModifier, ChildContextKind.ccfAny, SortingCriteria.None)
                 End If
             Next
 
@@ -1737,9 +1737,9 @@ Friend Class OptionsUpgrade
         Return result
     End Function
 
-    Private Function HasAccess(ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal access As ContainerKind) As Boolean
+    Private Function HasAccess(ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal access As AccessLevel) As Boolean
         Dim result As Boolean
-        Dim allowed As ContainerKind
+        Dim allowed As AccessLevel
         result = False
 
         allowed = CodeElementRules.GetAllowedAccesses(containerKind, elementKind)
@@ -1771,7 +1771,7 @@ Friend Class OptionsUpgrade
         Next
     End Sub
 
-    Private Sub AddSortElement(ByVal liste As List(Of TextChildCodeElement), ByVal language As ExecutionFlags, ByVal elementKind As CodeElementKind, ByVal access As ContainerKind, ByVal context As ChildContextKind, ByVal sorting As SortingCriteria)
+    Private Sub AddSortElement(ByVal liste As List(Of TextChildCodeElement), ByVal language As ExecutionFlags, ByVal elementKind As CodeElementKind, ByVal access As AccessLevel, ByVal context As ChildContextKind, ByVal sorting As SortingCriteria)
         ' Create item
         Dim element As TextChildCodeElement
         element = New TextChildCodeElement(Me._host, language)
@@ -1792,19 +1792,19 @@ Friend Class OptionsUpgrade
     ''' element kind. Otherwise it returns Unspecified, which AddByScope skips. The access passed in
     ''' as value does not affect the result.
     ''' </summary>
-    Private Function GetAccessIfAllowed(ByVal language As ExecutionFlags, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal value As ContainerKind, ByVal defaultValueIfUnset As ContainerKind) As ContainerKind
-        Dim newValue As ContainerKind
+    Private Function GetAccessIfAllowed(ByVal language As ExecutionFlags, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal value As AccessLevel, ByVal defaultValueIfUnset As AccessLevel) As AccessLevel
+        Dim newValue As AccessLevel
 
         If Me.HasAccess(containerKind, elementKind, defaultValueIfUnset) Then
             newValue = defaultValueIfUnset
         Else
-            newValue = ContainerKind.Unspecified
+            newValue = AccessLevel.NotSet
         End If
 
         Return newValue
     End Function
 
-    Private Sub AddByScope(ByVal liste As List(Of TextChildCodeElement), ByVal language As ExecutionFlags, ByVal priorities As SortPriorities, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal access As ContainerKind, ByVal context As ChildContextKind, ByVal sorting As SortingCriteria)
+    Private Sub AddByScope(ByVal liste As List(Of TextChildCodeElement), ByVal language As ExecutionFlags, ByVal priorities As SortPriorities, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal access As AccessLevel, ByVal context As ChildContextKind, ByVal sorting As SortingCriteria)
         Dim i As Integer
         ' This walks scope ranks 1 to ScopeCount and adds one entry per rank, in rank order. A
         ' rank that matches no scope priority keeps the incoming access and still adds an entry
@@ -1812,22 +1812,22 @@ Friend Class OptionsUpgrade
         ' original access.
         For i = 1 To SortPriorities.ScopeCount
 
-            Dim newAccess As ContainerKind = access
+            Dim newAccess As AccessLevel = access
             If priorities.Priority(SortPriorities.PriorityScopePublic) = i Then
-                newAccess = Me.GetAccessIfAllowed(language, containerKind, elementKind, access, ContainerKind.Public)
+                newAccess = Me.GetAccessIfAllowed(language, containerKind, elementKind, access, AccessLevel.PublicAccess)
             ElseIf priorities.Priority(SortPriorities.PriorityScopeProtected) = i Then
-                newAccess = Me.GetAccessIfAllowed(language, containerKind, elementKind, access, ContainerKind.Protected)
+                newAccess = Me.GetAccessIfAllowed(language, containerKind, elementKind, access, AccessLevel.ProtectedAccess)
             ElseIf priorities.Priority(SortPriorities.PriorityScopeProtectedFriend) = i Then
-                newAccess = Me.GetAccessIfAllowed(language, containerKind, elementKind, access, ContainerKind.ProtectedFriend)
+                newAccess = Me.GetAccessIfAllowed(language, containerKind, elementKind, access, AccessLevel.ProtectedFriendAccess)
             ElseIf priorities.Priority(SortPriorities.PriorityScopeFriend) = i Then
-                newAccess = Me.GetAccessIfAllowed(language, containerKind, elementKind, access, ContainerKind.Friend)
+                newAccess = Me.GetAccessIfAllowed(language, containerKind, elementKind, access, AccessLevel.FriendAccess)
             ElseIf priorities.Priority(SortPriorities.PriorityScopePrivate) = i Then
-                newAccess = Me.GetAccessIfAllowed(language, containerKind, elementKind, access, ContainerKind.Private)
+                newAccess = Me.GetAccessIfAllowed(language, containerKind, elementKind, access, AccessLevel.PrivateAccess)
             End If
 
             ' Unspecified means the container rules do not allow this scope for the element, so
             ' that rank adds nothing.
-            If newAccess <> ContainerKind.Unspecified Then
+            If newAccess <> AccessLevel.NotSet Then
                 Me.AddSortElement(liste, language, elementKind, newAccess, context, sorting)
             End If
         Next
@@ -1842,7 +1842,7 @@ Friend Class OptionsUpgrade
         Dim newValue As ChildContextKind
         If Me.HasContext(containerKind, elementKind, defaultValueIfUnset, language) Then
 
-            If context = ChildContextKind.Any Then
+            If context = ChildContextKind.ccfAny Then
                 newValue = defaultValueIfUnset
             Else
                 newValue = context Or defaultValueIfUnset
@@ -1854,7 +1854,7 @@ Friend Class OptionsUpgrade
         Return newValue
     End Function
 
-    Private Sub AddByInstance(ByVal liste As List(Of TextChildCodeElement), ByVal language As ExecutionFlags, ByVal priorities As SortPriorities, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal access As ContainerKind, ByVal context As ChildContextKind, ByVal sorting As SortingCriteria)
+    Private Sub AddByInstance(ByVal liste As List(Of TextChildCodeElement), ByVal language As ExecutionFlags, ByVal priorities As SortPriorities, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal access As AccessLevel, ByVal context As ChildContextKind, ByVal sorting As SortingCriteria)
         Dim i As Integer
         ' This walks ranks 1 to InstanceCount (shared and instance) and always adds an entry for
         ' each rank. A rank that matches neither priority adds the incoming context unchanged.
@@ -1863,16 +1863,16 @@ Friend Class OptionsUpgrade
             Dim newContext As ChildContextKind = context
 
             If priorities.Priority(SortPriorities.PriorityShared) = i Then
-                newContext = Me.GetContextIfAllowed(language, containerKind, elementKind, context, ChildContextKind.Shared)
+                newContext = Me.GetContextIfAllowed(language, containerKind, elementKind, context, ChildContextKind.ccfShared)
             ElseIf priorities.Priority(SortPriorities.PriorityInstance) = i Then
-                newContext = Me.GetContextIfAllowed(language, containerKind, elementKind, context, ChildContextKind.Instance)
+                newContext = Me.GetContextIfAllowed(language, containerKind, elementKind, context, ChildContextKind.ccfNotShared)
             End If
 
             Me.AddSortElement(liste, language, elementKind, access, newContext, sorting)
         Next
     End Sub
 
-    Private Sub AddSortElements(ByVal sortOptions As SortOptionsBase, ByVal priorities As SortPriorities, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal access As ContainerKind, ByVal context As ChildContextKind, ByVal sorting As SortingCriteria)
+    Private Sub AddSortElements(ByVal sortOptions As SortOptionsBase, ByVal priorities As SortPriorities, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal access As AccessLevel, ByVal context As ChildContextKind, ByVal sorting As SortingCriteria)
         Dim liste As List(Of TextChildCodeElement)
 
         liste = sortOptions.GetElementGroups()(containerKind)
@@ -1887,15 +1887,15 @@ Friend Class OptionsUpgrade
             Me.AddSortElement(liste, sortOptions.Kind, elementKind, access, context, sorting)
         ElseIf priorities.Priority(SortPriorities.PriorityScope) < priorities.Priority(SortPriorities.PriorityName) And _
                         priorities.Priority(SortPriorities.PriorityScope) < priorities.Priority(SortPriorities.PriorityInstanceShared) Then
-            ' ContainerKind.None is passed for namespaces and operators. On the scope-first path
+            ' AccessLevel.NotSet is passed for namespaces and operators. On the scope-first path
             ' it is widened to All, because splitting such elements by scope has no meaning. On
             ' the name-first and shared/instance paths the None value is kept as it is.
-            If access = ContainerKind.None Then
-                Me.AddSortElement(liste, sortOptions.Kind, elementKind, ContainerKind.All, context, sorting)
+            If access = AccessLevel.NotSet Then
+                Me.AddSortElement(liste, sortOptions.Kind, elementKind, AccessLevel.NoModifier, context, sorting)
             ElseIf containerKind = DeclarationKind.Interface Then
-                Me.AddSortElement(liste, sortOptions.Kind, elementKind, ContainerKind.All, context, sorting)
+                Me.AddSortElement(liste, sortOptions.Kind, elementKind, AccessLevel.NoModifier, context, sorting)
             ElseIf containerKind = DeclarationKind.Module And elementKind = CodeElementKind.Constructor Then
-                Me.AddSortElement(liste, sortOptions.Kind, elementKind, ContainerKind.All, context, sorting)
+                Me.AddSortElement(liste, sortOptions.Kind, elementKind, AccessLevel.NoModifier, context, sorting)
             Else
                 Me.AddByScope(liste, sortOptions.Kind, priorities, containerKind, elementKind, access, context, sorting)
             End If
@@ -1908,7 +1908,7 @@ Friend Class OptionsUpgrade
 
     End Sub
 
-    Private Sub AddSortElementsForAllContainers(ByVal sortOptions As SortOptionsBase, ByVal priorities As SortPriorities, ByVal elementKind As CodeElementKind, ByVal access As ContainerKind, ByVal context As ChildContextKind, ByVal sorting As SortingCriteria)
+    Private Sub AddSortElementsForAllContainers(ByVal sortOptions As SortOptionsBase, ByVal priorities As SortPriorities, ByVal elementKind As CodeElementKind, ByVal access As AccessLevel, ByVal context As ChildContextKind, ByVal sorting As SortingCriteria)
         Dim containerKind As DeclarationKind
 
         ' Only containers whose rules allow the element kind for this page's language get entries.

@@ -27,7 +27,7 @@ Friend Class OwnerDrawComboBox
             Else
                 o_Text = ""
             End If
-            p_ElementHost.b4().a(A_1, o_Text, 0)
+            p_ElementHost.ThemeManager.DrawListItem(A_1, o_Text, 0)
         End If
     End Sub
 

@@ -2,7 +2,7 @@ Friend Class PageHost
     Private _addin As AddInHost
     Private _optionsPage As OptionsPageBase
     Private _userControl As UserControl
-    Private _category As Definitions.OptionsCategory
+    Private _category As AddInSupport.OptionsCategory
     Private _displayName As String
     Private _icon As Image
     Private _optionName As String
@@ -18,15 +18,15 @@ Friend Class PageHost
             ' Create an instance of the UserControl
             Me._userControl = page.Control
         Catch ex As Exception
-            addin.LogException(ex, "")
+            addin.ShowException(ex, "")
         End Try
 
         ' Get the icon of the UserControl
         If Not (Me._userControl Is Nothing) AndAlso TypeOf (Me._userControl) Is IOptionsPage Then
             Dim userControl = CType(Me._userControl, IOptionsPage)
-            Dim iconIndex = userControl.IconIndex(addin.MainForm.Theme)
+            Dim iconIndex = userControl.IconIndex(addin.Ide.Version)
             ' The Images indexer throws on an out-of-range index, and nothing here catches it.
-            Me._icon = addin.Resources.GetCachedBitmap(Definitions.ImageKind.Options).ImageList.Images(CInt(iconIndex))
+            Me._icon = addin.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images(CInt(iconIndex))
         End If
     End Sub
 
@@ -37,19 +37,19 @@ Friend Class PageHost
         Try
             If Not (Me._userControl Is Nothing) AndAlso TypeOf (Me._userControl) Is IOptionsPage Then
                 userControl = CType(Me._userControl, IOptionsPage)
-                userControl.InitDialogBox(_optionsPage)
+                userControl.LoadOptions(_optionsPage)
                 ' _displayName is set only when InitDialogBox succeeds; otherwise Title returns
                 ' Nothing.
-                _displayName = userControl.DisplayName
+                _displayName = userControl.Description
                 FormLayout.InitializeForm(Nothing, Me._userControl)
                 ok = True
             End If
         Catch ex As Exception
             ' _userControl is never Nothing here, because the exception can only come from inside
             ' the If. Clear undoes a partial InitDialogBox.
-            _addin.LogException(ex, Me._userControl.GetType())
+            _addin.ShowException(ex, Me._userControl.GetType())
             If userControl IsNot Nothing Then
-                userControl.Clear()
+                userControl.DisposePage()
             End If
         End Try
         Return ok
@@ -59,7 +59,7 @@ Friend Class PageHost
     Friend Sub SetVisible(ByVal visible As Boolean)
         If TypeOf Me._userControl Is IOptionsPage Then
             Dim userControl = CType(Me._userControl, IOptionsPage)
-            userControl.ShowData(visible)
+            userControl.SetReadOnly(visible)
         End If
     End Sub
 
@@ -70,7 +70,7 @@ Friend Class PageHost
         If TypeOf Me._userControl Is IOptionsPage Then
             Dim userControl = CType(Me._userControl, IOptionsPage)
             Try
-                userControl.Clear()
+                userControl.DisposePage()
                 Me._userControl.Dispose()
             Catch ex As Exception
                 HandleError(ex)
@@ -81,7 +81,7 @@ Friend Class PageHost
     ' Log an exception of the UserControl
     Friend Sub HandleError(ByVal ex As Exception)
         ' Needs a non-null _userControl, since GetType is called on it.
-        _addin.LogException(ex, Me._userControl.GetType())
+        _addin.ShowException(ex, Me._userControl.GetType())
     End Sub
 
     Friend ReadOnly Property PageControl() As UserControl
@@ -109,14 +109,14 @@ Friend Class PageHost
             Dim userControl = CType(Me._userControl, IOptionsPage)
             Dim name As String = Nothing
             Try
-                name = userControl.UserControlName
+                name = userControl.HelpKeyword
             Catch ex As Exception
             End Try
             Return name
         End Get
     End Property
 
-    Friend ReadOnly Property Category() As Definitions.OptionsCategory
+    Friend ReadOnly Property Category() As AddInSupport.OptionsCategory
         Get
             Return _category
         End Get

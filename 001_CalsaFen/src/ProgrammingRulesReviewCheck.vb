@@ -5,7 +5,7 @@ Imports Definitions
 ''' Programming rule review
 ''' </summary>
 Friend Class ProgrammingRulesReviewCheck
-    Inherits ReviewBase
+    Inherits ViolationHandler
 
 #Region "Private variables"
     Private Const ReviewName As String = "ProgrammingRulesReview"
@@ -35,22 +35,22 @@ Friend Class ProgrammingRulesReviewCheck
 #End Region
 
 #Region "Protected methods"
-    Protected Overrides Sub ConfigureDefinition(ByVal columnNames As ReviewDefinition)
-        columnNames.b(ReviewName)
-        columnNames.a("TextProgrammingRulesReview")
-        columnNames.a(ScopeFlags.Scope2 Or ScopeFlags.Scope4)
-        columnNames.a(40)
+    Protected Overrides Sub ConfigureRule(ByVal columnNames As RuleBuilder)
+        columnNames.SetName(ReviewName)
+        columnNames.SetTitleKey("TextProgrammingRulesReview")
+        columnNames.SetScope(ScopeFlags.Scope2 Or ScopeFlags.Scope4)
+        columnNames.SetImageIndex(40)
     End Sub
 
-    Protected Overrides Function CreateSession() As SymbolNodeBase
+    Protected Overrides Function CreateContext() As SymbolNodeBase
         Return New ReviewSession(Me)
     End Function
 
-    Protected Overrides Function GetRuleType() As System.Type
+    Protected Overrides Function ControlType() As System.Type
         Return GetType(ProgrammingRuleEditor)
     End Function
 
-    Protected Overrides Function GetReviewScope() As ConditionTypes
+    Protected Overrides Function ReviewCategory() As ConditionTypes
         Return ConditionTypes.al
     End Function
 
@@ -59,16 +59,16 @@ Friend Class ProgrammingRulesReviewCheck
     ''' refills both criteria lists. Inactive rules are skipped, and an active rule of neither type
     ''' goes into no list. cancel is never set here.
     ''' </summary>
-    Protected Overrides Sub CollectRules(ByVal objects As PageSettings, ByRef cancel As Boolean)
+    Protected Overrides Sub BeginSession(ByVal objects As OptionsPageBase, ByRef cancel As Boolean)
         Dim cond As ProgrammingRuleBase
         Dim reviewTool As ReviewSession = DirectCast(objects, ReviewSession)
-        Me.host = Me.k().w()
-        Me.solution = Me.host.a3()
+        Me.host = Me.Operation.Host
+        Me.solution = Me.host.SolutionManager()
 
         'Store System.Conditions for review process
         Me.ObjectPropertiesCriteria.Clear()
         Me.AutomationCriteria.Clear()
-        For Each cond In reviewTool.b()
+        For Each cond In reviewTool.Rules
             If cond.GetActive() Then
                 If TypeOf (cond) Is ObjectPropertiesConditionCheck Then
                     Me.ObjectPropertiesCriteria.Add(cond)
@@ -84,7 +84,7 @@ Friend Class ProgrammingRulesReviewCheck
     ''' selected projects. Each step runs only if the earlier ones passed, and any failure sets
     ''' cancel. With no selection, only the first three run.
     ''' </summary>
-    Protected Overrides Sub CheckProjectNames(ByVal objects As PageSettings, ByVal selectedObjects As List(Of ProjectInfo), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckProjectNames(ByVal objects As OptionsPageBase, ByVal selectedObjects As List(Of ProjectInfo), ByRef cancel As Boolean)
         Dim value As Boolean = True
 
         ProjectFiles = New List(Of Project)
@@ -120,7 +120,7 @@ Friend Class ProgrammingRulesReviewCheck
     ''' The solution-level check runs only the operator test of each automation rule, with no
     ''' project or item.
     ''' </summary>
-    Protected Overrides Sub CheckSolution(ByVal objects As PageSettings, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckSolution(ByVal objects As OptionsPageBase, ByRef cancel As Boolean)
         Dim value As Boolean = True
 
         value = CheckProgRule(RuleKind.k, Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
@@ -130,7 +130,7 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckProjectNames(ByVal objects As PageSettings, ByVal selectedProjectItemFullNames As List(Of String), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckNames(ByVal objects As OptionsPageBase, ByVal selectedProjectItemFullNames As List(Of String), ByRef cancel As Boolean)
         ' Eight arguments pick the overload that applies each file to the automation rules. The
         ' per-file object-property loop then stops at the first failure and leaves cancel set.
         cancel = Not CheckProgRules(selectedProjectItemFullNames, RuleKind.e, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
@@ -145,7 +145,7 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckProjectPaths(ByVal objects As PageSettings, ByVal selectedFolderFullNames As List(Of String), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckParentNames(ByVal objects As OptionsPageBase, ByVal selectedFolderFullNames As List(Of String), ByRef cancel As Boolean)
         cancel = Not CheckProgRules(selectedFolderFullNames, RuleKind.g, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
         If Not cancel AndAlso Not selectedFolderFullNames Is Nothing Then
             For Each folderFullName As String In selectedFolderFullNames
@@ -163,7 +163,7 @@ Friend Class ProgrammingRulesReviewCheck
     ''' project properties, then references, then project files are checked, each only after the
     ''' previous one passed.
     ''' </summary>
-    Protected Overrides Sub CheckConfigurations(ByVal objects As PageSettings, ByVal targetProject As ProjectInfo, ByVal selectedProjectItems As List(Of ReferenceInfo), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckSubjectItems(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal selectedProjectItems As List(Of ReferenceInfo), ByRef cancel As Boolean)
         Dim value As Boolean = True
 
         If Not targetProject Is Nothing Then
@@ -189,7 +189,7 @@ Friend Class ProgrammingRulesReviewCheck
     ''' Three operator-only checks run in order, and a failure skips the rest. targetProject is
     ''' passed on even when it is Nothing.
     ''' </summary>
-    Protected Overrides Sub CheckProjectItemNames(ByVal objects As PageSettings, ByVal targetProject As ProjectInfo, ByVal selectedItems As List(Of ReferenceInfo), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckProjectItemNames(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal selectedItems As List(Of ReferenceInfo), ByRef cancel As Boolean)
         Dim value As Boolean = True
 
         value = CheckProgRule(RuleKind.w, targetProject, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
@@ -206,7 +206,7 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckProjectItemNames(ByVal objects As PageSettings, ByVal targetProject As ProjectInfo, ByVal selectedProjectSubFolders As List(Of String), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckSubjectNames(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal selectedProjectSubFolders As List(Of String), ByRef cancel As Boolean)
         cancel = Not CheckProgRules(selectedProjectSubFolders, RuleKind.m, targetProject, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
         If Not cancel AndAlso Not selectedProjectSubFolders Is Nothing Then
             For Each projectSubFolderFullName As String In selectedProjectSubFolders
@@ -219,7 +219,7 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckConfigurations(ByVal objects As PageSettings, ByVal targetProject As ProjectInfo, ByVal selectedProjectFiles As List(Of String), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckSubjectItems(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal selectedProjectFiles As List(Of String), ByRef cancel As Boolean)
         cancel = Not CheckProgRules(selectedProjectFiles, RuleKind.o, targetProject, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
         If Not cancel AndAlso Not selectedProjectFiles Is Nothing Then
             For Each projectFileFullName As String In selectedProjectFiles
@@ -231,7 +231,7 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckConfigurations(ByVal objects As PageSettings, ByVal targetProject As ProjectInfo, ByVal selectedConfigurations As List(Of Configuration), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckConfigurations(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal selectedConfigurations As List(Of Configuration), ByRef cancel As Boolean)
         cancel = Not CheckProgRules(selectedConfigurations, RuleKind.q, targetProject, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
         If Not cancel AndAlso Not selectedConfigurations Is Nothing Then
             For Each config As Configuration In selectedConfigurations
@@ -245,14 +245,14 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckItemCondition(ByVal objects As PageSettings, ByVal targetProject As ProjectInfo, ByVal selectedConfiguration As ReferenceInfo, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckItemCondition(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal selectedConfiguration As ReferenceInfo, ByRef cancel As Boolean)
         CheckProgRule(RuleKind.s, RuleKind.t, "", _
             "", targetProject, Nothing, "", "", selectedConfiguration, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
     End Sub
 
-    Protected Overrides Sub CheckItem(ByVal objects As PageSettings, ByVal selectedItem As ProjectItemWrapper, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckProjectItems(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByRef cancel As Boolean)
         If Not selectedItem Is Nothing Then
-            Dim projFile As ProjectInfo = selectedItem.p()
+            Dim projFile As ProjectInfo = selectedItem.Project()
             If Not projFile Is Nothing Then
                 ' Items without a project are skipped and leave cancel unchanged. The RuleKind.x
                 ' object-property check runs before the automation rules are applied for
@@ -265,9 +265,9 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckItemPath(ByVal objects As PageSettings, ByVal selectedItem As ProjectItemWrapper, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckItemPath(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByRef cancel As Boolean)
         If Not selectedItem Is Nothing Then
-            Dim projFile As ProjectInfo = selectedItem.p()
+            Dim projFile As ProjectInfo = selectedItem.Project()
             If Not projFile Is Nothing Then
                 cancel = Not CheckProgRule(RuleKind.u, RuleKind.v, "", _
                     "", projFile, Nothing, "", "", _
@@ -277,11 +277,11 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckElements(ByVal objects As PageSettings, ByVal selectedItem As ProjectItemWrapper, ByVal selectedLine As DesignerContext, ByVal elements As NamedItemList, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckElementFilter(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal selectedLine As DesignerContext, ByVal elements As NamedItemList, ByRef cancel As Boolean)
         Dim value As Boolean = True
 
         If Not selectedItem Is Nothing Then
-            Dim projFile As ProjectInfo = selectedItem.p()
+            Dim projFile As ProjectInfo = selectedItem.Project()
             ' Without a designer context, neither check runs.
             If Not projFile Is Nothing AndAlso Not selectedLine Is Nothing Then
                 Dim selectedClass As ControlWrapper = selectedLine.RootComponent()
@@ -306,11 +306,11 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckElementAttributes(ByVal objects As PageSettings, ByVal selectedItem As ProjectItemWrapper, ByVal selectedLine As DesignerContext, ByVal elements As NamedItemList, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckElementAttributes(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal selectedLine As DesignerContext, ByVal elements As NamedItemList, ByRef cancel As Boolean)
         Dim value As Boolean = True
 
         If Not selectedItem Is Nothing Then
-            Dim projFile As ProjectInfo = selectedItem.p()
+            Dim projFile As ProjectInfo = selectedItem.Project()
             If Not projFile Is Nothing Then
                 ' selectedLine is passed on even when it is Nothing.
                 value = CheckProgRule(RuleKind.z, projFile, _
@@ -325,9 +325,9 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckElementMembers(ByVal objects As PageSettings, ByVal selectedItem As ProjectItemWrapper, ByVal selectedLine As DesignerContext, ByVal selectedClass As ControlWrapper, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckControl(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal selectedLine As DesignerContext, ByVal selectedClass As ControlWrapper, ByRef cancel As Boolean)
         If Not selectedClass Is Nothing AndAlso Not selectedItem Is Nothing Then
-            Dim projFile As ProjectInfo = selectedItem.p()
+            Dim projFile As ProjectInfo = selectedItem.Project()
             If Not projFile Is Nothing Then
                 ' The RuleKind.aa object properties are checked first, then the automation rules
                 ' are applied for RuleKind.z. The RuleKind.ab object-property check runs only if
@@ -347,12 +347,12 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckNodes(ByVal objects As PageSettings, ByVal selectedItem As ProjectItemWrapper, ByVal selectedRegion As CodeModelItem, ByVal otherRegion As CodeModelItem, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckElement(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal selectedRegion As CodeModelItem, ByVal otherRegion As CodeModelItem, ByRef cancel As Boolean)
         If Not selectedRegion Is Nothing AndAlso Not selectedItem Is Nothing Then
             Dim procedures As List(Of CodeModelItem)
-            Dim regionType As ElementKind2
+            Dim regionType As AddInSupport.DeclarationKind
             Dim kind As RuleKind
-            Dim projFile As ProjectInfo = selectedItem.p()
+            Dim projFile As ProjectInfo = selectedItem.Project()
             If Not projFile Is Nothing Then
 
                 regionType = selectedRegion.GetKind()
@@ -395,10 +395,10 @@ Friend Class ProgrammingRulesReviewCheck
         Dim item As ProjectItemWrapper
         If Not projectItems Is Nothing Then
             For Each item In projectItems
-                projectFileToBeReviewed = item.x()
+                projectFileToBeReviewed = item.ProjectItem()
 
                 If Not projectFileToBeReviewed Is Nothing Then
-                    If item.aj() Then
+                    If item.HasCode() Then
                         selectedProjItemsClassInFile.Add(projectFileToBeReviewed)
 
                     Else
@@ -439,7 +439,7 @@ Friend Class ProgrammingRulesReviewCheck
     End Function
 
     ''' <summary>
-    ''' RuleKind.a in either kind turns that half off. The automation rules are applied only when
+    ''' RuleKind.None in either kind turns that half off. The automation rules are applied only when
     ''' the object-property check passed, and their outcome is not part of the returned value.
     ''' </summary>
     Private Function CheckProgRule(ByVal ruletype As RuleKind, ByVal propertiesType As RuleKind, _
@@ -451,13 +451,13 @@ Friend Class ProgrammingRulesReviewCheck
             ByVal selectedCodeElementBlock As ControlWrapper, ByVal selectedRegion As CodeModelItem) As Boolean
         Dim value As Boolean = True
 
-        If propertiesType <> RuleKind.a Then
+        If propertiesType <> RuleKind.None Then
             value = CheckObjectProperties(propertiesType, elementToBeAnalysedName, elementFolderName, targetProject, _
                 projectPlatform, projectConfiguration, config, selectedProjectItem, selectedCodeElement, changeSet, _
                 selectedCodeLine, selectedCodeElementBlock, selectedRegion)
         End If
 
-        If value AndAlso ruletype <> RuleKind.a Then
+        If value AndAlso ruletype <> RuleKind.None Then
             For Each rule As ProgrammingRuleBase In Me.AutomationCriteria
                 Dim currautomcond As ConditionRuleBase = DirectCast(rule, ConditionRuleBase)
 
@@ -475,7 +475,7 @@ Friend Class ProgrammingRulesReviewCheck
     ''' <summary>
     ''' For each automation rule, CheckItems runs first. On success, each item is applied under its
     ''' paired kind, and then the operator is checked. The first False is returned at once. Kinds
-    ''' outside the Select Case apply nothing. Returns True with no rules, no items or RuleKind.a.
+    ''' outside the Select Case apply nothing. Returns True with no rules, no items or RuleKind.None.
     ''' </summary>
     Private Function CheckProgRules(ByVal projectItemFullNames As System.Collections.IEnumerable, _
             ByVal objectType As RuleKind, ByVal targetProject As ProjectInfo, _
@@ -484,7 +484,7 @@ Friend Class ProgrammingRulesReviewCheck
             ByVal selectedFunction As ControlWrapper, ByVal selectedRegion As CodeModelItem) As Boolean
         Dim value As Boolean = True
 
-        If objectType <> RuleKind.a AndAlso Not projectItemFullNames Is Nothing Then
+        If objectType <> RuleKind.None AndAlso Not projectItemFullNames Is Nothing Then
             For Each rule As ProgrammingRuleBase In Me.AutomationCriteria
                 Dim currautomcond As ConditionRuleBase = DirectCast(rule, ConditionRuleBase)
 
@@ -573,7 +573,7 @@ Friend Class ProgrammingRulesReviewCheck
             ByVal selectedFunction As ControlWrapper, ByVal selectedRegion As CodeModelItem) As Boolean
         Dim value As Boolean = True
 
-        If objectType <> RuleKind.a AndAlso Not projectItemFullNames Is Nothing Then
+        If objectType <> RuleKind.None AndAlso Not projectItemFullNames Is Nothing Then
             For Each rule As ProgrammingRuleBase In Me.AutomationCriteria
                 Dim currautomcond As ConditionRuleBase = DirectCast(rule, ConditionRuleBase)
                 value = currautomcond.CheckItems(Me, objectType, projectItemFullNames, Me.solution, _
@@ -589,7 +589,7 @@ Friend Class ProgrammingRulesReviewCheck
 
     ''' <summary>
     ''' Runs the operator check only, with no item collection. Unlike the other helpers, it has no
-    ''' RuleKind.a guard.
+    ''' RuleKind.None guard.
     ''' </summary>
     Private Function CheckProgRule(ByVal objectType As RuleKind, ByVal targetProject As ProjectInfo, _
             ByVal selectedProjectItem As ReferenceInfo, ByVal selectedCodeElement As ProjectItemWrapper, _

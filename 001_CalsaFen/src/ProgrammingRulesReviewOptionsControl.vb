@@ -18,24 +18,24 @@ Partial Friend Class ProgrammingRulesReviewOptionsControl
     End Sub
 
 #Region "IOptionsPropertyPage"
-    Private Sub HelpKeyword() Implements IOptionsPage.a
-        Me.CollectionEditor.g()
+    Private Sub HelpKeyword() Implements IOptionsPage.DisposePage
+        Me.CollectionEditor.ClearCollection()
     End Sub
 
-    Public ReadOnly Property HelpKeywordValue() As String Implements IOptionsPage.c
+    Public ReadOnly Property HelpKeywordValue() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Programming_Rules_Review_Options"
         End Get
     End Property
 
-    Public ReadOnly Property PageDescription() As String Implements IOptionsPage.b
+    Public ReadOnly Property PageDescription() As String Implements IOptionsPage.Description
         Get
             ' Reads through host, which stays Nothing until Init runs, so Init must come first.
-            Return Me.host.n("TextProgrammingRulesReviewExplanation")
+            Return Me.host.GetString("TextProgrammingRulesReviewExplanation")
         End Get
     End Property
 
-    Public ReadOnly Property SettingsKey(ByVal objectTag As CodeModelService) As ConditionTypes Implements IOptionsPage.a
+    Public ReadOnly Property SettingsKey(ByVal objectTag As PageKindRequest) As ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return ConditionTypes.al
         End Get
@@ -45,52 +45,52 @@ Partial Friend Class ProgrammingRulesReviewOptionsControl
     ''' Sets host, so it must run before PageDescription. Rule items are created through
     ''' ProgrammingRuleBase.CreateFromXml.
     ''' </summary>
-    Private Sub Init(ByVal objects As PageSettings) Implements IOptionsPage.a
+    Private Sub Init(ByVal objects As OptionsPageBase) Implements IOptionsPage.LoadOptions
         ' Throws InvalidCastException unless the settings object is a ReviewSession.
         Dim page As ReviewSession = DirectCast(objects, ReviewSession)
 
-        Me.host = page.u()
+        Me.host = page.Host
 
-        Me.CollectionEditor.a(page.u(), ExecutionFlags.Option1, Me, _
-            "FormProgrammingRule", Me.host.n("TextProgrammingRule"), Me.host.n("TextRuleExplanation"), _
-            GetType(ProgrammingRuleBase), "ProgrammingRules", "ProgrammingRules", EditorStyle.d, page.b(), ConditionTypes.al, _
-                page.u().b4().c(ImageKind.a).a(), GetType(ProgrammingRuleEditor), GetType(FileFilterControl), GetType(FileFilterControl), _
+        Me.CollectionEditor.DisplayCollection(page.Host, ExecutionFlags.Option1, Me, _
+            "FormProgrammingRule", Me.host.GetString("TextProgrammingRule"), Me.host.GetString("TextRuleExplanation"), _
+            GetType(ProgrammingRuleBase), "ProgrammingRules", "ProgrammingRules", EditorStyle.NodeTree, page.Rules, ConditionTypes.al, _
+                page.Host.ThemeManager.GetPrimaryImages(ImageKind.General).ImageList, GetType(ProgrammingRuleEditor), GetType(FileFilterControl), GetType(FileFilterControl), _
                 New CollectionEditorControl.NodeItemFactory(AddressOf ProgrammingRuleBase.CreateFromXml))
     End Sub
 
-    Private Sub SetEnabled(ByVal value As Boolean) Implements IOptionsPage.a
+    Private Sub SetEnabled(ByVal value As Boolean) Implements IOptionsPage.SetReadOnly
         ' Allows calls made before Init, while host is still Nothing.
         If Me.host IsNot Nothing Then
-            Me.host.b4().a(Me.Controls, Not value)
+            Me.host.ThemeManager.SetControlsEnabled(Me.Controls, Not value)
         End If
     End Sub
 
-    Private Sub LoadData(ByVal objects As PageSettings, ByRef value As Boolean, ByRef propertyStatus As String) Implements IOptionsPage.a
+    Private Sub LoadData(ByVal objects As OptionsPageBase, ByRef value As Boolean, ByRef propertyStatus As String) Implements IOptionsPage.SaveOptions
         Dim page As ReviewSession = DirectCast(objects, ReviewSession)
 
-        Me.CollectionEditor.a(page.b(), ItemRemoval.a)
+        Me.CollectionEditor.FilterCollectionItems(page.Rules, ItemRemoval.a)
     End Sub
 
-    Private Sub LoadLocalizedData(ByVal itemData As Dictionary(Of String, PageHost)) Implements IOptionsPage.a
+    Private Sub LoadLocalizedData(ByVal itemData As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
 
     End Sub
 
-    Public Sub LoadGridItem(ByVal objectItem As Object) Implements IOptionsPage.a
+    Public Sub LoadGridItem(ByVal objectItem As Object) Implements IOptionsPage.Navigate
         ' Anything other than a programming rule is ignored. The cast to IExportable throws at run
         ' time if a rule type does not implement it.
         If TypeOf objectItem Is ProgrammingRuleBase Then
             Dim prgRule As ProgrammingRuleBase = DirectCast(objectItem, ProgrammingRuleBase)
-            Me.CollectionEditor.a(DirectCast(prgRule, IExportable))
+            Me.CollectionEditor.AddItem(DirectCast(prgRule, IExportable))
         End If
     End Sub
 
-    Public Function Entries() As List(Of LoadedAssembly) Implements IEntryListProvider.Entries
+    Public Function Entries() As List(Of LoadedAssembly)
         Return Me.loadedAssemblies
     End Function
 #End Region
 
 #Region "Private methods"
-    Private Sub CollectionEditor_CollectionPropertyGetter(ByVal obj As Object, ByVal p As PropertySpecEventArgs, ByRef value As Object) Handles CollectionEditor.CollectionPropertyGetter
+    Private Sub CollectionEditor_CollectionPropertyGetter(ByVal obj As Object, ByVal p As PropertySpecEventArgs, ByRef value As Object) Handles CollectionEditor.ItemAction
         ' Only this property is answered; for any other, value stays as passed in. A child item
         ' resolves to its parent first, so the node's tag supplies the rule kind. CType throws if
         ' the tag does not convert to RuleKind.

@@ -90,7 +90,7 @@ Friend Class ProjectInfo
             Case EnvDTE.Constants.vsProjectKindSolutionItems.ToUpper()
                 result = Definitions.ProjectKind.SolutionItems
             Case EnvDTE.Constants.vsProjectKindMisc.ToUpper()
-                result = Definitions.ProjectKind.Miscellaneous
+                result = Definitions.ProjectKind.MiscellaneousFiles
             Case "{C252FEB5-A946-4202-B1D4-9916A0590387}", _
                 "{A9ACE9BB-CECE-4E62-9AA4-C7E7C5BD2124}", _
                 "{C8D11400-126E-41CD-887F-60BD40844F9E}", _
@@ -294,7 +294,7 @@ Friend Class ProjectInfo
             ' Miscellaneous kinds. The sort order, parent counting and target codes all depend
             ' on that exact set of kinds.
             Select Case Me.ProjectKind
-                Case Definitions.ProjectKind.SolutionItems, Definitions.ProjectKind.Miscellaneous
+                Case Definitions.ProjectKind.SolutionItems, Definitions.ProjectKind.MiscellaneousFiles
                     result = True
                 Case Else
                     result = False
@@ -681,7 +681,7 @@ Friend Class ProjectInfo
         Dim result As ProjectInfo = Nothing
         Dim parentItem As ProjectItemWrapper = Me.GetParentItem()
         If parentItem IsNot Nothing Then
-            result = parentItem.ContainingProject
+            result = parentItem.Project
         End If
         Return result
     End Function
@@ -722,7 +722,7 @@ Friend Class ProjectInfo
             Dim referencedProject As ProjectInfo
             Dim reference As ReferenceInfo
             Dim outputFileName As String = Me.GetOutputFileName()
-            projects = m_host.Solution.GetProjects(languages)
+            projects = m_host.SolutionManager.GetProjects(languages)
             If projects IsNot Nothing Then
                 For Each candidate In projects
                     references = candidate.References
@@ -832,7 +832,7 @@ Friend Class ProjectInfo
                     ElseIf (languages And ExecutionFlags.Option128) <> 0 Then
                         result = True
                     End If
-                Case Definitions.ProjectKind.Miscellaneous
+                Case Definitions.ProjectKind.MiscellaneousFiles
                     If languages = ExecutionFlags.Option1 Then
                         result = True
                     End If
@@ -844,7 +844,7 @@ Friend Class ProjectInfo
                                 result = True
                         End Select
                     Else
-                        result = EditHelper.IsLanguageAllowed(m_host, language, languages, name, Definitions.ErrorPolicy.None)
+                        result = EditHelper.IsLanguageAllowed(m_host, language, languages, name, Definitions.ErrorPolicy.Silent)
                     End If
             End Select
         End If
@@ -866,7 +866,7 @@ Friend Class ProjectInfo
                         Case Definitions.TargetCodeKind.Alternate
                             result = 116
                     End Select
-                Case Definitions.ProjectKind.Miscellaneous
+                Case Definitions.ProjectKind.MiscellaneousFiles
                     Select Case target
                         Case Definitions.TargetCodeKind.Standard
                             result = 117
@@ -1147,9 +1147,9 @@ Friend Class ProjectInfo
             elements = assemblyInfo.CodeElements
             If elements IsNot Nothing Then
                 For Each element In elements
-                    If element.Name(Definitions.AttributeNameKind.ShortName) = "InternalsVisibleTo" Then
+                    If element.Name(AddInSupport.AttributeNameKind.ShortName) = "InternalsVisibleTo" Then
                         Try
-                            attribute = CType(element.Element, EnvDTE80.CodeAttribute2)
+                            attribute = CType(element.UnderlyingElement, EnvDTE80.CodeAttribute2)
                             For Each argument As EnvDTE80.CodeAttributeArgument In attribute.Arguments
                                 value = argument.Value
                                 If value <> "" Then
@@ -1160,7 +1160,7 @@ Friend Class ProjectInfo
                                     If value.StartsWith("""") And value.EndsWith("""") Then
                                         value = StringHelpers.TrimEnclosing(value, """"c, """"c)
                                     End If
-                                    value = StringHelpers.TextBeforeFirst(value, ",", Definitions.SplitOptions.ReturnSourceIfNotFound, StringComparison.InvariantCulture)
+                                    value = StringHelpers.TextBeforeFirst(value, ",", Definitions.SplitOptions.WholeIfNotFound, StringComparison.InvariantCulture)
                                     result.Add(value)
                                 End If
                             Next
@@ -1360,7 +1360,7 @@ Friend Class ProjectInfo
                     End If
                 End If
             Catch ex As Exception
-                m_host.ShowError(ex, "")
+                m_host.ShowException(ex, "")
             End Try
 
             Return result
@@ -1448,7 +1448,7 @@ Friend Class ProjectInfo
             Dim items As List(Of ProjectItemWrapper)
 
             Try
-                items = Me.GetProjectItemsFiltered(ExecutionFlags.Option1, ScopeFlags.Scope4, Definitions.AvailabilityKind.Any, "", Definitions.FileOptions.None)
+                items = Me.GetProjectItemsFiltered(ExecutionFlags.Option1, ScopeFlags.Scope4, Definitions.AvailabilityKind.All, "", Definitions.FileOptions.None)
                 If items IsNot Nothing Then
                     For Each item As ProjectItemWrapper In items
                         elements = item.CodeElements
@@ -1486,14 +1486,14 @@ Friend Class ProjectInfo
                 End If
                 ' The warning shows only the file name for full-path searches. For ByTitle
                 ' searches the display name is left Nothing.
-                If result Is Nothing AndAlso fileOptions = Definitions.FileOptions.WarnIfNotFound Then
+                If result Is Nothing AndAlso fileOptions = Definitions.FileOptions.ShowMessage Then
                     Select Case options
                         Case Definitions.ItemOptions.ByFullPath
                             displayName = System.IO.Path.GetFileName(name)
                         Case Definitions.ItemOptions.ByName
                             displayName = name
                     End Select
-                    m_host.ShowMessage(m_host.GetMessage("MsgProjectItemNotFound", displayName), System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
+                    m_host.ShowMessage(m_host.GetString("MsgProjectItemNotFound", displayName), System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
                 End If
             End If
         End If
@@ -1510,7 +1510,7 @@ Friend Class ProjectInfo
                 Case Definitions.ItemOptions.ByName
                     value = item.Name
                 Case Definitions.ItemOptions.ByTitle
-                    value = item.Caption
+                    value = item.Name
                 Case Definitions.ItemOptions.ByFullPath
                     value = item.GetPath(Definitions.NameKind.FullPath)
             End Select
@@ -1660,7 +1660,7 @@ Friend Class ProjectInfo
                 ' only when the parent passes IsIncluded. This happens even if the parent
                 ' itself fails Matches and is left out of the result.
                 If item.IsIncluded(fileOptions) Then
-                    If item.Matches(scope, availability, fileOptions) Then
+                    If item.MatchesScope(scope, availability, fileOptions) Then
                         result.Add(item)
                     End If
                     Me.CollectItems(item.GetChildItems(Definitions.ChildRelation.Direct), scope, availability, pattern, fileOptions, result)
@@ -1763,10 +1763,10 @@ Friend Class ProjectInfo
         Dim versionText As String
 
         Try
-            Dim ideVersion As CodeModelService = m_host.Ide.Version
+            Dim ideVersion As PageKindRequest = m_host.Ide.Version
             ' Under this IDE version the TargetFramework property is not read at all, and the
             ' project is taken to be 2.0.
-            If ideVersion = CodeModelService.VS2005 Then
+            If ideVersion = PageKindRequest.VS2005 Then
                 versionText = "20000"
             Else
                 targetFramework = CInt(Me.GetProjectPropertyValue("TargetFramework"))

@@ -8,7 +8,7 @@ Friend NotInheritable Class ProjectNode
 Inherits CommandBase2
 
 Friend Sub New(ByVal command As StatisticsCommand)
-    MyBase.New(command, Definitions.ActivationState.Normal, Definitions.CommandKind.Statistics)
+    MyBase.New(command, AddInSupport.ActivationState.Normal, Definitions.CommandKind.Statistics)
 End Sub
 
 End Class

@@ -113,7 +113,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         Dim currentSolution As SolutionManager
         Dim outputPath As String
 
-        currentSolution = Me.Host.a3
+        currentSolution = Me.Host.SolutionManager
 
         If Not currentSolution Is Nothing Then
 
@@ -137,9 +137,9 @@ Friend MustInherit Class ProjectStructureXmlWriter
                 If folder = "" Then
                     targetFolder = solutionDirectory
                 Else
-                    targetFolder = Me.Host.b(folder, Definitions.ExpansionMode.a)
+                    targetFolder = Me.Host.ExpandVariables(folder, Nothing, Nothing, Definitions.ExpansionMode.a)
                     ' CreateDirectory also creates any missing parent folders.
-                    If Not (FileHelper.a(Me.Host, targetFolder, Definitions.FileOptions.a)) Then
+                    If Not (FileHelper.FolderExists(Me.Host, targetFolder, Definitions.FileOptions.a)) Then
                         ' Create directory
                         IO.Directory.CreateDirectory(targetFolder)
                     End If
@@ -178,7 +178,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         Me._imagesFolder = imagesFolder
         Me._simplifyOutput = simplifyOutput
         ' The fields above are set even when the writer cannot be created.
-        Me._writer = FileHelper.a(Me.Host, filePath, encoding, Definitions.ErrorPolicy.b)
+        Me._writer = FileHelper.CreateXmlWriter(Me.Host, filePath, encoding, Definitions.ErrorPolicy.b)
 
         ' Exit if the file could not be created
         If Me._writer Is Nothing Then
@@ -199,7 +199,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                 Me._writer.WriteStartElement(SolutionTag)
 
                 ' Properties
-                Me.WriteSolutionProperties(Me.Host.a3)
+                Me.WriteSolutionProperties(Me.Host.SolutionManager)
 
                 ' Image
                 Me.WriteImage(SolutionManager.DetermineSolutionKind(Me.Host))
@@ -223,13 +223,13 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
     ''' <summary>
     ''' Closes, in reverse order, exactly the elements that BeginExport opened for this command
-    ''' kind, then closes the writer. command.z must therefore carry the same kind that was
+    ''' kind, then closes the writer. command.Kind must therefore carry the same kind that was
     ''' passed to BeginExport.
     ''' </summary>
     Protected Overrides Sub PrepareCommand(ByVal operation As ContextualOperation, ByVal command As CodeCommand)
-        Me.ShowProgressText(Me.Host.n("MsgWaitPlease"))
+        Me.ShowProgressText(Me.Host.GetString("MsgWaitPlease"))
 
-        Select Case command.z
+        Select Case command.Kind
 
             Case Definitions.CommandKind.f
 
@@ -273,7 +273,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
         'Delete the output file
         Dim outputFile As String = CType(CObj(command), GeneratorOptionsBase).OutputFileName
-        If FileHelper.b(Me.Host, outputFile, Definitions.FileOptions.a) Then FileHelper.e(outputFile)
+        If FileHelper.FileExists(Me.Host, outputFile, Definitions.FileOptions.a) Then FileHelper.DeleteFile(outputFile)
 
     End Sub
 
@@ -288,7 +288,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
         If Not (project Is Nothing) Then
             Try
-                Select Case command.z
+                Select Case command.Kind
 
                     ' A file-only export (kind d) writes no Project wrapper; its File elements
                     ' go straight under the Files element opened in BeginExport.
@@ -319,7 +319,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                 ' Non-fatal errors do not propagate; they stop the run through cancel.
                 cancel = True
                 If FilterHelper.IsFatalException(ex) Then Throw
-                Me.Host.a(ex, "")
+                Me.Host.ShowException(ex, "")
 
             End Try
 
@@ -334,7 +334,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
     Protected Overrides Sub ProcessItem(ByVal operation As ContextualOperation, ByVal command As CodeCommand, _
                               ByVal project As ProjectInfo, ByRef cancel As Boolean)
 
-        Select Case command.z
+        Select Case command.Kind
 
             Case Definitions.CommandKind.e, Definitions.CommandKind.f
 
@@ -374,10 +374,10 @@ Friend MustInherit Class ProjectStructureXmlWriter
             Me.WriteDesigner(item, designerHost)
 
             ' Code
-            If (item.ar) Then
+            If (item.HasCode) Then
 
                 ' Code elements
-                Dim codeElements As List(Of CodeModelItem) = item.y
+                Dim codeElements As List(Of CodeModelItem) = item.CodeElements
                 If Not (codeElements Is Nothing) Then
 
                     Me.WriteCodeElements(codeElements)
@@ -390,7 +390,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
             Me._writer.WriteEndElement()
 
         Catch ex As Exception
-            Me.Host.a(ex, "")
+            Me.Host.ShowException(ex, "")
             succeeded = False
         End Try
 
@@ -435,22 +435,22 @@ Friend MustInherit Class ProjectStructureXmlWriter
         Me._writer.WriteStartElement(PropertiesTag)
 
         ' Properties
-        Me.WriteValue(FileNameProperty, item.[as])
+        Me.WriteValue(FileNameProperty, item.FileName)
         ' FileName, FullPath and SubType are written here and excluded from WriteProperties
         ' below, so each appears only once.
-        Me.WriteValue(FullPathProperty, item.a(Definitions.NameKind.b))
+        Me.WriteValue(FullPathProperty, item.GetPath(Definitions.NameKind.b))
 
         ' Sub type
         Me.WriteSubType(item)
 
         ' Other properties
-        Me.WriteProperties(item.al, PropertyValueMode.Enumerated, FileNameProperty, FullPathProperty, SubTypeProperty)
+        Me.WriteProperties(item.Properties, PropertyValueMode.Enumerated, FileNameProperty, FullPathProperty, SubTypeProperty)
 
         ' End properties tag
         Me._writer.WriteEndElement()
 
         ' Picture file
-        Me.WriteImage(item.ao)
+        Me.WriteImage(item.GetImageIndex)
 
     End Sub
 
@@ -468,7 +468,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         ' Get properties
         If Not (designerHost Is Nothing) Then
 
-            designer = New DesignerContext(Me.Host, designerHost, item.am)
+            designer = New DesignerContext(Me.Host, designerHost, item.Language)
 
             Try
 
@@ -477,7 +477,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
                 ' Get components
                 components = designer.CollectComponents(Definitions.ChildScope.a, _
-                          Definitions.d9.b Or Definitions.d9.c, _
+                          Definitions.SelectionSource.Root Or Definitions.SelectionSource.Selection, _
                           Definitions.ArrangeFlags.b Or Definitions.ArrangeFlags.d, _
                           Definitions.SortMode.a)
 
@@ -523,7 +523,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         Me.WriteValue("LanguageGUID", project.CodeLanguage)
         ' These literal names are repeated in the exclusion list passed to WriteProperties
         ' below. Rename them together, or the option will be written twice.
-        Me.WriteValue("LanguageDescription", LanguageNameMap.GetDisplayName(Me.Host, project.BuildTarget, Definitions.DisplayScope.a))
+        Me.WriteValue("LanguageDescription", LanguageNameMap.GetDisplayName(Me.Host, project.BuildTarget, AddInSupport.DisplayScope.a))
 
         ' If the read fails, outputType keeps its default of 0. The Select below then treats
         ' it like any other value, so a failed read cannot be told apart from a project whose
@@ -682,7 +682,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                 ' WebReferences tag
                 Me._writer.WriteStartElement(WebReferencesTag)
 
-                Dim webReferences As List(Of ProjectItemWrapper) = webReferencesFolder.a(Definitions.ChildRelation.a)
+                Dim webReferences As List(Of ProjectItemWrapper) = webReferencesFolder.GetChildItems(Definitions.ChildRelation.a)
                 If Not (webReferences Is Nothing) Then
 
                     For Each webReference As ProjectItemWrapper In webReferences
@@ -694,7 +694,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                         Me._writer.WriteStartElement(PropertiesTag)
 
                         ' Properties
-                        Me.WriteProperties(webReference.al, PropertyValueMode.Enumerated)
+                        Me.WriteProperties(webReference.Properties, PropertyValueMode.Enumerated)
 
                         ' End properties tag
                         Me._writer.WriteEndElement()
@@ -702,7 +702,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                         ' Files tag
                         Me._writer.WriteStartElement(FilesTag)
 
-                        Dim files As List(Of ProjectItemWrapper) = webReference.a(Definitions.ChildRelation.a)
+                        Dim files As List(Of ProjectItemWrapper) = webReference.GetChildItems(Definitions.ChildRelation.a)
                         If Not (files Is Nothing) Then
 
                             For Each file As ProjectItemWrapper In files
@@ -714,7 +714,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                                 Me._writer.WriteStartElement(PropertiesTag)
 
                                 ' Properties
-                                Me.WriteProperties(file.al, PropertyValueMode.Enumerated)
+                                Me.WriteProperties(file.Properties, PropertyValueMode.Enumerated)
 
                                 ' End properties tag
                                 Me._writer.WriteEndElement()
@@ -775,7 +775,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
         Dim subType As String
 
-        Select Case item.ad
+        Select Case item.ItemKind
 
             Case Definitions.ItemKind.b
                 subType = CodeSubType
@@ -850,7 +850,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
             source = New ComboSource(Me.Host, componentType)
 
             ' Types of objects
-            descriptors = source.a(Definitions.c6.a, Definitions.fn.b, Definitions.[as].b, Definitions.x.b, Definitions.cn.a)
+            descriptors = source.GetProperties(Definitions.PropertyScope.All, Definitions.PropertyFilter.Editable, Definitions.NamesMode.Exclude, Definitions.TabIndexMode.Exclude, Definitions.ExpansionMode.None)
 
             ' Type
             Me.WriteValue(ItemNameProperty, component.Name)
@@ -959,36 +959,36 @@ Friend MustInherit Class ProjectStructureXmlWriter
                     ' empty because only the start and end tags are written.
                     Select Case element.GetKind
 
-                        Case Definitions.ElementKind2.b
+                        Case AddInSupport.DeclarationKind.ImportStatement
 
                             ' Import
                             Me.WriteImport(element)
 
-                        Case Definitions.ElementKind2.c
+                        Case AddInSupport.DeclarationKind.Namespace
 
                             ' Namespace
                             Me.WriteNamespace(element)
 
-                        Case Definitions.ElementKind2.l
+                        Case AddInSupport.DeclarationKind.Method
 
                             ' Method
                             Me.WriteMethod(element, OverloadScope.Overloadable)
 
-                        Case Definitions.ElementKind2.k
+                        Case AddInSupport.DeclarationKind.Property
 
                             ' Property
                             Me.WriteMember(element, FileNameOption.Include, OverloadScope.Overloadable)
 
                         ' These are the kinds that GetKindName labels as constant, field or
                         ' enum item. Keep the two lists in step.
-                        Case Definitions.ElementKind2.m, Definitions.ElementKind2.n, Definitions.ElementKind2.o, _
-                             Definitions.ElementKind2.p, Definitions.ElementKind2.q, Definitions.ElementKind2.r, _
-                             Definitions.ElementKind2.v
+                        Case AddInSupport.DeclarationKind.ClassConstant, AddInSupport.DeclarationKind.ClassField, AddInSupport.DeclarationKind.ModuleConstant, _
+                             AddInSupport.DeclarationKind.ModuleField, AddInSupport.DeclarationKind.StructConstant, AddInSupport.DeclarationKind.StructField, _
+                             AddInSupport.DeclarationKind.EnumMember
 
                             ' Constant, field or enum item
                             Me.WriteVariable(element)
 
-                        Case Definitions.ElementKind2.j
+                        Case AddInSupport.DeclarationKind.Event
 
                             ' Event
                             Me.WriteEvent(element)
@@ -1046,7 +1046,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
             Me._writer.WriteStartElement(PropertiesTag)
 
             Me.WriteKind(element)
-            Me.WriteValue(NameProperty, element.Name(Definitions.AttributeNameKind.a))
+            Me.WriteValue(NameProperty, element.Name(AddInSupport.AttributeNameKind.a))
             Me.WriteValue(AliasProperty, element.GetCodeImport.Alias)
 
             ' End of properties
@@ -1066,7 +1066,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
             Me.WriteNamespaceProperties(element)
 
             ' Code
-            Me.WriteCodeElements(element.GetChildren(Definitions.SearchScope.a, Definitions.ChildQuery.b))
+            Me.WriteCodeElements(element.GetChildren(AddInSupport.SearchScope.a, Definitions.ChildQuery.b))
 
         End If
     End Sub
@@ -1094,20 +1094,20 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
                 ' Bases and Implemented Interfaces
                 Select Case element.GetKind
-                    Case Definitions.ElementKind2.h
+                    Case AddInSupport.DeclarationKind.Delegate
                         ' Delegate
                         Me.WriteParameters(element.Parameters)
                     ' Classes list both base types and interfaces. Structures list only
                     ' interfaces, and interfaces list only their bases. Any other kind leaves
                     ' both lists as Nothing, so neither element is written.
-                    Case Definitions.ElementKind2.d
+                    Case AddInSupport.DeclarationKind.Class
                         ' Classes
                         baseTypes = element.GetBaseTypes(Definitions.ChildQuery.a)
                         interfaces = element.GetInterfaceMembers(Definitions.ChildQuery.a)
-                    Case Definitions.ElementKind2.f
+                    Case AddInSupport.DeclarationKind.Structure
                         ' Structures
                         interfaces = element.GetInterfaceMembers(Definitions.ChildQuery.a)
-                    Case Definitions.ElementKind2.g
+                    Case AddInSupport.DeclarationKind.Interface
                         ' Interfaces
                         baseTypes = element.GetBaseTypes(Definitions.ChildQuery.a)
                 End Select
@@ -1123,7 +1123,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                 End If
 
                 ' Code
-                Me.WriteCodeElements(element.GetChildren(Definitions.SearchScope.a, Definitions.ChildQuery.b))
+                Me.WriteCodeElements(element.GetChildren(AddInSupport.SearchScope.a, Definitions.ChildQuery.b))
 
             End If
         End If
@@ -1242,7 +1242,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
     Private Sub WriteTypeProperties(ByVal element As CodeModelItem)
 
-        Dim kind As Definitions.ElementKind2
+        Dim kind As AddInSupport.DeclarationKind
         Dim isAbstract As String
 
         ' Properties tag
@@ -1257,19 +1257,19 @@ Friend MustInherit Class ProjectStructureXmlWriter
         kind = element.GetKind
         Select Case kind
 
-            Case Definitions.ElementKind2.d
+            Case AddInSupport.DeclarationKind.Class
                 ' Class
                 isAbstract = element.IsAbstractMember.ToString
                 If isAbstract <> "" Then
                     Me.WriteValue(IsAbstractProperty, isAbstract)
                 End If
 
-            Case Definitions.ElementKind2.h
+            Case AddInSupport.DeclarationKind.Delegate
                 ' Delegate
-                Dim memberKind As Definitions.MemberKind = element.GetMemberKind
-                ' A delegate's MethodKind is looked up with ElementKind2.l, the kind that
+                Dim memberKind As AddInSupport.MemberRole = element.GetMemberKind
+                ' A delegate's MethodKind is looked up with DeclarationKind.Method, the kind that
                 ' WriteCodeElement uses for methods.
-                Dim kindText As String = CodeModelItem.GetKindText(Me.Host, Definitions.ElementKind2.l, element.GetLanguage, memberKind)
+                Dim kindText As String = CodeModelItem.GetKindText(Me.Host, AddInSupport.DeclarationKind.Method, element.GetLanguage, memberKind)
                 Me.WriteValue(MethodKindProperty, kindText)
 
         End Select
@@ -1333,7 +1333,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
     Private Sub WriteMemberProperties(ByVal element As CodeModelItem, ByVal methodKind As String, ByVal scope As OverloadScope)
 
-        Dim kind As Definitions.ElementKind2
+        Dim kind As AddInSupport.DeclarationKind
 
         ' Properties Tag
         Me._writer.WriteStartElement(PropertiesTag)
@@ -1345,7 +1345,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         kind = element.GetKind
         ' A getter or setter access value is written only when that accessor exists, so a
         ' property can carry one, both or neither of them.
-        If kind = Definitions.ElementKind2.k Then
+        If kind = AddInSupport.DeclarationKind.Property Then
 
             ' Get
             Dim getter As CodeModelItem = element.GetGetterMember
@@ -1362,7 +1362,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         End If
 
         ' Property declaration: read, write, readwrite
-        If kind = Definitions.ElementKind2.k Then
+        If kind = AddInSupport.DeclarationKind.Property Then
             If element.IsReadWriteProperty Then
                 Me.WriteValue(ReadWriteProperty, "ReadOnly")
             ElseIf element.IsWriteOnlyProperty Then
@@ -1438,14 +1438,14 @@ Friend MustInherit Class ProjectStructureXmlWriter
     ''' Each element kind maps to a fixed label. For an import in a language matched by neither
     ''' case, kindName stays Nothing, and the Kind element is written empty.
     ''' </summary>
-    Private Function GetKindName(ByVal kind As Definitions.ElementKind2, ByVal language As ExecutionFlags) As String
+    Private Function GetKindName(ByVal kind As AddInSupport.DeclarationKind, ByVal language As ExecutionFlags) As String
 
         Dim kindName As String
 
         ' Label
         Select Case kind
 
-            Case Definitions.ElementKind2.b
+            Case AddInSupport.DeclarationKind.ImportStatement
                 Select Case language
                     Case ExecutionFlags.Option4
                         kindName = "Using"
@@ -1453,63 +1453,63 @@ Friend MustInherit Class ProjectStructureXmlWriter
                         kindName = "Import"
                 End Select
 
-            Case Definitions.ElementKind2.c
+            Case AddInSupport.DeclarationKind.Namespace
                 kindName = "Namespace"
 
-            Case Definitions.ElementKind2.d
+            Case AddInSupport.DeclarationKind.Class
                 kindName = "Class"
 
-            Case Definitions.ElementKind2.f
+            Case AddInSupport.DeclarationKind.Structure
                 kindName = "Struct"
 
-            Case Definitions.ElementKind2.i
+            Case AddInSupport.DeclarationKind.Module
                 kindName = "Module"
 
-            Case Definitions.ElementKind2.e
+            Case AddInSupport.DeclarationKind.Enum
                 kindName = "Enum"
 
-            Case Definitions.ElementKind2.g
+            Case AddInSupport.DeclarationKind.Interface
                 kindName = "Interface"
 
-            Case Definitions.ElementKind2.h
+            Case AddInSupport.DeclarationKind.Delegate
                 kindName = "Delegate"
 
-            Case Definitions.ElementKind2.j
+            Case AddInSupport.DeclarationKind.Event
                 kindName = "Event"
 
-            Case Definitions.ElementKind2.k
+            Case AddInSupport.DeclarationKind.Property
                 kindName = "Property"
 
-            Case Definitions.ElementKind2.l
+            Case AddInSupport.DeclarationKind.Method
                 kindName = "Method"
 
             ' Three pairs of kinds share the labels "Constant" and "Field", so the label alone
             ' does not tell which kind produced it.
-            Case Definitions.ElementKind2.m
+            Case AddInSupport.DeclarationKind.ClassConstant
                 kindName = "Constant"
 
-            Case Definitions.ElementKind2.n
+            Case AddInSupport.DeclarationKind.ClassField
                 kindName = "Field"
 
-            Case Definitions.ElementKind2.q
+            Case AddInSupport.DeclarationKind.StructConstant
                 kindName = "Constant"
 
-            Case Definitions.ElementKind2.r
+            Case AddInSupport.DeclarationKind.StructField
                 kindName = "Field"
 
-            Case Definitions.ElementKind2.o
+            Case AddInSupport.DeclarationKind.ModuleConstant
                 kindName = "Constant"
 
-            Case Definitions.ElementKind2.p
+            Case AddInSupport.DeclarationKind.ModuleField
                 kindName = "Field"
 
-            Case Definitions.ElementKind2.v
+            Case AddInSupport.DeclarationKind.EnumMember
                 kindName = "Enum Item"
 
-            Case Definitions.ElementKind2.w
+            Case AddInSupport.DeclarationKind.Attribute
                 kindName = "Attribute"
 
-            Case Definitions.ElementKind2.u
+            Case AddInSupport.DeclarationKind.Parameter
                 kindName = "Parameter"
 
             Case Else
@@ -1528,7 +1528,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
     ''' <param name="element">CodeElement information</param>
     Private Sub WriteKind(ByVal element As CodeModelItem)
 
-        Dim kind As Definitions.ElementKind2 = element.GetKind
+        Dim kind As AddInSupport.DeclarationKind = element.GetKind
         Dim kindName As String = Me.GetKindName(kind, element.GetLanguage)
         Me.WriteValue(KindProperty, kindName)
 
@@ -1538,7 +1538,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         If Not (element Is Nothing) Then
 
             ' Properties
-            Me.WriteValue(NameProperty, element.Name(Definitions.AttributeNameKind.a))
+            Me.WriteValue(NameProperty, element.Name(AddInSupport.AttributeNameKind.a))
             Me.WriteValue(FullNameProperty, element.FullName)
             Dim typeFullName, typeAliasedName, typeName As String
 
@@ -1553,7 +1553,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
             Me.WriteKind(element)
 
             ' Declaration
-            Me.WriteValue(DeclarationProperty, element.GetDeclarationText(Definitions.DeclarationKind.b))
+            Me.WriteValue(DeclarationProperty, element.GetDeclarationText(AddInSupport.DeclarationKind.ImportStatement))
 
             ' Access
             Me.WriteAccess(AccessProperty, element.GetAccessLevel, element.GetLanguage)
@@ -1574,9 +1574,9 @@ Friend MustInherit Class ProjectStructureXmlWriter
         End If
     End Sub
 
-    Private Sub WriteAccess(ByVal propertyName As String, ByVal access As Definitions.AccessLevel, ByVal language As ExecutionFlags)
+    Private Sub WriteAccess(ByVal propertyName As String, ByVal access As AddInSupport.AccessLevel, ByVal language As ExecutionFlags)
         ' AccessLevel.a writes nothing.
-        If access <> Definitions.AccessLevel.a Then
+        If access <> AddInSupport.AccessLevel.NotSet Then
             Dim accessText As String = LanguageSyntax.ResolveContainerPrefix(access, language)
             Me.WriteValue(propertyName, accessText)
         End If
@@ -1629,7 +1629,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                 ' Property
                 Me._writer.WriteStartElement(PropertiesTag)
                 ' This literal equals NameProperty.
-                Me.WriteValue("Name", typeElement.Name(Definitions.AttributeNameKind.a))
+                Me.WriteValue("Name", typeElement.Name(AddInSupport.AttributeNameKind.a))
                 Me.WriteValue(FullNameProperty, typeElement.FullName)
                 Me._writer.WriteEndElement()
 
@@ -1811,12 +1811,12 @@ Friend MustInherit Class ProjectStructureXmlWriter
         imagePath = IO.Path.Combine(Me._imagesFolder, fileName)
         ' An existing file is kept, not overwritten, so each image is saved only once per
         ' folder.
-        If Not (FileHelper.b(Me.Host, imagePath, Definitions.FileOptions.a)) Then
+        If Not (FileHelper.FileExists(Me.Host, imagePath, Definitions.FileOptions.a)) Then
 
             ' File doesn't exists. Write it now.
 
             ' Get image
-            image = Me.Host.b4().c(Definitions.ImageKind.a).a().Images(imageIndex)
+            image = Me.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList.Images(imageIndex)
 
             ' Save image on disk
             image.Save(imagePath, System.Drawing.Imaging.ImageFormat.Png)
@@ -2021,9 +2021,9 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
                     Select Case element.GetKind
 
-                        Case Definitions.ElementKind2.k, Definitions.ElementKind2.l, Definitions.ElementKind2.m, _
-                             Definitions.ElementKind2.n, Definitions.ElementKind2.o, Definitions.ElementKind2.p, _
-                             Definitions.ElementKind2.q, Definitions.ElementKind2.r
+                        Case AddInSupport.DeclarationKind.Property, AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.ClassConstant, _
+                             AddInSupport.DeclarationKind.ClassField, AddInSupport.DeclarationKind.ModuleConstant, AddInSupport.DeclarationKind.ModuleField, _
+                             AddInSupport.DeclarationKind.StructConstant, AddInSupport.DeclarationKind.StructField
 
                             ' Do not write non public elements
                             checkAccess = True
@@ -2034,7 +2034,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                 If checkAccess Then
                     ' Only AccessLevel.f passes. A type that fails takes every member inside
                     ' it out of the export.
-                    If element.GetAccessLevel <> Definitions.AccessLevel.f Then result = False
+                    If element.GetAccessLevel <> AddInSupport.AccessLevel.PublicAccess Then result = False
                 End If
 
             End If

@@ -39,7 +39,7 @@ Friend Class ProjectTypeResolver
                 End If
             End If
         End If
-        If result Is Nothing AndAlso MyBase.Host.ConsoleMode = Definitions.CommandDefinition.Yes AndAlso Options = Definitions.ErrorPolicy.Silent Then
+        If result Is Nothing AndAlso MyBase.Host.RunMode = Definitions.CommandDefinition.Yes AndAlso Options = Definitions.ErrorPolicy.Silent Then
             ' Not found: build the error message
             Dim lineText As String
             lineText = EditHelper.GetLines(Point, 1)
@@ -90,7 +90,7 @@ Friend Class ProjectTypeResolver
         Dim items As List(Of CodeModelItem)
         Dim found As CodeModelItem
         If Not File Is Nothing Then
-            items = File.CodeItems
+            items = File.CodeElements
             If Not items Is Nothing Then
                 ' In file
                 found = CodeModelItem.FindByNameAndType(items, TypeName, "")

@@ -101,9 +101,9 @@ Friend Class PropertyValueEditor
             If (Me.ComboBoxPropertyValue.Visible) Then
                 ' combo box
                 If (TypeOf (Me.ComboBoxPropertyValue.Items(0)) Is NameValuePair) Then
-                    ComboBoxHelper2.SelectByText(pDialogEx, ComboBoxPropertyValue, pDialogEx.GetLocalizedText("TextValue"), value, Definitions.CommandBarLookupError.Ignore)
+                    ComboBoxHelper2.SelectByText(pDialogEx, ComboBoxPropertyValue, pDialogEx.GetString("TextValue"), value, Definitions.CommandBarLookupError.Ignore)
                 Else
-                    ComboBoxHelper2.SelectByStringValue(pDialogEx, ComboBoxPropertyValue, pDialogEx.GetLocalizedText("TextValue"), value, Definitions.CommandBarLookupError.Ignore)
+                    ComboBoxHelper2.SelectByStringValue(pDialogEx, ComboBoxPropertyValue, pDialogEx.GetString("TextValue"), value, Definitions.CommandBarLookupError.Ignore)
                 End If
 
                 Me.ComboBoxPropertyValue.Focus()
@@ -144,9 +144,9 @@ Friend Class PropertyValueEditor
             Dim kind As EditorKind = GetEditorKind(metadata)
             ShowTextBox(kind)
 
-            If (metadata.SourceKind = Definitions.NameSource.Enumeration) Then
+            If (metadata.Kind = Definitions.NameSource.Enumeration) Then
                 LoadPropertyEnum(pDialogEx, ComboBoxPropertyValue, metadata)
-            ElseIf (metadata.EffectiveTypeCode = TypeCode.Boolean) Then
+            ElseIf (metadata.TypeCode = TypeCode.Boolean) Then
                 ComboBoxPropertyValue.Items.Clear()
                 ComboBoxPropertyValue.Items.Add("False")
                 ComboBoxPropertyValue.Items.Add("True")
@@ -167,7 +167,7 @@ Friend Class PropertyValueEditor
     ''' </summary>
     Private Sub LoadPropertyEnum(ByVal dialog As AddInHost, ByVal comboBox As System.Windows.Forms.ComboBox, ByVal metadata As ComboSource)
         comboBox.Items.Clear()
-        Dim values As List(Of NameValuePair) = metadata.GetValues
+        Dim values As List(Of NameValuePair) = metadata.GetEnumMembers()
         If (Not values Is Nothing) Then
             For Each value As NameValuePair In values
                 comboBox.Items.Add(value)
@@ -184,7 +184,7 @@ Friend Class PropertyValueEditor
         ' code. Type codes not listed, such as DateTime or Object, give None.
         Dim kind As EditorKind = EditorKind.None
 
-        If (metadata.SourceKind = Definitions.NameSource.Enumeration) Then
+        If (metadata.Kind = Definitions.NameSource.Enumeration) Then
             ' enumeration
             kind = EditorKind.ComboInput
 
@@ -195,7 +195,7 @@ Friend Class PropertyValueEditor
             kind = EditorKind.ColorInput
 
         Else
-            Select Case (metadata.EffectiveTypeCode)
+            Select Case (metadata.TypeCode)
                 Case TypeCode.Boolean
                     kind = EditorKind.ComboInput
 

@@ -21,7 +21,7 @@ Friend Class QualityReviewSelection
         Return New QualityReviewOptionsPage
     End Function
 
-    Protected Overrides ReadOnly Property ReviewsToExecuteTitle() As String
+    Protected Overrides ReadOnly Property Title() As String
         Get
             Return Me.Host.GetString("TextReviewsToExecute")
         End Get
@@ -57,7 +57,7 @@ Partial Friend Class QualityReviewOptionsPage
     ''' Replaces the selection with the checked items in list order. If nothing is checked, the
     ''' selection is empty. applied and errorMessage are left unchanged.
     ''' </summary>
-    Private Sub Apply(ByVal result As CommandResult, ByRef applied As Boolean, ByRef errorMessage As String) Implements ICommandHost.Apply
+    Private Sub Apply(ByVal result As CodeCommand, ByRef applied As Boolean, ByRef errorMessage As String) Implements ICommandHost.Apply
         Dim selection As QualityReviewSelection = CType(result, QualityReviewSelection)
 
         selection.SelectedReviews.Clear()
@@ -78,7 +78,7 @@ Partial Friend Class QualityReviewOptionsPage
         End If
     End Sub
 
-    Private Sub Connect(ByVal operation As CodeOperationBase, ByVal options As OptionsPageBase, ByVal result As CommandResult) Implements ICommandHost.Connect
+    Private Sub Connect(ByVal operation As CodeOperationBase, ByVal options As OptionsPageBase, ByVal result As CodeCommand) Implements ICommandHost.Connect
         Dim reviewCommand As ReviewQualityCommand = CType(operation, ReviewQualityCommand)
         Dim selection As QualityReviewSelection = CType(result, QualityReviewSelection)
 
@@ -87,7 +87,7 @@ Partial Friend Class QualityReviewOptionsPage
 
         ' Fill listview with the exhaustive list of rules
         mList = New CheckedListViewHandler(mHost, Me.ReviewsListView, "CheckedListViewQualityReviewUserOptions", Nothing, Nothing)
-        Me.ReviewsListView.SmallImageList = mHost.Resources.GetImages(AddInSupport.ImageKind.Standard).ImageList
+        Me.ReviewsListView.SmallImageList = mHost.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
 
         ' Every rule is listed. A rule is checked when the selection holds a review with the same
         ' Key, so matching is by Key rather than by reference.
@@ -124,11 +124,11 @@ Partial Friend Class QualityReviewOptionsPage
 
     Private ReadOnly Property TabImage() As System.Drawing.Image Implements ICommandHost.Icon
         Get
-            Return mHost.Resources.GetImages(AddInSupport.ImageKind.OptionsTab).ImageList.Images(8)
+            Return mHost.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images(8)
         End Get
     End Property
 
-    Private Sub Disconnect(ByVal operation As CodeOperationBase, ByVal options As OptionsPageBase, ByVal result As CommandResult) Implements ICommandHost.Disconnect
+    Private Sub Disconnect(ByVal operation As CodeOperationBase, ByVal options As OptionsPageBase, ByVal result As CodeCommand) Implements ICommandHost.Disconnect
         ' Nothing to do
     End Sub
 
@@ -153,7 +153,7 @@ Partial Friend Class QualityReviewOptionsPage
         Try
             mList.CheckAll()
         Catch ex As Exception
-            mHost.ShowError(ex, "")
+            mHost.ShowException(ex, "")
         End Try
     End Sub
 
@@ -161,7 +161,7 @@ Partial Friend Class QualityReviewOptionsPage
         Try
             mList.UncheckAll()
         Catch ex As Exception
-            mHost.ShowError(ex, "")
+            mHost.ShowException(ex, "")
         End Try
     End Sub
 

@@ -24,11 +24,11 @@ Friend Class ReferenceLookupOperation
             ' When the project no longer has the reference, its project node is selected and a
             ' warning names the assembly. The result stays False and the processor is not run.
             If reference Is Nothing Then
-                Me.Host.SelectInSolutionExplorer(Me.ProjectUniqueName, "", AddInSupport.ReferenceMessageKind.Project, AddInSupport.ExpandMode.Default)
-                Dim message As String = Me.Host.GetFormattedText("MsgReferenceNotFound", New String() {mReferenceName})
+                Me.Host.SelectInSolutionExplorer(Me.ProjectUniqueName, "", Definitions.ReferenceMessageKind.Project, AddInSupport.ExpandMode.Default)
+                Dim message As String = Me.Host.GetString("MsgReferenceNotFound", New String() {mReferenceName})
                 Me.Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Else
-                result = Me.Host.SelectInSolutionExplorer(Me.ProjectUniqueName, mReferenceName, AddInSupport.ReferenceMessageKind.Reference, AddInSupport.ExpandMode.Default)
+                result = Me.Host.SelectInSolutionExplorer(Me.ProjectUniqueName, mReferenceName, Definitions.ReferenceMessageKind.Reference, AddInSupport.ExpandMode.Default)
                 If result AndAlso processor IsNot Nothing Then
                     processor.InvokeExecuteWithTarget(context, command, text, reference, arguments)
                 End If

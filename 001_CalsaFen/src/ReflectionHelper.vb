@@ -288,7 +288,7 @@ Friend Class ReflectionHelper
             combo.Text = ""
 
             ' The drop-down opens by itself only when the active command is ListMembers.
-            If project.GetActiveCommand() = Definitions.CommandDefinition.ListMembers Then
+            If project.RunMode = Definitions.CommandDefinition.ListMembers Then
                 combo.DroppedDown = True
             End If
 
@@ -343,7 +343,7 @@ Friend Class ReflectionHelper
         End With
 
         For Each type In types
-            If type.IsPublicType() Then
+            If type.IsPublic() Then
 
                 addItem = False
 
@@ -352,30 +352,30 @@ Friend Class ReflectionHelper
                     Case Definitions.TypeFilter.AllTypes
                         addItem = True
                     Case Definitions.TypeFilter.Classes
-                        If type.GetTypeKind() = Definitions.NameSource.ClassType Then
+                        If type.Kind() = Definitions.NameSource.ClassType Then
                             addItem = True
                         End If
                     Case Definitions.TypeFilter.Enums
-                        If type.GetTypeKind() = Definitions.NameSource.EnumType Then
+                        If type.Kind() = Definitions.NameSource.EnumType Then
                             addItem = True
                         End If
                     Case Definitions.TypeFilter.Structures
-                        If type.GetTypeKind() = Definitions.NameSource.ValueType Then
+                        If type.Kind() = Definitions.NameSource.ValueType Then
                             addItem = True
                         End If
                     Case Definitions.TypeFilter.Interfaces
-                        If type.GetTypeKind() = Definitions.NameSource.InterfaceType Then
+                        If type.Kind() = Definitions.NameSource.InterfaceType Then
                             addItem = True
                         End If
                     Case Definitions.TypeFilter.Delegates
-                        If type.GetTypeKind() = Definitions.NameSource.DelegateType Then
+                        If type.Kind() = Definitions.NameSource.DelegateType Then
                             addItem = True
                         End If
                     ' A type qualifies when it is creatable or has a public constructor.
                     Case Definitions.TypeFilter.CreatableClasses
                         If type.IsCreatable() Then
                             addItem = True
-                        ElseIf type.HasMemberFlag(Definitions.MemberFlag.PublicConstructor) Then
+                        ElseIf type.IsComponent(Definitions.MemberFlag.PublicConstructor) Then
                             addItem = True
                         End If
                     Case Definitions.TypeFilter.VisualClasses
@@ -384,8 +384,8 @@ Friend Class ReflectionHelper
                             Case "System.Windows.Forms.Control", "System.Windows.Forms.Form"
                                 addItem = True
                             Case Else
-                                If type.GetTypeKind() = Definitions.NameSource.ClassType Then
-                                    If type.HasMemberFlag(Definitions.MemberFlag.Designable) Then
+                                If type.Kind() = Definitions.NameSource.ClassType Then
+                                    If type.IsComponent(Definitions.MemberFlag.Designable) Then
                                         addItem = True
                                     ElseIf type.IsCreatable() Then
                                         addItem = True
@@ -443,7 +443,7 @@ Friend Class ReflectionHelper
 
         Dim codeElement As CodeModelItem
         Dim codeElements As List(Of CodeModelItem)
-        Dim element As Definitions.ElementKind2
+        Dim element As AddInSupport.DeclarationKind
 
         ' The first parameter is the output list of names and the second the code elements to
         ' scan. A Nothing input adds nothing.
@@ -456,13 +456,13 @@ Friend Class ReflectionHelper
             element = codeElement.GetKind()
 
             Select Case element
-                Case Definitions.ElementKind2.NamespaceElement
+                Case AddInSupport.DeclarationKind.Namespace
 
                     ' Namespace
-                    codeElements = codeElement.GetChildren(Definitions.SearchScope.DirectChildren, Definitions.ChildQuery.Types)
+                    codeElements = codeElement.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.Types)
                     AddTypesToItemsFromFileCodeModels(fileCodeModels, codeElements, scopeToShow)
 
-                Case Definitions.ElementKind2.ClassElement
+                Case AddInSupport.DeclarationKind.Class
 
                     ' Class
                     Select Case scopeToShow
@@ -481,42 +481,42 @@ Friend Class ReflectionHelper
                     End Select
 
                     ' Analyze if the class has nested classes
-                    codeElements = codeElement.GetChildren(Definitions.SearchScope.DirectChildren, Definitions.ChildQuery.Types)
+                    codeElements = codeElement.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.Types)
                     ' Nested types are searched whether or not the class itself was added.
                     AddTypesToItemsFromFileCodeModels(fileCodeModels, codeElements, scopeToShow)
 
-                Case Definitions.ElementKind2.EnumElement
+                Case AddInSupport.DeclarationKind.Enum
 
                     ' Enums
                     If scopeToShow = Definitions.TypeFilter.Enums Then
                         fileCodeModels.Add(codeElement.FullName())
                     End If
 
-                Case Definitions.ElementKind2.StructElement
+                Case AddInSupport.DeclarationKind.Structure
 
                     ' Structs
                     If scopeToShow = Definitions.TypeFilter.Structures Then
                         fileCodeModels.Add(codeElement.FullName())
                     End If
 
-                Case Definitions.ElementKind2.InterfaceElement
+                Case AddInSupport.DeclarationKind.Interface
 
                     ' Interfaces
                     If scopeToShow = Definitions.TypeFilter.Interfaces Then
                         fileCodeModels.Add(codeElement.FullName())
                     End If
 
-                Case Definitions.ElementKind2.DelegateElement
+                Case AddInSupport.DeclarationKind.Delegate
 
                     ' Delegates
                     If scopeToShow = Definitions.TypeFilter.Delegates Then
                         fileCodeModels.Add(codeElement.FullName())
                     End If
 
-                Case Definitions.ElementKind2.ModuleElement
+                Case AddInSupport.DeclarationKind.Module
 
                     ' Modules
-                    codeElements = codeElement.GetChildren(Definitions.SearchScope.DirectChildren, Definitions.ChildQuery.Types)
+                    codeElements = codeElement.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.Types)
                     ' Modules and namespaces are never listed themselves; only the types inside
                     ' them are.
                     AddTypesToItemsFromFileCodeModels(fileCodeModels, codeElements, scopeToShow)
@@ -930,7 +930,7 @@ Friend Class ReflectionHelper
                     Throw
                 End If
                 Select Case options
-                    Case Definitions.ErrorPolicy.Report
+                    Case Definitions.ErrorPolicy.ShowMessage
                         project.ShowException(ex, "")
                     Case Definitions.ErrorPolicy.Silent
                 End Select

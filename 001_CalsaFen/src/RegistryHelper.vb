@@ -154,7 +154,7 @@ Friend Class RegistryHelper
 
             ' Every exception ends here as False. It is logged only when AddIn is supplied.
             If Not (AddIn Is Nothing) Then
-                AddIn.LogException(ex, "")
+                AddIn.ShowException(ex, "")
             End If
 
         Finally
@@ -292,7 +292,7 @@ Friend Class RegistryHelper
                 End If
 
             Catch ex As Exception
-                AddIn.LogException(ex, "")
+                AddIn.ShowException(ex, "")
 
             Finally
                 If Not objRegKey Is Nothing Then
@@ -329,8 +329,8 @@ Friend Class RegistryHelper
                     Throw
                 End If
 
-                If eSilenceMode = Definitions.ErrorPolicy.NoSilence Then
-                    AddIn.LogException(ex, "")
+                If eSilenceMode = Definitions.ErrorPolicy.ShowMessage Then
+                    AddIn.ShowException(ex, "")
                 End If
             End Try
         End If
@@ -391,8 +391,8 @@ Friend Class RegistryHelper
                 Throw
             End If
 
-            If eSilenceMode = Definitions.ErrorPolicy.NoSilence Then
-                AddIn.LogException(ex, "")
+            If eSilenceMode = Definitions.ErrorPolicy.ShowMessage Then
+                AddIn.ShowException(ex, "")
             End If
 
         Finally

@@ -15,7 +15,7 @@ Imports Microsoft.Win32
 "TextRegistryKey", _
 "TextCondition", _
 "TextHowToFix"})> _
-Friend Class RegistryReviewRule
+Partial Friend Class RegistryReviewRule
     Implements IItemProvider, IToggleable
 
 
@@ -44,7 +44,7 @@ Friend Class RegistryReviewRule
     Private mRegistryHive As Definitions.RegistryHive2
     Private mRegistryKey As String
     Private mValueName As String
-    Private mOperator As Definitions.CountOperatorKind
+    Private mOperator As AddInSupport.CountOperatorKind
     Private mValue As String
     Private mHowToFix As String
 #End Region
@@ -72,11 +72,11 @@ Friend Class RegistryReviewRule
         End Set
     End Property
 
-    Private Function GetIsEnabled() As Boolean Implements IToggleable.IsEnabled
+    Private Function GetIsEnabled() As Boolean
         Return Me.IsEnabled
     End Function
 
-    Private Sub SetIsEnabled(ByVal value As Boolean) Implements IToggleable.IsEnabled
+    Private Sub SetIsEnabled(ByVal value As Boolean)
         Me.IsEnabled = value
     End Sub
 
@@ -136,11 +136,11 @@ Friend Class RegistryReviewRule
     ''' Operator
     ''' </summary>
     ''' <remarks></remarks>
-    Friend Property [Operator]() As Definitions.CountOperatorKind
+    Friend Property [Operator]() As AddInSupport.CountOperatorKind
         Get
             [Operator] = mOperator
         End Get
-        Set(ByVal value As Definitions.CountOperatorKind)
+        Set(ByVal value As AddInSupport.CountOperatorKind)
             mOperator = value
         End Set
     End Property
@@ -177,11 +177,11 @@ Friend Class RegistryReviewRule
     ''' </summary>
     Friend ReadOnly Property ReviewNumber() As Integer
         Get
-            ReviewNumber = ResolveReviewNumber(Me.mHost.Ide().CodeModel())
+            ReviewNumber = ResolveReviewNumber(Me.mHost.Ide().ActiveDocumentKind())
         End Get
     End Property
 
-    Private Function Level() As Integer Implements IExportable.Level
+    Private Function Level() As Integer
         Return Me.ReviewNumber
     End Function
 
@@ -216,9 +216,9 @@ Friend Class RegistryReviewRule
         ' Active falls back to True.
         Dim hiveName As String
 
-        Me.IsEnabled = PageSettings.ReadValue(xmlNode, NodeActive, True)
-        Me.Description = PageSettings.ReadValue(xmlNode, NodeDescription, "")
-        hiveName = PageSettings.ReadValue(xmlNode, NodeRegistryHive, "")
+        Me.IsEnabled = OptionsPageBase.ReadValue(xmlNode, NodeActive, True)
+        Me.Description = OptionsPageBase.ReadValue(xmlNode, NodeDescription, "")
+        hiveName = OptionsPageBase.ReadValue(xmlNode, NodeRegistryHive, "")
         ' A hive name other than the two known ones leaves RegistryHive unchanged.
         Select Case hiveName
             Case NodeHkeyCurrentUser
@@ -226,11 +226,11 @@ Friend Class RegistryReviewRule
             Case NodeHkeyLocalMachine
                 Me.RegistryHive = Definitions.RegistryHive2.LocalMachine
         End Select
-        Me.RegistryKey = PageSettings.ReadValue(xmlNode, NodeRegistryKey, "")
-        Me.ValueName = PageSettings.ReadValue(xmlNode, NodeName, "")
+        Me.RegistryKey = OptionsPageBase.ReadValue(xmlNode, NodeRegistryKey, "")
+        Me.ValueName = OptionsPageBase.ReadValue(xmlNode, NodeName, "")
         Me.Operator = FilterHelper.ReadOperator(xmlNode, NodeOperator)
-        Me.ExpectedValue = PageSettings.ReadValue(xmlNode, NodeValue, "")
-        Me.HowToFix = PageSettings.ReadValue(xmlNode, NodeHowToFix, "")
+        Me.ExpectedValue = OptionsPageBase.ReadValue(xmlNode, NodeValue, "")
+        Me.HowToFix = OptionsPageBase.ReadValue(xmlNode, NodeHowToFix, "")
     End Sub
 
     ''' <summary>
@@ -242,24 +242,24 @@ Friend Class RegistryReviewRule
         ' Writes one Review element. The hive element is left out when the hive is neither known
         ' value, so such a rule reads back with its hive unchanged.
         xtw.WriteStartElement(NodeReview)
-        PageSettings.WriteValue(xtw, NodeActive, Me.IsEnabled)
-        PageSettings.WriteValue(xtw, NodeDescription, Me.Description)
+        OptionsPageBase.WriteValue(xtw, NodeActive, Me.IsEnabled)
+        OptionsPageBase.WriteValue(xtw, NodeDescription, Me.Description)
         Select Case Me.RegistryHive
             Case Definitions.RegistryHive2.LocalMachine
-                PageSettings.WriteValue(xtw, NodeRegistryHive, NodeHkeyLocalMachine)
+                OptionsPageBase.WriteValue(xtw, NodeRegistryHive, NodeHkeyLocalMachine)
             Case Definitions.RegistryHive2.CurrentUser
-                PageSettings.WriteValue(xtw, NodeRegistryHive, NodeHkeyCurrentUser)
+                OptionsPageBase.WriteValue(xtw, NodeRegistryHive, NodeHkeyCurrentUser)
         End Select
-        PageSettings.WriteValue(xtw, NodeRegistryKey, Me.RegistryKey)
-        PageSettings.WriteValue(xtw, NodeName, Me.ValueName)
+        OptionsPageBase.WriteValue(xtw, NodeRegistryKey, Me.RegistryKey)
+        OptionsPageBase.WriteValue(xtw, NodeName, Me.ValueName)
         FilterHelper.WriteOperator(xtw, NodeOperator, Me.Operator)
         ' A Nothing expected value is written as an empty element value.
         If Not Me.ExpectedValue Is Nothing Then
-            PageSettings.WriteValue(xtw, NodeValue, Me.ExpectedValue.ToString)
+            OptionsPageBase.WriteValue(xtw, NodeValue, Me.ExpectedValue.ToString)
         Else
-            PageSettings.WriteValue(xtw, NodeValue, "")
+            OptionsPageBase.WriteValue(xtw, NodeValue, "")
         End If
-        PageSettings.WriteValue(xtw, NodeHowToFix, Me.HowToFix)
+        OptionsPageBase.WriteValue(xtw, NodeHowToFix, Me.HowToFix)
         xtw.WriteEndElement()
     End Sub
 #End Region
@@ -276,8 +276,8 @@ Friend Class RegistryReviewRule
         Dim registryHiveStr As String = Nothing
 
         ' Get the condition, based on the operator
-        If Me.[Operator] = Definitions.CountOperatorKind.Exists Then
-            condition = Me.mHost.GetResourceString("TextRegistryKeyMustExist")
+        If Me.[Operator] = AddInSupport.CountOperatorKind.OperatorMustExist Then
+            condition = Me.mHost.GetString("TextRegistryKeyMustExist")
         Else
             condition = Me.ValueName & " " & FilterHelper.GetOperatorLabel(Me.mHost, Me.Operator) & " " & Me.ExpectedValue
         End If
@@ -296,12 +296,12 @@ Friend Class RegistryReviewRule
 
 
 #Region "Public shared methods"
-    Friend Shared Function ResolveReviewNumber(ByVal codeModel As CodeModelService) As Integer
+    Friend Shared Function ResolveReviewNumber(ByVal codeModel As PageKindRequest) As Integer
         Dim number As Integer = 46
         ResolveReviewNumber = number
     End Function
 
-    Friend Shared Function GetReviewSeverity(ByVal codeModel As CodeModelService) As Definitions.ConditionTypes
+    Friend Shared Function GetReviewSeverity(ByVal codeModel As PageKindRequest) As Definitions.ConditionTypes
         Dim severity As Definitions.ConditionTypes = Definitions.ConditionTypes.Registry
         GetReviewSeverity = severity
     End Function
@@ -336,14 +336,14 @@ Friend Class RegistryReviewRule
     ''' The results dialog opens whenever any rule fails, whatever the mode, and the flag passed to
     ''' it is True only in Show mode. When all rules pass, a message appears only in Show mode.
     ''' </summary>
-    Friend Shared Sub ReportReviewResults(ByVal host As AddInHost, ByVal reviews As List(Of RegistryReviewRule), ByVal scope As Definitions.ReviewScope, ByVal mode As Definitions.ReportMode)
+    Friend Shared Sub ReportReviewResults(ByVal host As AddInHost, ByVal reviews As List(Of RegistryReviewRule), ByVal scope As Definitions.ReviewScope, ByVal mode As AddInSupport.ReportMode)
         Dim successful As Boolean
         Dim failedReviews As List(Of RegistryReviewRule)
 
         failedReviews = GetFailedReviews(host, reviews, scope)
 
         If failedReviews.Count > 0 Then
-            If mode = Definitions.ReportMode.Show Then
+            If mode = AddInSupport.ReportMode.Show Then
                 successful = True
             Else
                 successful = False
@@ -353,7 +353,7 @@ Friend Class RegistryReviewRule
                 reviewForm.ShowResults(host, failedReviews, successful)
             End Using
         Else
-            If mode = Definitions.ReportMode.Show Then
+            If mode = AddInSupport.ReportMode.Show Then
                 host.ShowMessage(host.GetString("MsgAllReviewsPassed"), MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         End If
@@ -394,7 +394,7 @@ Friend Class RegistryReviewRule
                 ' Exists included.
                 baseKey2 = baseKey.OpenSubKey(review.RegistryKey, False)
                 If Not baseKey2 Is Nothing Then
-                    If review.Operator = Definitions.CountOperatorKind.Exists Then
+                    If review.Operator = AddInSupport.CountOperatorKind.OperatorMustExist Then
                         returnValue = True
                     Else
                         Dim value1 As String = review.ExpectedValue
@@ -415,7 +415,7 @@ Friend Class RegistryReviewRule
                         End If
 
                         ' The expected value is passed first and the actual value second.
-                        returnValue = FilterHelper.CompareValues(value1, review.Operator, value2Str).Success
+                        returnValue = FilterHelper.CompareValues(value1, review.Operator, value2Str).IsValid
                     End If
                 End If
             Else

@@ -13,10 +13,10 @@ Friend Class ReloadActiveDocumentFromDiskCommand
     Friend Sub New(ByVal host As AddInHost)
         MyBase.New(host, "ReloadActiveDocumentFromDisk", _
                    118, _
-                   Definitions.CommandFlags2.DesignTime Or Definitions.CommandFlags2.RunTime, _
-                   Definitions.CommandFlags2.None, _
+                   AddInSupport.CommandFlags2.DesignTime Or AddInSupport.CommandFlags2.RunTime, _
+                   AddInSupport.CommandFlags2.None, _
                    SearchOptions.Option1, _
-                   Definitions.CommandCategory.General)
+                   AddInSupport.CommandCategory.General)
     End Sub
 
     ''' <summary>
@@ -33,25 +33,25 @@ Friend Class ReloadActiveDocumentFromDiskCommand
         Dim message As String = ""
 
         ' Find the active window
-        activeWindow = Me.GetActiveWindow(Definitions.ErrorPolicy.ReportError)
+        activeWindow = Me.GetActiveWindow(Definitions.ErrorPolicy.ShowMessage)
         If Not activeWindow Is Nothing Then
             ' The caption is kept as text because the reload closes the window itself; the
             ' reopened window is found again by this caption.
             caption = activeWindow.Caption
             document = activeWindow.Document()
             If document Is Nothing Then
-                Me.Host().ShowMessage(Me.Host().FormatString("MsgExecuteCommandOnSelectedFilesFailed", New String() {message}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Me.Host().ShowMessage(Me.Host().GetString("MsgExecuteCommandOnSelectedFilesFailed", New String() {message}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Else
                 message = document.GetFullName()
                 projectItem = document.GetProjectItem()
                 If projectItem Is Nothing Then
-                    Me.Host().ShowMessage(Me.Host().FormatString("MsgExecuteCommandOnSelectedFilesFailed", New String() {message}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    Me.Host().ShowMessage(Me.Host().GetString("MsgExecuteCommandOnSelectedFilesFailed", New String() {message}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Else
                     ' Confirm
                     returnResult = False
                     ' In AutomaticYes reporting mode the confirmation prompt is skipped and the
                     ' reload goes ahead.
-                    If Me.Host().GetReportingMode() = Definitions.CommandDefinition.AutomaticYes Then
+                    If Me.Host().RunMode = Definitions.CommandDefinition.AutomaticYes Then
                         returnResult = True
                     Else
                         If Me.Host().ShowMessage(Me.Host().GetString("MsgConfirmReload"), _
@@ -77,7 +77,7 @@ Friend Class ReloadActiveDocumentFromDiskCommand
     End Function
 
     Private Sub ActivateWindow(ByVal caption As String)
-        Dim windows As List(Of WindowWrapper) = ElementLocator.GetOpenWindows(Me.Host())
+        Dim windows As List(Of WindowWrapper) = DocumentFactory.GetOpenWindows(Me.Host())
         Dim window As WindowWrapper
 
         If Not windows Is Nothing Then
@@ -133,7 +133,7 @@ Friend Class ReloadActiveDocumentFromDiskCommand
                 If Not windows Is Nothing Then
                     For Each window In windows
                         If window.IsDesignerOpen() Then
-                            window.CloseWindow(Definitions.CloseMode.Default)
+                            window.CloseWindow(AddInSupport.CloseMode.Default)
                         End If
                     Next
                 End If
@@ -141,7 +141,7 @@ Friend Class ReloadActiveDocumentFromDiskCommand
 
             ' We now close the files
             For Each file In fileList
-                file.Close(Definitions.CloseMode.Default)
+                file.Close(AddInSupport.CloseMode.Default)
             Next
 
             ' Reopen the files in the same views
@@ -240,13 +240,13 @@ Friend Class ReloadActiveDocumentFromDiskCommand
     End Sub
 
     Private Function GetActiveWindow(ByVal policy As Definitions.ErrorPolicy) As WindowWrapper
-        Dim activeWindow As WindowWrapper = ElementLocator.GetWindow(Me.Host(), Definitions.ElementSource.ActiveWindow, ExecutionFlags.Option1, policy)
+        Dim activeWindow As WindowWrapper = DocumentFactory.GetWindow(Me.Host(), Definitions.ElementSource.ActiveWindow, ExecutionFlags.Option1, policy)
         GetActiveWindow = activeWindow
     End Function
 
-    Protected Overrides ReadOnly Property GetCommandText() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            GetCommandText = Me.Host().GetString("TextCommandReloadActiveDocumentFromDisk")
+            CommandText = Me.Host().GetString("TextCommandReloadActiveDocumentFromDisk")
         End Get
     End Property
 

@@ -55,7 +55,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
     ''' <summary>
     ''' Resets the results
     ''' </summary>
-    Protected Overrides Sub ResetTree()
+    Protected Overrides Sub ClearResults()
 
         ' With no tree yet, resetting does nothing.
         Dim treeView As ResultTreeView = GetTreeView()
@@ -88,16 +88,16 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         ' The expand and collapse commands are added before the base class commands and the
         ' result commands after them. Moving these calls changes the order in which the
         ' command table receives them.
-        Me.ResultsWindow().CommandTable().AddCommand(ExpandNodeId, "TextExpandNode", -1, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Normal, Definitions.CommandFlags.ContextMenu, Definitions.CommandCategory.Results)
-        Me.ResultsWindow().CommandTable().AddCommand(ExpandAllNodesId, "TextExpandAllNodes", -1, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Normal, Definitions.CommandFlags.ContextMenu, Definitions.CommandCategory.Results)
-        Me.ResultsWindow().CommandTable().AddCommand(CollapseNodeId, "TextCollapseNode", -1, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Normal, Definitions.CommandFlags.ContextMenu, Definitions.CommandCategory.Results)
+        Me.ResultsWindow().Commands.AddCommand(ExpandNodeId, "TextExpandNode", -1, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Normal, Definitions.CommandFlags.ContextMenu, AddInSupport.CommandCategory.Results)
+        Me.ResultsWindow().Commands.AddCommand(ExpandAllNodesId, "TextExpandAllNodes", -1, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Normal, Definitions.CommandFlags.ContextMenu, AddInSupport.CommandCategory.Results)
+        Me.ResultsWindow().Commands.AddCommand(CollapseNodeId, "TextCollapseNode", -1, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Normal, Definitions.CommandFlags.ContextMenu, AddInSupport.CommandCategory.Results)
 
         MyBase.RegisterCommands()
 
         ' Locate is the only Primary command, and it and Remove are the only ones also shown
         ' on the toolbar.
-        Me.ResultsWindow().CommandTable().AddCommand(LocateResultId, "TextLocateResultItemInSourceCode", 3, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Primary, Definitions.CommandFlags.Toolbar Or Definitions.CommandFlags.ContextMenu, Definitions.CommandCategory.Results)
-        Me.ResultsWindow().CommandTable().AddCommand(RemoveResultId, "TextRemoveResultItemFromTheList", 4, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Normal, Definitions.CommandFlags.Toolbar Or Definitions.CommandFlags.ContextMenu, Definitions.CommandCategory.Results)
+        Me.ResultsWindow().Commands.AddCommand(LocateResultId, "TextLocateResultItemInSourceCode", 3, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Primary, Definitions.CommandFlags.Toolbar Or Definitions.CommandFlags.ContextMenu, AddInSupport.CommandCategory.Results)
+        Me.ResultsWindow().Commands.AddCommand(RemoveResultId, "TextRemoveResultItemFromTheList", 4, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Normal, Definitions.CommandFlags.Toolbar Or Definitions.CommandFlags.ContextMenu, AddInSupport.CommandCategory.Results)
 
     End Sub
 
@@ -375,7 +375,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             Me.ResultsWindow().UpdateCommandStates()
 
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -413,7 +413,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
     End Function
 
     Protected Sub ApplyImageList(ByVal treeView As ResultTreeView)
-        treeView.ImageList = Me.Connect().Images().GetImageSet(Definitions.ImageKind.Default).GetImageList()
+        treeView.ImageList = Me.Connect().ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
     End Sub
 
 #End Region
@@ -438,7 +438,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
                 End If
 
             Catch ex As Exception
-                Me.Connect().LogError(ex, "")
+                Me.Connect().ShowException(ex, "")
             End Try
 
         End If
@@ -447,7 +447,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
     End Function
 
-    Friend Function AddSolutionConfigurationNode(ByVal solutionName As String, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddSolutionNode(ByVal solutionName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         Dim builder As New SolutionNodeBuilder(Me.Connect())
@@ -458,7 +458,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddSolutionPlatformNode(ByVal solutionName As String, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddSolutionConfigurationsNode(ByVal solutionName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         Dim builder As New ReferencesNodeBuilder(Me.Connect())
@@ -467,7 +467,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddProjectNode(ByVal solutionName As String, ByVal configurationName As String, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddSolutionConfigurationNode(ByVal solutionName As String, ByVal configurationName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         ' The configuration name goes in as a solution configuration name, so this node goes
@@ -478,7 +478,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddSolutionNode(ByVal solutionName As String, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddSolutionPlatformsNode(ByVal solutionName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         Dim builder As New ProjectsNodeBuilder(Me.Connect())
@@ -487,7 +487,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddProjectConfigurationNode(ByVal solutionName As String, ByVal platformName As String, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddSolutionPlatformNode(ByVal solutionName As String, ByVal platformName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         Dim builder As New FilteredNodeBuilder(Me.Connect(), platformName)
@@ -497,7 +497,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddProjectConfigurationNamesNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddProjectConfigurationsNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         ' Returns False without logging when project is Nothing. The project-level helpers
@@ -510,7 +510,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddProjectConfigurationNameNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal configurationName As String, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddProjectConfigurationNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal configurationName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
@@ -521,7 +521,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddProjectPlatformNamesNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddProjectPlatformsNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
@@ -532,7 +532,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddProjectPlatformNameNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal platformName As String, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddProjectPlatformNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal platformName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
@@ -543,7 +543,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddProjectBuildConfigurationsNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddConfigurationRowsNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
@@ -554,7 +554,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddProjectConfigurationPlatformNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal configurationName As String, ByVal platformName As String, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddConfigurationRowNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal configurationName As String, ByVal platformName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
@@ -567,7 +567,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddProjectReferencesNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddReferencesNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
@@ -579,7 +579,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Return result
     End Function
 
-    Friend Function AddProjectResultNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal text As String, ByVal tag As Object) As Boolean
+    Friend Function AddProjectNode(ByVal solutionName As String, ByVal project As ProjectInfo, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
@@ -594,7 +594,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Dim result As Boolean = False
 
         If Not projectItem Is Nothing Then
-            Dim project As ProjectInfo = projectItem.GetProject()
+            Dim project As ProjectInfo = projectItem.Project()
             If Not project Is Nothing Then
                 Dim operation As New SelectOperation(Me.Connect(), project, projectItem, scope)
                 ' Only the project item is set, so the parent is that item's node.
@@ -612,7 +612,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         ' nothing is added and the result is False.
         If Not codeElement Is Nothing AndAlso Not projectItem Is Nothing Then
             Dim operation As GoToCodeElementOperation
-            Dim project As ProjectInfo = projectItem.GetProject()
+            Dim project As ProjectInfo = projectItem.Project()
             If Not project Is Nothing Then
                 operation = New GoToCodeElementOperation(Me.Connect(), project, projectItem, codeElement)
                 result = AddResult(solutionName, "", "", project, "", "", Nothing, projectItem, codeElement, Nothing, text, Definitions.CommandVisibility.Visible, operation, tag)
@@ -638,7 +638,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
         If Not projectItem Is Nothing Then
             Dim operation As FindItemOperation
-            Dim project As ProjectInfo = projectItem.GetProject()
+            Dim project As ProjectInfo = projectItem.Project()
             ' Both the project and the component are required. If either is missing, the
             ' result is False.
             If Not project Is Nothing AndAlso Not component Is Nothing Then
@@ -666,7 +666,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
         If Not projectItem Is Nothing Then
             Dim operation As TextRangeOperation
-            Dim project As ProjectInfo = projectItem.GetProject()
+            Dim project As ProjectInfo = projectItem.Project()
             If Not project Is Nothing Then
                 ' codeElement may be Nothing. In that case the result goes directly under the
                 ' project item node and not under a code element.
@@ -798,7 +798,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
                            project, projectConfigurationName, projectPlatformName, reference, projectItem, codeElement, component, builder)
 
                     If parentNode Is Nothing Then
-                        Me.Connect().LogWarning(New ApplicationException("Could not get target treenode collection."), "")
+                        Me.Connect().ShowException(New ApplicationException("Could not get target treenode collection."), "")
                     Else
 
                         ' get target node collection
@@ -815,10 +815,10 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
                             If Not treeNode Is Nothing Then
 
-                                Me.Connect().Images().ApplyNodeImage(treeNode)
+                                Me.Connect().ThemeManager.ThemeTreeNode(treeNode)
 
                                 ' update node count
-                                treeView.SetResultCount(treeView.ResultCount() + 1)
+                                treeView.ResultCount = treeView.ResultCount + 1
                                 UpdateResultsMessage(treeView)
 
                                 ' Repaints on each add only for the first 19 results. Larger
@@ -845,7 +845,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
                 End If
 
             Catch ex As Exception
-                Me.Connect().LogError(ex, "")
+                Me.Connect().ShowException(ex, "")
             End Try
 
         End If
@@ -874,7 +874,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             parentNode = TreeViewHelper.BuildSearchTree(Me.Connect(), treeView, solutionConfigurationName, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for solution configuration " & solutionConfigurationName), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for solution configuration " & solutionConfigurationName), "")
             End If
 
             ' is solution platform node
@@ -882,7 +882,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             parentNode = TreeViewHelper.BuildFilteredTree(Me.Connect(), treeView, solutionPlatformName, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for solution platform " & solutionPlatformName), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for solution platform " & solutionPlatformName), "")
             End If
 
             ' is project configuration node
@@ -890,7 +890,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             parentNode = TreeViewHelper.BuildProjectPairTree(Me.Connect(), treeView, project, projectConfigurationName, projectPlatformName, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for project configuration " & projectConfigurationName & "/" & projectPlatformName & " of project " & project.ProjectName()), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for project configuration " & projectConfigurationName & "/" & projectPlatformName & " of project " & project.ProjectName()), "")
             End If
 
             ' is project build configuration node
@@ -898,7 +898,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             parentNode = TreeViewHelper.BuildNamedProjectTree(Me.Connect(), treeView, project, projectConfigurationName, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for project build configuration name " & projectConfigurationName & " of project " & project.ProjectName()), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for project build configuration name " & projectConfigurationName & " of project " & project.ProjectName()), "")
             End If
 
             ' is project build platform node
@@ -906,7 +906,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             parentNode = TreeViewHelper.BuildProjectNamedTree(Me.Connect(), treeView, project, projectPlatformName, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for project build platform name " & projectPlatformName & " of project " & project.ProjectName()), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for project build platform name " & projectPlatformName & " of project " & project.ProjectName()), "")
             End If
 
             ' is reference node
@@ -914,7 +914,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             parentNode = TreeViewHelper.BuildProjectConfigurationTree(Me.Connect(), treeView, project, reference, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for reference " & component.Name()), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for reference " & component.Name()), "")
             End If
 
             ' is component node
@@ -922,7 +922,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             parentNode = TreeViewHelper.BuildItemTree(Me.Connect(), treeView, project, projectItem, component, Me.CurrentOperation().ActionFlags(), Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for component " & component.Name()), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for component " & component.Name()), "")
             End If
 
             ' is code element node
@@ -930,7 +930,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             parentNode = TreeViewHelper.BuildConfigurationItemTree(Me.Connect(), treeView, project, projectItem, codeElement, Me.CurrentOperation().ActionFlags(), Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for code element " & codeElement.FullName()), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for code element " & codeElement.FullName()), "")
             End If
 
             ' is project item
@@ -938,7 +938,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             parentNode = TreeViewHelper.BuildItemNodeTree(Me.Connect(), treeView, projectItem, Definitions.ProjectKind2.Default, Definitions.InsertScope.Refresh, Me.CurrentOperation().ActionFlags(), Nothing, Nothing, Nothing, Nothing)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for project item " & projectItem.Name()), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for project item " & projectItem.Name()), "")
             End If
 
             ' is project
@@ -948,27 +948,27 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             If TypeOf builder Is ProjectFolderBuilder Then
                 parentNode = TreeViewHelper.BuildProjectFolderTree(Me.Connect(), treeView, project, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
-                    Me.Connect().LogWarning(New ApplicationException("Could not add node for build configuration names of project " & project.ProjectName()), "")
+                    Me.Connect().ShowException(New ApplicationException("Could not add node for build configuration names of project " & project.ProjectName()), "")
                 End If
             ElseIf TypeOf builder Is ProjectFilesBuilder Then
                 parentNode = TreeViewHelper.BuildProjectFilesTree(Me.Connect(), treeView, project, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
-                    Me.Connect().LogWarning(New ApplicationException("Could not add node for build platform names of project " & project.ProjectName()), "")
+                    Me.Connect().ShowException(New ApplicationException("Could not add node for build platform names of project " & project.ProjectName()), "")
                 End If
             ElseIf TypeOf builder Is ProjectRootBuilder Then
                 parentNode = TreeViewHelper.BuildProjectRootTree(Me.Connect(), treeView, project, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
-                    Me.Connect().LogWarning(New ApplicationException("Could not add node for build configurations of project " & project.ProjectName()), "")
+                    Me.Connect().ShowException(New ApplicationException("Could not add node for build configurations of project " & project.ProjectName()), "")
                 End If
             ElseIf TypeOf builder Is FindReferencesOperation Then
                 parentNode = TreeViewHelper.BuildProjectConfigTree(Me.Connect(), treeView, project, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
-                    Me.Connect().LogWarning(New ApplicationException("Could not add node for references folder for project " & project.ProjectName()), "")
+                    Me.Connect().ShowException(New ApplicationException("Could not add node for references folder for project " & project.ProjectName()), "")
                 End If
             Else
                 parentNode = TreeViewHelper.BuildNodeTree(Me.Connect(), treeView, project, Definitions.ProjectKind2.Default, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
-                    Me.Connect().LogWarning(New ApplicationException("Could not add node for project " & project.ProjectName()), "")
+                    Me.Connect().ShowException(New ApplicationException("Could not add node for project " & project.ProjectName()), "")
                 End If
             End If
 
@@ -976,20 +976,20 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         ElseIf TypeOf builder Is ReferencesNodeBuilder Then
             parentNode = TreeViewHelper.BuildSolutionRoot(Me.Connect(), treeView, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for solution build configuration names"), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for solution build configuration names"), "")
             End If
 
         ElseIf TypeOf builder Is ProjectsNodeBuilder Then
             parentNode = TreeViewHelper.BuildProjectsTree(Me.Connect(), treeView, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for solution build platform names"), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for solution build platform names"), "")
             End If
 
         Else
 
             parentNode = TreeViewHelper.BuildSolutionTree(Me.Connect(), treeView, Definitions.ProjectKind2.Default, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().LogWarning(New ApplicationException("Could not add node for solution"), "")
+                Me.Connect().ShowException(New ApplicationException("Could not add node for solution"), "")
             End If
 
         End If
@@ -1075,7 +1075,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
                 End If
 
             Catch ex As Exception
-                Me.Connect().LogError(ex, "")
+                Me.Connect().ShowException(ex, "")
             End Try
         End If
 
@@ -1176,7 +1176,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             End If
 
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1198,14 +1198,14 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             ' decrease the result count, if not a subresult
             If DirectCast(treeNode, SymbolTreeNode).GetKind() = Definitions.NodeKind.Result Then
-                treeView.SetResultCount(treeView.ResultCount() - 1)
+                treeView.ResultCount = treeView.ResultCount - 1
                 UpdateResultsMessage(treeView)
             End If
 
             treeNode.Remove()
 
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1219,7 +1219,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Try
 
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1234,7 +1234,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             treeNode.ApplyImageIndex()
 
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1252,7 +1252,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             If Not node Is Nothing Then LocateResult(node, NodeAction.Select)
 
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1299,7 +1299,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             End Select
 
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1331,7 +1331,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             End If
 
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1343,7 +1343,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             ' command states.
             NotifyHostChanged()
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1353,7 +1353,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Try
 
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1366,7 +1366,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             treeNode.ApplyImageIndex()
 
         Catch ex As Exception
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1394,18 +1394,18 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
                         ' Only Result nodes carry the run's context, command, prefix and tag.
                         ' Group nodes execute with empty arguments. The current operation must
                         ' be a GuardedTextCommand, or the cast throws and is logged.
-                        bValid = builder.Execute(DirectCast(Me.CurrentOperation(), GuardedTextCommand), treeView.Context(), treeView.Command(), resultNode.GetPrefix(), resultNode.GetTag())
+                        bValid = builder.GoToItem(DirectCast(Me.CurrentOperation(), GuardedTextCommand), treeView.Context(), treeView.Command(), resultNode.GetPrefix(), resultNode.GetTag())
                     Else
-                        bValid = builder.Execute(Nothing, Nothing, Nothing, "", Nothing)
+                        bValid = builder.GoToItem(Nothing, Nothing, Nothing, "", Nothing)
                     End If
                 End If
 
                 ' The tool window is deactivated when execution fails, and also on Activate
                 ' after success. Select with success leaves the tool window active.
                 If Not bValid Then
-                    Me.ToolWindow().Deactivate()
+                    Me.ResultsWindow().Deactivate()
                 ElseIf action = NodeAction.Activate Then
-                    Me.ToolWindow().Deactivate()
+                    Me.ResultsWindow().Deactivate()
                 End If
 
             End If
@@ -1414,7 +1414,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             ' Fatal exceptions are rethrown and not logged, so the process can fail instead of
             ' continuing in a broken state.
             If FilterHelper.IsFatalException(ex) Then Throw
-            Me.Connect().LogError(ex, "")
+            Me.Connect().ShowException(ex, "")
         End Try
 
     End Sub

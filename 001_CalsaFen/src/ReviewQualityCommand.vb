@@ -93,7 +93,7 @@ Friend NotInheritable Class ReviewQualityCommand
         Return found
     End Function
 
-    Friend Function FindRuleInSet(ByVal name As String, ByVal command As CommandResult) As ReviewItem
+    Friend Function FindRuleInSet(ByVal name As String, ByVal command As CodeCommand) As ReviewItem
         Dim found As ReviewItem = Nothing
         Dim rules As List(Of ReviewItem)
         ' command must be a QualityReviewSelection, otherwise DirectCast throws. Only the
@@ -130,14 +130,14 @@ Friend NotInheritable Class ReviewQualityCommand
     Private Function EnsureSolutionBuilt() As Boolean
         Dim build As Boolean
         Dim result As Boolean = True
-        Dim commandText As String = Host.GetCaption("TextCommandReviewQuality")
+        Dim commandText As String = Host.GetString("TextCommandReviewQuality")
 
         ' In automated runs no prompt is shown. The build happens only while isEnabled is
         ' True, and isEnabled starts True in the constructor.
         If Host.RunMode = Definitions.CommandDefinition.Automated Then
             build = isEnabled
         Else
-            If Host.ShowMessage(Host.GetFormattedString("MsgSolutionMustBeBuilt", New String() {commandText}), MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) = DialogResult.Cancel Then
+            If Host.ShowMessage(Host.GetString("MsgSolutionMustBeBuilt", New String() {commandText}), MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) = DialogResult.Cancel Then
                 build = False
             Else
                 build = True
@@ -147,7 +147,7 @@ Friend NotInheritable Class ReviewQualityCommand
         If build Then
             ' A failed build cancels the review in both modes after the error message is
             ' shown.
-            If Not Host.Solution.BuildSolution(Definitions.BuildKind.Full) Then
+            If Not Host.SolutionManager.BuildSolution(Definitions.BuildKind.Full) Then
                 result = False
                 Host.ShowMessage(Host.GetString("MsgSolutionWithBuildErrors"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
             End If
@@ -352,7 +352,7 @@ Friend NotInheritable Class ReviewQualityCommand
                 Dim page As OptionsPageBase
                 Dim referenceName As String = reference.AssemblyName
 
-                MyBase.SetStatusText(Host.GetFormattedString("TextReviewing", New String() {referenceText, referenceName}))
+                MyBase.SetStatusText(Host.GetString("TextReviewing", New String() {referenceText, referenceName}))
 
                 For Each rule In selection.SelectedReviews
                     page = context.GetPage(rule)
@@ -364,7 +364,7 @@ Friend NotInheritable Class ReviewQualityCommand
 
                 ' The "reviewed" text is shown even when a rule cancelled. The outer loop is
                 ' left only after that.
-                MyBase.SetStatusText(Host.GetFormattedString("TextReviewed", New String() {referenceText, referenceName}))
+                MyBase.SetStatusText(Host.GetString("TextReviewed", New String() {referenceText, referenceName}))
 
                 If cancel Then
                     Exit For
@@ -375,7 +375,7 @@ Friend NotInheritable Class ReviewQualityCommand
         Return Not cancel
     End Function
 
-    Private Function ReviewProjectItem(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As AssistantViewHandler) As Boolean
+    Private Function ReviewProjectItem(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As ProjectItemWrapper) As Boolean
         Dim cancel As Boolean = False
 
         For Each rule As ReviewItem In selection.SelectedReviews
@@ -389,7 +389,7 @@ Friend NotInheritable Class ReviewQualityCommand
         Return Not cancel
     End Function
 
-    Private Function ReviewDesigner(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As AssistantViewHandler, ByVal designer As DesignerContext, ByVal controls As NamedItemList) As Boolean
+    Private Function ReviewDesigner(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal controls As NamedItemList) As Boolean
         Dim cancel As Boolean = False
 
         ' designer is Nothing when the item has no designer or no selected rule has Scope2. In
@@ -407,7 +407,7 @@ Friend NotInheritable Class ReviewQualityCommand
         Return Not cancel
     End Function
 
-    Private Function ReviewComponents(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As AssistantViewHandler, ByVal designer As DesignerContext, ByVal controls As NamedItemList) As Boolean
+    Private Function ReviewComponents(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal controls As NamedItemList) As Boolean
         Dim cancel As Boolean = False
 
         If designer IsNot Nothing Then
@@ -423,7 +423,7 @@ Friend NotInheritable Class ReviewQualityCommand
         Return Not cancel
     End Function
 
-    Private Function ReviewControls(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As AssistantViewHandler, ByVal designer As DesignerContext, ByVal controls As NamedItemList) As Boolean
+    Private Function ReviewControls(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal controls As NamedItemList) As Boolean
         Dim cancel As Boolean = False
 
         ' Every entry in controls is cast to ControlWrapper, so the list may hold only that
@@ -434,7 +434,7 @@ Friend NotInheritable Class ReviewQualityCommand
                 Dim page As OptionsPageBase
                 Dim controlName As String = control.Name
 
-                MyBase.SetStatusText(Host.GetFormattedString("TextReviewing", New String() {controlText, controlName}))
+                MyBase.SetStatusText(Host.GetString("TextReviewing", New String() {controlText, controlName}))
 
                 For Each rule In selection.SelectedReviews
                     page = context.GetPage(rule)
@@ -444,7 +444,7 @@ Friend NotInheritable Class ReviewQualityCommand
                     End If
                 Next
 
-                MyBase.SetStatusText(Host.GetFormattedString("TextReviewed", New String() {controlText, controlName}))
+                MyBase.SetStatusText(Host.GetString("TextReviewed", New String() {controlText, controlName}))
 
                 If cancel Then
                     Exit For
@@ -459,7 +459,7 @@ Friend NotInheritable Class ReviewQualityCommand
     ''' Finds the first designer region start marker, then the first region end after it. It
     ''' returns their line numbers, or 0,0 when there is no region.
     ''' </summary>
-    Private Sub GetDesignerRegionLines(ByVal item As AssistantViewHandler, ByVal language As ExecutionFlags, ByRef startLine As Integer, ByRef endLine As Integer)
+    Private Sub GetDesignerRegionLines(ByVal item As ProjectItemWrapper, ByVal language As ExecutionFlags, ByRef startLine As Integer, ByRef endLine As Integer)
         startLine = 0
         endLine = 0
 
@@ -483,7 +483,7 @@ Friend NotInheritable Class ReviewQualityCommand
                         found = False
                         Dim regionEnd As String
                         Dim ranges As TextRanges = Nothing
-                        If EditHelper.FindPatternInRange(Host, startPoint, endPoint, regionStart, AddInSupport.ParseFlags.None, AddInSupport.ScanStep.None, AddInSupport.ScanMode.None, language, foundStart, foundEnd, ranges, found) Then
+                        If EditHelper.FindPatternInRange(Host, startPoint, endPoint, regionStart, AddInSupport.FindOption.None, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.None, language, foundStart, foundEnd, ranges, found) Then
                             If found Then
                                 startLine = foundStart.Line
                                 regionEnd = LanguageSyntax.RegionEnd(language)
@@ -492,7 +492,7 @@ Friend NotInheritable Class ReviewQualityCommand
                                 startPoint = foundStart
                                 found = False
                                 ranges = Nothing
-                                If EditHelper.FindPatternInRange(Host, startPoint, endPoint, regionEnd, AddInSupport.ParseFlags.None, AddInSupport.ScanStep.None, AddInSupport.ScanMode.None, language, foundStart, foundEnd, ranges, found) Then
+                                If EditHelper.FindPatternInRange(Host, startPoint, endPoint, regionEnd, AddInSupport.FindOption.None, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.None, language, foundStart, foundEnd, ranges, found) Then
                                     If found Then
                                         ' The line of the end marker's match start is used.
                                         endLine = foundStart.Line
@@ -518,7 +518,7 @@ Friend NotInheritable Class ReviewQualityCommand
 
         If element IsNot Nothing Then
             If startLine <> 0 AndAlso endLine <> 0 Then
-                Dim point As EditPoint = element.GetEditPoint(Definitions.BoundaryKind.Start, Definitions.ElementPart.Whole)
+                Dim point As EditPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
                 If point IsNot Nothing AndAlso point.Line > startLine AndAlso point.Line < endLine Then
                     result = True
                 End If
@@ -528,7 +528,7 @@ Friend NotInheritable Class ReviewQualityCommand
             ' applies when the range is 0,0, so a hand-written Dispose is never reviewed
             ' either.
             If Not result Then
-                Dim name As String = element.Name(Definitions.AttributeNameKind.Short)
+                Dim name As String = element.Name(AddInSupport.AttributeNameKind.ShortName)
                 Select Case name
                     Case "components"
                         result = True
@@ -565,7 +565,7 @@ Friend NotInheritable Class ReviewQualityCommand
         ' Only Variable elements can match. A method or property that shares a control's name
         ' is still reviewed.
         If controls IsNot Nothing AndAlso element IsNot Nothing AndAlso element.GetKind = AddInSupport.DeclarationKind.Variable Then
-            Dim name As String = element.Name(Definitions.AttributeNameKind.Short)
+            Dim name As String = element.Name(AddInSupport.AttributeNameKind.ShortName)
             ' Fields whose short name matches a collected control or component are left out of
             ' the code pass. An empty name never matches.
             If name <> "" AndAlso controls.FindByName(name) IsNot Nothing Then
@@ -576,7 +576,7 @@ Friend NotInheritable Class ReviewQualityCommand
         Return result
     End Function
 
-    Private Function ReviewCodeElements(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As AssistantViewHandler, ByVal elements As List(Of CodeModelItem), ByVal parent As CodeModelItem, ByVal state As AddInSupport.ReviewState, ByVal designerStartLine As Integer, ByVal designerEndLine As Integer, ByVal controls As NamedItemList) As Boolean
+    Private Function ReviewCodeElements(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As ProjectItemWrapper, ByVal elements As List(Of CodeModelItem), ByVal parent As CodeModelItem, ByVal state As AddInSupport.ReviewState, ByVal designerStartLine As Integer, ByVal designerEndLine As Integer, ByVal controls As NamedItemList) As Boolean
         Dim cancel As Boolean = False
 
         If elements IsNot Nothing Then
@@ -596,12 +596,12 @@ Friend NotInheritable Class ReviewQualityCommand
 
                     elementName = element.FullName
 
-                    MyBase.SetStatusText(Host.GetFormattedString("TextReviewing", New String() {kindText, elementName}))
+                    MyBase.SetStatusText(Host.GetString("TextReviewing", New String() {kindText, elementName}))
                     cancel = Not ReviewCodeElement(context, selection, item, element, parent)
-                    MyBase.SetStatusText(Host.GetFormattedString("TextReviewed", New String() {kindText, elementName}))
+                    MyBase.SetStatusText(Host.GetString("TextReviewed", New String() {kindText, elementName}))
 
                     If Not cancel Then
-                        MyBase.SetStatusText(Host.GetFormattedString("TextReviewing", New String() {attributesText, elementName}))
+                        MyBase.SetStatusText(Host.GetString("TextReviewing", New String() {attributesText, elementName}))
                         children = element.GetAttributes
                         If children IsNot Nothing AndAlso children.Count <> 0 Then
                             ' Attributes are reviewed with a 0,0 designer range, so the region
@@ -609,11 +609,11 @@ Friend NotInheritable Class ReviewQualityCommand
                             ' IsDesignerGenerated still do.
                             cancel = Not ReviewCodeElements(context, selection, item, children, element, state, 0, 0, controls)
                         End If
-                        MyBase.SetStatusText(Host.GetFormattedString("TextReviewed", New String() {attributesText, elementName}))
+                        MyBase.SetStatusText(Host.GetString("TextReviewed", New String() {attributesText, elementName}))
                     End If
 
                     If Not cancel Then
-                        MyBase.SetStatusText(Host.GetFormattedString("TextReviewing", New String() {parametersText, elementName}))
+                        MyBase.SetStatusText(Host.GetString("TextReviewing", New String() {parametersText, elementName}))
                         children = element.Parameters
                         If children IsNot Nothing AndAlso children.Count <> 0 Then
                             ' Parameters and members keep the parent's designer range, so
@@ -621,13 +621,13 @@ Friend NotInheritable Class ReviewQualityCommand
                             ' parent would be.
                             cancel = Not ReviewCodeElements(context, selection, item, children, element, state, designerStartLine, designerEndLine, controls)
                         End If
-                        MyBase.SetStatusText(Host.GetFormattedString("TextReviewed", New String() {parametersText, elementName}))
+                        MyBase.SetStatusText(Host.GetString("TextReviewed", New String() {parametersText, elementName}))
                     End If
 
                     If Not cancel Then
                         Select Case kind
                             Case AddInSupport.DeclarationKind.Method
-                                MyBase.SetStatusText(Host.GetFormattedString("TextReviewing", New String() {methodContentsText, elementName}))
+                                MyBase.SetStatusText(Host.GetString("TextReviewing", New String() {methodContentsText, elementName}))
                                 children = element.GetNestedMembers(state, ElementCache, Definitions.DeclarationRole.Any)
                                 If children IsNot Nothing AndAlso children.Count <> 0 Then
                                     ' Method contents are gathered with the current review
@@ -636,7 +636,7 @@ Friend NotInheritable Class ReviewQualityCommand
                                     ' region check.
                                     cancel = Not ReviewCodeElements(context, selection, item, children, element, state, 0, 0, controls)
                                 End If
-                                MyBase.SetStatusText(Host.GetFormattedString("TextReviewed", New String() {methodContentsText, elementName}))
+                                MyBase.SetStatusText(Host.GetString("TextReviewed", New String() {methodContentsText, elementName}))
 
                             ' Leaf kinds, including Unknown, are not searched for children.
                             ' Any kind not listed here, such as Namespace, Class or Property,
@@ -645,23 +645,23 @@ Friend NotInheritable Class ReviewQualityCommand
                                  AddInSupport.DeclarationKind.Variable,
                                  AddInSupport.DeclarationKind.EnumMember,
                                  AddInSupport.DeclarationKind.Delegate,
-                                 AddInSupport.DeclarationKind.DeclareStatement,
+                                 AddInSupport.DeclarationKind.ExternalDeclaration,
                                  AddInSupport.DeclarationKind.Parameter,
                                  AddInSupport.DeclarationKind.Attribute,
                                  AddInSupport.DeclarationKind.AttributeArgument,
-                                 AddInSupport.DeclarationKind.Import,
+                                 AddInSupport.DeclarationKind.ImportStatement,
                                  AddInSupport.DeclarationKind.LocalConstant,
                                  AddInSupport.DeclarationKind.LocalVariable,
                                  AddInSupport.DeclarationKind.Unknown
                                 ' These elements have no members to review
 
                             Case Else
-                                MyBase.SetStatusText(Host.GetFormattedString("TextReviewing", New String() {membersText, elementName}))
-                                children = element.GetChildren(Definitions.SearchScope.Members, Definitions.ChildQuery.Direct)
+                                MyBase.SetStatusText(Host.GetString("TextReviewing", New String() {membersText, elementName}))
+                                children = element.GetChildren(AddInSupport.SearchScope.Members, Definitions.ChildQuery.Immediate)
                                 If children IsNot Nothing AndAlso children.Count <> 0 Then
                                     cancel = Not ReviewCodeElements(context, selection, item, children, element, state, designerStartLine, designerEndLine, controls)
                                 End If
-                                MyBase.SetStatusText(Host.GetFormattedString("TextReviewed", New String() {membersText, elementName}))
+                                MyBase.SetStatusText(Host.GetString("TextReviewed", New String() {membersText, elementName}))
                         End Select
                     End If
 
@@ -681,7 +681,7 @@ Friend NotInheritable Class ReviewQualityCommand
         Return Not cancel
     End Function
 
-    Private Function ReviewCodeElement(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As AssistantViewHandler, ByVal element As CodeModelItem, ByVal parent As CodeModelItem) As Boolean
+    Private Function ReviewCodeElement(ByVal context As ReviewContext, ByVal selection As QualityReviewSelection, ByVal item As ProjectItemWrapper, ByVal element As CodeModelItem, ByVal parent As CodeModelItem) As Boolean
         Dim cancel As Boolean = False
 
         If element IsNot Nothing Then
@@ -703,11 +703,11 @@ Friend NotInheritable Class ReviewQualityCommand
                      AddInSupport.DeclarationKind.Variable,
                      AddInSupport.DeclarationKind.EnumMember,
                      AddInSupport.DeclarationKind.Delegate,
-                     AddInSupport.DeclarationKind.DeclareStatement,
+                     AddInSupport.DeclarationKind.ExternalDeclaration,
                      AddInSupport.DeclarationKind.Parameter,
                      AddInSupport.DeclarationKind.Attribute,
                      AddInSupport.DeclarationKind.AttributeArgument,
-                     AddInSupport.DeclarationKind.Import,
+                     AddInSupport.DeclarationKind.ImportStatement,
                      AddInSupport.DeclarationKind.LocalConstant,
                      AddInSupport.DeclarationKind.LocalVariable
 
@@ -872,9 +872,9 @@ Friend NotInheritable Class ReviewQualityCommand
     Protected Overrides Sub ConfigureOperation(ByVal settings As OperationSettings)
         settings.Scope = ExecutionFlags.Option2 Or ExecutionFlags.Option4
         settings.Kinds = ScopeFlags.Scope1 Or ScopeFlags.Scope2 Or ScopeFlags.Scope4 Or ScopeFlags.Scope8 Or ScopeFlags.Scope16
-        settings.Includes = Definitions.CommandFlags2.Solution Or Definitions.CommandFlags2.Project
+        settings.Includes = AddInSupport.CommandFlags2.Solution Or AddInSupport.CommandFlags2.Project
         settings.Mode = Definitions.AvailabilityKind.SolutionOpen
-        settings.Excludes = Definitions.CommandFlags2.Solution Or Definitions.CommandFlags2.Project
+        settings.Excludes = AddInSupport.CommandFlags2.Solution Or AddInSupport.CommandFlags2.Project
         settings.Pattern = "ReviewQuality"
         settings.Index = 149
         settings.MatchMode = SearchOptions.Option1
@@ -895,19 +895,19 @@ Friend NotInheritable Class ReviewQualityCommand
         Return New ReviewContext(Me, Definitions.ResourceProvider.Default)
     End Function
 
-    Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CommandResult
+    Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CodeCommand
         ' The selection starts with no rules. FindCommand is what fills a selection from the
         ' chosen keys.
-        Dim selection As New QualityReviewSelection(Me, Definitions.ActivationState.Active)
+        Dim selection As New QualityReviewSelection(Me, AddInSupport.ActivationState.Active)
         Return selection
     End Function
 
-    Protected Overrides Function FindCommand(ByVal operation As ContextualOperation) As CommandResult
+    Protected Overrides Function FindCommand(ByVal operation As ContextualOperation) As CodeCommand
         Dim keys As List(Of String)
         Dim context As ReviewContext = DirectCast(operation, ReviewContext)
         ' rulesByKey must already be filled through GetRules. This method does not create the
         ' rules.
-        keys = context.SelectedRuleKeys
+        keys = context.ReviewsBeforeBuild
 
         Dim selection As QualityReviewSelection = Nothing
         Dim rule As ReviewItem
@@ -915,10 +915,10 @@ Friend NotInheritable Class ReviewQualityCommand
 
         ' With no selected keys the result is Nothing, not an empty selection.
         If keys.Count > 0 Then
-            selection = New QualityReviewSelection(Me, Definitions.ActivationState.Active)
+            selection = New QualityReviewSelection(Me, AddInSupport.ActivationState.Active)
             For Each key In keys
                 ' Keys with no registered rule are ignored. Rules are added in the order of
-                ' SelectedRuleKeys, not key order, and that order is the order in which every
+                ' ReviewsBeforeBuild, not key order, and that order is the order in which every
                 ' review pass calls them. A key listed twice adds its rule twice.
                 If rulesByKey.ContainsKey(key) Then
                     rule = rulesByKey(key)
@@ -930,7 +930,7 @@ Friend NotInheritable Class ReviewQualityCommand
         Return selection
     End Function
 
-    Protected Overrides Sub CompleteCommand(ByVal operation As ContextualOperation, ByVal command As CommandResult)
+    Protected Overrides Sub CompleteCommand(ByVal operation As ContextualOperation, ByVal command As CodeCommand)
         Dim context As ReviewContext
         Dim selection As QualityReviewSelection
         Dim rule As ReviewItem
@@ -969,7 +969,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub ExecuteCommand(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal reason As Definitions.ActivationReason, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteCommand(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal reason As Definitions.ActivationReason, ByRef cancel As Boolean)
         Try
             MyBase.ExecuteCommand(operation, command, reason, cancel)
 
@@ -993,7 +993,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub PrepareCommand(ByVal operation As ContextualOperation, ByVal command As CommandResult)
+    Protected Overrides Sub PrepareCommand(ByVal operation As ContextualOperation, ByVal command As CodeCommand)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim selection As QualityReviewSelection = DirectCast(command, QualityReviewSelection)
@@ -1005,14 +1005,14 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub ExecuteItems(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal projects As List(Of ProjectInfo), ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteItems(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal projects As List(Of ProjectInfo), ByRef cancel As Boolean)
         Dim allProjects As List(Of ProjectInfo)
         Dim configurations As SolutionConfigurations = Nothing
 
         Try
             Dim context As ReviewContext
             Dim selection As QualityReviewSelection
-            Dim solutionManager As SolutionManager = Host.Solution
+            Dim solutionManager As SolutionManager = Host.SolutionManager
 
             allProjects = New List(Of ProjectInfo)
             CollectProjects(projects, allProjects)
@@ -1046,7 +1046,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub ProcessCommand(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByRef cancel As Boolean)
+    Protected Overrides Sub ProcessCommand(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByRef cancel As Boolean)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim selection As QualityReviewSelection = DirectCast(command, QualityReviewSelection)
@@ -1058,7 +1058,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub ExecuteOnItem(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal project As ProjectInfo, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnItem(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal project As ProjectInfo, ByRef cancel As Boolean)
         Dim references As List(Of ReferenceInfo)
         Dim manager As EnvDTE.ConfigurationManager = Nothing
 
@@ -1103,7 +1103,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub ProcessItem(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal project As ProjectInfo, ByRef cancel As Boolean)
+    Protected Overrides Sub ProcessItem(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal project As ProjectInfo, ByRef cancel As Boolean)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim selection As QualityReviewSelection = DirectCast(command, QualityReviewSelection)
@@ -1115,7 +1115,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal item As AssistantViewHandler, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal designerHost As IDesignerHost, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal designerHost As IDesignerHost, ByRef cancel As Boolean)
         Dim codeElements As List(Of CodeModelItem) = Nothing
         Dim controls As NamedItemList = Nothing
         Dim designerEndLine As Integer
@@ -1219,7 +1219,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub ExecuteOnElement(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal item As AssistantViewHandler, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnElement(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal item As ProjectItemWrapper, ByRef cancel As Boolean)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim selection As QualityReviewSelection = DirectCast(command, QualityReviewSelection)
@@ -1238,7 +1238,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnPreExecute(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal data As Object)
+    Protected Overrides Sub OnPreExecute(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             ' Dispatches to the selected rule with this Name. An unknown name is ignored.
@@ -1254,7 +1254,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecute(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal data As Object)
+    Protected Overrides Sub OnExecute(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1267,7 +1267,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecuteWithText(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal text As String, ByVal ruleName As String, ByVal data As Object)
+    Protected Overrides Sub OnExecuteWithText(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal text As String, ByVal ruleName As String, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1280,7 +1280,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnPostExecute(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal data As Object)
+    Protected Overrides Sub OnPostExecute(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1293,7 +1293,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecuteWithArg(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal argument As String, ByVal data As Object)
+    Protected Overrides Sub OnExecuteWithArg(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal argument As String, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1306,7 +1306,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecuteWithItem(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal data As Object)
+    Protected Overrides Sub OnExecuteWithItem(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1319,7 +1319,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnQueryItem(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal data As Object)
+    Protected Overrides Sub OnQueryItem(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1332,7 +1332,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecuteWithItemArg(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal argument As String, ByVal data As Object)
+    Protected Overrides Sub OnExecuteWithItemArg(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal argument As String, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1345,7 +1345,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnPostExecuteWithItem(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal data As Object)
+    Protected Overrides Sub OnPostExecuteWithItem(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1358,7 +1358,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnPostExecuteWithItemArg(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal argument As String, ByVal data As Object)
+    Protected Overrides Sub OnPostExecuteWithItemArg(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal argument As String, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1371,7 +1371,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnPreExecuteWithItem(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal data As Object)
+    Protected Overrides Sub OnPreExecuteWithItem(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1384,7 +1384,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecuteWithItemTexts(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal firstText As String, ByVal secondText As String, ByVal data As Object)
+    Protected Overrides Sub OnExecuteWithItemTexts(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal firstText As String, ByVal secondText As String, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1397,7 +1397,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnItemQuery(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal data As Object)
+    Protected Overrides Sub OnItemQuery(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal project As ProjectInfo, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1410,7 +1410,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecuteWithTarget(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal reference As ReferenceInfo, ByVal data As Object)
+    Protected Overrides Sub OnExecuteWithTarget(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal reference As ReferenceInfo, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1423,7 +1423,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecuteWithSource(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal item As AssistantViewHandler, ByVal data As Object)
+    Protected Overrides Sub OnExecuteWithSource(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal item As ProjectItemWrapper, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1436,7 +1436,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecuteWithCode(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal control As ControlWrapper, ByVal data As Object)
+    Protected Overrides Sub OnExecuteWithCode(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal control As ControlWrapper, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1449,7 +1449,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecuteWithKind(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal element As CodeModelItem, ByVal data As Object)
+    Protected Overrides Sub OnExecuteWithKind(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal element As CodeModelItem, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)
@@ -1462,7 +1462,7 @@ Friend NotInheritable Class ReviewQualityCommand
         End Try
     End Sub
 
-    Protected Overrides Sub OnExecuteInDocument(ByVal operation As ContextualOperation, ByVal command As CommandResult, ByVal ruleName As String, ByVal document As TextDocument, ByVal text As String, ByVal startLine As Integer, ByVal startColumn As Integer, ByVal endLine As Integer, ByVal endColumn As Integer, ByVal data As Object)
+    Protected Overrides Sub OnExecuteInDocument(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal ruleName As String, ByVal document As TextDocument, ByVal text As String, ByVal startLine As Integer, ByVal startColumn As Integer, ByVal endLine As Integer, ByVal endColumn As Integer, ByVal data As Object)
         Try
             Dim context As ReviewContext = DirectCast(operation, ReviewContext)
             Dim rule As ReviewItem = FindRuleInSet(ruleName, command)

@@ -35,7 +35,7 @@ Partial Friend Class RuleEditorPropertyPage
             Or Definitions.ConditionFlags.[Not] Or Definitions.ConditionFlags.[And] Or Definitions.ConditionFlags.[Or] _
             Or Definitions.ConditionFlags.Parentheses)
         ComboBoxHelper2.FillGenderOptions(_extension, CollectionItemOperator, Definitions.CaseStyle2.ConditionOperators)
-        ComboBoxHelper2.FillByCategory(_extension, CollectionCountOperator, Definitions.PropertyKind.Number)
+        ComboBoxHelper2.FillByCategory(_extension, CollectionCountOperator, AddInSupport.PropertyKind.Number)
 
         Return success
     End Function
@@ -46,16 +46,16 @@ Partial Friend Class RuleEditorPropertyPage
         Dim condition As CollectionCountRule
         Dim collectionItemCondition As CollectionItemRule
 
-        CollectionEditor.Initialize( _
+        CollectionEditor.DisplayCollection( _
             _extension, _
             ExecutionFlags.Option1, _
             Nothing, _
             "FormCollectionItemCondition", _
-            _extension.GetText("TextCondition"), _
-            _extension.GetMultilineText("TextConditionExplanation"), _
+            _extension.GetString("TextCondition"), _
+            _extension.GetString("TextConditionExplanation"), _
             GetType(ItemCondition), _
-            "CollectionItemConditions", "CollectionItemConditions", Definitions.EditorStyle.None, Nothing, Definitions.ConditionTypes.CollectionItemConditions, _
-            _extension.EditorManager.GetImages(Definitions.ImageKind.Standard).ImageList, _
+            "CollectionItemConditions", "CollectionItemConditions", Definitions.EditorStyle.List, Nothing, Definitions.ConditionTypes.CollectionItemConditions, _
+            _extension.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList, _
             GetType(ItemConditionComparer), Nothing, Nothing, AddressOf ItemCondition.Create)
 
         ' Checking the item radio and then the count radio makes both radios raise CheckedChanged
@@ -82,7 +82,7 @@ Partial Friend Class RuleEditorPropertyPage
             ' The stored count must lie within the box's Minimum and Maximum. The designer leaves
             ' these at the NumericUpDown defaults of 0 and 100, and assigning a value outside that
             ' range throws.
-            CollectionCountBox.Value = CInt(condition.IsEnabled.Value.Primary.Data)
+            CollectionCountBox.Value = CInt(condition.IsEnabled.Values.SingleValue.Value)
 
         ElseIf TypeOf item Is CollectionItemRule Then
             ' Collection item conditions
@@ -90,7 +90,7 @@ Partial Friend Class RuleEditorPropertyPage
             CollectionItemRadio.Checked = True
 
             collectionItemCondition = DirectCast(item, CollectionItemRule)
-            CollectionEditor.SetItems(collectionItemCondition.Level)
+            CollectionEditor.FillCollectionTreeview(collectionItemCondition.Level)
 
             success = ComboBoxHelper2.SelectByObjectValue(_extension, CollectionItemOperator, _
                 CollectionItemRadio.Text, collectionItemCondition.IsEnabled, Definitions.CommandBarLookupError.ShowMessage)
@@ -99,15 +99,15 @@ Partial Friend Class RuleEditorPropertyPage
         ' A new item leaves the page read-only. Because the radios are disabled, their
         ' CheckedChanged handlers skip their updates, so the disabled state is not undone.
         If isNew Then
-            _extension.EditorManager.EnableControl(ObjectPanel, False)
-            _extension.EditorManager.EnableControl(CollectionCountRadio, False)
-            _extension.EditorManager.EnableControl(CollectionCountOperator, False)
-            _extension.EditorManager.EnableControl(CollectionCountBox, False)
-            _extension.EditorManager.EnableControl(CollectionItemRadio, False)
-            _extension.EditorManager.EnableControl(CollectionItemOperator, False)
-            _extension.EditorManager.EnableControl(CollectionItemLabel, False)
+            _extension.ThemeManager.SetControlEnabled(ObjectPanel, False)
+            _extension.ThemeManager.SetControlEnabled(CollectionCountRadio, False)
+            _extension.ThemeManager.SetControlEnabled(CollectionCountOperator, False)
+            _extension.ThemeManager.SetControlEnabled(CollectionCountBox, False)
+            _extension.ThemeManager.SetControlEnabled(CollectionItemRadio, False)
+            _extension.ThemeManager.SetControlEnabled(CollectionItemOperator, False)
+            _extension.ThemeManager.SetControlEnabled(CollectionItemLabel, False)
 
-            CollectionEditor.SetEnabled(False)
+            CollectionEditor.ShowNewSimpleItemDialog(False)
         End If
 
         Return success
@@ -133,7 +133,7 @@ Partial Friend Class RuleEditorPropertyPage
 
     Private Sub Terminate() Implements IDocumentManager.Refresh
         ObjectConditionEditor.UnbindValues()
-        CollectionEditor.Terminate()
+        CollectionEditor.ClearCollection()
     End Sub
 
     ''' <summary>
@@ -155,10 +155,10 @@ Partial Friend Class RuleEditorPropertyPage
             ' An operator must be selected; with none, operatorItem is Nothing and reading its
             ' Value throws.
             Dim operatorItem As NameValuePair = CType(CollectionCountOperator.SelectedItem, NameValuePair)
-            condition.IsEnabled.ComparisonOperator = CType(CInt(operatorItem.Value), Definitions.CountOperatorKind)
+            condition.IsEnabled.ComparisonOperator = CType(CInt(operatorItem.Value), AddInSupport.CountOperatorKind)
             ' Data and Text are kept in step: a box value of 5 stores Data 5 and Text "5".
-            condition.IsEnabled.Value.Primary.Data = Convert.ToInt32(CollectionCountBox.Value)
-            condition.IsEnabled.Value.Primary.Text = condition.IsEnabled.Value.Primary.Data.ToString()
+            condition.IsEnabled.Values.SingleValue.Value = Convert.ToInt32(CollectionCountBox.Value)
+            condition.IsEnabled.Values.SingleValue.Text = condition.IsEnabled.Values.SingleValue.Value.ToString()
 
             success = True
 
@@ -167,8 +167,8 @@ Partial Friend Class RuleEditorPropertyPage
 
             Dim condition As CollectionItemRule = DirectCast(item, CollectionItemRule)
             Dim operatorItem As NameValuePair = CType(CollectionItemOperator.SelectedItem, NameValuePair)
-            condition.ItemsOperator = CType(CInt(operatorItem.Value), Definitions.ConditionsOperator)
-            CollectionEditor.ApplyChanges(condition.Level, Definitions.ItemRemoval.None)
+            condition.ItemsOperator = CType(CInt(operatorItem.Value), AddInSupport.ConditionsOperator)
+            CollectionEditor.FilterCollectionItems(condition.Level, Definitions.ItemRemoval.None)
 
             success = True
         End If
@@ -264,7 +264,7 @@ Partial Friend Class RuleEditorPropertyPage
                 ' For this kind the property list depends on an assembly and type, which
                 ' SetObjectProperties supplies later.
                 If kind <> Definitions.RuleKind.DesignerComponentOfType Then
-                    expressions = RuleNode.GetPropertyItems(_extension, kind, "", "")
+                    expressions = RuleNode.GetRuleProperties(_extension, kind, "", "")
                 End If
                 ' The second argument is the negation of preSelectOptions.
                 ObjectConditionEditor.ApplyCondition(Nothing, Not preSelectOptions, expressions)
@@ -277,7 +277,7 @@ Partial Friend Class RuleEditorPropertyPage
                 SetCollectionItemConditionsMode(CollectionCountRadio.Checked)
                 SetCollectionItemConditionMode(CollectionItemRadio.Checked)
 
-                CollectionEditor.Clear()
+                CollectionEditor.ClearCollection()
                 ObjectPanel.Visible = False
                 CollectionPanel.Visible = True
         End Select
@@ -290,12 +290,12 @@ Partial Friend Class RuleEditorPropertyPage
             ' Without an assembly or with an empty type name, the editor receives no property
             ' list.
             If sourceAssembly IsNot Nothing AndAlso typeName <> "" Then
-                expressions = RuleNode.GetPropertyItems(_extension, Definitions.RuleKind.DesignerComponentOfType, sourceAssembly.GetFullName(), typeName)
+                expressions = RuleNode.GetRuleProperties(_extension, Definitions.RuleKind.DesignerComponentOfType, sourceAssembly.GetFullName(), typeName)
             End If
             ObjectConditionEditor.ApplyCondition(Nothing, Not preSelectOptions, expressions)
 
         Catch ex As Exception
-            _extension.Report(ex, "")
+            _extension.ShowException(ex, "")
         End Try
     End Sub
 
@@ -317,22 +317,22 @@ Partial Friend Class RuleEditorPropertyPage
         ' The designer's Checked = True on the count radio raises CheckedChanged inside
         ' InitializeComponent. That happens before Initialize has assigned _extension.
         If _extension IsNot Nothing Then
-            _extension.EditorManager.EnableControl(CollectionCountOperator, value)
-            _extension.EditorManager.EnableControl(CollectionCountBox, value)
+            _extension.ThemeManager.SetControlEnabled(CollectionCountOperator, value)
+            _extension.ThemeManager.SetControlEnabled(CollectionCountBox, value)
         End If
     End Sub
 
     Private Sub SetCollectionItemConditionMode(ByVal value As Boolean)
         ' No Nothing test here; only reached after Initialize, since the item radio is never
         ' checked during InitializeComponent.
-        _extension.EditorManager.EnableControl(CollectionItemOperator, value)
+        _extension.ThemeManager.SetControlEnabled(CollectionItemOperator, value)
 
         ' Leaving item mode drops the edited conditions, so they are not kept for a count rule.
         If Not value Then
-            CollectionEditor.Clear()
+            CollectionEditor.ClearCollection()
         End If
 
-        CollectionEditor.SetEnabled(value)
+        CollectionEditor.ShowNewSimpleItemDialog(value)
     End Sub
 
     ''' <summary>
@@ -360,10 +360,10 @@ Partial Friend Class RuleEditorPropertyPage
         Return nextKind
     End Function
 
-    Private Sub CollectionEditor_PropertiesRequired(ByVal sender As Object, ByVal e As Definitions.PropertySpecEventArgs, ByRef properties As Object) Handles CollectionEditor.PropertiesRequired
+    Private Sub CollectionEditor_PropertiesRequired(ByVal sender As Object, ByVal e As Definitions.PropertySpecEventArgs, ByRef properties As Object) Handles CollectionEditor.ItemAction
         ' Item conditions list the properties of the item kind, e.g. Project for Projects.
         Dim propertyType As Definitions.RuleKind = GetNextExpression(_type)
-        properties = RuleNode.GetPropertyItems(_extension, propertyType, "", "")
+        properties = RuleNode.GetRuleProperties(_extension, propertyType, "", "")
     End Sub
 
 #End Region

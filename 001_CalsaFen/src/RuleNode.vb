@@ -7,7 +7,7 @@ Imports System.Xml
 ''' the results tree. The shared members build the property lists the rule editor offers. The paths
 ''' they store are the ones GetRuleValue reads, so both sides have to change together.
 ''' </summary>
-Friend MustInherit Class RuleNode
+Partial Friend MustInherit Class RuleNode
     Implements IDataItem, IToggleable
 
     ' Properties
@@ -174,7 +174,7 @@ Friend MustInherit Class RuleNode
     Private m_RuleKind As Definitions.RuleKind
     Private m_AssemblyName As String
     Private m_ControlTypeFullName As String
-    Private m_ConditionsOperator As Definitions.ConditionsOperator
+    Private m_ConditionsOperator As AddInSupport.ConditionsOperator
     Private m_Explanation As String
     Private m_HowToFix As String
 
@@ -187,16 +187,16 @@ Friend MustInherit Class RuleNode
 
         ' The operator starts as Unknown. A rule built in code must be given an operator before
         ' its conditions can ever pass. m_Active stays False until it is set or read from XML.
-        Me.SetConditionsOperator(Definitions.ConditionsOperator.Unknown)
+        Me.SetConditionsOperator(AddInSupport.ConditionsOperator.Unknown)
         m_Host = host
         m_XmlName = xmlName
     End Sub
 
-    Friend Function GetActive() As Boolean Implements IToggleable.IsEnabled
+    Friend Function GetActive() As Boolean
         Return m_Active
     End Function
 
-    Friend Sub IsEnabled(ByVal value As Boolean) Implements IToggleable.IsEnabled
+    Friend Sub IsEnabled(ByVal value As Boolean)
         m_Active = value
     End Sub
 
@@ -240,11 +240,11 @@ Friend MustInherit Class RuleNode
         m_ControlTypeFullName = value
     End Sub
 
-    Friend Function Key() As Definitions.ConditionsOperator
+    Friend Function Key() As AddInSupport.ConditionsOperator
         Return m_ConditionsOperator
     End Function
 
-    Friend Sub SetConditionsOperator(ByVal value As Definitions.ConditionsOperator)
+    Friend Sub SetConditionsOperator(ByVal value As AddInSupport.ConditionsOperator)
         m_ConditionsOperator = value
     End Sub
 
@@ -279,7 +279,7 @@ Friend MustInherit Class RuleNode
     ''' With an ID, the key is "ID: description", for example "R12: Avoid empty catch". Without an
     ''' ID, it is only the description, so two unnamed rules with the same description share a key.
     ''' </summary>
-    Private Function KeyText() As String Implements IDataItem.Key
+    Private Function KeyText() As String
         Dim result As String
         If Me.GetId() <> "" Then
             result = Me.GetId() & ": " & Me.GetDescription()
@@ -289,21 +289,21 @@ Friend MustInherit Class RuleNode
         Return result
     End Function
 
-    Friend Function GetCodeValue() As Integer Implements IExportable.Level
+    Friend Function GetCodeValue() As Integer
         Dim result As Integer = Me.Value()
         Return result
     End Function
 
-    Private Function ItemTitle() As String Implements IDataItem.Title
+    Private Function ItemTitle() As String
         Dim result As String = GetTextRuleName(m_Host, Me.GetRuleKind())
         Return result
     End Function
 
-    Private Function ItemValue() As Object Implements IDataItem.Value
+    Private Function ItemValue() As Object
         Return Me.GetRuleKind()
     End Function
 
-    Private Sub SetItemValue(ByVal value As Object) Implements IDataItem.SetValue
+    Private Sub SetItemValue(ByVal value As Object)
     End Sub
 
     Private ReadOnly Property GlyphIndex() As Integer
@@ -312,7 +312,7 @@ Friend MustInherit Class RuleNode
         End Get
     End Property
 
-    Private Function ItemOrder() As Integer Implements IDataItem.Order
+    Private Function ItemOrder() As Integer
         ' The order value is the numeric rule kind, so reordering the RuleKind members changes it.
         Dim result As Integer = CInt(Me.GetRuleKind())
         Return result
@@ -321,20 +321,20 @@ Friend MustInherit Class RuleNode
     Friend Sub ReadProperties(ByVal node As XmlNode) Implements IExportable.WriteNode
 
         ' A missing Active attribute means the rule is active. Missing text attributes become "".
-        Me.IsEnabled(OptionsPageBase.GetAttribute(node, cActiveProperty, True))
-        Me.SetId(OptionsPageBase.GetAttribute(node, cRuleIdProperty, ""))
-        Me.SetDescription(OptionsPageBase.GetAttribute(node, cDescriptionProperty, ""))
+        Me.IsEnabled(OptionsPageBase.ReadValue(node, cActiveProperty, True))
+        Me.SetId(OptionsPageBase.ReadValue(node, cRuleIdProperty, ""))
+        Me.SetDescription(OptionsPageBase.ReadValue(node, cDescriptionProperty, ""))
 
-        Dim kind As String = OptionsPageBase.GetAttribute(node, cRuleKindCollectionProperty, "")
+        Dim kind As String = OptionsPageBase.ReadValue(node, cRuleKindCollectionProperty, "")
         ' An unknown or missing kind string becomes RuleKind.None.
         Me.SetRuleKind(ParseRuleKind(kind))
 
-        Me.SetAssemblyName(OptionsPageBase.GetAttribute(node, cAssemblyNameProperty, ""))
-        Me.SetControlTypeFullName(OptionsPageBase.GetAttribute(node, cControlTypeFullNameProperty, ""))
-        Me.SetExplanation(OptionsPageBase.GetAttribute(node, cExplanationProperty, ""))
-        Me.SetHowToFix(OptionsPageBase.GetAttribute(node, cHowToFixProperty, ""))
+        Me.SetAssemblyName(OptionsPageBase.ReadValue(node, cAssemblyNameProperty, ""))
+        Me.SetControlTypeFullName(OptionsPageBase.ReadValue(node, cControlTypeFullNameProperty, ""))
+        Me.SetExplanation(OptionsPageBase.ReadValue(node, cExplanationProperty, ""))
+        Me.SetHowToFix(OptionsPageBase.ReadValue(node, cHowToFixProperty, ""))
 
-        Dim conditionsOperator As String = OptionsPageBase.GetAttribute(node, cWhenConditionsOperatorProperty, "")
+        Dim conditionsOperator As String = OptionsPageBase.ReadValue(node, cWhenConditionsOperatorProperty, "")
         ' An unknown operator string becomes Unknown, and EvaluateAll then fails for any rule that
         ' has conditions.
         Me.SetConditionsOperator(Me.ParseConditionsOperator(conditionsOperator))
@@ -351,23 +351,23 @@ Friend MustInherit Class RuleNode
         ' constructor.
         writer.WriteStartElement(m_XmlName)
 
-        OptionsPageBase.WriteAttribute(writer, cActiveProperty, Me.GetActive())
-        OptionsPageBase.WriteAttribute(writer, cRuleIdProperty, Me.GetId())
-        OptionsPageBase.WriteAttribute(writer, cDescriptionProperty, Me.GetDescription())
+        OptionsPageBase.WriteValue(writer, cActiveProperty, Me.GetActive())
+        OptionsPageBase.WriteValue(writer, cRuleIdProperty, Me.GetId())
+        OptionsPageBase.WriteValue(writer, cDescriptionProperty, Me.GetDescription())
         ' The kind is saved as its resource string, not its number, and ParseRuleKind reverses it.
         ' Renaming one of those strings makes rules saved earlier load as None.
         Dim kind As String = GetRuleKindResource(Me.GetRuleKind())
-        OptionsPageBase.WriteAttribute(writer, cRuleKindCollectionProperty, kind)
-        OptionsPageBase.WriteAttribute(writer, cAssemblyNameProperty, Me.GetAssemblyName())
-        OptionsPageBase.WriteAttribute(writer, cControlTypeFullNameProperty, Me.GetControlTypeFullName())
+        OptionsPageBase.WriteValue(writer, cRuleKindCollectionProperty, kind)
+        OptionsPageBase.WriteValue(writer, cAssemblyNameProperty, Me.GetAssemblyName())
+        OptionsPageBase.WriteValue(writer, cControlTypeFullNameProperty, Me.GetControlTypeFullName())
         ' Unknown is saved as "", which reads back as Unknown.
         Dim conditionsOperator As String = Me.ConditionsOperatorName(Me.Key())
-        OptionsPageBase.WriteAttribute(writer, cWhenConditionsOperatorProperty, conditionsOperator)
+        OptionsPageBase.WriteValue(writer, cWhenConditionsOperatorProperty, conditionsOperator)
 
         FilterHelper.WriteItems(writer, Me.Order(), cWhenConditionsProperty)
 
-        OptionsPageBase.WriteAttribute(writer, cExplanationProperty, Me.GetExplanation())
-        OptionsPageBase.WriteAttribute(writer, cHowToFixProperty, Me.GetHowToFix())
+        OptionsPageBase.WriteValue(writer, cExplanationProperty, Me.GetExplanation())
+        OptionsPageBase.WriteValue(writer, cHowToFixProperty, Me.GetHowToFix())
 
         ' The derived class writes inside this rule's element, after the shared data and before
         ' the element is closed.
@@ -398,10 +398,10 @@ Friend MustInherit Class RuleNode
     Friend Sub ExecuteRules(ByVal page As OptionsPageBase, ByVal ruleType As Type, ByVal conditionTypes As Definitions.ConditionTypes)
         Try
             Using runner As New RuleRunner()
-                runner.Run(page.Context(), page.GetType(), Me, ruleType, conditionTypes)
+                runner.Run(page.Host, page.GetType(), Me, ruleType, conditionTypes)
             End Using
         Catch ex As Exception
-            m_Host.ReportException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -461,14 +461,14 @@ Friend MustInherit Class RuleNode
     ''' These names are written to XML. Unknown and any other value are written as "", which
     ''' ParseConditionsOperator reads back as Unknown, so the pair round-trips.
     ''' </summary>
-    Protected Function ConditionsOperatorName(ByVal conditionsOperator As Definitions.ConditionsOperator) As String
+    Protected Function ConditionsOperatorName(ByVal conditionsOperator As AddInSupport.ConditionsOperator) As String
         Dim result As String
         Select Case conditionsOperator
-            Case Definitions.ConditionsOperator.All
+            Case AddInSupport.ConditionsOperator.All
                 result = cWhenConditionsOperatorAll
-            Case Definitions.ConditionsOperator.Any
+            Case AddInSupport.ConditionsOperator.Any
                 result = cWhenConditionsOperatorAny
-            Case Definitions.ConditionsOperator.None
+            Case AddInSupport.ConditionsOperator.None
                 result = cWhenConditionsOperatorNone
             Case Else
                 result = ""
@@ -476,22 +476,22 @@ Friend MustInherit Class RuleNode
         Return result
     End Function
 
-    Protected Function ParseConditionsOperator(ByVal text As String) As Definitions.ConditionsOperator
-        Dim result As Definitions.ConditionsOperator
+    Protected Function ParseConditionsOperator(ByVal text As String) As AddInSupport.ConditionsOperator
+        Dim result As AddInSupport.ConditionsOperator
         Select Case text
             Case cWhenConditionsOperatorAll
-                result = Definitions.ConditionsOperator.All
+                result = AddInSupport.ConditionsOperator.All
             Case cWhenConditionsOperatorAny
-                result = Definitions.ConditionsOperator.Any
+                result = AddInSupport.ConditionsOperator.Any
             Case cWhenConditionsOperatorNone
-                result = Definitions.ConditionsOperator.None
+                result = AddInSupport.ConditionsOperator.None
             Case Else
-                result = Definitions.ConditionsOperator.Unknown
+                result = AddInSupport.ConditionsOperator.Unknown
         End Select
         Return result
     End Function
 
-    Protected Function EvaluateNode(ByVal kind As Definitions.RuleKind, ByVal condition As ItemCondition, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal item As AssistantViewHandler, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
+    Protected Function EvaluateNode(ByVal kind As Definitions.RuleKind, ByVal condition As ItemCondition, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
 
         Dim result As Boolean = True
         Dim expandedCondition As ItemCondition
@@ -515,7 +515,7 @@ Friend MustInherit Class RuleNode
     ''' That includes the Unknown set by the constructor and the Unknown read from an unrecognised
     ''' XML value. Such a rule never matches while it has conditions.
     ''' </summary>
-    Protected Function EvaluateAll(ByVal kind As Definitions.RuleKind, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal item As AssistantViewHandler, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
+    Protected Function EvaluateAll(ByVal kind As Definitions.RuleKind, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
 
         Dim result As Boolean = False
         If m_Conditions Is Nothing Then
@@ -524,7 +524,7 @@ Friend MustInherit Class RuleNode
             result = True
         Else
             Select Case Me.Key()
-                Case Definitions.ConditionsOperator.All
+                Case AddInSupport.ConditionsOperator.All
                     result = True
                     For Each condition As WhenCondition In m_Conditions
                         If Not Me.EvaluateWhenCondition(kind, condition, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, item, designer, control, element) Then
@@ -533,7 +533,7 @@ Friend MustInherit Class RuleNode
                         End If
                     Next
 
-                Case Definitions.ConditionsOperator.Any
+                Case AddInSupport.ConditionsOperator.Any
                     result = False
                     For Each condition As WhenCondition In m_Conditions
                         If Me.EvaluateWhenCondition(kind, condition, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, item, designer, control, element) Then
@@ -542,7 +542,7 @@ Friend MustInherit Class RuleNode
                         End If
                     Next
 
-                Case Definitions.ConditionsOperator.None
+                Case AddInSupport.ConditionsOperator.None
                     result = True
                     For Each condition As WhenCondition In m_Conditions
                         If Me.EvaluateWhenCondition(kind, condition, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, item, designer, control, element) Then
@@ -573,7 +573,7 @@ Friend MustInherit Class RuleNode
         Return result
     End Function
 
-    Private Function ExpandConditionVariables(ByVal condition As ItemCondition, ByVal item As AssistantViewHandler, ByVal element As CodeModelItem) As ItemCondition
+    Private Function ExpandConditionVariables(ByVal condition As ItemCondition, ByVal item As ProjectItemWrapper, ByVal element As CodeModelItem) As ItemCondition
 
         Dim mode As Definitions.ExpansionMode
         Dim result As ItemCondition
@@ -591,13 +591,13 @@ Friend MustInherit Class RuleNode
             result = New ItemCondition(m_Host)
             result.PropertyName = condition.PropertyName
             result.PropertyPath = condition.PropertyPath
-            result.ConditionOperator = condition.ConditionOperator
+            result.ComparisonOperator = condition.ComparisonOperator
             result.PropertyKind = condition.PropertyKind
 
             ' Only MatchesPattern and NotMatchesPattern use the expected value as a pattern, so
             ' only they ask for Regex expansion.
-            Select Case result.ConditionOperator
-                Case Definitions.CountOperatorKind.MatchesPattern, Definitions.CountOperatorKind.NotMatchesPattern
+            Select Case result.ComparisonOperator
+                Case AddInSupport.CountOperatorKind.OperatorMatching, AddInSupport.CountOperatorKind.OperatorNotMatching
                     mode = Definitions.ExpansionMode.Regex
                 Case Else
                     mode = Definitions.ExpansionMode.None
@@ -623,7 +623,7 @@ Friend MustInherit Class RuleNode
         Return result
     End Function
 
-    Private Function EvaluateWhenCondition(ByVal kind As Definitions.RuleKind, ByVal condition As WhenCondition, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal item As AssistantViewHandler, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
+    Private Function EvaluateWhenCondition(ByVal kind As Definitions.RuleKind, ByVal condition As WhenCondition, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
 
         Dim result As Boolean = False
         Dim conditionKind As Definitions.RuleKind = condition.Kind
@@ -705,7 +705,7 @@ Friend MustInherit Class RuleNode
         Dim frameworkCode As Integer
         Dim value As Object
         Dim result As String
-        Dim version As PageKindRequest = m_Host.VisualStudio().Version()
+        Dim version As PageKindRequest = m_Host.Ide().Version()
 
         ' Visual Studio 2005 only targets .NET Framework 2.0
         If version = PageKindRequest.VisualStudio2005 Then
@@ -730,7 +730,7 @@ Friend MustInherit Class RuleNode
         Return result
     End Function
 
-    Private Function GetFolderValue(ByVal item As AssistantViewHandler, ByVal name As String) As Object
+    Private Function GetFolderValue(ByVal item As ProjectItemWrapper, ByVal name As String) As Object
         Dim result As Object = Nothing
         If Not Me.TryGetItemValue(item, name, result) Then
             result = Me.GetPropertyValue(item.ProjectItem(), name)
@@ -738,7 +738,7 @@ Friend MustInherit Class RuleNode
         Return result
     End Function
 
-    Private Function GetFileValue(ByVal item As AssistantViewHandler, ByVal name As String) As Object
+    Private Function GetFileValue(ByVal item As ProjectItemWrapper, ByVal name As String) As Object
         Dim result As Object = Nothing
         If Not Me.TryGetItemValue(item, name, result) Then
             result = Me.GetPropertyValue(item.ProjectItem(), name)
@@ -768,7 +768,7 @@ Friend MustInherit Class RuleNode
             Select Case name
                 Case cNameProperty
                     ' This is the simple name. The qualified name is covered by FullName.
-                    result = element.Name(Definitions.AttributeNameKind.Simple)
+                    result = element.Name(AddInSupport.AttributeNameKind.Simple)
 
                 Case cElementNameLengthProperty
                     elementValue = Me.GetCodeElementValue(element, cNameProperty)
@@ -783,10 +783,10 @@ Friend MustInherit Class RuleNode
                 Case cElementCodeProperty
                     ' Local variables and constants have no body of their own
                     Select Case element.GetKind()
-                        Case Definitions.ElementKind2.MethodVariable, Definitions.ElementKind2.MethodConstant
+                        Case AddInSupport.DeclarationKind.LocalVariable, AddInSupport.DeclarationKind.LocalConstant
                             ' The declaration text stands in for a body, so Code for a local
                             ' variable or constant equals its Declaration.
-                            result = element.GetDeclarationText(Definitions.DeclarationKind.Complete)
+                            result = element.GetDeclarationText(AddInSupport.DeclarationKind.Complete)
                         Case Else
                             Me.GetElementBounds(element, startPoint, endPoint)
                             result = EditHelper.GetTextRange(m_Host, startPoint, endPoint)
@@ -794,7 +794,7 @@ Friend MustInherit Class RuleNode
 
                 Case cElementCodeLineCountProperty
                     Select Case element.GetKind()
-                        Case Definitions.ElementKind2.MethodVariable, Definitions.ElementKind2.MethodConstant
+                        Case AddInSupport.DeclarationKind.LocalVariable, AddInSupport.DeclarationKind.LocalConstant
                             elementValue = Me.GetCodeElementValue(element, cElementCodeProperty)
                             If elementValue IsNot Nothing Then
                                 ' Lines are counted by CR LF pairs. A declaration broken once with
@@ -807,7 +807,7 @@ Friend MustInherit Class RuleNode
                     End Select
 
                 Case cElementDeclarationProperty
-                    result = element.GetDeclarationText(Definitions.DeclarationKind.Complete)
+                    result = element.GetDeclarationText(AddInSupport.DeclarationKind.Complete)
 
                 Case cElementAccessProperty
                     ' Access is compared as an Integer, against the numbers AddAccessProperty
@@ -898,7 +898,7 @@ Friend MustInherit Class RuleNode
     End Function
 
     Private Function GetMethodElementValue(ByVal element As CodeModelItem, ByVal name As String) As Object
-        Dim memberKind As Definitions.MemberKind
+        Dim memberKind As AddInSupport.MemberRole
         Dim result As Object = Nothing
         If element IsNot Nothing Then
             Select Case name
@@ -935,7 +935,7 @@ Friend MustInherit Class RuleNode
     ''' argument, and arguments for other levels may be Nothing. Apart from the RuleKind path,
     ''' unlisted kinds give Nothing, and that includes every collection kind.
     ''' </summary>
-    Protected Function GetRuleValue(ByVal kind As Definitions.RuleKind, ByVal propertyPath As String, ByVal propertyName As String, ByVal propertyKind As Definitions.PropertyKind, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal item As AssistantViewHandler, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Object
+    Protected Function GetRuleValue(ByVal kind As Definitions.RuleKind, ByVal propertyPath As String, ByVal propertyName As String, ByVal propertyKind As AddInSupport.PropertyKind, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Object
 
         Dim result As Object = Nothing
         Dim container As ControlWrapper
@@ -955,7 +955,7 @@ Friend MustInherit Class RuleNode
                     ' VisualStudioProperties and SolutionProperties read from the host, not from
                     ' the solution argument. They always describe the running IDE and its open
                     ' solution.
-                    result = Me.GetVisualStudioValue(m_Host.VisualStudio().Dte(), propertyPath)
+                    result = Me.GetVisualStudioValue(m_Host.Ide().Dte(), propertyPath)
 
                 Case Definitions.RuleKind.SolutionProperties
                     result = Me.GetSolutionValue(m_Host.SolutionManager(), propertyPath)
@@ -1044,7 +1044,7 @@ Friend MustInherit Class RuleNode
                     If element IsNot Nothing Then
                         ' For a parameter, its parent is read. For any other element, the element
                         ' itself is read.
-                        If element.GetKind() = Definitions.ElementKind2.Parameter Then
+                        If element.GetKind() = AddInSupport.DeclarationKind.Parameter Then
                             parentElement = element.GetParent()
                         Else
                             parentElement = element
@@ -1094,7 +1094,7 @@ Friend MustInherit Class RuleNode
     ''' This adjusts a value that was already read, so it is in the form the editor's choices use
     ''' before the comparison runs.
     ''' </summary>
-    Private Function ConvertValue(ByVal value As Object, ByVal propertyKind As Definitions.PropertyKind, ByVal propertyName As String) As Object
+    Private Function ConvertValue(ByVal value As Object, ByVal propertyKind As AddInSupport.PropertyKind, ByVal propertyName As String) As Object
         Dim result As Object = value
         If value IsNot Nothing Then
             Dim text As String
@@ -1115,7 +1115,7 @@ Friend MustInherit Class RuleNode
 
                 Case Else
                     Select Case propertyKind
-                        Case Definitions.PropertyKind.Boolean, Definitions.PropertyKind.Enum, Definitions.PropertyKind.FlagsEnum
+                        Case AddInSupport.PropertyKind.Boolean, AddInSupport.PropertyKind.Enum, AddInSupport.PropertyKind.FlagsEnum
                             ' Enumerations are compared as integers
                             If TypeOf value Is UInteger Then
                                 ' Only UInteger values are turned into Integer, and only under the
@@ -1247,7 +1247,7 @@ Friend MustInherit Class RuleNode
     ''' without the collection and AnyItemProperties handling of EvaluateWhenCondition. A missing or
     ''' empty list passes, and an unrecognised operator gives False.
     ''' </summary>
-    Protected Function EvaluateList(ByVal kind As Definitions.RuleKind, ByVal conditionsOperator As Definitions.ConditionsOperator, ByVal conditions As List(Of ItemCondition), ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal item As AssistantViewHandler, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
+    Protected Function EvaluateList(ByVal kind As Definitions.RuleKind, ByVal conditionsOperator As AddInSupport.ConditionsOperator, ByVal conditions As List(Of ItemCondition), ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
 
         Dim result As Boolean = False
         If conditions Is Nothing Then
@@ -1256,7 +1256,7 @@ Friend MustInherit Class RuleNode
             result = True
         Else
             Select Case conditionsOperator
-                Case Definitions.ConditionsOperator.All
+                Case AddInSupport.ConditionsOperator.All
                     result = True
                     For Each condition As ItemCondition In conditions
                         If Not Me.EvaluateNode(kind, condition, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, item, designer, control, element) Then
@@ -1265,7 +1265,7 @@ Friend MustInherit Class RuleNode
                         End If
                     Next
 
-                Case Definitions.ConditionsOperator.Any
+                Case AddInSupport.ConditionsOperator.Any
                     result = False
                     For Each condition As ItemCondition In conditions
                         If Me.EvaluateNode(kind, condition, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, item, designer, control, element) Then
@@ -1274,7 +1274,7 @@ Friend MustInherit Class RuleNode
                         End If
                     Next
 
-                Case Definitions.ConditionsOperator.None
+                Case AddInSupport.ConditionsOperator.None
                     result = True
                     For Each condition As ItemCondition In conditions
                         If Me.EvaluateNode(kind, condition, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, item, designer, control, element) Then
@@ -1308,7 +1308,7 @@ Friend MustInherit Class RuleNode
     ''' For files and folders, Code and CodeLineCount cover the whole document, from its first edit
     ''' point to its last. Other names return False, and the caller falls back to reflection.
     ''' </summary>
-    Private Function TryGetItemValue(ByVal item As AssistantViewHandler, ByVal name As String, ByRef value As Object) As Boolean
+    Private Function TryGetItemValue(ByVal item As ProjectItemWrapper, ByVal name As String, ByRef value As Object) As Boolean
         Dim result As Boolean = False
         Dim endPoint As EnvDTE.EditPoint = Nothing
         Dim startPoint As EnvDTE.EditPoint = Nothing
@@ -1325,7 +1325,7 @@ Friend MustInherit Class RuleNode
         Return result
     End Function
 
-    Private Sub GetItemBounds(ByVal item As AssistantViewHandler, ByRef startPoint As EnvDTE.EditPoint, ByRef endPoint As EnvDTE.EditPoint)
+    Private Sub GetItemBounds(ByVal item As ProjectItemWrapper, ByRef startPoint As EnvDTE.EditPoint, ByRef endPoint As EnvDTE.EditPoint)
         Dim document As DocumentWrapper = item.Document()
         ' Without a document, both points stay as the caller passed them, which is Nothing from
         ' every caller here.
@@ -1341,7 +1341,7 @@ Friend MustInherit Class RuleNode
     ''' </summary>
     Private Sub GetElementBounds(ByVal element As CodeModelItem, ByRef startPoint As EnvDTE.EditPoint, ByRef endPoint As EnvDTE.EditPoint)
         startPoint = element.FindDeclarationStart(Definitions.ElementKind.Default)
-        endPoint = element.GetEditPoint(Definitions.BoundaryKind.End, Definitions.ElementPart.Whole)
+        endPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
     End Sub
 
     ''' <summary>
@@ -1350,7 +1350,7 @@ Friend MustInherit Class RuleNode
     ''' </summary>
     Private Function TryGetControlValue(ByVal control As ControlWrapper, ByVal name As String, ByRef value As Object) As Boolean
         Dim result As Boolean = False
-        Dim access As Definitions.AccessLevel
+        Dim access As AddInSupport.AccessLevel
         Select Case name
             Case cElementAccessProperty
                 access = control.GetAccessModifier()
@@ -1395,7 +1395,7 @@ Friend MustInherit Class RuleNode
     ''' <summary>
     ''' Adds a node for the item that matched the rule to the results tree
     ''' </summary>
-    Protected Function AddResultNode(ByVal review As ReviewItem, ByVal kind As Definitions.RuleKind, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal reference As ReferenceInfo, ByVal item As AssistantViewHandler, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem, ByVal matchedText As String, ByVal matchOffset As Integer, ByVal message As String) As Boolean
+    Protected Function AddResultNode(ByVal review As ReviewItem, ByVal kind As Definitions.RuleKind, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem, ByVal matchedText As String, ByVal matchOffset As Integer, ByVal message As String) As Boolean
 
         Dim result As Boolean = True
         Dim endPoint As EnvDTE.EditPoint = Nothing
@@ -1406,49 +1406,49 @@ Friend MustInherit Class RuleNode
         ' attach to their project.
         Select Case kind
             Case Definitions.RuleKind.VisualStudioProperties, Definitions.RuleKind.SolutionProperties, Definitions.RuleKind.SolutionFolderCollection, Definitions.RuleKind.ProjectCollection
-                result = review.Review.Results.AddSolutionNode(review.ParentNode, message, Me)
+                result = review.Operation.GetState.AddSolutionNode(review.Name, message, Me)
 
             Case Definitions.RuleKind.SolutionFolderProperties
-                result = review.Review.Results.AddProjectNode(review.ParentNode, project, message, Me)
+                result = review.Operation.GetState.AddProjectNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.SolutionBuildConfigurationNameCollection
-                result = review.Review.Results.AddSolutionConfigurationsNode(review.ParentNode, message, Me)
+                result = review.Operation.GetState.AddSolutionConfigurationsNode(review.Name, message, Me)
 
             Case Definitions.RuleKind.SolutionBuildConfigurationName
-                result = review.Review.Results.AddSolutionConfigurationNode(review.ParentNode, solutionConfigurationName, message, Me)
+                result = review.Operation.GetState.AddSolutionConfigurationNode(review.Name, solutionConfigurationName, message, Me)
 
             Case Definitions.RuleKind.SolutionBuildPlatformNameCollection
-                result = review.Review.Results.AddSolutionPlatformsNode(review.ParentNode, message, Me)
+                result = review.Operation.GetState.AddSolutionPlatformsNode(review.Name, message, Me)
 
             Case Definitions.RuleKind.SolutionBuildPlatformName
-                result = review.Review.Results.AddSolutionPlatformNode(review.ParentNode, solutionPlatformName, message, Me)
+                result = review.Operation.GetState.AddSolutionPlatformNode(review.Name, solutionPlatformName, message, Me)
 
             Case Definitions.RuleKind.ProjectProperties, Definitions.RuleKind.ProjectFolderCollection, Definitions.RuleKind.FileCollection
-                result = review.Review.Results.AddProjectNode(review.ParentNode, project, message, Me)
+                result = review.Operation.GetState.AddProjectNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildConfigurationNameCollection
-                result = review.Review.Results.AddProjectConfigurationsNode(review.ParentNode, project, message, Me)
+                result = review.Operation.GetState.AddProjectConfigurationsNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildConfigurationName
-                result = review.Review.Results.AddProjectConfigurationNode(review.ParentNode, project, projectConfigurationName, message, Me)
+                result = review.Operation.GetState.AddProjectConfigurationNode(review.Name, project, projectConfigurationName, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildPlatformNameCollection
-                result = review.Review.Results.AddProjectPlatformsNode(review.ParentNode, project, message, Me)
+                result = review.Operation.GetState.AddProjectPlatformsNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildPlatformName
-                result = review.Review.Results.AddProjectPlatformNode(review.ParentNode, project, projectPlatformName, message, Me)
+                result = review.Operation.GetState.AddProjectPlatformNode(review.Name, project, projectPlatformName, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildConfigurationCollection
-                result = review.Review.Results.AddConfigurationRowsNode(review.ParentNode, project, message, Me)
+                result = review.Operation.GetState.AddConfigurationRowsNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildConfigurationProperties
-                result = review.Review.Results.AddConfigurationRowNode(review.ParentNode, project, projectConfigurationName, projectPlatformName, message, Me)
+                result = review.Operation.GetState.AddConfigurationRowNode(review.Name, project, projectConfigurationName, projectPlatformName, message, Me)
 
             Case Definitions.RuleKind.ReferenceCollection
-                result = review.Review.Results.AddReferencesNode(review.ParentNode, project, message, Me)
+                result = review.Operation.GetState.AddReferencesNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.ReferenceProperties
-                result = review.Review.Results.AddReferenceNode(review.ParentNode, project, reference, message, Me)
+                result = review.Operation.GetState.AddReferenceResult(review.Name, project, reference, message, Me)
 
             Case Definitions.RuleKind.FileProperties
                 ' With matched text, the node points at the match inside the file. Without it, the
@@ -1465,22 +1465,22 @@ Friend MustInherit Class RuleNode
                         ' the selection runs from 11 to 16.
                         startPoint.MoveToAbsoluteOffset(startPoint.AbsoluteCharOffset + matchOffset)
                         endPoint.MoveToAbsoluteOffset(startPoint.AbsoluteCharOffset + matchedText.Length)
-                        result = review.Review.Results.AddTextNode(review.ParentNode, item, element, message, Definitions.CommandVisibility.Default, matchedText, startPoint.Line, startPoint.LineCharOffset, endPoint.Line, endPoint.LineCharOffset, Nothing, Me)
+                        result = review.Operation.GetState.AddTextResult(review.Name, item, element, message, Definitions.CommandVisibility.Default, matchedText, startPoint.Line, startPoint.LineCharOffset, endPoint.Line, endPoint.LineCharOffset, Nothing, Me)
                     End If
                 Else
-                    result = review.Review.Results.AddItemNode(review.ParentNode, item, scope, message, Me)
+                    result = review.Operation.GetState.AddProjectItemResult(review.Name, item, scope, message, Me)
                 End If
 
             Case Definitions.RuleKind.ProjectFolderProperties
-                result = review.Review.Results.AddItemNode(review.ParentNode, item, scope, message, Me)
+                result = review.Operation.GetState.AddProjectItemResult(review.Name, item, scope, message, Me)
 
             Case Definitions.RuleKind.FormProperties, Definitions.RuleKind.ControlCollection
                 ' A designer is required here. FormProperties and ControlCollection results point
                 ' at its root component.
-                result = review.Review.Results.AddControlNode(review.ParentNode, item, designer.RootComponent(), message, Me)
+                result = review.Operation.GetState.AddControlResult(review.Name, item, designer.RootComponent(), message, Me)
 
             Case Definitions.RuleKind.ControlProperties, Definitions.RuleKind.SpecificControlProperties
-                result = review.Review.Results.AddControlNode(review.ParentNode, item, control, message, Me)
+                result = review.Operation.GetState.AddControlResult(review.Name, item, control, message, Me)
 
             Case Definitions.RuleKind.CodeElementProperties, Definitions.RuleKind.NamespaceProperties, Definitions.RuleKind.ClassProperties,
                  Definitions.RuleKind.ClassConstantProperties, Definitions.RuleKind.ClassFieldProperties, Definitions.RuleKind.ModuleProperties,
@@ -1490,7 +1490,7 @@ Friend MustInherit Class RuleNode
                  Definitions.RuleKind.EventProperties, Definitions.RuleKind.PropertyProperties, Definitions.RuleKind.MethodProperties,
                  Definitions.RuleKind.MethodConstantProperties, Definitions.RuleKind.MethodVariableProperties, Definitions.RuleKind.ParameterCollection,
                  Definitions.RuleKind.ParameterProperties, Definitions.RuleKind.AttributeProperties
-                result = review.Review.Results.AddCodeElementNode(review.ParentNode, item, element, message, Me)
+                result = review.Operation.GetState.AddCodeElementResult(review.Name, item, element, message, Me)
 
             Case Else
                 ' Every kind not handled above throws, including None, AnyItemProperties and the
@@ -1508,113 +1508,113 @@ Friend MustInherit Class RuleNode
         Dim result As String
         Select Case kind
             Case Definitions.RuleKind.AnyItemProperties
-                result = host.GetResourceString("TextRuleAnyItemProperties")
+                result = host.GetString("TextRuleAnyItemProperties")
             Case Definitions.RuleKind.VisualStudioProperties
-                result = host.GetResourceString("TextRuleVisualStudioProperties")
+                result = host.GetString("TextRuleVisualStudioProperties")
             Case Definitions.RuleKind.SolutionProperties
-                result = host.GetResourceString("TextRuleSolutionProperties")
+                result = host.GetString("TextRuleSolutionProperties")
             Case Definitions.RuleKind.SolutionBuildConfigurationNameCollection
-                result = host.GetResourceString("TextRuleSolutionBuildConfigurationNameCollection")
+                result = host.GetString("TextRuleSolutionBuildConfigurationNameCollection")
             Case Definitions.RuleKind.SolutionBuildConfigurationName
-                result = host.GetResourceString("TextRuleSolutionBuildConfigurationName")
+                result = host.GetString("TextRuleSolutionBuildConfigurationName")
             Case Definitions.RuleKind.SolutionBuildPlatformNameCollection
-                result = host.GetResourceString("TextRuleSolutionBuildPlatformNameCollection")
+                result = host.GetString("TextRuleSolutionBuildPlatformNameCollection")
             Case Definitions.RuleKind.SolutionBuildPlatformName
-                result = host.GetResourceString("TextRuleSolutionBuildPlatformName")
+                result = host.GetString("TextRuleSolutionBuildPlatformName")
             Case Definitions.RuleKind.SolutionFolderCollection
-                result = host.GetResourceString("TextRuleSolutionFolderCollection")
+                result = host.GetString("TextRuleSolutionFolderCollection")
             Case Definitions.RuleKind.SolutionFolderProperties
-                result = host.GetResourceString("TextRuleSolutionFolderProperties")
+                result = host.GetString("TextRuleSolutionFolderProperties")
             Case Definitions.RuleKind.ProjectCollection
-                result = host.GetResourceString("TextRuleProjectCollection")
+                result = host.GetString("TextRuleProjectCollection")
             Case Definitions.RuleKind.ProjectProperties
-                result = host.GetResourceString("TextRuleProjectProperties")
+                result = host.GetString("TextRuleProjectProperties")
             Case Definitions.RuleKind.ProjectBuildConfigurationNameCollection
-                result = host.GetResourceString("TextRuleProjectBuildConfigurationNameCollection")
+                result = host.GetString("TextRuleProjectBuildConfigurationNameCollection")
             Case Definitions.RuleKind.ProjectBuildConfigurationName
-                result = host.GetResourceString("TextRuleProjectBuildConfigurationName")
+                result = host.GetString("TextRuleProjectBuildConfigurationName")
             Case Definitions.RuleKind.ProjectBuildPlatformNameCollection
-                result = host.GetResourceString("TextRuleProjectBuildPlatformNameCollection")
+                result = host.GetString("TextRuleProjectBuildPlatformNameCollection")
             Case Definitions.RuleKind.ProjectBuildPlatformName
-                result = host.GetResourceString("TextRuleProjectBuildPlatformName")
+                result = host.GetString("TextRuleProjectBuildPlatformName")
             Case Definitions.RuleKind.ProjectBuildConfigurationCollection
-                result = host.GetResourceString("TextRuleProjectBuildConfigurationCollection")
+                result = host.GetString("TextRuleProjectBuildConfigurationCollection")
             Case Definitions.RuleKind.ProjectBuildConfigurationProperties
-                result = host.GetResourceString("TextRuleProjectBuildConfigurationProperties")
+                result = host.GetString("TextRuleProjectBuildConfigurationProperties")
             Case Definitions.RuleKind.ReferenceCollection
-                result = host.GetResourceString("TextRuleReferenceCollection")
+                result = host.GetString("TextRuleReferenceCollection")
             Case Definitions.RuleKind.ReferenceProperties
-                result = host.GetResourceString("TextRuleReferenceProperties")
+                result = host.GetString("TextRuleReferenceProperties")
             Case Definitions.RuleKind.FileCollection
-                result = host.GetResourceString("TextRuleFileCollection")
+                result = host.GetString("TextRuleFileCollection")
             Case Definitions.RuleKind.FileProperties
-                result = host.GetResourceString("TextRuleFileProperties")
+                result = host.GetString("TextRuleFileProperties")
             Case Definitions.RuleKind.ProjectFolderCollection
-                result = host.GetResourceString("TextRuleProjectFolderCollection")
+                result = host.GetString("TextRuleProjectFolderCollection")
             Case Definitions.RuleKind.ProjectFolderProperties
-                result = host.GetResourceString("TextRuleProjectFolderProperties")
+                result = host.GetString("TextRuleProjectFolderProperties")
             Case Definitions.RuleKind.FormProperties
-                result = host.GetResourceString("TextRuleFormProperties")
+                result = host.GetString("TextRuleFormProperties")
             Case Definitions.RuleKind.ControlCollection
-                result = host.GetResourceString("TextRuleControlCollection")
+                result = host.GetString("TextRuleControlCollection")
             Case Definitions.RuleKind.ControlProperties
-                result = host.GetResourceString("TextRuleControlProperties")
+                result = host.GetString("TextRuleControlProperties")
             Case Definitions.RuleKind.SpecificControlProperties
-                result = host.GetResourceString("TextRuleSpecificControlProperties")
+                result = host.GetString("TextRuleSpecificControlProperties")
             Case Definitions.RuleKind.CodeElementProperties
-                result = host.GetResourceString("TextRuleCodeElementProperties")
+                result = host.GetString("TextRuleCodeElementProperties")
             Case Definitions.RuleKind.NamespaceProperties
-                result = host.GetResourceString("TextRuleNamespaceProperties")
+                result = host.GetString("TextRuleNamespaceProperties")
             Case Definitions.RuleKind.ClassProperties
-                result = host.GetResourceString("TextRuleClassProperties")
+                result = host.GetString("TextRuleClassProperties")
             Case Definitions.RuleKind.ModuleProperties
-                result = host.GetResourceString("TextRuleModuleProperties")
+                result = host.GetString("TextRuleModuleProperties")
             Case Definitions.RuleKind.StructProperties
-                result = host.GetResourceString("TextRuleStructProperties")
+                result = host.GetString("TextRuleStructProperties")
             Case Definitions.RuleKind.EnumProperties
-                result = host.GetResourceString("TextRuleEnumProperties")
+                result = host.GetString("TextRuleEnumProperties")
             Case Definitions.RuleKind.EnumItemProperties
-                result = host.GetResourceString("TextRuleEnumItemProperties")
+                result = host.GetString("TextRuleEnumItemProperties")
             Case Definitions.RuleKind.DelegateProperties
-                result = host.GetResourceString("TextRuleDelegateProperties")
+                result = host.GetString("TextRuleDelegateProperties")
             Case Definitions.RuleKind.InterfaceProperties
-                result = host.GetResourceString("TextRuleInterfaceProperties")
+                result = host.GetString("TextRuleInterfaceProperties")
             Case Definitions.RuleKind.EventProperties
-                result = host.GetResourceString("TextRuleEventProperties")
+                result = host.GetString("TextRuleEventProperties")
             Case Definitions.RuleKind.PropertyProperties
-                result = host.GetResourceString("TextRulePropertyProperties")
+                result = host.GetString("TextRulePropertyProperties")
             Case Definitions.RuleKind.MethodProperties
-                result = host.GetResourceString("TextRuleMethodProperties")
+                result = host.GetString("TextRuleMethodProperties")
             Case Definitions.RuleKind.ClassConstantProperties
-                result = host.GetResourceString("TextRuleClassConstantProperties")
+                result = host.GetString("TextRuleClassConstantProperties")
             Case Definitions.RuleKind.ClassFieldProperties
-                result = host.GetResourceString("TextRuleClassFieldProperties")
+                result = host.GetString("TextRuleClassFieldProperties")
             Case Definitions.RuleKind.ModuleConstantProperties
-                result = host.GetResourceString("TextRuleModuleConstantProperties")
+                result = host.GetString("TextRuleModuleConstantProperties")
             Case Definitions.RuleKind.ModuleFieldProperties
-                result = host.GetResourceString("TextRuleModuleFieldProperties")
+                result = host.GetString("TextRuleModuleFieldProperties")
             Case Definitions.RuleKind.StructConstantProperties
-                result = host.GetResourceString("TextRuleStructConstantProperties")
+                result = host.GetString("TextRuleStructConstantProperties")
             Case Definitions.RuleKind.StructFieldProperties
-                result = host.GetResourceString("TextRuleStructFieldProperties")
+                result = host.GetString("TextRuleStructFieldProperties")
             Case Definitions.RuleKind.MethodConstantProperties
-                result = host.GetResourceString("TextRuleMethodConstantProperties")
+                result = host.GetString("TextRuleMethodConstantProperties")
             Case Definitions.RuleKind.MethodVariableProperties
-                result = host.GetResourceString("TextRuleMethodVariableProperties")
+                result = host.GetString("TextRuleMethodVariableProperties")
             Case Definitions.RuleKind.ParameterCollection
-                result = host.GetResourceString("TextRuleParameterCollection")
+                result = host.GetString("TextRuleParameterCollection")
             Case Definitions.RuleKind.ParameterProperties
-                result = host.GetResourceString("TextRuleParameterProperties")
+                result = host.GetString("TextRuleParameterProperties")
             Case Definitions.RuleKind.AttributeProperties
-                result = host.GetResourceString("TextRuleAttributeProperties")
+                result = host.GetString("TextRuleAttributeProperties")
             Case Definitions.RuleKind.ParentCodeElementProperties, Definitions.RuleKind.ParameterCollectionParentCodeElementProperties
-                result = host.GetResourceString("TextRuleParentCodeElementProperties")
+                result = host.GetString("TextRuleParentCodeElementProperties")
             Case Definitions.RuleKind.ContainerControlProperties
-                result = host.GetResourceString("TextRuleContainerControlProperties")
+                result = host.GetString("TextRuleContainerControlProperties")
             Case Definitions.RuleKind.ParentFormProperties
-                result = host.GetResourceString("TextRuleParentFormProperties")
+                result = host.GetString("TextRuleParentFormProperties")
             Case Definitions.RuleKind.ParentUserControlProperties
-                result = host.GetResourceString("TextRuleParentUserControlProperties")
+                result = host.GetString("TextRuleParentUserControlProperties")
             Case Else
                 result = ""
         End Select
@@ -1627,118 +1627,118 @@ Friend MustInherit Class RuleNode
     ''' the control glyph, the parent form kind uses the form glyph, and the parent code element
     ''' kinds get none.
     ''' </summary>
-    Friend Shared Function BuildChildRules(ByVal host As AddInHost, ByVal kind As Definitions.RuleKind) As Definitions.GlyphKind
-        Dim result As Definitions.GlyphKind
+    Friend Shared Function BuildChildRules(ByVal host As AddInHost, ByVal kind As Definitions.RuleKind) As AddInSupport.GlyphKind
+        Dim result As AddInSupport.GlyphKind
         Select Case kind
             Case Definitions.RuleKind.AnyItemProperties
-                result = Definitions.GlyphKind.AnyItem
+                result = AddInSupport.GlyphKind.AnyItem
             Case Definitions.RuleKind.VisualStudioProperties
-                Select Case host.VisualStudio().Version()
+                Select Case host.Ide().Version()
                     Case PageKindRequest.VisualStudio2005, PageKindRequest.VisualStudio2008
-                        result = Definitions.GlyphKind.VisualStudio2008
+                        result = AddInSupport.GlyphKind.VisualStudio2008
                     Case PageKindRequest.VisualStudio2010
-                        result = Definitions.GlyphKind.VisualStudio2010
+                        result = AddInSupport.GlyphKind.VisualStudio2010
                     Case Else
-                        result = Definitions.GlyphKind.VisualStudio2012
+                        result = AddInSupport.GlyphKind.VisualStudio2012
                 End Select
             Case Definitions.RuleKind.SolutionProperties
                 result = SolutionManager.DetermineSolutionKind(host)
             Case Definitions.RuleKind.SolutionBuildConfigurationNameCollection
-                result = Definitions.GlyphKind.ConfigurationNames
+                result = AddInSupport.GlyphKind.ConfigurationNames
             Case Definitions.RuleKind.SolutionBuildConfigurationName
-                result = Definitions.GlyphKind.ConfigurationName
+                result = AddInSupport.GlyphKind.ConfigurationName
             Case Definitions.RuleKind.SolutionBuildPlatformNameCollection
-                result = Definitions.GlyphKind.PlatformNames
+                result = AddInSupport.GlyphKind.PlatformNames
             Case Definitions.RuleKind.SolutionBuildPlatformName
-                result = Definitions.GlyphKind.PlatformName
+                result = AddInSupport.GlyphKind.PlatformName
             Case Definitions.RuleKind.SolutionFolderCollection
-                result = Definitions.GlyphKind.SolutionFolders
+                result = AddInSupport.GlyphKind.SolutionFolders
             Case Definitions.RuleKind.SolutionFolderProperties
-                result = Definitions.GlyphKind.SolutionFolder
+                result = AddInSupport.GlyphKind.SolutionFolder
             Case Definitions.RuleKind.ProjectCollection
-                result = Definitions.GlyphKind.Projects
+                result = AddInSupport.GlyphKind.Projects
             Case Definitions.RuleKind.ProjectProperties
-                result = Definitions.GlyphKind.Project
+                result = AddInSupport.GlyphKind.Project
             Case Definitions.RuleKind.ProjectBuildConfigurationNameCollection
-                result = Definitions.GlyphKind.ConfigurationNames
+                result = AddInSupport.GlyphKind.ConfigurationNames
             Case Definitions.RuleKind.ProjectBuildConfigurationName
-                result = Definitions.GlyphKind.ConfigurationName
+                result = AddInSupport.GlyphKind.ConfigurationName
             Case Definitions.RuleKind.ProjectBuildPlatformNameCollection
-                result = Definitions.GlyphKind.PlatformNames
+                result = AddInSupport.GlyphKind.PlatformNames
             Case Definitions.RuleKind.ProjectBuildPlatformName
-                result = Definitions.GlyphKind.PlatformName
+                result = AddInSupport.GlyphKind.PlatformName
             Case Definitions.RuleKind.ProjectBuildConfigurationCollection
-                result = Definitions.GlyphKind.ConfigurationRows
+                result = AddInSupport.GlyphKind.ConfigurationRows
             Case Definitions.RuleKind.ProjectBuildConfigurationProperties
-                result = Definitions.GlyphKind.ConfigurationRow
+                result = AddInSupport.GlyphKind.ConfigurationRow
             Case Definitions.RuleKind.ProjectFolderCollection
-                result = Definitions.GlyphKind.ProjectFolders
+                result = AddInSupport.GlyphKind.ProjectFolders
             Case Definitions.RuleKind.ProjectFolderProperties
-                result = Definitions.GlyphKind.ProjectFolder
+                result = AddInSupport.GlyphKind.ProjectFolder
             Case Definitions.RuleKind.ReferenceCollection
-                result = Definitions.GlyphKind.References
+                result = AddInSupport.GlyphKind.References
             Case Definitions.RuleKind.ReferenceProperties
-                result = Definitions.GlyphKind.Reference
+                result = AddInSupport.GlyphKind.Reference
             Case Definitions.RuleKind.FileCollection
-                result = Definitions.GlyphKind.Files
+                result = AddInSupport.GlyphKind.Files
             Case Definitions.RuleKind.FileProperties
-                result = Definitions.GlyphKind.File
+                result = AddInSupport.GlyphKind.File
             Case Definitions.RuleKind.FormProperties
-                result = Definitions.GlyphKind.Form
+                result = AddInSupport.GlyphKind.Form
             Case Definitions.RuleKind.ControlCollection
-                result = Definitions.GlyphKind.Controls
+                result = AddInSupport.GlyphKind.Controls
             Case Definitions.RuleKind.ControlProperties
-                result = Definitions.GlyphKind.Control
+                result = AddInSupport.GlyphKind.Control
             Case Definitions.RuleKind.SpecificControlProperties
-                result = Definitions.GlyphKind.Control
+                result = AddInSupport.GlyphKind.Control
             Case Definitions.RuleKind.CodeElementProperties
-                result = Definitions.GlyphKind.CodeElement
+                result = AddInSupport.GlyphKind.CodeElement
             Case Definitions.RuleKind.NamespaceProperties
-                result = Definitions.GlyphKind.Namespace
+                result = AddInSupport.GlyphKind.Namespace
             Case Definitions.RuleKind.ClassProperties
-                result = Definitions.GlyphKind.Class
+                result = AddInSupport.GlyphKind.Class
             Case Definitions.RuleKind.ClassConstantProperties
-                result = Definitions.GlyphKind.Constant
+                result = AddInSupport.GlyphKind.Constant
             Case Definitions.RuleKind.ClassFieldProperties
-                result = Definitions.GlyphKind.Field
+                result = AddInSupport.GlyphKind.Field
             Case Definitions.RuleKind.StructProperties
-                result = Definitions.GlyphKind.Struct
+                result = AddInSupport.GlyphKind.Structure
             Case Definitions.RuleKind.StructConstantProperties
-                result = Definitions.GlyphKind.Constant
+                result = AddInSupport.GlyphKind.Constant
             Case Definitions.RuleKind.StructFieldProperties
-                result = Definitions.GlyphKind.Field
+                result = AddInSupport.GlyphKind.Field
             Case Definitions.RuleKind.ModuleProperties
-                result = Definitions.GlyphKind.Module
+                result = AddInSupport.GlyphKind.Module
             Case Definitions.RuleKind.ModuleConstantProperties
-                result = Definitions.GlyphKind.Constant
+                result = AddInSupport.GlyphKind.Constant
             Case Definitions.RuleKind.ModuleFieldProperties
-                result = Definitions.GlyphKind.Field
+                result = AddInSupport.GlyphKind.Field
             Case Definitions.RuleKind.InterfaceProperties
-                result = Definitions.GlyphKind.Interface
+                result = AddInSupport.GlyphKind.Interface
             Case Definitions.RuleKind.EnumProperties
-                result = Definitions.GlyphKind.Enum
+                result = AddInSupport.GlyphKind.Enum
             Case Definitions.RuleKind.EnumItemProperties
-                result = Definitions.GlyphKind.EnumItem
+                result = AddInSupport.GlyphKind.EnumItem
             Case Definitions.RuleKind.DelegateProperties
-                result = Definitions.GlyphKind.Delegate
+                result = AddInSupport.GlyphKind.Delegate
             Case Definitions.RuleKind.EventProperties
-                result = Definitions.GlyphKind.Event
+                result = AddInSupport.GlyphKind.Event
             Case Definitions.RuleKind.PropertyProperties
-                result = Definitions.GlyphKind.Property
+                result = AddInSupport.GlyphKind.Property
             Case Definitions.RuleKind.MethodProperties
-                result = Definitions.GlyphKind.Method
+                result = AddInSupport.GlyphKind.Method
             Case Definitions.RuleKind.MethodConstantProperties
-                result = Definitions.GlyphKind.LocalConstant
+                result = AddInSupport.GlyphKind.LocalConstant
             Case Definitions.RuleKind.MethodVariableProperties
-                result = Definitions.GlyphKind.LocalVariable
+                result = AddInSupport.GlyphKind.LocalVariable
             Case Definitions.RuleKind.ParameterCollection
-                result = Definitions.GlyphKind.Parameters
+                result = AddInSupport.GlyphKind.Parameters
             Case Definitions.RuleKind.ParameterProperties
-                result = Definitions.GlyphKind.Parameter
+                result = AddInSupport.GlyphKind.Parameter
             Case Definitions.RuleKind.AttributeProperties
-                result = Definitions.GlyphKind.Attribute
+                result = AddInSupport.GlyphKind.Attribute
             Case Definitions.RuleKind.ParentCodeElementProperties, Definitions.RuleKind.ParameterCollectionParentCodeElementProperties
-                result = Definitions.GlyphKind.None
+                result = AddInSupport.GlyphKind.None
             Case Definitions.RuleKind.ContainerControlProperties
                 result = BuildChildRules(host, Definitions.RuleKind.ControlProperties)
             Case Definitions.RuleKind.ParentFormProperties
@@ -1746,7 +1746,7 @@ Friend MustInherit Class RuleNode
             Case Definitions.RuleKind.ParentUserControlProperties
                 result = BuildChildRules(host, Definitions.RuleKind.ControlProperties)
             Case Else
-                result = Definitions.GlyphKind.None
+                result = AddInSupport.GlyphKind.None
         End Select
         Return result
     End Function
@@ -1795,42 +1795,42 @@ Friend MustInherit Class RuleNode
     ''' These names are used both to read MethodKind and to list its choices. Unlisted kinds give
     ''' Nothing.
     ''' </summary>
-    Friend Shared Function GetMethodKindName(ByVal memberKind As Definitions.MemberKind) As String
+    Friend Shared Function GetMethodKindName(ByVal memberKind As AddInSupport.MemberRole) As String
         Dim result As String = Nothing
         Select Case memberKind
-            Case Definitions.MemberKind.MethodWithoutReturnValue
+            Case AddInSupport.MemberRole.Sub
                 result = "MethodWithoutReturnValue"
-            Case Definitions.MemberKind.MethodWithReturnValue
+            Case AddInSupport.MemberRole.Function
                 result = "MethodWithReturnValue"
-            Case Definitions.MemberKind.Property
+            Case AddInSupport.MemberRole.Property
                 result = "Property"
-            Case Definitions.MemberKind.Constructor
+            Case AddInSupport.MemberRole.Constructor
                 result = "Constructor"
-            Case Definitions.MemberKind.Destructor
+            Case AddInSupport.MemberRole.Destructor
                 result = "Destructor"
-            Case Definitions.MemberKind.PropertyGet
+            Case AddInSupport.MemberRole.PropertyGet
                 result = "PropertyGet"
-            Case Definitions.MemberKind.PropertyLet
+            Case AddInSupport.MemberRole.PropertyLet
                 result = "PropertyLet"
-            Case Definitions.MemberKind.PropertySet
+            Case AddInSupport.MemberRole.PropertySet
                 result = "PropertySet"
-            Case Definitions.MemberKind.Operator
+            Case AddInSupport.MemberRole.Operator
                 result = "Operator"
-            Case Definitions.MemberKind.Event
+            Case AddInSupport.MemberRole.Event
                 result = "Event"
-            Case Definitions.MemberKind.EventAdd
+            Case AddInSupport.MemberRole.EventAdd
                 result = "EventAdd"
-            Case Definitions.MemberKind.EventRemove
+            Case AddInSupport.MemberRole.EventRemove
                 result = "EventRemove"
-            Case Definitions.MemberKind.DllImportMethodWithoutReturnValue
+            Case AddInSupport.MemberRole.DllImportMethodWithoutReturnValue
                 result = "DllImportMethodWithoutReturnValue"
-            Case Definitions.MemberKind.DllImportMethodWithReturnValue
+            Case AddInSupport.MemberRole.DllImportMethodWithReturnValue
                 result = "DllImportMethodWithReturnValue"
-            Case Definitions.MemberKind.DeclareMethodWithoutReturnValue
+            Case AddInSupport.MemberRole.DeclareSub
                 result = "DeclareMethodWithoutReturnValue"
-            Case Definitions.MemberKind.DeclareMethodWithReturnValue
+            Case AddInSupport.MemberRole.DeclareFunction
                 result = "DeclareMethodWithReturnValue"
-            Case Definitions.MemberKind.EventRaiseEvent
+            Case AddInSupport.MemberRole.EventRaise
                 result = "EventRaiseEvent"
         End Select
         Return result
@@ -2127,12 +2127,12 @@ Friend MustInherit Class RuleNode
             Case Definitions.RuleKind.CodeElementProperties
                 AddCommonElementProperties(host, result)
                 AddAccessProperty(host, cElementAccessProperty, result)
-                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", Definitions.PropertyKind.Boolean)
-                AddProperty(host, result, cElementIsSharedProperty, cElementIsSharedProperty, "", Definitions.PropertyKind.Boolean)
+                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", AddInSupport.PropertyKind.Boolean)
+                AddProperty(host, result, cElementIsSharedProperty, cElementIsSharedProperty, "", AddInSupport.PropertyKind.Boolean)
                 AddCodeElementKindProperty(host, result)
-                AddProperty(host, result, cElementIsCodeTypeProperty, cElementIsCodeTypeProperty, "", Definitions.PropertyKind.Boolean)
+                AddProperty(host, result, cElementIsCodeTypeProperty, cElementIsCodeTypeProperty, "", AddInSupport.PropertyKind.Boolean)
 
             Case Definitions.RuleKind.NamespaceProperties
                 AddCommonElementProperties(host, result)
@@ -2140,21 +2140,21 @@ Friend MustInherit Class RuleNode
             Case Definitions.RuleKind.ClassProperties
                 AddCommonElementProperties(host, result)
                 AddAccessProperty(host, cElementAccessProperty, result)
-                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", Definitions.PropertyKind.Boolean)
+                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", AddInSupport.PropertyKind.Boolean)
                 ' ClassKind and InheritanceKind are not in IsCodeElementProperty, so they are read
                 ' by reflection from the underlying element.
                 AddEnumProperty(host, result, cElementClassKindProperty, cElementClassKindProperty, "", GetType(EnvDTE80.vsCMClassKind), Definitions.ItemAccess.AllowNone, "TextNone")
-                AddProperty(host, result, cElementIsAbstractProperty, cElementIsAbstractProperty, "", Definitions.PropertyKind.Boolean)
+                AddProperty(host, result, cElementIsAbstractProperty, cElementIsAbstractProperty, "", AddInSupport.PropertyKind.Boolean)
                 AddEnumProperty(host, result, cElementInheritanceKindProperty, cElementInheritanceKindProperty, "", GetType(EnvDTE80.vsCMInheritanceKind), Definitions.ItemAccess.AllowNone, "TextNone")
 
             Case Definitions.RuleKind.ModuleProperties, Definitions.RuleKind.StructProperties, Definitions.RuleKind.EnumProperties,
                  Definitions.RuleKind.ClassConstantProperties, Definitions.RuleKind.ModuleConstantProperties, Definitions.RuleKind.StructConstantProperties
                 AddCommonElementProperties(host, result)
                 AddAccessProperty(host, cElementAccessProperty, result)
-                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", Definitions.PropertyKind.String)
+                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", AddInSupport.PropertyKind.String)
 
             Case Definitions.RuleKind.EnumItemProperties
                 AddCommonElementProperties(host, result)
@@ -2162,63 +2162,63 @@ Friend MustInherit Class RuleNode
             Case Definitions.RuleKind.DelegateProperties, Definitions.RuleKind.InterfaceProperties
                 AddCommonElementProperties(host, result)
                 AddAccessProperty(host, cElementAccessProperty, result)
-                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", Definitions.PropertyKind.Boolean)
+                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", AddInSupport.PropertyKind.Boolean)
 
             Case Definitions.RuleKind.EventProperties
                 AddCommonElementProperties(host, result)
                 AddAccessProperty(host, cElementAccessProperty, result)
-                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementIsSharedProperty, cElementIsSharedProperty, "", Definitions.PropertyKind.Boolean)
-                AddProperty(host, result, cElementIsPropertyStyleEventProperty, cElementIsPropertyStyleEventProperty, "", Definitions.PropertyKind.Boolean)
+                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementIsSharedProperty, cElementIsSharedProperty, "", AddInSupport.PropertyKind.Boolean)
+                AddProperty(host, result, cElementIsPropertyStyleEventProperty, cElementIsPropertyStyleEventProperty, "", AddInSupport.PropertyKind.Boolean)
                 AddEnumProperty(host, result, cElementOverrideKindProperty, cElementOverrideKindProperty, "", GetType(EnvDTE80.vsCMOverrideKind), Definitions.ItemAccess.AllowNone, "TextNone")
 
             Case Definitions.RuleKind.PropertyProperties
                 AddCommonElementProperties(host, result)
                 AddAccessProperty(host, cElementAccessProperty, result)
-                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", Definitions.PropertyKind.Boolean)
-                AddProperty(host, result, cElementIsSharedProperty, cElementIsSharedProperty, "", Definitions.PropertyKind.Boolean)
-                AddProperty(host, result, cElementIsDefaultProperty, cElementIsDefaultProperty, "", Definitions.PropertyKind.Boolean)
+                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", AddInSupport.PropertyKind.Boolean)
+                AddProperty(host, result, cElementIsSharedProperty, cElementIsSharedProperty, "", AddInSupport.PropertyKind.Boolean)
+                AddProperty(host, result, cElementIsDefaultProperty, cElementIsDefaultProperty, "", AddInSupport.PropertyKind.Boolean)
                 AddEnumProperty(host, result, cElementOverrideKindProperty, cElementOverrideKindProperty, "", GetType(EnvDTE80.vsCMOverrideKind), Definitions.ItemAccess.AllowNone, "TextNone")
                 AddEnumProperty(host, result, cElementReadWriteProperty, cElementReadWriteProperty, "", GetType(EnvDTE80.vsCMPropertyKind), Definitions.ItemAccess.AllowNone, "TextNone")
 
             Case Definitions.RuleKind.MethodProperties
                 AddCommonElementProperties(host, result)
                 AddAccessProperty(host, cElementAccessProperty, result)
-                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", Definitions.PropertyKind.Boolean)
-                AddProperty(host, result, cElementIsSharedProperty, cElementIsSharedProperty, "", Definitions.PropertyKind.Boolean)
-                AddProperty(host, result, cElementCanOverrideProperty, cElementCanOverrideProperty, "", Definitions.PropertyKind.Boolean)
-                AddProperty(host, result, cElementIsOverloadedProperty, cElementIsOverloadedProperty, "", Definitions.PropertyKind.Boolean)
-                AddProperty(host, result, cElementMustImplementProperty, cElementMustImplementProperty, "", Definitions.PropertyKind.Boolean)
+                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", AddInSupport.PropertyKind.Boolean)
+                AddProperty(host, result, cElementIsSharedProperty, cElementIsSharedProperty, "", AddInSupport.PropertyKind.Boolean)
+                AddProperty(host, result, cElementCanOverrideProperty, cElementCanOverrideProperty, "", AddInSupport.PropertyKind.Boolean)
+                AddProperty(host, result, cElementIsOverloadedProperty, cElementIsOverloadedProperty, "", AddInSupport.PropertyKind.Boolean)
+                AddProperty(host, result, cElementMustImplementProperty, cElementMustImplementProperty, "", AddInSupport.PropertyKind.Boolean)
                 AddMethodKindProperty(host, result)
                 AddEnumProperty(host, result, cElementOverrideKindProperty, cElementOverrideKindProperty, "", GetType(EnvDTE80.vsCMOverrideKind), Definitions.ItemAccess.AllowNone, "TextNone")
 
             Case Definitions.RuleKind.ClassFieldProperties, Definitions.RuleKind.ModuleFieldProperties, Definitions.RuleKind.StructFieldProperties
                 AddCommonElementProperties(host, result)
                 AddAccessProperty(host, cElementAccessProperty, result)
-                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", Definitions.PropertyKind.String)
-                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", Definitions.PropertyKind.Boolean)
-                AddProperty(host, result, cElementIsSharedProperty, cElementIsSharedProperty, "", Definitions.PropertyKind.Boolean)
+                AddProperty(host, result, cElementDocCommentProperty, cElementDocCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementCommentProperty, cElementCommentProperty, "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, cElementIsGenericProperty, cElementIsGenericProperty, "", AddInSupport.PropertyKind.Boolean)
+                AddProperty(host, result, cElementIsSharedProperty, cElementIsSharedProperty, "", AddInSupport.PropertyKind.Boolean)
 
             Case Definitions.RuleKind.MethodConstantProperties, Definitions.RuleKind.MethodVariableProperties
                 AddCommonElementProperties(host, result)
 
             Case Definitions.RuleKind.ParameterProperties
                 AddCommonElementProperties(host, result)
-                AddProperty(host, result, "DefaultValue", "DefaultValue", "", Definitions.PropertyKind.String)
+                AddProperty(host, result, "DefaultValue", "DefaultValue", "", AddInSupport.PropertyKind.String)
                 AddEnumProperty(host, result, "ParameterKind", "ParameterKind", "", GetType(EnvDTE80.vsCMParameterKind), Definitions.ItemAccess.AllowNone, "TextNone")
 
             Case Definitions.RuleKind.AttributeProperties
                 AddCommonElementProperties(host, result)
-                AddProperty(host, result, "Target", "Target", "", Definitions.PropertyKind.String)
-                AddProperty(host, result, "Value", "Value", "", Definitions.PropertyKind.String)
+                AddProperty(host, result, "Target", "Target", "", AddInSupport.PropertyKind.String)
+                AddProperty(host, result, "Value", "Value", "", AddInSupport.PropertyKind.String)
 
             Case Definitions.RuleKind.ParentCodeElementProperties, Definitions.RuleKind.ParameterCollectionParentCodeElementProperties
                 result = GetRuleProperties(host, Definitions.RuleKind.CodeElementProperties, assemblyName, typeFullName)
@@ -2230,7 +2230,7 @@ Friend MustInherit Class RuleNode
                 result = GetRuleProperties(host, Definitions.RuleKind.ControlProperties, assemblyName, typeFullName)
 
             Case Else
-                AddProperty(host, result, "Count", "Count", "", Definitions.PropertyKind.Int32)
+                AddProperty(host, result, "Count", "Count", "", AddInSupport.PropertyKind.Int32)
         End Select
         Return result
     End Function
@@ -2239,9 +2239,9 @@ Friend MustInherit Class RuleNode
     ''' Boolean properties get fixed False and True choices. Every property added through this
     ''' overload is Required and uses "TextNone".
     ''' </summary>
-    Private Shared Sub AddProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem), ByVal name As String, ByVal path As String, ByVal description As String, ByVal kind As Definitions.PropertyKind)
+    Private Shared Sub AddProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem), ByVal name As String, ByVal path As String, ByVal description As String, ByVal kind As AddInSupport.PropertyKind)
         Dim values As List(Of NameValuePair) = Nothing
-        If kind = Definitions.PropertyKind.Boolean Then
+        If kind = AddInSupport.PropertyKind.Boolean Then
             values = New List(Of NameValuePair)
             AddValue(values, "False", False)
             AddValue(values, "True", True)
@@ -2249,7 +2249,7 @@ Friend MustInherit Class RuleNode
         AddProperty(host, properties, name, path, description, kind, values, Definitions.ItemAccess.Required, "TextNone")
     End Sub
 
-    Private Shared Sub AddProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem), ByVal name As String, ByVal path As String, ByVal description As String, ByVal kind As Definitions.PropertyKind, ByVal values As List(Of NameValuePair), ByVal access As Definitions.ItemAccess, ByVal noneText As String)
+    Private Shared Sub AddProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem), ByVal name As String, ByVal path As String, ByVal description As String, ByVal kind As AddInSupport.PropertyKind, ByVal values As List(Of NameValuePair), ByVal access As Definitions.ItemAccess, ByVal noneText As String)
         ' A property named "Name" is always shown as "(Name)". Only the display name changes, and
         ' the path stays "Name".
         If name = cNameProperty Then
@@ -2261,20 +2261,20 @@ Friend MustInherit Class RuleNode
 
     Private Shared Sub AddEnumProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem), ByVal name As String, ByVal path As String, ByVal description As String, ByVal enumType As Type, ByVal access As Definitions.ItemAccess, ByVal noneText As String)
         Dim values As List(Of NameValuePair) = GetEnumValues(enumType)
-        Dim kind As Definitions.PropertyKind
+        Dim kind As AddInSupport.PropertyKind
         ' An enum with exactly two members is offered as Boolean and keeps its own two values.
         ' Three or more members make it an Enum.
         If values.Count = 2 Then
-            kind = Definitions.PropertyKind.Boolean
+            kind = AddInSupport.PropertyKind.Boolean
         Else
-            kind = Definitions.PropertyKind.Enum
+            kind = AddInSupport.PropertyKind.Enum
         End If
         AddProperty(host, properties, name, path, description, kind, values, access, noneText)
     End Sub
 
     Private Shared Sub AddFlagsEnumProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem), ByVal name As String, ByVal path As String, ByVal description As String, ByVal enumType As Type, ByVal access As Definitions.ItemAccess, ByVal noneText As String)
         Dim values As List(Of NameValuePair) = GetEnumValues(enumType)
-        AddProperty(host, properties, name, path, description, Definitions.PropertyKind.FlagsEnum, values, access, noneText)
+        AddProperty(host, properties, name, path, description, AddInSupport.PropertyKind.FlagsEnum, values, access, noneText)
     End Sub
 
     Private Shared Sub AddRuleKindProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem), ByVal filter As RuleKindFilter)
@@ -2313,15 +2313,15 @@ Friend MustInherit Class RuleNode
                 End If
             Next
         End If
-        AddProperty(host, properties, "Kind", cRuleKindPathProperty, "", Definitions.PropertyKind.Enum, values, Definitions.ItemAccess.Required, "TextNone")
+        AddProperty(host, properties, "Kind", cRuleKindPathProperty, "", AddInSupport.PropertyKind.Enum, values, Definitions.ItemAccess.Required, "TextNone")
     End Sub
 
     Private Shared Sub AddCodeElementKindProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
         Dim values As New List(Of NameValuePair)
         Dim fields() As FieldInfo
-        Dim kind As Definitions.ElementKind2
+        Dim kind As AddInSupport.DeclarationKind
         Dim instance As Object
-        Dim enumType As Type = GetType(Definitions.ElementKind2)
+        Dim enumType As Type = GetType(AddInSupport.DeclarationKind)
 
         instance = Activator.CreateInstance(enumType)
         fields = enumType.GetFields()
@@ -2334,18 +2334,18 @@ Friend MustInherit Class RuleNode
                     Continue For
                 End If
                 fieldValue = field.GetValue(instance)
-                kind = CType(CInt(fieldValue), Definitions.ElementKind2)
+                kind = CType(CInt(fieldValue), AddInSupport.DeclarationKind)
                 ' Other is never offered, and kinds without display text are dropped.
-                If kind <> Definitions.ElementKind2.Other Then
+                If kind <> AddInSupport.DeclarationKind.Other Then
                     resource = CodeModelItem.GetElementKindName(kind)
-                    text = CodeModelItem.GetKindText(host, kind, ExecutionFlags.Option1, Definitions.MemberKind.None)
+                    text = CodeModelItem.GetKindText(host, kind, ExecutionFlags.Option1, AddInSupport.MemberRole.None)
                     If text <> "" Then
                         AddValue(values, text, resource)
                     End If
                 End If
             Next
         End If
-        AddProperty(host, properties, "Kind", cElementKindProperty, "", Definitions.PropertyKind.Enum, values, Definitions.ItemAccess.Required, "TextNone")
+        AddProperty(host, properties, "Kind", cElementKindProperty, "", AddInSupport.PropertyKind.Enum, values, Definitions.ItemAccess.Required, "TextNone")
     End Sub
 
     Private Shared Sub AddAnyItemProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
@@ -2360,40 +2360,40 @@ Friend MustInherit Class RuleNode
         AddValue(values, "Visual Studio 2008", "9.0")
         AddValue(values, "Visual Studio 2010", "10.0")
         AddValue(values, "Visual Studio 2012", "11.0")
-        AddProperty(host, properties, "Version", "Version", "", Definitions.PropertyKind.Enum, values, Definitions.ItemAccess.Required, "TextNone")
-        AddProperty(host, properties, "Edition", "Edition", "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "Version", "Version", "", AddInSupport.PropertyKind.Enum, values, Definitions.ItemAccess.Required, "TextNone")
+        AddProperty(host, properties, "Edition", "Edition", "", AddInSupport.PropertyKind.String)
         ' "File Name" and "Folder" share the FullName path, and ConvertValue tells them apart by
         ' display name.
-        AddProperty(host, properties, "File Name", cElementFullNameProperty, "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "Folder", cElementFullNameProperty, "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "LocaleId", "LocaleID", "", Definitions.PropertyKind.Int32)
+        AddProperty(host, properties, "File Name", cElementFullNameProperty, "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "Folder", cElementFullNameProperty, "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "LocaleId", "LocaleID", "", AddInSupport.PropertyKind.Int32)
     End Sub
 
     Private Shared Sub AddSolutionProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
-        AddProperty(host, properties, "(Name)", "Properties.Item(""Name"").Value", "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "(Name)", "Properties.Item(""Name"").Value", "", AddInSupport.PropertyKind.String)
         ' Both entries read the solution's Path property. ConvertValue cuts it down to the file
         ' name or the folder.
-        AddProperty(host, properties, "File Name", "Properties.Item(""Path"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "Folder", "Properties.Item(""Path"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, cDescriptionProperty, "Properties.Item(""Description"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "ActiveConfig", "Properties.Item(""ActiveConfig"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "StartupProject", "Properties.Item(""StartupProject"").Value", "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "File Name", "Properties.Item(""Path"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "Folder", "Properties.Item(""Path"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, cDescriptionProperty, "Properties.Item(""Description"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "ActiveConfig", "Properties.Item(""ActiveConfig"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "StartupProject", "Properties.Item(""StartupProject"").Value", "", AddInSupport.PropertyKind.String)
     End Sub
 
     Private Shared Sub AddConfigurationNameProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
-        AddProperty(host, properties, "(ConfigurationName)", cNameProperty, "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "(ConfigurationName)", cNameProperty, "", AddInSupport.PropertyKind.String)
     End Sub
 
     Private Shared Sub AddPlatformNameProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
-        AddProperty(host, properties, "(PlatformName)", cNameProperty, "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "(PlatformName)", cNameProperty, "", AddInSupport.PropertyKind.String)
     End Sub
 
     Private Shared Sub AddSolutionFolderProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
-        AddProperty(host, properties, "(Name)", cNameProperty, "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "(Name)", cNameProperty, "", AddInSupport.PropertyKind.String)
     End Sub
 
     Private Shared Sub AddProjectProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
-        AddProperty(host, properties, "(Name)", cNameProperty, "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "(Name)", cNameProperty, "", AddInSupport.PropertyKind.String)
         AddTargetFrameworkProperty(host, properties)
         AddProjectLanguageProperty(host, properties)
         AddProjectTypeGuidsProperty(host, properties)
@@ -2408,8 +2408,8 @@ Friend MustInherit Class RuleNode
     Private Shared Sub AddProjectConfigurationProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
         ' ConfigurationName and PlatformName are read directly from the configuration object. The
         ' reflected properties go through its Properties collection.
-        AddProperty(host, properties, "(ConfigurationName)", "ConfigurationName", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "(PlatformName)", "PlatformName", "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "(ConfigurationName)", "ConfigurationName", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "(PlatformName)", "PlatformName", "", AddInSupport.PropertyKind.String)
         AddTypeProperties(host, properties, GetType(VSLangProj80.ProjectConfigurationProperties3), ItemAccessMode.Prefixed, New NameFilter(AddressOf IsExcludedConfigurationProperty), "")
     End Sub
 
@@ -2419,27 +2419,27 @@ Friend MustInherit Class RuleNode
 
     Private Shared Sub AddFileProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
         AddFileLanguageProperty(host, properties)
-        AddProperty(host, properties, "(Name)", cNameProperty, "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "Filesize", "Properties.Item(""Filesize"").Value", "", Definitions.PropertyKind.UInt32)
-        AddProperty(host, properties, "HTMLTitle", "Properties.Item(""HTMLTitle"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "Author", "Properties.Item(""Author"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "DateCreated", "Properties.Item(""DateCreated"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "DateModified", "Properties.Item(""DateModified"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "ModifiedBy", "Properties.Item(""ModifiedBy"").Value", "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "(Name)", cNameProperty, "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "Filesize", "Properties.Item(""Filesize"").Value", "", AddInSupport.PropertyKind.UInt32)
+        AddProperty(host, properties, "HTMLTitle", "Properties.Item(""HTMLTitle"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "Author", "Properties.Item(""Author"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "DateCreated", "Properties.Item(""DateCreated"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "DateModified", "Properties.Item(""DateModified"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "ModifiedBy", "Properties.Item(""ModifiedBy"").Value", "", AddInSupport.PropertyKind.String)
         AddEnumProperty(host, properties, "BuildAction", "Properties.Item(""BuildAction"").Value", "", GetType(VSLangProj.prjBuildAction), Definitions.ItemAccess.AllowNone, "TextNone")
-        AddProperty(host, properties, "CustomTool", "Properties.Item(""CustomTool"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "CustomToolNamespace", "Properties.Item(""CustomToolNamespace"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "CustomToolOutput", "Properties.Item(""CustomToolOutput"").Value", "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, "IsCustomToolOutput", "Properties.Item(""IsCustomToolOutput"").Value", "", Definitions.PropertyKind.Boolean)
-        AddProperty(host, properties, "IsDependentFile", "Properties.Item(""IsDependentFile"").Value", "", Definitions.PropertyKind.Boolean)
-        AddProperty(host, properties, "IsLink", "Properties.Item(""IsLink"").Value", "", Definitions.PropertyKind.Boolean)
-        AddProperty(host, properties, "IsDesignTimeBuildInput", "Properties.Item(""IsDesignTimeBuildInput"").Value", "", Definitions.PropertyKind.Boolean)
+        AddProperty(host, properties, "CustomTool", "Properties.Item(""CustomTool"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "CustomToolNamespace", "Properties.Item(""CustomToolNamespace"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "CustomToolOutput", "Properties.Item(""CustomToolOutput"").Value", "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, "IsCustomToolOutput", "Properties.Item(""IsCustomToolOutput"").Value", "", AddInSupport.PropertyKind.Boolean)
+        AddProperty(host, properties, "IsDependentFile", "Properties.Item(""IsDependentFile"").Value", "", AddInSupport.PropertyKind.Boolean)
+        AddProperty(host, properties, "IsLink", "Properties.Item(""IsLink"").Value", "", AddInSupport.PropertyKind.Boolean)
+        AddProperty(host, properties, "IsDesignTimeBuildInput", "Properties.Item(""IsDesignTimeBuildInput"").Value", "", AddInSupport.PropertyKind.Boolean)
         AddEnumProperty(host, properties, "CopyToOutputDirectory", "Properties.Item(""CopyToOutputDirectory"").Value", "", GetType(VSLangProj80.__COPYTOOUTPUTSTATE), Definitions.ItemAccess.AllowNone, "TextNone")
         AddCodeProperties(host, properties)
     End Sub
 
     Private Shared Sub AddProjectFolderProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
-        AddProperty(host, properties, "(Name)", cNameProperty, "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "(Name)", cNameProperty, "", AddInSupport.PropertyKind.String)
     End Sub
 
     Private Shared Sub AddFormProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
@@ -2460,7 +2460,7 @@ Friend MustInherit Class RuleNode
             ' just leaves the list empty.
             Dim controlType As Type = controlAssembly.GetType(typeFullName, False, True)
             If controlType IsNot Nothing Then
-                AddProperty(host, properties, "(Name)", cNameProperty, "", Definitions.PropertyKind.String)
+                AddProperty(host, properties, "(Name)", cNameProperty, "", AddInSupport.PropertyKind.String)
                 ' "(Name)" is added first, and the filter drops the reflected Name so it is not
                 ' listed twice.
                 AddTypeProperties(host, properties, controlType, ItemAccessMode.Direct, New NameFilter(AddressOf IsNameProperty), "")
@@ -2469,11 +2469,11 @@ Friend MustInherit Class RuleNode
     End Sub
 
     Private Shared Sub AddCommonElementProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
-        AddProperty(host, properties, "(Name)", cNameProperty, "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, cElementNameLengthProperty, cElementNameLengthProperty, "", Definitions.PropertyKind.Int32)
-        AddProperty(host, properties, cElementFullNameProperty, cElementFullNameProperty, "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, "(Name)", cNameProperty, "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, cElementNameLengthProperty, cElementNameLengthProperty, "", AddInSupport.PropertyKind.Int32)
+        AddProperty(host, properties, cElementFullNameProperty, cElementFullNameProperty, "", AddInSupport.PropertyKind.String)
         AddCodeProperties(host, properties)
-        AddProperty(host, properties, cElementDeclarationProperty, cElementDeclarationProperty, "", Definitions.PropertyKind.String)
+        AddProperty(host, properties, cElementDeclarationProperty, cElementDeclarationProperty, "", AddInSupport.PropertyKind.String)
     End Sub
 
     ''' <summary>
@@ -2481,7 +2481,7 @@ Friend MustInherit Class RuleNode
     ''' </summary>
     Private Shared Sub AddTypeProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem), ByVal targetType As Type, ByVal accessMode As ItemAccessMode, ByVal filter As NameFilter, Optional ByVal prefix As String = "")
         Dim descriptors As Dictionary(Of String, PropertyDescriptorItem)
-        Dim kind As Definitions.PropertyKind
+        Dim kind As AddInSupport.PropertyKind
         Dim valueType As Type
         Dim source As ComboSource
         Dim description As String
@@ -2514,7 +2514,7 @@ Friend MustInherit Class RuleNode
                         description = descriptor.GetDescription()
                         valueType = descriptor.ValueType()
                         kind = GetPropertyKind(valueType)
-                        If kind = Definitions.PropertyKind.Unknown Then
+                        If kind = AddInSupport.PropertyKind.Unknown Then
                             ' Only one level of sub-properties
                             If prefix = "" Then
                                 ' A type with no comparable kind is dropped unless
@@ -2524,11 +2524,11 @@ Friend MustInherit Class RuleNode
                                     AddTypeProperties(host, properties, valueType, ItemAccessMode.Direct, Nothing, name)
                                 End If
                             End If
-                        ElseIf kind = Definitions.PropertyKind.Enum Then
+                        ElseIf kind = AddInSupport.PropertyKind.Enum Then
                             ' Enums and flags enums get their member lists, so the editor can
                             ' offer named choices.
                             AddEnumProperty(host, properties, name, path, description, valueType, Definitions.ItemAccess.AllowNone, "TextNone")
-                        ElseIf kind = Definitions.PropertyKind.FlagsEnum Then
+                        ElseIf kind = AddInSupport.PropertyKind.FlagsEnum Then
                             AddFlagsEnumProperty(host, properties, name, path, description, valueType, Definitions.ItemAccess.AllowNone, "TextNone")
                         Else
                             AddProperty(host, properties, name, path, description, kind)
@@ -2560,48 +2560,48 @@ Friend MustInherit Class RuleNode
     ''' Types that are not listed, such as arrays or other classes, give Unknown. The caller then
     ''' skips them or expands them. Flags enums are told apart through ReflectionHelper.IsFlagsEnum.
     ''' </summary>
-    Private Shared Function GetPropertyKind(ByVal valueType As Type) As Definitions.PropertyKind
-        Dim result As Definitions.PropertyKind = Definitions.PropertyKind.Unknown
+    Private Shared Function GetPropertyKind(ByVal valueType As Type) As AddInSupport.PropertyKind
+        Dim result As AddInSupport.PropertyKind = AddInSupport.PropertyKind.Unknown
         If valueType IsNot Nothing Then
             If valueType.IsEnum Then
                 If ReflectionHelper.IsFlagsEnum(valueType) Then
-                    result = Definitions.PropertyKind.FlagsEnum
+                    result = AddInSupport.PropertyKind.FlagsEnum
                 Else
-                    result = Definitions.PropertyKind.Enum
+                    result = AddInSupport.PropertyKind.Enum
                 End If
             Else
                 Dim fullName As String = valueType.FullName
                 Select Case fullName
                     Case "System.String"
-                        result = Definitions.PropertyKind.String
+                        result = AddInSupport.PropertyKind.String
                     Case "System.Byte"
-                        result = Definitions.PropertyKind.Byte
+                        result = AddInSupport.PropertyKind.Byte
                     Case "System.SByte"
-                        result = Definitions.PropertyKind.SByte
+                        result = AddInSupport.PropertyKind.SByte
                     Case "System.Int16"
-                        result = Definitions.PropertyKind.Int16
+                        result = AddInSupport.PropertyKind.Int16
                     Case "System.UInt16"
-                        result = Definitions.PropertyKind.UInt16
+                        result = AddInSupport.PropertyKind.UInt16
                     Case "System.Int32"
-                        result = Definitions.PropertyKind.Int32
+                        result = AddInSupport.PropertyKind.Int32
                     Case "System.UInt32"
-                        result = Definitions.PropertyKind.UInt32
+                        result = AddInSupport.PropertyKind.UInt32
                     Case "System.Int64"
-                        result = Definitions.PropertyKind.Int64
+                        result = AddInSupport.PropertyKind.Int64
                     Case "System.UInt64"
-                        result = Definitions.PropertyKind.UInt64
+                        result = AddInSupport.PropertyKind.UInt64
                     Case "System.Single"
-                        result = Definitions.PropertyKind.Single
+                        result = AddInSupport.PropertyKind.Single
                     Case "System.Double"
-                        result = Definitions.PropertyKind.Double
+                        result = AddInSupport.PropertyKind.Double
                     Case "System.Decimal"
-                        result = Definitions.PropertyKind.Decimal
+                        result = AddInSupport.PropertyKind.Decimal
                     Case "System.Boolean"
-                        result = Definitions.PropertyKind.Boolean
+                        result = AddInSupport.PropertyKind.Boolean
                     Case "System.DateTime"
-                        result = Definitions.PropertyKind.DateTime
+                        result = AddInSupport.PropertyKind.DateTime
                     Case "System.Drawing.Color"
-                        result = Definitions.PropertyKind.Color
+                        result = AddInSupport.PropertyKind.Color
                 End Select
             End If
         End If
@@ -2624,8 +2624,8 @@ Friend MustInherit Class RuleNode
     End Sub
 
     Private Shared Sub AddCodeProperties(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
-        AddProperty(host, properties, cElementCodeProperty, cElementCodeProperty, "", Definitions.PropertyKind.String)
-        AddProperty(host, properties, cElementCodeLineCountProperty, cElementCodeLineCountProperty, "", Definitions.PropertyKind.Int32)
+        AddProperty(host, properties, cElementCodeProperty, cElementCodeProperty, "", AddInSupport.PropertyKind.String)
+        AddProperty(host, properties, cElementCodeLineCountProperty, cElementCodeLineCountProperty, "", AddInSupport.PropertyKind.Int32)
     End Sub
 
     Private Shared Sub AddTargetFrameworkProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
@@ -2634,7 +2634,7 @@ Friend MustInherit Class RuleNode
         AddValue(values, ".NET Framework 3.0", "30000")
         AddValue(values, ".NET Framework 3.5", "30005")
         AddValue(values, ".NET Framework 4.0", "40000")
-        AddProperty(host, properties, cTargetFrameworkProperty, cTargetFrameworkPathProperty, "", Definitions.PropertyKind.Enum, values, Definitions.ItemAccess.AllowNone, "TextNone")
+        AddProperty(host, properties, cTargetFrameworkProperty, cTargetFrameworkPathProperty, "", AddInSupport.PropertyKind.Enum, values, Definitions.ItemAccess.AllowNone, "TextNone")
     End Sub
 
     Private Shared Sub AddOptionInferProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
@@ -2643,7 +2643,7 @@ Friend MustInherit Class RuleNode
         ' value is compared as a number.
         AddValue(values, "Off", 0)
         AddValue(values, "On", 1)
-        AddProperty(host, properties, "OptionInfer", "Properties.Item(""OptionInfer"").Value", "", Definitions.PropertyKind.Boolean, values, Definitions.ItemAccess.AllowNone, "TextNone")
+        AddProperty(host, properties, "OptionInfer", "Properties.Item(""OptionInfer"").Value", "", AddInSupport.PropertyKind.Boolean, values, Definitions.ItemAccess.AllowNone, "TextNone")
     End Sub
 
     Private Shared Sub AddProjectLanguageProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
@@ -2657,9 +2657,9 @@ Friend MustInherit Class RuleNode
     Private Shared Sub AddMethodKindProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
         Dim values As New List(Of NameValuePair)
         Dim fields() As FieldInfo
-        Dim kind As Definitions.MemberKind
+        Dim kind As AddInSupport.MemberRole
         Dim instance As Object
-        Dim enumType As Type = GetType(Definitions.MemberKind)
+        Dim enumType As Type = GetType(AddInSupport.MemberRole)
 
         instance = Activator.CreateInstance(enumType)
         fields = enumType.GetFields()
@@ -2672,11 +2672,11 @@ Friend MustInherit Class RuleNode
                     Continue For
                 End If
                 fieldValue = field.GetValue(instance)
-                kind = CType(CInt(fieldValue), Definitions.MemberKind)
+                kind = CType(CInt(fieldValue), AddInSupport.MemberRole)
                 Select Case kind
                     ' None, Property, PropertyLet and Event are left out of the choices offered
                     ' for methods.
-                    Case Definitions.MemberKind.None, Definitions.MemberKind.Property, Definitions.MemberKind.PropertyLet, Definitions.MemberKind.Event
+                    Case AddInSupport.MemberRole.None, AddInSupport.MemberRole.Property, AddInSupport.MemberRole.PropertyLet, AddInSupport.MemberRole.Event
                         Continue For
                 End Select
                 resource = GetMethodKindName(kind)
@@ -2686,7 +2686,7 @@ Friend MustInherit Class RuleNode
                 End If
             Next
         End If
-        AddProperty(host, properties, "MethodKind", "MethodKind", "", Definitions.PropertyKind.Enum, values, Definitions.ItemAccess.Required, "TextNone")
+        AddProperty(host, properties, "MethodKind", "MethodKind", "", AddInSupport.PropertyKind.Enum, values, Definitions.ItemAccess.Required, "TextNone")
     End Sub
 
     ''' <summary>
@@ -2737,7 +2737,7 @@ Friend MustInherit Class RuleNode
             text = GetLanguageName(language)
             AddValue(values, text, languageGuid)
         Next
-        AddProperty(host, properties, "Language", path, "", Definitions.PropertyKind.Enum, values, Definitions.ItemAccess.Required, "TextNone")
+        AddProperty(host, properties, "Language", path, "", AddInSupport.PropertyKind.Enum, values, Definitions.ItemAccess.Required, "TextNone")
     End Sub
 
     ''' <summary>
@@ -2975,7 +2975,7 @@ Friend MustInherit Class RuleNode
         AddValue(values, "private", 4)
         AddValue(values, "internal (C#), Friend (VB.NET)", 8)
         AddValue(values, "protected internal (C#), Protected Friend (VB.NET)", 64)
-        AddProperty(host, properties, name, cElementAccessProperty, "", Definitions.PropertyKind.Enum, values, Definitions.ItemAccess.AllowNone, "TextNone")
+        AddProperty(host, properties, name, cElementAccessProperty, "", AddInSupport.PropertyKind.Enum, values, Definitions.ItemAccess.AllowNone, "TextNone")
     End Sub
 
     Private Shared Sub AddProjectTypeGuidsProperty(ByVal host As AddInHost, ByVal properties As List(Of PropertyItem))
@@ -3010,60 +3010,60 @@ Friend MustInherit Class RuleNode
         Next
         ' Registered as FlagsEnum, with upper-case GUID strings as values. These are compared with
         ' the value TryGetProjectValue reads for the TypeGuids path.
-        AddProperty(host, properties, cProjectTypeGuidsProperty, cTypeGuidsProperty, "", Definitions.PropertyKind.FlagsEnum, values, Definitions.ItemAccess.AllowNone, "TextProjectTypeGuid")
+        AddProperty(host, properties, cProjectTypeGuidsProperty, cTypeGuidsProperty, "", AddInSupport.PropertyKind.FlagsEnum, values, Definitions.ItemAccess.AllowNone, "TextProjectTypeGuid")
     End Sub
 
     ''' <summary>
     ''' Maps element rule kinds to code element kinds. Every other kind, including
     ''' CodeElementProperties, gives None.
     ''' </summary>
-    Friend Shared Function ToCodeElementKind(ByVal kind As Definitions.RuleKind) As Definitions.ElementKind2
-        Dim result As Definitions.ElementKind2
+    Friend Shared Function ToCodeElementKind(ByVal kind As Definitions.RuleKind) As AddInSupport.DeclarationKind
+        Dim result As AddInSupport.DeclarationKind
         Select Case kind
             Case Definitions.RuleKind.NamespaceProperties
-                result = Definitions.ElementKind2.Namespace
+                result = AddInSupport.DeclarationKind.Namespace
             Case Definitions.RuleKind.ClassProperties
-                result = Definitions.ElementKind2.Class
+                result = AddInSupport.DeclarationKind.Class
             Case Definitions.RuleKind.StructProperties
-                result = Definitions.ElementKind2.Struct
+                result = AddInSupport.DeclarationKind.Structure
             Case Definitions.RuleKind.ModuleProperties
-                result = Definitions.ElementKind2.Module
+                result = AddInSupport.DeclarationKind.Module
             Case Definitions.RuleKind.EnumProperties
-                result = Definitions.ElementKind2.Enum
+                result = AddInSupport.DeclarationKind.Enum
             Case Definitions.RuleKind.EnumItemProperties
-                result = Definitions.ElementKind2.EnumItem
+                result = AddInSupport.DeclarationKind.EnumMember
             Case Definitions.RuleKind.DelegateProperties
-                result = Definitions.ElementKind2.Delegate
+                result = AddInSupport.DeclarationKind.Delegate
             Case Definitions.RuleKind.InterfaceProperties
-                result = Definitions.ElementKind2.Interface
+                result = AddInSupport.DeclarationKind.Interface
             Case Definitions.RuleKind.EventProperties
-                result = Definitions.ElementKind2.Event
+                result = AddInSupport.DeclarationKind.Event
             Case Definitions.RuleKind.PropertyProperties
-                result = Definitions.ElementKind2.Property
+                result = AddInSupport.DeclarationKind.Property
             Case Definitions.RuleKind.MethodProperties
-                result = Definitions.ElementKind2.Method
+                result = AddInSupport.DeclarationKind.Method
             Case Definitions.RuleKind.ClassConstantProperties
-                result = Definitions.ElementKind2.ClassConstant
+                result = AddInSupport.DeclarationKind.ClassConstant
             Case Definitions.RuleKind.ClassFieldProperties
-                result = Definitions.ElementKind2.ClassField
+                result = AddInSupport.DeclarationKind.ClassField
             Case Definitions.RuleKind.ModuleConstantProperties
-                result = Definitions.ElementKind2.ModuleConstant
+                result = AddInSupport.DeclarationKind.ModuleConstant
             Case Definitions.RuleKind.ModuleFieldProperties
-                result = Definitions.ElementKind2.ModuleField
+                result = AddInSupport.DeclarationKind.ModuleField
             Case Definitions.RuleKind.StructConstantProperties
-                result = Definitions.ElementKind2.StructConstant
+                result = AddInSupport.DeclarationKind.StructConstant
             Case Definitions.RuleKind.StructFieldProperties
-                result = Definitions.ElementKind2.StructField
+                result = AddInSupport.DeclarationKind.StructField
             Case Definitions.RuleKind.MethodConstantProperties
-                result = Definitions.ElementKind2.MethodConstant
+                result = AddInSupport.DeclarationKind.LocalConstant
             Case Definitions.RuleKind.MethodVariableProperties
-                result = Definitions.ElementKind2.MethodVariable
+                result = AddInSupport.DeclarationKind.LocalVariable
             Case Definitions.RuleKind.ParameterProperties
-                result = Definitions.ElementKind2.Parameter
+                result = AddInSupport.DeclarationKind.Parameter
             Case Definitions.RuleKind.AttributeProperties
-                result = Definitions.ElementKind2.Attribute
+                result = AddInSupport.DeclarationKind.Attribute
             Case Else
-                result = Definitions.ElementKind2.None
+                result = AddInSupport.DeclarationKind.Unknown
         End Select
         Return result
     End Function
@@ -3071,50 +3071,50 @@ Friend MustInherit Class RuleNode
     ''' <summary>
     ''' Reverses ToCodeElementKind. Any unmapped element kind falls back to CodeElementProperties.
     ''' </summary>
-    Friend Shared Function FromCodeElementKind(ByVal elementKind As Definitions.ElementKind2) As Definitions.RuleKind
+    Friend Shared Function FromCodeElementKind(ByVal elementKind As AddInSupport.DeclarationKind) As Definitions.RuleKind
         Dim result As Definitions.RuleKind
         Select Case elementKind
-            Case Definitions.ElementKind2.Namespace
+            Case AddInSupport.DeclarationKind.Namespace
                 result = Definitions.RuleKind.NamespaceProperties
-            Case Definitions.ElementKind2.Class
+            Case AddInSupport.DeclarationKind.Class
                 result = Definitions.RuleKind.ClassProperties
-            Case Definitions.ElementKind2.Struct
+            Case AddInSupport.DeclarationKind.Structure
                 result = Definitions.RuleKind.StructProperties
-            Case Definitions.ElementKind2.Module
+            Case AddInSupport.DeclarationKind.Module
                 result = Definitions.RuleKind.ModuleProperties
-            Case Definitions.ElementKind2.Enum
+            Case AddInSupport.DeclarationKind.Enum
                 result = Definitions.RuleKind.EnumProperties
-            Case Definitions.ElementKind2.EnumItem
+            Case AddInSupport.DeclarationKind.EnumMember
                 result = Definitions.RuleKind.EnumItemProperties
-            Case Definitions.ElementKind2.Delegate
+            Case AddInSupport.DeclarationKind.Delegate
                 result = Definitions.RuleKind.DelegateProperties
-            Case Definitions.ElementKind2.Interface
+            Case AddInSupport.DeclarationKind.Interface
                 result = Definitions.RuleKind.InterfaceProperties
-            Case Definitions.ElementKind2.Event
+            Case AddInSupport.DeclarationKind.Event
                 result = Definitions.RuleKind.EventProperties
-            Case Definitions.ElementKind2.Property
+            Case AddInSupport.DeclarationKind.Property
                 result = Definitions.RuleKind.PropertyProperties
-            Case Definitions.ElementKind2.Method
+            Case AddInSupport.DeclarationKind.Method
                 result = Definitions.RuleKind.MethodProperties
-            Case Definitions.ElementKind2.ClassConstant
+            Case AddInSupport.DeclarationKind.ClassConstant
                 result = Definitions.RuleKind.ClassConstantProperties
-            Case Definitions.ElementKind2.ClassField
+            Case AddInSupport.DeclarationKind.ClassField
                 result = Definitions.RuleKind.ClassFieldProperties
-            Case Definitions.ElementKind2.ModuleConstant
+            Case AddInSupport.DeclarationKind.ModuleConstant
                 result = Definitions.RuleKind.ModuleConstantProperties
-            Case Definitions.ElementKind2.ModuleField
+            Case AddInSupport.DeclarationKind.ModuleField
                 result = Definitions.RuleKind.ModuleFieldProperties
-            Case Definitions.ElementKind2.StructConstant
+            Case AddInSupport.DeclarationKind.StructConstant
                 result = Definitions.RuleKind.StructConstantProperties
-            Case Definitions.ElementKind2.StructField
+            Case AddInSupport.DeclarationKind.StructField
                 result = Definitions.RuleKind.StructFieldProperties
-            Case Definitions.ElementKind2.MethodConstant
+            Case AddInSupport.DeclarationKind.LocalConstant
                 result = Definitions.RuleKind.MethodConstantProperties
-            Case Definitions.ElementKind2.MethodVariable
+            Case AddInSupport.DeclarationKind.LocalVariable
                 result = Definitions.RuleKind.MethodVariableProperties
-            Case Definitions.ElementKind2.Parameter
+            Case AddInSupport.DeclarationKind.Parameter
                 result = Definitions.RuleKind.ParameterProperties
-            Case Definitions.ElementKind2.Attribute
+            Case AddInSupport.DeclarationKind.Attribute
                 result = Definitions.RuleKind.AttributeProperties
             Case Else
                 result = Definitions.RuleKind.CodeElementProperties

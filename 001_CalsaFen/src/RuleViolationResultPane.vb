@@ -16,11 +16,11 @@ Partial Friend Class RuleViolationResultPane
     Protected Overrides Sub RegisterCommands()
         MyBase.RegisterCommands()
 
-        Me.GetToolbar().GetCommands().AddCommand(csViewRuleViolation, "TextViewRuleViolation", _
+        Me.ResultsWindow().Commands.AddCommand(csViewRuleViolation, "TextViewRuleViolation", _
             11, _
-            AddInSupport.CheckState3.Unchecked, _
-            AddInSupport.CommandGroup.ButtonAndMenu, _
-            AddInSupport.CommandFlags.NeedsActiveDocument Or AddInSupport.CommandFlags.NeedsSourceCodeDocument, _
+            Definitions.CheckState3.Unchecked, _
+            Definitions.CommandGroup.ButtonAndMenu, _
+            Definitions.CommandFlags.NeedsActiveDocument Or Definitions.CommandFlags.NeedsSourceCodeDocument, _
             AddInSupport.CommandCategory.Custom)
     End Sub
 
@@ -29,7 +29,7 @@ Partial Friend Class RuleViolationResultPane
             ' Enabled only when the selected node's tag is a RuleNode. Otherwise enabled keeps the
             ' value the caller passed in.
             Case csViewRuleViolation
-                Dim treeView As ResultTree = Me.GetTreeView()
+                Dim treeView As ResultTreeView = Me.GetTreeView()
                 If treeView IsNot Nothing Then
                     Dim selectedNode As TreeNode = treeView.SelectedNode
                     If selectedNode IsNot Nothing Then
@@ -50,14 +50,14 @@ Partial Friend Class RuleViolationResultPane
     Protected Overrides Sub ExecuteCommand(ByVal commandName As String)
         Select Case commandName
             Case csViewRuleViolation
-                Dim treeView As ResultTree = Me.GetTreeView()
+                Dim treeView As ResultTreeView = Me.GetTreeView()
                 If treeView IsNot Nothing Then
                     Dim selectedNode As TreeNode = treeView.SelectedNode
                     If selectedNode IsNot Nothing Then
                         Dim symbolNode As SymbolTreeNode = DirectCast(selectedNode, SymbolTreeNode)
                         If symbolNode IsNot Nothing Then
                             If TypeOf symbolNode.GetTag() Is RuleNode Then
-                                ViewRuleViolation(symbolNode, treeView.GetOperation(), CType(treeView.GetResult(), CommandResult))
+                                ViewRuleViolation(symbolNode, treeView.Context(), CType(treeView.Command(), CodeCommand))
                             End If
                         End If
                     End If
@@ -74,7 +74,7 @@ Partial Friend Class RuleViolationResultPane
     Private Sub ViewRuleViolation( _
                 ByVal symbolNode As SymbolTreeNode, _
                 ByVal operation As ContextualOperation, _
-                ByVal commandResult As CommandResult)
+                ByVal commandResult As CodeCommand)
 
         If symbolNode IsNot Nothing Then
             If TypeOf symbolNode.GetTag() Is RuleNode Then
@@ -82,7 +82,7 @@ Partial Friend Class RuleViolationResultPane
                 Dim review As ReviewItem
                 Dim rule As RuleNode = CType(symbolNode.GetTag(), RuleNode)
                 ' The parent operation must be a ReviewQualityCommand, or this cast throws.
-                reviewCommand = CType(Me.GetParentOperation(), ReviewQualityCommand)
+                reviewCommand = CType(Me.CurrentOperation(), ReviewQualityCommand)
                 review = reviewCommand.FindRuleInSet(symbolNode.GetPrefix(), commandResult)
                 If TypeOf review Is ViolationHandler Then
                     Dim handler As ViolationHandler = CType(review, ViolationHandler)

@@ -6,12 +6,12 @@
 Friend MustInherit Class ScopedOperationBase
     Inherits INodeBuilder
 
-    Private mItem As AssistantViewHandler
+    Private mItem As ProjectItemWrapper
     Private mProjectName As String
     Private mItemName As String
     Private mKind As ScopeFlags
 
-    Protected Sub New(ByVal host As AddInHost, ByVal project As ProjectInfo, ByVal item As AssistantViewHandler, ByVal kind As ScopeFlags)
+    Protected Sub New(ByVal host As AddInHost, ByVal project As ProjectInfo, ByVal item As ProjectItemWrapper, ByVal kind As ScopeFlags)
         MyBase.New(host)
         If project IsNot Nothing Then
             mProjectName = project.UniqueName()
@@ -34,14 +34,14 @@ Friend MustInherit Class ScopedOperationBase
     ''' opened in a window of Kind and activated. Returns False when neither the item nor its
     ''' window can be obtained.
     ''' </summary>
-    Protected Function TryGetSymbol(ByRef item As AssistantViewHandler, ByRef window As WindowWrapper) As Boolean
+    Protected Function TryGetSymbol(ByRef item As ProjectItemWrapper, ByRef window As WindowWrapper) As Boolean
         Dim result As Boolean = False
-        item = ResolveSymbol(AddInSupport.FileOptions.OpenIfNeeded, AddInSupport.ScopeSelector.Active)
+        item = ResolveSymbol(Definitions.FileOptions.OpenIfNeeded, AddInSupport.ScopeSelector.Active)
         If item IsNot Nothing Then
             If item.IsFolder() Then
-                result = Me.Host.SelectInSolutionExplorer(mProjectName, mItemName, AddInSupport.ReferenceMessageKind.ProjectItem, AddInSupport.ExpandMode.Default)
+                result = Me.Host.SelectInSolutionExplorer(mProjectName, mItemName, Definitions.ReferenceMessageKind.ProjectItem, AddInSupport.ExpandMode.Default)
             Else
-                window = item.OpenWindow(mKind, AddInSupport.ErrorPolicy.ShowMessage, AddInSupport.LookupMode.Default)
+                window = item.GetWindow(mKind, Definitions.ErrorPolicy.ShowMessage, Definitions.LookupMode.Default)
                 If window IsNot Nothing Then
                     window.Activate()
                     result = True
@@ -55,12 +55,12 @@ Friend MustInherit Class ScopedOperationBase
     ''' Original returns the item captured at construction. Any other selector searches again by
     ''' full name, and returns Nothing when either stored name is empty.
     ''' </summary>
-    Friend Function ResolveSymbol(ByVal options As AddInSupport.FileOptions, ByVal selector As AddInSupport.ScopeSelector) As AssistantViewHandler
-        Dim result As AssistantViewHandler = Nothing
+    Friend Function ResolveSymbol(ByVal options As Definitions.FileOptions, ByVal selector As AddInSupport.ScopeSelector) As ProjectItemWrapper
+        Dim result As ProjectItemWrapper = Nothing
         If selector = AddInSupport.ScopeSelector.Original Then
             result = mItem
         ElseIf mProjectName <> "" And mItemName <> "" Then
-            result = AssistantViewHandler.Find(Me.Host, mProjectName, mItemName, AddInSupport.ItemOptions.ByFullName, options)
+            result = ProjectItemWrapper.FindProjectItem(Me.Host, mProjectName, mItemName, Definitions.ItemOptions.ByFullName, options)
         End If
         Return result
     End Function

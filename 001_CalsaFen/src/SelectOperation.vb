@@ -7,12 +7,12 @@ Imports System.Windows.Forms
 Friend Class SelectOperation
     Inherits ScopedOperationBase
 
-    Friend Sub New(ByVal host As AddInHost, ByVal project As ProjectInfo, ByVal item As AssistantViewHandler, ByVal kind As ScopeFlags)
+    Friend Sub New(ByVal host As AddInHost, ByVal project As ProjectInfo, ByVal item As ProjectItemWrapper, ByVal kind As ScopeFlags)
         MyBase.New(host, project, item, kind)
     End Sub
 
     Protected Overrides Function Execute(ByVal processor As GuardedTextCommand, ByVal context As ContextualOperation, ByVal command As CodeCommand, ByVal text As String, ByVal arguments As Object) As Boolean
-        Dim item As AssistantViewHandler = Nothing
+        Dim item As ProjectItemWrapper = Nothing
         Dim window As WindowWrapper = Nothing
         Cursor.Current = Cursors.WaitCursor
 

@@ -13,11 +13,11 @@ Partial Class ShowCodeElementsOption
         MyBase.RegisterCommands()
         ' Registered unchecked; LoadTreeData then syncs the check with the loaded tree's insert
         ' mode.
-        Me.CommandContext.Commands.Add(ShowCodeElementsCommandName, "TextShowCodeElements", 7, AddInSupport.CheckState3.Unchecked, AddInSupport.CommandGroup.Toolbar, AddInSupport.CommandFlags.Toggle, AddInSupport.CommandCategory.General)
+        Me.ResultsWindow().Commands.AddCommand(ShowCodeElementsCommandName, "TextShowCodeElements", 7, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Toolbar, Definitions.CommandFlags.Toggle, AddInSupport.CommandCategory.General)
     End Sub
 
     Protected Overrides Sub QueryCommandState(ByVal commandName As String, ByRef enabled As Boolean)
-        Dim tree As ResultTree
+        Dim tree As ResultTreeView
 
         Select Case commandName
             Case ShowCodeElementsCommandName
@@ -34,7 +34,7 @@ Partial Class ShowCodeElementsOption
 
     Protected Overrides Sub ExecuteCommand(ByVal commandName As String)
         Dim isChecked As Boolean
-        Dim tree As ResultTree
+        Dim tree As ResultTreeView
         Dim configurable As ConfigurableCommandBase
 
         Select Case commandName
@@ -44,8 +44,8 @@ Partial Class ShowCodeElementsOption
                     ' The tree's command must be a ConfigurableCommandBase or CType throws. The
                     ' insert mode follows the toggle's Checked state, and the selected item is
                     ' shown again so the change takes effect.
-                    configurable = CType(tree.GetCommand(), ConfigurableCommandBase)
-                    isChecked = Me.CommandContext.Commands.Item(ShowCodeElementsCommandName).Checked
+                    configurable = CType(tree.Command(), ConfigurableCommandBase)
+                    isChecked = Me.ResultsWindow().Commands.Item(ShowCodeElementsCommandName).Checked
                     If isChecked Then
                         configurable.InsertMode = AddInSupport.InsertMode.CodeElements
                     Else
@@ -59,24 +59,24 @@ Partial Class ShowCodeElementsOption
         End Select
     End Sub
 
-    Protected Overrides Sub LoadTreeData(ByVal operation As ContextualOperation, ByVal command As CommandBase2, ByVal reason As AddInSupport.ActivationReason)
+    Protected Overrides Sub LoadTreeData(ByVal operation As ContextualOperation, ByVal command As CommandBase2, ByVal reason As Definitions.ActivationReason)
         MyBase.LoadTreeData(operation, command, reason)
         ' Keeps the toggle in step with the loaded tree, whose command may already be in
         ' code-elements mode.
         If IsShowingCodeElements() Then
-            Me.CommandContext.Commands.Item(ShowCodeElementsCommandName).Checked = True
+            Me.ResultsWindow().Commands.Item(ShowCodeElementsCommandName).Checked = True
         Else
-            Me.CommandContext.Commands.Item(ShowCodeElementsCommandName).Checked = False
+            Me.ResultsWindow().Commands.Item(ShowCodeElementsCommandName).Checked = False
         End If
     End Sub
 
     Private Function IsShowingCodeElements() As Boolean
         Dim result As Boolean = False
-        Dim tree As ResultTree = Me.GetTreeView()
+        Dim tree As ResultTreeView = Me.GetTreeView()
 
         ' With no tree this reports False.
         If tree IsNot Nothing Then
-            Dim configurable As ConfigurableCommandBase = CType(tree.GetCommand(), ConfigurableCommandBase)
+            Dim configurable As ConfigurableCommandBase = CType(tree.Command(), ConfigurableCommandBase)
             If configurable.InsertMode = AddInSupport.InsertMode.CodeElements Then
                 result = True
             Else

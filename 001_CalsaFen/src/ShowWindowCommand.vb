@@ -7,10 +7,10 @@ Friend Class ShowWindowCommand
     Private mWindow As GuardedTextCommand
 
 
-    Friend Sub New(ByVal window As GuardedTextCommand, ByVal shortcut As Definitions.CommandFlags2)
+    Friend Sub New(ByVal window As GuardedTextCommand, ByVal shortcut As AddInSupport.CommandFlags2)
         ' The command takes its name from the window. The constructor reads window.Host, so a
         ' Nothing window fails here.
-        MyBase.New(window.Host, window.CommandName, -1, Definitions.CommandFlags2.WindowList, shortcut, SearchOptions.Option1 Or SearchOptions.Option2, Definitions.CommandCategory.General)
+        MyBase.New(window.Host, window.GetCommandName, -1, AddInSupport.CommandFlags2.WindowList, shortcut, SearchOptions.Option1 Or SearchOptions.Option2, AddInSupport.CommandCategory.General)
         mWindow = window
     End Sub
 
@@ -31,11 +31,11 @@ Friend Class ShowWindowCommand
     ''' <summary>
     ''' Returns the default text with the window name.
     ''' </summary>
-    Protected Overrides ReadOnly Property GetCommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
             ' Accelerator markers are stripped from the window title before it is formatted into
             ' the menu text.
-            Return Host.FormatText("TextCommandShowWindow", StringHelpers.RemoveAccelerators(mWindow.Title))
+            Return Host.GetString("TextCommandShowWindow", StringHelpers.RemoveAccelerators(mWindow.GetToolName()))
         End Get
     End Property
 

@@ -15,16 +15,16 @@ Friend MustInherit Class SolutionListOptions
         End Get
     End Property
 
-    Friend Sub New(ByVal addIn As AddInHost, ByVal id As String, ByVal solutionType As AddInSupport.ResourceProvider)
+    Friend Sub New(ByVal addIn As AddInHost, ByVal id As String, ByVal solutionType As Definitions.ResourceProvider)
         MyBase.New(addIn, id, solutionType, "", "TextNone", -1, AddInSupport.OptionsCategory.None)
         _solutions = New Dictionary(Of String, String)
     End Sub
 
-    Protected NotOverridable Overrides Function CreateControl() As System.Windows.Forms.UserControl
+    Protected NotOverridable Overrides Function CreateOptionsControl() As System.Windows.Forms.UserControl
         Return Nothing
     End Function
 
-    Protected NotOverridable Overrides Sub LoadSolutions(ByVal node As System.Xml.XmlNode)
+    Protected NotOverridable Overrides Sub LoadSettings(ByVal node As System.Xml.XmlNode)
         ' Clearing first means a reload replaces the list instead of merging into it.
         _solutions.Clear()
 
@@ -41,14 +41,14 @@ Friend MustInherit Class SolutionListOptions
         End If
     End Sub
 
-    Protected NotOverridable Overrides Sub SaveSolutions(ByVal writer As System.Xml.XmlTextWriter)
+    Protected NotOverridable Overrides Sub SaveSettings(ByVal writer As System.Xml.XmlTextWriter)
         ' Keys and values are the same path, so each stored path is written once.
         For Each solutionFileName As String In _solutions.Values
-            OptionsPageBase.WriteElementString(writer, SolutionElementName, solutionFileName)
+            OptionsPageBase.WriteValue(writer, SolutionElementName, solutionFileName)
         Next
     End Sub
 
-    Friend Overrides ReadOnly Property HasChildren() As Boolean
+    Friend Overrides ReadOnly Property ShowsHeader() As Boolean
         Get
             Return False
         End Get

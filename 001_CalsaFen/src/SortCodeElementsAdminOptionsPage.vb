@@ -11,12 +11,12 @@ Friend Class SortCodeElementsAdminOptionsPage
     Private mVbNetOptions As VbNetSortOptions
     Private mCSharpOptions As CSharpSortOptions
 
-    Friend Sub New(ByVal host As AddInHost, ByVal resources As AddInSupport.ResourceProvider)
+    Friend Sub New(ByVal host As AddInHost, ByVal resources As Definitions.ResourceProvider)
         MyBase.New(host, OptionsPageName, resources, "", "TextCodeElementsOrder", 24, AddInSupport.OptionsCategory.Administration)
         mVbNetOptions = New VbNetSortOptions(host, resources)
         mCSharpOptions = New CSharpSortOptions(host, resources)
-        AddPage(mCSharpOptions)
-        AddPage(mVbNetOptions)
+        AddChildPage(mCSharpOptions)
+        AddChildPage(mVbNetOptions)
     End Sub
 
     ''' <summary>
@@ -48,7 +48,7 @@ Friend Class SortCodeElementsAdminOptionsPage
     ''' <summary>
     ''' This page only shows an explanation; the editing happens on the two language pages.
     ''' </summary>
-    Protected Overrides Function CreateView() As System.Windows.Forms.UserControl
+    Protected Overrides Function CreateOptionsControl() As System.Windows.Forms.UserControl
         Return New ExplanationControl()
     End Function
 
@@ -56,13 +56,13 @@ Friend Class SortCodeElementsAdminOptionsPage
     ''' Left empty because this page keeps no settings of its own, so nothing is read or written
     ''' here.
     ''' </summary>
-    Protected Overrides Sub LoadXml(ByVal node As XmlNode)
+    Protected Overrides Sub LoadSettings(ByVal node As XmlNode)
     End Sub
 
-    Protected Overrides Sub SaveXml(ByVal writer As XmlTextWriter)
+    Protected Overrides Sub SaveSettings(ByVal writer As XmlTextWriter)
     End Sub
 
-    Protected Overrides ReadOnly Property IsReadOnly() As Boolean
+    Protected Overrides ReadOnly Property IsEnabled() As Boolean
         Get
             Return False
         End Get

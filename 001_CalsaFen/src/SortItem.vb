@@ -16,8 +16,8 @@ Friend Class SortItem
     Friend Sub New(ByVal C As CodeModelItem, ByVal Where As Definitions.DocumentationMode)
 
         Me.m_Ref = C
-        Me.m_Name = C.Name(Definitions.AttributeNameKind.VarName)
-        Me.m_AnchorName = C.GetDeclarationText(Definitions.DeclarationKind.FullAnchorName)
+        Me.m_Name = C.Name(AddInSupport.AttributeNameKind.VarName)
+        Me.m_AnchorName = C.GetDeclarationText(AddInSupport.DeclarationKind.FullAnchorName)
 
         Dim StartWay As Definitions.ElementKind
         If Where = Definitions.DocumentationMode.WithoutDocumentation Then
@@ -27,7 +27,7 @@ Friend Class SortItem
         End If
 
         Dim StartPoint As EnvDTE.EditPoint = C.FindDeclarationStart(StartWay)
-        Dim EndPoint As EnvDTE.EditPoint = C.GetEditPoint(Definitions.BoundaryKind.Body, Definitions.ElementPart.Body)
+        Dim EndPoint As EnvDTE.EditPoint = C.GetEditPoint(Definitions.BoundaryKind.Body, AddInSupport.ElementPart.Body)
         Me.m_StartLine = StartPoint.Line
         Me.m_InsertLine = EndPoint.Line
     End Sub
@@ -42,12 +42,12 @@ Friend Class SortItem
         Me.m_InsertLine = Imp.EndLine
     End Sub
 
-    Friend Sub New(ByVal Var As AssistantViewHandler)
+    Friend Sub New(ByVal Var As ProjectItemWrapper)
         Me.m_Ref = Var
         Me.m_Name = ""
         Me.m_AnchorName = ""
-        Me.m_StartLine = Var.af.n.Line
-        Dim O As EnvDTE.EditPoint = Var.af.c
+        Me.m_StartLine = Var.Document.GetStartEditPoint().Line
+        Dim O As EnvDTE.EditPoint = Var.Document.GetEndEditPoint()
 
         If O.AtStartOfLine Then
             Me.m_InsertLine = O.Line - 1

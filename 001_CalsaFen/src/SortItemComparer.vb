@@ -40,11 +40,11 @@ Friend Class SortItemComparer
         If Obj Is Nothing Then
             Res = Integer.MaxValue
 
-            If TypeOf D.Source Is CodeModelItem AndAlso CType(D.Source, CodeModelItem).GetKind = Definitions.ElementKind2.ImportsStatement Then
+            If TypeOf D.Source Is CodeModelItem AndAlso CType(D.Source, CodeModelItem).GetKind = AddInSupport.DeclarationKind.ImportStatement Then
                 Res = Integer.MinValue
             End If
         Else
-            Res = Obj.Level
+            Res = Obj.Index
         End If
 
         Return Res
@@ -80,7 +80,7 @@ Friend Class SortItemComparer
         Dim F1, F2, F3, F4 As Integer
         Dim ProcName1 As String = ""
         Dim ProcName2 As String = ""
-        Dim EmSortBy As Definitions.SortingCriteria
+        Dim EmSortBy As AddInSupport.SortingCriteria
 
         ' An item compares equal to itself without any rule lookup.
         If Object.ReferenceEquals(Declaration1, Declaration2) Then
@@ -102,18 +102,18 @@ Friend Class SortItemComparer
                     I = Me.CompareNames(Declaration1, Declaration2)
                 Else
                     '3- Both items match a rule, finding what sort by
-                    EmSortBy = Definitions.SortingCriteria.ByName
+                    EmSortBy = AddInSupport.SortingCriteria.SortByNameWithoutPrefixSuffixAndAttributes
                     ' Two imports statements both get MinValue and have no rule, so Obj1 is
                     ' Nothing and the ByName default stays.
                     If Obj1 IsNot Nothing Then EmSortBy = Obj1.SortingCriteria
 
                     Select Case EmSortBy
 
-                        Case Definitions.SortingCriteria.ByName
+                        Case AddInSupport.SortingCriteria.SortByNameWithoutPrefixSuffixAndAttributes
                             '3.a- The sorting key is the name
                             I = Me.CompareNames(Declaration1, Declaration2)
 
-                        Case Definitions.SortingCriteria.ByType
+                        Case AddInSupport.SortingCriteria.SortByTypeRef
                             '3.b- The sorting key is the type, then the name
                             If TypeOf Declaration1.Source Is CodeModelItem Then
                                 ProcName1 = CType(Declaration1.Source, CodeModelItem).GetRawTypeString
@@ -131,7 +131,7 @@ Friend Class SortItemComparer
                                 I = Me.CompareNames(Declaration1, Declaration2)
                             End If
 
-                        Case Definitions.SortingCriteria.ByPosition
+                        Case AddInSupport.SortingCriteria.SortByExistingOrder
                             '3.c- The sorting key is the start line
                             F3 = Declaration1.StartLine
                             F4 = Declaration2.StartLine

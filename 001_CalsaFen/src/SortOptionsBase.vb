@@ -6,7 +6,7 @@ Friend MustInherit Class SortOptionsBase
     Inherits OptionsPageBase
 
     Private m_Language As ExecutionFlags
-    Private m_DeclarationsByLine As Dictionary(Of Definitions.ElementKind2, List(Of TextChildCodeElement))
+    Private m_DeclarationsByLine As Dictionary(Of AddInSupport.DeclarationKind, List(Of TextChildCodeElement))
 
     Friend Sub New( _
         ByVal Admin As AddInHost, _
@@ -15,37 +15,37 @@ Friend MustInherit Class SortOptionsBase
         ByVal SerializationKey As String, _
         ByVal DialogKey As Integer)
 
-        MyBase.New(Admin, SerializationKey, VsCompletion, "", "TextNone", DialogKey, Definitions.OptionsCategory.CodeElements)
+        MyBase.New(Admin, SerializationKey, VsCompletion, "", "TextNone", DialogKey, AddInSupport.OptionsCategory.CodeElements)
         ' The keys added here are the only container kinds that can hold rules; LoadFromXml and
         ' SaveToXml walk these same keys, so a kind missing here is never read or written.
-        Me.m_DeclarationsByLine = New Dictionary(Of Definitions.ElementKind2, List(Of TextChildCodeElement))
+        Me.m_DeclarationsByLine = New Dictionary(Of AddInSupport.DeclarationKind, List(Of TextChildCodeElement))
 
         Me.m_Language = Language
-        Me.m_DeclarationsByLine.Add(Definitions.ElementKind2.Namespace, New List(Of TextChildCodeElement))
-        Me.m_DeclarationsByLine.Add(Definitions.ElementKind2.Class, New List(Of TextChildCodeElement))
-        Me.m_DeclarationsByLine.Add(Definitions.ElementKind2.Structure, New List(Of TextChildCodeElement))
-        Me.m_DeclarationsByLine.Add(Definitions.ElementKind2.Interface, New List(Of TextChildCodeElement))
+        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Namespace, New List(Of TextChildCodeElement))
+        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Class, New List(Of TextChildCodeElement))
+        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Structure, New List(Of TextChildCodeElement))
+        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Interface, New List(Of TextChildCodeElement))
         ' Only options built with Option2 get a Module group; for other languages, members of a
         ' module find no group and so match no rule.
         If Language = ExecutionFlags.Option2 Then
-            Me.m_DeclarationsByLine.Add(Definitions.ElementKind2.Module, New List(Of TextChildCodeElement))
+            Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Module, New List(Of TextChildCodeElement))
         End If
-        Me.m_DeclarationsByLine.Add(Definitions.ElementKind2.Property, New List(Of TextChildCodeElement))
-        Me.m_DeclarationsByLine.Add(Definitions.ElementKind2.Event, New List(Of TextChildCodeElement))
+        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Property, New List(Of TextChildCodeElement))
+        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Event, New List(Of TextChildCodeElement))
     End Sub
 
     Friend Overrides ReadOnly Property Title() As String
         Get
-            Return LanguageNameMap.GetDisplayName(Me.u, Me.m_Language, Definitions.DisplayScope.NoLink)
+            Return LanguageNameMap.GetDisplayName(Me.Host, Me.m_Language, AddInSupport.DisplayScope.NoLink)
         End Get
     End Property
 
-    Protected Overrides Function CreatePage() As System.Windows.Forms.UserControl
+    Protected Overrides Function CreateOptionsControl() As System.Windows.Forms.UserControl
         Return New ChildrenOrderControl
     End Function
 
-    Protected Overrides Sub LoadFromXml(ByVal M As System.Xml.XmlNode)
-        Dim Key As Definitions.ElementKind2
+    Protected Overrides Sub LoadSettings(ByVal M As System.Xml.XmlNode)
+        Dim Key As AddInSupport.DeclarationKind
         Dim UcKey As String
 
         ' Only the lists change inside this loop, never the dictionary, so enumerating Keys stays
@@ -56,12 +56,12 @@ Friend MustInherit Class SortOptionsBase
             Me.m_DeclarationsByLine(Key).Clear()
             ' Each group is read from the XML under its element kind name, the same name SaveToXml
             ' writes it under.
-            FilterHelper.LoadChildItems(Me.u, Me.m_Language, M, CType(Me.m_DeclarationsByLine(Key), IList), UcKey, AddressOf TextChildCodeElement.CreateChild)
+            FilterHelper.LoadChildItems(Me.Host, Me.m_Language, M, CType(Me.m_DeclarationsByLine(Key), IList), UcKey, AddressOf TextChildCodeElement.CreateChild)
         Next
     End Sub
 
-    Protected Overrides Sub SaveToXml(ByVal X As System.Xml.XmlTextWriter)
-        Dim Key As Definitions.ElementKind2
+    Protected Overrides Sub SaveSettings(ByVal X As System.Xml.XmlTextWriter)
+        Dim Key As AddInSupport.DeclarationKind
         Dim UcKey As String
 
         For Each Key In Me.m_DeclarationsByLine.Keys
@@ -70,7 +70,7 @@ Friend MustInherit Class SortOptionsBase
         Next
     End Sub
 
-    Protected Overrides ReadOnly Property SupportsSorting() As Boolean
+    Protected Overrides ReadOnly Property IsEnabled() As Boolean
         Get
             Return False
         End Get
@@ -82,9 +82,9 @@ Friend MustInherit Class SortOptionsBase
         End Get
     End Property
 
-    Friend ReadOnly Property GetElementGroups() As Dictionary(Of Definitions.ElementKind2, List(Of TextChildCodeElement))
+    Friend ReadOnly Property GetElementGroups() As Dictionary(Of AddInSupport.DeclarationKind, List(Of TextChildCodeElement))
         Get
-            Me.t()
+            Me.EnsureLoaded()
             Return Me.m_DeclarationsByLine
         End Get
     End Property
@@ -96,21 +96,21 @@ Friend MustInherit Class SortOptionsBase
     ''' </summary>
     Private Function MatchesRule(ByVal Var As CodeModelItem, ByVal Wrapper As TextChildCodeElement) As Boolean
         Dim Res As Boolean
-        Dim V As Definitions.CodeElementKind
-        Dim Flag As Definitions.ChildContextKind
+        Dim V As AddInSupport.CodeElementKind
+        Dim Flag As AddInSupport.ChildContextKind
 
         V = Me.GetCodeElementKind(Var)
 
         If Wrapper.Kind = V Then
-            If Wrapper.Accesses = Definitions.AccessLevel.NoModifier OrElse (Wrapper.Accesses And Var.GetAccessLevel) <> 0 Then
-                If Wrapper.Contexts = Definitions.ChildContextKind.NoCondition Then
+            If Wrapper.Accesses = AddInSupport.AccessLevel.NoModifier OrElse (Wrapper.Accesses And Var.GetAccessLevel) <> 0 Then
+                If Wrapper.Contexts = AddInSupport.ChildContextKind.ccfAny Then
                     Res = True
 
                 Else
                     Res = True
                     ' Only the enum values whose bits are set in Contexts are tested, and the
                     ' first one that fails stops the loop.
-                    For Each Flag In System.Enum.GetValues(GetType(Definitions.ChildContextKind))
+                    For Each Flag In System.Enum.GetValues(GetType(AddInSupport.ChildContextKind))
                         If (Wrapper.Contexts And Flag) <> 0 Then
                             If Not Me.MatchesContext(Var, Flag) Then
                                 Res = False
@@ -129,64 +129,64 @@ Friend MustInherit Class SortOptionsBase
     ''' Each flag is answered by one CodeModelItem predicate. A flag with no case here leaves Res
     ''' False, so a rule that requires it never matches.
     ''' </summary>
-    Private Function MatchesContext(ByVal Var As CodeModelItem, ByVal Flag As Definitions.ChildContextKind) As Boolean
+    Private Function MatchesContext(ByVal Var As CodeModelItem, ByVal Flag As AddInSupport.ChildContextKind) As Boolean
         Dim Res As Boolean
 
         Select Case Flag
-            Case Definitions.ChildContextKind.IsPartial : Res = Var.IsSharedMember
-            Case Definitions.ChildContextKind.IsNotPartial : Res = Not Var.IsSharedMember
-            Case Definitions.ChildContextKind.IsGeneric : Res = Var.HasOverrideModifier
-            Case Definitions.ChildContextKind.IsNotGeneric : Res = Not Var.HasOverrideModifier
-            Case Definitions.ChildContextKind.IsPInvokeImport : Res = Var.HasConstModifier
-            Case Definitions.ChildContextKind.IsNotPInvokeImport : Res = Not Var.HasConstModifier
-            Case Definitions.ChildContextKind.IsReadOnly : Res = Var.HasInheritanceModifier
-            Case Definitions.ChildContextKind.IsNotReadOnly : Res = Not Var.HasInheritanceModifier
-            Case Definitions.ChildContextKind.IsConst : Res = Var.HasSpecifierKeyword
-            Case Definitions.ChildContextKind.IsNotConst : Res = Not Var.HasSpecifierKeyword
-            Case Definitions.ChildContextKind.IsVolatile : Res = Var.IsReadWriteProperty
-            Case Definitions.ChildContextKind.IsWithEvents : Res = Var.IsWriteOnlyProperty
+            Case AddInSupport.ChildContextKind.ccfShared : Res = Var.IsSharedMember
+            Case AddInSupport.ChildContextKind.ccfNotShared : Res = Not Var.IsSharedMember
+            Case AddInSupport.ChildContextKind.ccfOverride : Res = Var.HasOverrideModifier
+            Case AddInSupport.ChildContextKind.ccfNotOverride : Res = Not Var.HasOverrideModifier
+            Case AddInSupport.ChildContextKind.ccfReadOnly : Res = Var.HasConstModifier
+            Case AddInSupport.ChildContextKind.ccfNotReadOnly : Res = Not Var.HasConstModifier
+            Case AddInSupport.ChildContextKind.ccfVirtual : Res = Var.HasInheritanceModifier
+            Case AddInSupport.ChildContextKind.ccfNotVirtual : Res = Not Var.HasInheritanceModifier
+            Case AddInSupport.ChildContextKind.ccfVolatile : Res = Var.HasSpecifierKeyword
+            Case AddInSupport.ChildContextKind.ccfNotVolatile : Res = Not Var.HasSpecifierKeyword
+            Case AddInSupport.ChildContextKind.ccfPropertyWithGetAndSet : Res = Var.IsReadWriteProperty
+            Case AddInSupport.ChildContextKind.ccfPropertyWithOnlySet : Res = Var.IsWriteOnlyProperty
             ' False when the member is write-only or read-write.
-            Case Definitions.ChildContextKind.IsNotWithEvents : Res = Not (Var.IsWriteOnlyProperty OrElse Var.IsReadWriteProperty)
-            Case Definitions.ChildContextKind.IsStatic : Res = Var.IsEditableMember
-            Case Definitions.ChildContextKind.IsNotStatic : Res = Not Var.IsEditableMember
+            Case AddInSupport.ChildContextKind.ccfPropertyWithOnlyGet : Res = Not (Var.IsWriteOnlyProperty OrElse Var.IsReadWriteProperty)
+            Case AddInSupport.ChildContextKind.ccfWithEvents : Res = Var.IsEditableMember
+            Case AddInSupport.ChildContextKind.ccfNotWithEvents : Res = Not Var.IsEditableMember
             ' True only for the three returning member kinds; any other member kind leaves Res
             ' False.
-            Case Definitions.ChildContextKind.HasReturnValue
+            Case AddInSupport.ChildContextKind.ccfMethodWithReturnType
                 Select Case Var.GetMemberKind
-                    Case Definitions.MemberKind.Function, Definitions.MemberKind.DelegateFunction, Definitions.MemberKind.DeclareFunction
+                    Case AddInSupport.MemberRole.Function, AddInSupport.MemberRole.DelegateFunction, AddInSupport.MemberRole.DeclareFunction
                         Res = True
                 End Select
-            Case Definitions.ChildContextKind.HasNoReturnValue
+            Case AddInSupport.ChildContextKind.ccfMethodWithoutReturnType
                 Select Case Var.GetMemberKind
-                    Case Definitions.MemberKind.Sub, Definitions.MemberKind.DelegateSub, Definitions.MemberKind.DeclareSub
+                    Case AddInSupport.MemberRole.Sub, AddInSupport.MemberRole.DelegateSub, AddInSupport.MemberRole.DeclareSub
                         Res = True
                 End Select
-            Case Definitions.ChildContextKind.IsFunction : Res = Var.HasMatchingAttribute
-            Case Definitions.ChildContextKind.IsNotFunction : Res = Not Var.HasMatchingAttribute
-            Case Definitions.ChildContextKind.IsProperty : Res = Var.IsEventHandler
-            Case Definitions.ChildContextKind.IsNotProperty : Res = Not Var.IsEventHandler
-            Case Definitions.ChildContextKind.IsSub : Res = Var.IsGenericElement
-            Case Definitions.ChildContextKind.IsNotSub : Res = Not Var.IsGenericElement
-            Case Definitions.ChildContextKind.IsExtension : Res = Var.IsOverloadedMember
-            Case Definitions.ChildContextKind.IsNotExtension : Res = Not Var.IsOverloadedMember
-            Case Definitions.ChildContextKind.IsAbstract : Res = Var.HasDllImportAttribute
-            Case Definitions.ChildContextKind.IsNotAbstract : Res = Not Var.HasDllImportAttribute
-            Case Definitions.ChildContextKind.IsParameterArray : Res = Var.IsPropertyElement
-            Case Definitions.ChildContextKind.IsNotParameterArray : Res = Not Var.IsPropertyElement
-            Case Definitions.ChildContextKind.IsOptional : Res = Var.HasNewModifier
-            Case Definitions.ChildContextKind.IsNotOptional : Res = Not Var.HasNewModifier
-            Case Definitions.ChildContextKind.IsNew : Res = Var.IsAbstractMember
-            Case Definitions.ChildContextKind.IsNotNew : Res = Not Var.IsAbstractMember
-            Case Definitions.ChildContextKind.IsOverloads : Res = Var.HasPrimaryModifier
-            Case Definitions.ChildContextKind.IsNotOverloads : Res = Not Var.HasPrimaryModifier
-            Case Definitions.ChildContextKind.IsOverrides : Res = Var.IsAbstractMember
-            Case Definitions.ChildContextKind.IsNotOverrides : Res = Not Var.IsAbstractMember
-            Case Definitions.ChildContextKind.IsByVal : Res = Var.CanBeModified(Definitions.RefactorMode.IsByVal)
-            Case Definitions.ChildContextKind.IsNotByVal : Res = Not Var.CanBeModified(Definitions.RefactorMode.IsByVal)
-            Case Definitions.ChildContextKind.IsPrivate : Res = Var.HasAttributeModifier
-            Case Definitions.ChildContextKind.IsNotPrivate : Res = Not Var.HasAttributeModifier
-            Case Definitions.ChildContextKind.IsFriend : Res = Var.HasImplementationModifier
-            Case Definitions.ChildContextKind.IsNotFriend : Res = Not Var.HasImplementationModifier
+            Case AddInSupport.ChildContextKind.ccfPartial : Res = Var.HasMatchingAttribute
+            Case AddInSupport.ChildContextKind.ccfNotPartial : Res = Not Var.HasMatchingAttribute
+            Case AddInSupport.ChildContextKind.ccfEventHandler : Res = Var.IsEventHandler
+            Case AddInSupport.ChildContextKind.ccfNotEventHandler : Res = Not Var.IsEventHandler
+            Case AddInSupport.ChildContextKind.ccfGeneric : Res = Var.IsGenericElement
+            Case AddInSupport.ChildContextKind.ccfNotGeneric : Res = Not Var.IsGenericElement
+            Case AddInSupport.ChildContextKind.ccfOverloaded : Res = Var.IsOverloadedMember
+            Case AddInSupport.ChildContextKind.ccfNotOverloaded : Res = Not Var.IsOverloadedMember
+            Case AddInSupport.ChildContextKind.ccfExtern : Res = Var.HasDllImportAttribute
+            Case AddInSupport.ChildContextKind.ccfNotExtern : Res = Not Var.HasDllImportAttribute
+            Case AddInSupport.ChildContextKind.ccfAutoProperty : Res = Var.IsPropertyElement
+            Case AddInSupport.ChildContextKind.ccfNotAutoProperty : Res = Not Var.IsPropertyElement
+            Case AddInSupport.ChildContextKind.ccfShadows : Res = Var.HasNewModifier
+            Case AddInSupport.ChildContextKind.ccfNotShadows : Res = Not Var.HasNewModifier
+            Case AddInSupport.ChildContextKind.ccfAbstract : Res = Var.IsAbstractMember
+            Case AddInSupport.ChildContextKind.ccfNotAbstract : Res = Not Var.IsAbstractMember
+            Case AddInSupport.ChildContextKind.ccfDefault : Res = Var.HasPrimaryModifier
+            Case AddInSupport.ChildContextKind.ccfNotDefault : Res = Not Var.HasPrimaryModifier
+            Case AddInSupport.ChildContextKind.ccfAbstractClass : Res = Var.IsAbstractMember
+            Case AddInSupport.ChildContextKind.ccfNotAbstractClass : Res = Not Var.IsAbstractMember
+            Case AddInSupport.ChildContextKind.ccfFinal : Res = Var.CanBeModified(Definitions.RefactorMode.IsByVal)
+            Case AddInSupport.ChildContextKind.ccfNotFinal : Res = Not Var.CanBeModified(Definitions.RefactorMode.IsByVal)
+            Case AddInSupport.ChildContextKind.ccfDeclare : Res = Var.HasAttributeModifier
+            Case AddInSupport.ChildContextKind.ccfNotDeclare : Res = Not Var.HasAttributeModifier
+            Case AddInSupport.ChildContextKind.ccfSealed : Res = Var.HasImplementationModifier
+            Case AddInSupport.ChildContextKind.ccfNotSealed : Res = Not Var.HasImplementationModifier
         End Select
 
         Return Res
@@ -195,45 +195,45 @@ Friend MustInherit Class SortOptionsBase
     ''' <summary>
     ''' Kinds not listed map to None, so such members match only a rule whose kind is None.
     ''' </summary>
-    Private Function GetCodeElementKind(ByVal Var As CodeModelItem) As Definitions.CodeElementKind
-        Dim Res As Definitions.CodeElementKind = Definitions.CodeElementKind.None
+    Private Function GetCodeElementKind(ByVal Var As CodeModelItem) As AddInSupport.CodeElementKind
+        Dim Res As AddInSupport.CodeElementKind = AddInSupport.CodeElementKind.None
 
         Select Case Var.GetKind
-            Case Definitions.ElementKind2.Namespace : Res = Definitions.CodeElementKind.Namespace
-            Case Definitions.ElementKind2.Class : Res = Definitions.CodeElementKind.Class
-            Case Definitions.ElementKind2.Structure : Res = Definitions.CodeElementKind.Structure
-            Case Definitions.ElementKind2.Module : Res = Definitions.CodeElementKind.Module
-            Case Definitions.ElementKind2.Interface : Res = Definitions.CodeElementKind.Interface
-            Case Definitions.ElementKind2.Enumeration : Res = Definitions.CodeElementKind.Enumeration
-            Case Definitions.ElementKind2.Delegate : Res = Definitions.CodeElementKind.Delegate
-            Case Definitions.ElementKind2.Event : Res = Definitions.CodeElementKind.Event
-            Case Definitions.ElementKind2.Property
+            Case AddInSupport.DeclarationKind.Namespace : Res = AddInSupport.CodeElementKind.Namespace
+            Case AddInSupport.DeclarationKind.Class : Res = AddInSupport.CodeElementKind.Class
+            Case AddInSupport.DeclarationKind.Structure : Res = AddInSupport.CodeElementKind.Structure
+            Case AddInSupport.DeclarationKind.Module : Res = AddInSupport.CodeElementKind.Module
+            Case AddInSupport.DeclarationKind.Interface : Res = AddInSupport.CodeElementKind.Interface
+            Case AddInSupport.DeclarationKind.Enum : Res = AddInSupport.CodeElementKind.Enum
+            Case AddInSupport.DeclarationKind.Delegate : Res = AddInSupport.CodeElementKind.Delegate
+            Case AddInSupport.DeclarationKind.Event : Res = AddInSupport.CodeElementKind.Event
+            Case AddInSupport.DeclarationKind.Property
                 ' A property named like its parent type counts as DefaultProperty, so it can be
                 ' ordered apart from other properties.
                 If Var.IsNamedLikeParentType Then
-                    Res = Definitions.CodeElementKind.DefaultProperty
+                    Res = AddInSupport.CodeElementKind.DefaultProperty
                 Else
-                    Res = Definitions.CodeElementKind.Property
+                    Res = AddInSupport.CodeElementKind.Property
                 End If
-            Case Definitions.ElementKind2.Procedure
+            Case AddInSupport.DeclarationKind.Method
                 Select Case Var.GetMemberKind
-                    Case Definitions.MemberKind.Constructor : Res = Definitions.CodeElementKind.Constructor
-                    Case Definitions.MemberKind.Destructor : Res = Definitions.CodeElementKind.Destructor
-                    Case Definitions.MemberKind.StaticConstructor : Res = Definitions.CodeElementKind.StaticConstructor
-                    Case Definitions.MemberKind.Operator : Res = Definitions.CodeElementKind.Operator
-                    Case Definitions.MemberKind.ConversionOperator : Res = Definitions.CodeElementKind.ConversionOperator
-                    Case Definitions.MemberKind.PropertyGetter : Res = Definitions.CodeElementKind.PropertyGetter
-                    Case Definitions.MemberKind.PropertySetter : Res = Definitions.CodeElementKind.PropertySetter
-                    Case Definitions.MemberKind.EventAccessor : Res = Definitions.CodeElementKind.EventAccessor
+                    Case AddInSupport.MemberRole.Constructor : Res = AddInSupport.CodeElementKind.Constructor
+                    Case AddInSupport.MemberRole.Destructor : Res = AddInSupport.CodeElementKind.Destructor
+                    Case AddInSupport.MemberRole.SharedConstructor : Res = AddInSupport.CodeElementKind.StaticConstructor
+                    Case AddInSupport.MemberRole.Operator : Res = AddInSupport.CodeElementKind.Operator
+                    Case AddInSupport.MemberRole.ConversionOperator : Res = AddInSupport.CodeElementKind.ConversionOperator
+                    Case AddInSupport.MemberRole.PropertyGet : Res = AddInSupport.CodeElementKind.PropertyGetter
+                    Case AddInSupport.MemberRole.PropertySet : Res = AddInSupport.CodeElementKind.PropertySetter
+                    Case AddInSupport.MemberRole.EventAccessor : Res = AddInSupport.CodeElementKind.EventAccessor
                     ' Any procedure kind not listed, such as a plain Sub or Function, is a Method.
-                    Case Else : Res = Definitions.CodeElementKind.Method
+                    Case Else : Res = AddInSupport.CodeElementKind.Method
                 End Select
             ' Local variables and constants fall into the Field and Constant kinds, so the same
             ' rules cover them.
-            Case Definitions.ElementKind2.Field, Definitions.ElementKind2.SharedField, Definitions.ElementKind2.LocalVariable
-                Res = Definitions.CodeElementKind.Field
-            Case Definitions.ElementKind2.Constant, Definitions.ElementKind2.SharedConstant, Definitions.ElementKind2.LocalConstant
-                Res = Definitions.CodeElementKind.Constant
+            Case AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.SharedField, AddInSupport.DeclarationKind.LocalVariable
+                Res = AddInSupport.CodeElementKind.Field
+            Case AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.SharedConstant, AddInSupport.DeclarationKind.LocalConstant
+                Res = AddInSupport.CodeElementKind.Constant
         End Select
 
         Return Res
@@ -246,7 +246,7 @@ Friend MustInherit Class SortOptionsBase
     ''' </summary>
     Friend Function FindMatchingRule(ByVal Decl As SortItem) As TextChildCodeElement
         Dim Res As TextChildCodeElement = Nothing
-        Dim Key As Definitions.ElementKind2
+        Dim Key As AddInSupport.DeclarationKind
         Dim ObjBloc As List(Of TextChildCodeElement)
         Dim Var As CodeModelItem
         Dim W As TextChildCodeElement
@@ -261,7 +261,7 @@ Friend MustInherit Class SortOptionsBase
                     Key = Block.GetKind
                 Else
                     ' An element with no parent is looked up in the Namespace group.
-                    Key = Definitions.ElementKind2.Namespace
+                    Key = AddInSupport.DeclarationKind.Namespace
                 End If
 
                 If Me.GetElementGroups.ContainsKey(Key) Then

@@ -3,7 +3,7 @@ Imports EnvDTE
 ''' <summary>
 ''' Base class for text commands.
 ''' </summary>
-Friend MustInherit Class TextCommandBase
+Partial Friend MustInherit Class TextCommandBase
     Inherits CodeOperationBase
 
     Private _commandControl As ResultsControlBase
@@ -27,7 +27,7 @@ Friend MustInherit Class TextCommandBase
             ' CommandBase2 throws out of RunCommand instead of being logged.
             Dim tc = DirectCast(command, CommandBase2)
 
-            _commandControl.b(context, tc, reason)
+            _commandControl.BeginResults(context, tc, reason)
 
             ' Pending messages are processed before the wait cursor is set and the command
             ' runs, so the panel update can be handled first.
@@ -62,7 +62,7 @@ Friend MustInherit Class TextCommandBase
     ''' </summary>
     Protected Overrides Sub OnShutdown()
         If _commandControl IsNot Nothing Then
-            _commandControl.at()
+            _commandControl.Shutdown()
         End If
     End Sub
 
@@ -153,7 +153,7 @@ Friend MustInherit Class TextCommandBase
     ''' </summary>
     Friend Sub UpdateResults(ByVal value As Definitions.aq)
         If _commandName <> "" AndAlso EnsureInitialized() AndAlso _commandControl IsNot Nothing Then
-            _commandControl.a(value)
+            _commandControl.UpdateResults(value)
         End If
     End Sub
 
@@ -349,17 +349,17 @@ Friend MustInherit Class TextCommandBase
             _commandControl = DirectCast(Activator.CreateInstance(_commandType), ResultsControlBase)
             ' The control is kept before the host accepts it. If registration fails,
             ' _initialized stays False and the next call creates a new instance.
-            _commandControl.a(Me, _flags)
+            _commandControl.Initialize(Me, _flags)
 
             'create window (not visible)
             Dim argsString As String
-            Dim captionString As String = Me.y()
+            Dim captionString As String = Me.GetToolName()
             ' Accelerator markers are removed from the caption before it is passed to the host
             ' for the window arguments.
-            argsString = Me.Host.a("TextCommandShowWindow", New String() {StringHelpers.RemoveAccelerators(captionString)})
+            argsString = Me.Host.GetString("TextCommandShowWindow", New String() {StringHelpers.RemoveAccelerators(captionString)})
             ' The control is also cast to UserControl here and to IDisplaySettings below, so
             ' the target type must implement both.
-            If Me.Host.a(DirectCast(_commandControl, System.Windows.Forms.UserControl), _commandName, argsString, Me.MaxAttempts, Definitions.d1.b) Then
+            If Me.Host.CreateToolWindow(DirectCast(_commandControl, System.Windows.Forms.UserControl), _commandName, argsString, Me.MaxAttempts, Definitions.ToolWindowKind.b) Then
                 SetProgressDisplay(DirectCast(_commandControl, IDisplaySettings))
 
                 ' This is set only after the host accepts the window, so a refused window is

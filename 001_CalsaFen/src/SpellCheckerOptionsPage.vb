@@ -39,50 +39,50 @@ Friend Class SpellCheckerOptionsPage
 
     Private m_language As AddInHost
 
-    Private Sub IOptionsPage_Apply() Implements IOptionsPage.a
+    Private Sub IOptionsPage_Apply() Implements IOptionsPage.DisposePage
     End Sub
 
-    Private ReadOnly Property IOptionsPage_HelpKeyword() As String Implements IOptionsPage.c
+    Private ReadOnly Property IOptionsPage_HelpKeyword() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Spell_Checker_Options"
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_HelpText() As String Implements IOptionsPage.b
+    Private ReadOnly Property IOptionsPage_HelpText() As String Implements IOptionsPage.Description
         Get
-            Return m_language.n("TextSpellCheckerExplanation")
+            Return m_language.GetString("TextSpellCheckerExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_HelpType(ByVal pageKind As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.a
+    Private ReadOnly Property IOptionsPage_HelpType(ByVal pageKind As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.SpellChecker
         End Get
     End Property
 
-    Private Sub IOptionsPage_Initialize(ByVal options As OptionsPageBase) Implements IOptionsPage.a
+    Private Sub IOptionsPage_Initialize(ByVal options As OptionsPageBase) Implements IOptionsPage.LoadOptions
         With CType(options, SpellCheckContext)
             ' Initialize member variables
-            m_language = .u()
-            Me.HintPictureBox.Image = .u().b4().c(Definitions.ImageKind.Standard).a().Images(5)
+            m_language = .Host
+            Me.HintPictureBox.Image = .Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList.Images(5)
 
             ' Must run after m_language is assigned, because the captions are read through it.
             FillCombo()
 
-            SelectLanguageInComboBox(.e())
-            ReviewControlTextCheckBox.Checked = .b()
+            SelectLanguageInComboBox(.LanguageId)
+            ReviewControlTextCheckBox.Checked = .LookInCode
             ' Reads the checkbox state loaded just above, so it must stay after that assignment.
-            m_language.b4().b(SkipReviewLabel, ReviewControlTextCheckBox.Checked)
-            ReviewMsgBoxCheckBox.Checked = .g()
-            ReviewDescriptionCheckBox.Checked = .d()
+            m_language.ThemeManager.SetControlEnabled(SkipReviewLabel, ReviewControlTextCheckBox.Checked)
+            ReviewMsgBoxCheckBox.Checked = .LookInMessageBox
+            ReviewDescriptionCheckBox.Checked = .LookInDescriptions
         End With
     End Sub
 
-    Private Sub IOptionsPage_SetDirty(ByVal isDirty As Boolean) Implements IOptionsPage.a
+    Private Sub IOptionsPage_SetDirty(ByVal isDirty As Boolean) Implements IOptionsPage.SetReadOnly
         ' SetDirty can arrive before Initialize. m_language is Nothing then, and the call is
         ' skipped.
         If m_language IsNot Nothing Then
-            m_language.b4().a(Me.Controls, Not isDirty)
+            m_language.ThemeManager.SetControlsEnabled(Me.Controls, Not isDirty)
         End If
     End Sub
 
@@ -118,7 +118,7 @@ Friend Class SpellCheckerOptionsPage
     ''' </summary>
     Private Sub FillCombo()
         ' Set captions
-        LanguageGroup.Text = m_language.n("TextLanguage2")
+        LanguageGroup.Text = m_language.GetString("TextLanguage2")
         ' The caption is set before the combo is placed, because the combo's Left comes from the
         ' label's Right. With the designer size, 8 + 100 = 108 gives Left 118.
         FormLayout.SetLocalizedCaption(m_language, LanguageLabel, "TextUseThisLanguage")
@@ -127,35 +127,33 @@ Friend Class SpellCheckerOptionsPage
         LanguageComboBox.Left = LanguageLabel.Right + 10
         FormLayout.AlignVerticallyTo(LanguageComboBox, LanguageLabel)
 
-        ItemsGroup.Text = m_language.n("TextItemsToSpellCheck")
+        ItemsGroup.Text = m_language.GetString("TextItemsToSpellCheck")
         FormLayout.SetLocalizedCaption(m_language, ReviewControlTextCheckBox, "TextTextPropertyOfControls")
         ' The literal is the tag name shown to the user. It must match the tag the spell check
         ' skips.
-        SkipReviewLabel.Text = m_language.a("TextSkipControlsWithSkipReviewInTag", New String() {"SkipCalsaFenSpellChecker"})
+        SkipReviewLabel.Text = m_language.GetString("TextSkipControlsWithSkipReviewInTag", New String() {"SkipCalsaFenSpellChecker"})
         FormLayout.SetLocalizedCaption(m_language, ReviewMsgBoxCheckBox, "TextTextOfMessageBoxes")
         FormLayout.SetLocalizedCaption(m_language, ReviewDescriptionCheckBox, "TextTextOfDescriptionAttribute")
     End Sub
 
-    Private Sub IOptionsPage_Apply1(ByVal options As OptionsPageBase, ByRef pfCancelled As Boolean, ByRef pvarRst As String) Implements IOptionsPage.a
+    Private Sub IOptionsPage_Apply1(ByVal options As OptionsPageBase, ByRef pfCancelled As Boolean, ByRef pvarRst As String) Implements IOptionsPage.SaveOptions
         Dim item As CultureItem
         With CType(options, SpellCheckContext)
             ' Relies on Initialize having selected an item. Without one, SelectedItem is Nothing
             ' and item.Lcid throws.
             item = DirectCast(LanguageComboBox.SelectedItem, CultureItem)
-            ' The overload is chosen by argument type: Integer here, Boolean for the next three
-            ' calls.
-            .a(item.Lcid)
-            .a(ReviewControlTextCheckBox.Checked)
-            .b(ReviewMsgBoxCheckBox.Checked)
-            .c(ReviewDescriptionCheckBox.Checked)
+            .LanguageId = item.Lcid
+            .LookInCode = ReviewControlTextCheckBox.Checked
+            .LookInMessageBox = ReviewMsgBoxCheckBox.Checked
+            .LookInDescriptions = ReviewDescriptionCheckBox.Checked
         End With
     End Sub
 
-    Private Sub IOptionsPage_InitializeActiveCodeReview(ByVal codeReviews As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.a
+    Private Sub IOptionsPage_InitializeActiveCodeReview(ByVal codeReviews As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
         ' Nothing to do
     End Sub
 
-    Private Sub IOptionsPage_Initialize1(ByVal codeReview As Object) Implements IOptionsPage.a
+    Private Sub IOptionsPage_Initialize1(ByVal codeReview As Object) Implements IOptionsPage.Navigate
         ' Nothing to do
     End Sub
 End Class

@@ -25,20 +25,20 @@ Friend NotInheritable Class SplitLinesCommand
         newCommand.MatchMode = SearchOptions.Option1
         newCommand.Includes = AddInSupport.CommandFlags2.AllowBackgroundChangesOnCodeAnalysisFile Or AddInSupport.CommandFlags2.AllowBackgroundChangesOnDesignerFile
         newCommand.Excludes = AddInSupport.CommandFlags2.GeneratedCode
-        newCommand.Mode = AddInSupport.AvailabilityKind.TextEditor
+        newCommand.Mode = Definitions.AvailabilityKind.TextEditor
         newCommand.Replacement = Me.Host.GetString("TextCommandSplitLines")
 
     End Sub
 
     Protected Overrides Function ResolveElement() As ContextualOperation
 
-        Return New LineSplitOptions(Me, AddInSupport.ResourceProvider.Main)
+        Return New LineSplitOptions(Me, Definitions.ResourceProvider.Main)
 
     End Function
 
-    Protected Overrides Function CreateCommand(ByVal options As ContextualOperation) As CommandResult
+    Protected Overrides Function CreateCommand(ByVal options As ContextualOperation) As CodeCommand
 
-        Return New LineJoiningCommandButton(Me, "Split_Lines", Me.Host.UserInterface.GetImages(AddInSupport.ImageKind.CommandImages).ImageList.Images(42))
+        Return New LineJoiningCommandButton(Me, "Split_Lines", Me.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images(42))
 
     End Function
 
@@ -184,7 +184,7 @@ Friend NotInheritable Class SplitLinesCommand
                             If restOfLine <> "" Then insertedText &= restOfLine
 
                             ' Replace the entire line
-                            result = EditHelper.ReplaceTextBetween(Me.Host, startPoint, endPoint, insertedText, AddInSupport.ReplaceFlags.None)
+                            result = EditHelper.ReplaceTextBetween(Me.Host, startPoint, endPoint, insertedText, Definitions.ReplaceFlags.None)
                         End If
                     End If
                 End If
@@ -193,7 +193,7 @@ Friend NotInheritable Class SplitLinesCommand
                 ' Only a result of -1 keeps the loop going; it is checked at the end of the
                 ' current line and again after moving to the next one.
                 If EditHelper.ComparePoints(endPoint, selectionEnd) <> -1 Then Exit While
-                result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.TextPart.NextLine)
+                result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.TextPart.LineDown)
                 If result Then
                     If EditHelper.ComparePoints(endPoint, selectionEnd) <> -1 Then Exit While
                     ' startPoint follows endPoint onto the next line before that line is read.

@@ -12,26 +12,26 @@ Friend NotInheritable Class StatisticsCommand
     ''' <summary>
     ''' Default level. Element and child project rows are added only at Files.
     ''' </summary>
-    Private m_reviewIn As Definitions.StatisticsLevel = Definitions.StatisticsLevel.Files
+    Private m_reviewIn As Definitions.StatisticsLevel = Definitions.StatisticsLevel.Flat
     Private m_disposedValue As Boolean = False        ' To detect redundant calls
 
     Protected Overrides Sub ConfigureOperation(ByVal settings As OperationSettings)
         With settings
             .Scope = ExecutionFlags.Option2 Or ExecutionFlags.Option4 Or ExecutionFlags.Option128
             .Kinds = ScopeFlags.Scope4 Or ScopeFlags.Scope8 Or ScopeFlags.Scope16
-            .Includes = Definitions.CommandFlags2.Solution Or Definitions.CommandFlags2.Project
-            .Excludes = Definitions.CommandFlags2.MiscellaneousFiles
+            .Includes = AddInSupport.CommandFlags2.Solution Or AddInSupport.CommandFlags2.Project
+            .Excludes = AddInSupport.CommandFlags2.MiscellaneousFiles
             .Index = 102
             .Pattern = "Statistics"
             .MatchMode = SearchOptions.Option1
             .Label = "ViewStatisticsResults"
             .Flags = Definitions.FlagGroup.Standard
             .TargetType = GetType(StatisticsResultPane)
-            .Replacement = Me.Host.n("TextCommandStatistics")
+            .Replacement = Me.Host.GetString("TextCommandStatistics")
         End With
     End Sub
 
-    Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CommandResult
+    Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CodeCommand
         Dim item As New ProjectNode(Me)
         Return item
     End Function
@@ -40,11 +40,11 @@ Friend NotInheritable Class StatisticsCommand
     ''' Sorted both before the run and in CompleteCommand, so rows added during the run end up
     ''' ordered by column 0.
     ''' </summary>
-    Protected Overrides Sub PrepareCommand(ByVal operation As ContextualOperation, ByVal result As CommandResult)
+    Protected Overrides Sub PrepareCommand(ByVal operation As ContextualOperation, ByVal result As CodeCommand)
         SortResults()
     End Sub
 
-    Protected Overrides Sub ExecuteOnItem(ByVal operation As ContextualOperation, ByVal result As CommandResult, ByVal project As ProjectInfo, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnItem(ByVal operation As ContextualOperation, ByVal result As CodeCommand, ByVal project As ProjectInfo, ByRef cancel As Boolean)
         Dim node As ProjectNode = DirectCast(result, ProjectNode)
         ' A missing project row does not stop the run, unlike the other handlers.
         If AddProjectItem(project, m_reviewIn) Is Nothing Then
@@ -52,20 +52,20 @@ Friend NotInheritable Class StatisticsCommand
         End If
     End Sub
 
-    Protected Overrides Sub ExecuteOnElement(ByVal operation As ContextualOperation, ByVal result As CommandResult, ByVal item As AssistantViewHandler, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnElement(ByVal operation As ContextualOperation, ByVal result As CodeCommand, ByVal item As ProjectItemWrapper, ByRef cancel As Boolean)
         If item IsNot Nothing Then
             Dim node As ProjectNode = DirectCast(result, ProjectNode)
             ' Adds an empty-count row for the element, and only at Files level.
-            If m_reviewIn = Definitions.StatisticsLevel.Files AndAlso AddFileItem(item, m_reviewIn, New StatisticsCounts()) Is Nothing Then
+            If m_reviewIn = Definitions.StatisticsLevel.Flat AndAlso AddFileItem(item, m_reviewIn, New StatisticsCounts()) Is Nothing Then
                 cancel = True
             End If
         End If
     End Sub
 
-    Protected Overrides Sub ExecuteChildItem(ByVal operation As ContextualOperation, ByVal result As CommandResult, ByVal project As ProjectInfo, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteChildItem(ByVal operation As ContextualOperation, ByVal result As CodeCommand, ByVal project As ProjectInfo, ByRef cancel As Boolean)
         If project IsNot Nothing Then
             Dim node As ProjectNode = DirectCast(result, ProjectNode)
-            If m_reviewIn = Definitions.StatisticsLevel.Files AndAlso AddProjectItem(project, m_reviewIn) Is Nothing Then
+            If m_reviewIn = Definitions.StatisticsLevel.Flat AndAlso AddProjectItem(project, m_reviewIn) Is Nothing Then
                 cancel = True
             End If
         End If
@@ -75,7 +75,7 @@ Friend NotInheritable Class StatisticsCommand
     ''' Classifies each line as blank, comment or code. Each non-blank line is counted once, so
     ''' CodeLines + CommentLines + BlankLines = TotalLines.
     ''' </summary>
-    Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal result As CommandResult, ByVal item As AssistantViewHandler, ByVal startPoint As EnvDTE.EditPoint, ByVal endPoint As EnvDTE.EditPoint, ByVal designerHost As System.ComponentModel.Design.IDesignerHost, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal result As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EnvDTE.EditPoint, ByVal endPoint As EnvDTE.EditPoint, ByVal designerHost As System.ComponentModel.Design.IDesignerHost, ByRef cancel As Boolean)
         Dim isCommentSectionStart As Boolean
         Dim inFindStartingCommentsBlock As Boolean = False
         Dim elements As List(Of CodeModelItem)
@@ -94,7 +94,7 @@ Friend NotInheritable Class StatisticsCommand
             'Count the number of lines, blank lines and comments
             If startPoint IsNot Nothing And endPoint IsNot Nothing Then
                 endLine = endPoint.Line
-                language = item.am()
+                language = item.Language()
 
                 'Get the comment block characters of the language
                 Dim startCommentBlock As String = LanguageSyntax.GetBlockCommentStart(language)
@@ -142,7 +142,7 @@ Friend NotInheritable Class StatisticsCommand
 
         ' Element tallies go into the same object as the line counts, so both appear in the file
         ' row and its totals.
-        elements = item.y()
+        elements = item.CodeElements()
         AddElementCounts(elements, counts)
 
         resultItem = AddFileItem(item, m_reviewIn, counts)
@@ -156,16 +156,16 @@ Friend NotInheritable Class StatisticsCommand
         End If
     End Sub
 
-    Protected Overrides Sub CompleteCommand(ByVal operation As ContextualOperation, ByVal result As CommandResult)
+    Protected Overrides Sub CompleteCommand(ByVal operation As ContextualOperation, ByVal result As CodeCommand)
         MyBase.CompleteCommand(operation, result)
         SortResults()
     End Sub
 
-    Protected Overrides Sub ExecuteCommand(ByVal operation As ContextualOperation, ByVal result As CommandResult, ByVal reason As Definitions.ActivationReason, ByRef cancel As Boolean)
+    Protected Overrides Sub ExecuteCommand(ByVal operation As ContextualOperation, ByVal result As CodeCommand, ByVal reason As Definitions.ActivationReason, ByRef cancel As Boolean)
         ' The pane is fetched on every run. While it is Nothing, every Add* helper returns
         ' Nothing, so cancel is set.
         m_frmCodeStatistics = DirectCast(Me.GetCommand(), StatisticsResultPane)
-        If AddSolutionItem(Me.Host.a3()) Is Nothing Then
+        If AddSolutionItem(Me.Host.SolutionManager()) Is Nothing Then
             cancel = True
         End If
     End Sub
@@ -186,7 +186,7 @@ Friend NotInheritable Class StatisticsCommand
         Return item
     End Function
 
-    Private Function AddFileItem(ByVal file As AssistantViewHandler, ByVal level As Definitions.StatisticsLevel, ByVal counts As StatisticsCounts) As ListViewItem
+    Private Function AddFileItem(ByVal file As ProjectItemWrapper, ByVal level As Definitions.StatisticsLevel, ByVal counts As StatisticsCounts) As ListViewItem
         Dim item As ListViewItem = Nothing
         If file IsNot Nothing AndAlso m_frmCodeStatistics IsNot Nothing Then
             item = m_frmCodeStatistics.CreateFileItem(file, counts, level)
@@ -203,23 +203,23 @@ Friend NotInheritable Class StatisticsCommand
     End Function
 
     ''' <summary>
-    ''' Walks upward from item and updates each row whose KeyRouter.a value is below the last
+    ''' Walks upward from item and updates each row whose ColumnSorting.GetIndentLevel value is below the last
     ''' matched one. For example, with values 2, 1, 1, 0, it updates the rows with 1 and then 0 and
     ''' skips rows with an equal value. Returns False if no row was updated or an update failed.
     ''' </summary>
     Private Function UpdateParentTotals(ByVal item As ListViewItem, ByVal counts As StatisticsCounts) As Boolean
         Dim updated As Boolean = False
         If item IsNot Nothing Then
-            Dim level As Integer = KeyRouter.a(item)
+            Dim level As Integer = ColumnSorting.GetIndentLevel(item)
             For i As Integer = item.Index - 1 To 0 Step -1
                 Dim parentItem As ListViewItem = item.ListView.Items(i)
-                If KeyRouter.a(parentItem) < level Then
+                If ColumnSorting.GetIndentLevel(parentItem) < level Then
                     updated = UpdateItemTotals(parentItem, counts)
                     If Not updated Then
                         Exit For
                     End If
                     ' Lowering the level means each depth above item is updated only once.
-                    level = KeyRouter.a(parentItem)
+                    level = ColumnSorting.GetIndentLevel(parentItem)
                 End If
             Next
         End If
@@ -240,39 +240,39 @@ Friend NotInheritable Class StatisticsCommand
     Private Sub AddElementCounts(ByVal elements As List(Of CodeModelItem), ByVal counts As StatisticsCounts)
         Dim hasChildren As Boolean
         Dim children As List(Of CodeModelItem)
-        Dim kind As Definitions.ElementKind2
+        Dim kind As AddInSupport.DeclarationKind
 
         If elements IsNot Nothing Then
             For Each element As CodeModelItem In elements
                 hasChildren = False
                 kind = element.GetKind()
                 Select Case kind
-                    Case Definitions.ElementKind2.[Namespace]
+                    Case AddInSupport.DeclarationKind.[Namespace]
                         hasChildren = True
-                    Case Definitions.ElementKind2.[Class]
+                    Case AddInSupport.DeclarationKind.[Class]
                         counts.ErrorCount += 1
                         hasChildren = True
-                    Case Definitions.ElementKind2.[Structure]
+                    Case AddInSupport.DeclarationKind.[Structure]
                         counts.WarningCount += 1
                         hasChildren = True
-                    Case Definitions.ElementKind2.[Interface]
+                    Case AddInSupport.DeclarationKind.[Interface]
                         counts.MessageCount += 1
                         hasChildren = True
-                    Case Definitions.ElementKind2.Method
+                    Case AddInSupport.DeclarationKind.Method
                         counts.NoteCount += 1
-                    Case Definitions.ElementKind2.[Property]
+                    Case AddInSupport.DeclarationKind.[Property]
                         counts.HintCount += 1
-                    Case Definitions.ElementKind2.[Module]
+                    Case AddInSupport.DeclarationKind.[Module]
                         counts.TaskCount += 1
                         hasChildren = True
-                    Case Definitions.ElementKind2.[Enum]
+                    Case AddInSupport.DeclarationKind.[Enum]
                         counts.OtherCount += 1
-                    Case Definitions.ElementKind2.[Event]
+                    Case AddInSupport.DeclarationKind.[Event]
                         counts.UnknownCount += 1
                 End Select
                 If hasChildren Then
                     ' Direct children only; the recursion reaches deeper levels.
-                    children = element.GetChildren(Definitions.SearchScope.Direct, Definitions.ChildQuery.All)
+                    children = element.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.All)
                     If children IsNot Nothing Then
                         AddElementCounts(children, counts)
                     End If

@@ -8,7 +8,7 @@ Option Strict On
 Friend NotInheritable Class StatisticsResultPane
 
     ''' <summary>
-    ''' Key shared by RegisterOptions, LoadState, ToggleOption and TryGetOptionValue.
+    ''' Key shared by RegisterCommands, LoadTreeData, ExecuteCommand and QueryCommandState.
     ''' </summary>
     Private Const STATISTICS_OPTION As String = "ID_SHOW_FOLDERS_IN_STATISTICS"
 
@@ -44,26 +44,26 @@ Friend NotInheritable Class StatisticsResultPane
 
 #Region " Specialized code "
 
-    Protected Overrides Function GetContentControl() As Control
+    Protected Overrides Function GetDisplayControl() As Control
         Return ResultsList
     End Function
 
-    Protected Overrides Sub OnActivating()
+    Protected Overrides Sub OnActivated()
         ' Nothing to do
     End Sub
 
-    Protected Overrides Sub LoadState(ByVal context As ContextualOperation, ByVal command As CommandBase2, ByVal reason As Definitions.ActivationReason)
+    Protected Overrides Sub LoadTreeData(ByVal context As ContextualOperation, ByVal command As CommandBase2, ByVal reason As Definitions.ActivationReason)
         ' GetOperation must return a StatisticsCommand and command must be a ProjectNode; other
         ' types throw InvalidCastException.
-        _command = CType(GetOperation(), StatisticsCommand)
+        _command = CType(CurrentOperation(), StatisticsCommand)
         _node = CType(command, ProjectNode)
 
         ' The option's check state mirrors the command's mode, so the option shows the mode being
         ' displayed.
-        If _command.Mode = Definitions.StatisticsMode.WithFolders Then
-            GetPackage().GetOptionsStore().GetOptionByName(STATISTICS_OPTION).IsEnabled = True
+        If _command.Mode = Definitions.StatisticsLevel.WithFolders Then
+            ResultsWindow().Commands.Item(STATISTICS_OPTION).Checked = True
         Else
-            GetPackage().GetOptionsStore().GetOptionByName(STATISTICS_OPTION).IsEnabled = False
+            ResultsWindow().Commands.Item(STATISTICS_OPTION).Checked = False
         End If
 
         ResultsList.Items.Clear()
@@ -73,16 +73,16 @@ Friend NotInheritable Class StatisticsResultPane
         ' Nothing to do
     End Sub
 
-    Protected Overrides Sub SaveSelection()
-        GetOperation().RunCommandOnCurrent(_node)
+    Protected Overrides Sub ShowSelectedItem()
+        CurrentOperation().RunCommandOnCurrent(_node)
     End Sub
 
     Protected Overrides Sub ApplyImageList()
-        ResultsList.SmallImageList = PackageInstance.GetImageManager().GetImageList(Definitions.ImageKind.Normal).ImageList
+        ResultsList.SmallImageList = Connect().ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
     End Sub
 
     Protected Overrides Sub ReleaseImageList()
-        PackageInstance.GetImageManager().ReleaseListView(ResultsList)
+        Connect().ThemeManager.ReleaseListView(ResultsList)
     End Sub
 
     Protected Overrides Sub ConfigureListView()
@@ -121,35 +121,35 @@ Friend NotInheritable Class StatisticsResultPane
         columns = Nothing
     End Sub
 
-    Protected Overrides Sub RegisterOptions()
-        MyBase.RegisterOptions()
-        ' LoadState and ToggleOption look this option up by name and use the result directly, so
+    Protected Overrides Sub RegisterCommands()
+        MyBase.RegisterCommands()
+        ' LoadTreeData and ExecuteCommand look this option up by name and use the result directly, so
         ' it must be registered first.
-        GetPackage().GetOptionsStore().CreateOption(STATISTICS_OPTION, "TextShowFoldersInStatistics", 10, Definitions.CheckState3.Checked, Definitions.CommandGroup.Options, Definitions.CommandFlags.Behavior, Definitions.CommandCategory.General)
+        ResultsWindow().Commands.AddCommand(STATISTICS_OPTION, "TextShowFoldersInStatistics", 10, Definitions.CheckState3.Checked, Definitions.CommandGroup.Options, Definitions.CommandFlags.Behavior, AddInSupport.CommandCategory.General)
     End Sub
 
-    Protected Overrides Sub LocalizeColumnHeaders()
+    Protected Overrides Sub UpdateStatus()
         Dim columns As ListView.ColumnHeaderCollection
 
         columns = ResultsList.Columns
-        columns(COLUMN_HEADER).Text = PackageInstance.GetLabel("TextFile")
-        columns(COLUMN_FILE_TYPE).Text = PackageInstance.GetString("TextFileType")
-        columns(COLUMN_FILES_COUNT).Text = PackageInstance.GetString("TextFiles")
-        columns(COLUMN_TOTAL_LINES_COUNT).Text = PackageInstance.GetString("TextTotalLinesCount")
-        columns(COLUMN_CODE_LINES_COUNT).Text = PackageInstance.GetString("TextCodeLinesCount")
-        columns(COLUMN_COMMENT_LINES_COUNT).Text = PackageInstance.GetString("TextCommentLinesCount")
-        columns(COLUMN_BLANK_LINES_COUNT).Text = PackageInstance.GetString("TextBlankLinesCount")
-        columns(COLUMN_CODE_LINES_PERCENTAGE).Text = "% " & PackageInstance.GetString("TextCodeLinesCount")
-        columns(COLUMN_COMMENT_LINES_PERCENTAGE).Text = "% " & PackageInstance.GetString("TextCommentLinesCount")
-        columns(COLUMN_BLANK_LINES_PERCENTAGE).Text = "% " & PackageInstance.GetString("TextBlankLinesCount")
-        columns(COLUMN_CLASSES_COUNT).Text = PackageInstance.GetString("TextClassesCount")
-        columns(COLUMN_MODULES_COUNT).Text = PackageInstance.GetString("TextModulesCount")
-        columns(COLUMN_METHODS_COUNT).Text = PackageInstance.GetString("TextMethodsCount")
-        columns(COLUMN_PROPERTIES_COUNT).Text = PackageInstance.GetString("TextPropertiesCount")
-        columns(COLUMN_INTERFACES_COUNT).Text = PackageInstance.GetString("TextInterfacesCount")
-        columns(COLUMN_STRUCTURES_COUNT).Text = PackageInstance.GetString("TextStructuresCount")
-        columns(COLUMN_ENUMS_COUNT).Text = PackageInstance.GetString("TextEnumsCount")
-        columns(COLUMN_DELEGATES_COUNT).Text = PackageInstance.GetString("TextDelegatesCount")
+        columns(COLUMN_HEADER).Text = Connect().GetString("TextFile")
+        columns(COLUMN_FILE_TYPE).Text = Connect().GetString("TextFileType")
+        columns(COLUMN_FILES_COUNT).Text = Connect().GetString("TextFiles")
+        columns(COLUMN_TOTAL_LINES_COUNT).Text = Connect().GetString("TextTotalLinesCount")
+        columns(COLUMN_CODE_LINES_COUNT).Text = Connect().GetString("TextCodeLinesCount")
+        columns(COLUMN_COMMENT_LINES_COUNT).Text = Connect().GetString("TextCommentLinesCount")
+        columns(COLUMN_BLANK_LINES_COUNT).Text = Connect().GetString("TextBlankLinesCount")
+        columns(COLUMN_CODE_LINES_PERCENTAGE).Text = "% " & Connect().GetString("TextCodeLinesCount")
+        columns(COLUMN_COMMENT_LINES_PERCENTAGE).Text = "% " & Connect().GetString("TextCommentLinesCount")
+        columns(COLUMN_BLANK_LINES_PERCENTAGE).Text = "% " & Connect().GetString("TextBlankLinesCount")
+        columns(COLUMN_CLASSES_COUNT).Text = Connect().GetString("TextClassesCount")
+        columns(COLUMN_MODULES_COUNT).Text = Connect().GetString("TextModulesCount")
+        columns(COLUMN_METHODS_COUNT).Text = Connect().GetString("TextMethodsCount")
+        columns(COLUMN_PROPERTIES_COUNT).Text = Connect().GetString("TextPropertiesCount")
+        columns(COLUMN_INTERFACES_COUNT).Text = Connect().GetString("TextInterfacesCount")
+        columns(COLUMN_STRUCTURES_COUNT).Text = Connect().GetString("TextStructuresCount")
+        columns(COLUMN_ENUMS_COUNT).Text = Connect().GetString("TextEnumsCount")
+        columns(COLUMN_DELEGATES_COUNT).Text = Connect().GetString("TextDelegatesCount")
         columns = Nothing
 
         ' Resize the visible columns to fit to their contents
@@ -163,35 +163,35 @@ Friend NotInheritable Class StatisticsResultPane
         ResultsList.Items.Clear()
     End Sub
 
-    Protected Overrides Sub TryGetOptionValue(ByVal optionName As String, ByRef handled As Boolean)
+    Protected Overrides Sub QueryCommandState(ByVal optionName As String, ByRef handled As Boolean)
         Select Case optionName
             Case STATISTICS_OPTION
                 ' Marks the folder option as handled without setting a value, so the base class
                 ' does not process it.
                 handled = True
             Case Else
-                MyBase.TryGetOptionValue(optionName, handled)
+                MyBase.QueryCommandState(optionName, handled)
         End Select
     End Sub
 
-    Protected Overrides Sub ToggleOption(ByVal name As String)
+    Protected Overrides Sub ExecuteCommand(ByVal name As String)
         Select Case name
             Case STATISTICS_OPTION
-                ' The mode follows the option's current enabled state, then SaveSelection reruns
+                ' The mode follows the option's current enabled state, then ShowSelectedItem reruns
                 ' the command on _node in that mode.
-                If GetPackage().GetOptionsStore().GetOptionByName(STATISTICS_OPTION).IsEnabled Then
-                    _command.Mode = Definitions.StatisticsMode.WithFolders
+                If ResultsWindow().Commands.Item(STATISTICS_OPTION).Checked Then
+                    _command.Mode = Definitions.StatisticsLevel.WithFolders
                 Else
-                    _command.Mode = Definitions.StatisticsMode.Flat
+                    _command.Mode = Definitions.StatisticsLevel.Flat
                 End If
 
-                SaveSelection()
+                ShowSelectedItem()
             Case Else
-                MyBase.ToggleOption(name)
+                MyBase.ExecuteCommand(name)
         End Select
     End Sub
 
-    Protected Overrides Function GetMainControl() As Windows.Forms.Control
+    Protected Overrides Function GetHostControl() As Windows.Forms.Control
         Return ResultsList
     End Function
 
@@ -212,12 +212,12 @@ Friend NotInheritable Class StatisticsResultPane
             If solution IsNot Nothing Then
                 ' Initialize variables
                 itemName = solution.GetSolutionName()
-                solutionText = PackageInstance.GetString("TextSolution")
+                solutionText = Connect().GetString("TextSolution")
 
                 ' Avoid solutions without name
                 If itemName <> "" Then
                     ' Create a new StatisticsListItem with text itemName
-                    listViewItem = CreateListItem(itemName, Definitions.ReferenceMessageKind.Solution, New SolutionNodeBuilder(PackageInstance), solution.SolutionKindValue)
+                    listViewItem = CreateListItem(itemName, Definitions.ReferenceMessageKind.Solution, New SolutionNodeBuilder(Connect()), solution.SolutionKindValue)
                     If listViewItem IsNot Nothing Then
                         listViewItem.Font = New Font(ResultsList.Font, FontStyle.Bold)
 
@@ -243,7 +243,7 @@ Friend NotInheritable Class StatisticsResultPane
                 Throw
             End If
 
-            PackageInstance.ReportBug(ex, "")
+            Connect().ShowException(ex, "")
         End Try
 
         Return listViewItem
@@ -255,7 +255,7 @@ Friend NotInheritable Class StatisticsResultPane
     ''' <param name="project">The project or folder.</param>
     ''' <param name="mode">The statistics mode.</param>
     ''' <returns>The list view item created or Nothing.</returns>
-    Friend Function CreateFolderItem(ByVal project As ProjectInfo, ByVal mode As Definitions.StatisticsMode) As ListViewItem
+    Friend Function CreateFolderItem(ByVal project As ProjectInfo, ByVal mode As Definitions.StatisticsLevel) As ListViewItem
         Dim fileType As Definitions.ReferenceMessageKind
 
         Dim listViewItem As StatisticsListItem = Nothing
@@ -271,14 +271,14 @@ Friend NotInheritable Class StatisticsResultPane
                 If project.IsWebOrSilverlight Then
                     itemId = project.GetTargetCode(Definitions.TargetCodeKind.ImageIndex)
                     fileType = Definitions.ReferenceMessageKind.Folder
-                    text = PackageInstance.GetString("TextFolder")
+                    text = Connect().GetString("TextFolder")
                 Else
                     itemId = project.GetFrameworkCode()
                     fileType = Definitions.ReferenceMessageKind.Project
-                    text = PackageInstance.GetString("TextProject")
+                    text = Connect().GetString("TextProject")
                 End If
 
-                If mode = Definitions.StatisticsMode.WithFolders Then
+                If mode = Definitions.StatisticsLevel.WithFolders Then
                     ' Indent is the parent count plus one. CreateFileItem places files deeper, and
                     ' SortByColumn uses the difference to find each file's parent row.
                     itemLevel = project.CountParents(Definitions.CountMode.Folders) + 1
@@ -287,7 +287,7 @@ Friend NotInheritable Class StatisticsResultPane
                 End If
 
                 ' Create a new StatisticsListItem with the project name
-                listViewItem = CreateListItem(project.ProjectName, fileType, New ProjectNodeBuilder(PackageInstance, project), itemId)
+                listViewItem = CreateListItem(project.ProjectName, fileType, New ProjectNodeBuilder(Connect(), project), itemId)
                 If listViewItem IsNot Nothing Then
                     listViewItem.Font = New Font(ResultsList.Font, FontStyle.Bold)
 
@@ -308,7 +308,7 @@ Friend NotInheritable Class StatisticsResultPane
                     Throw
                 End If
 
-                PackageInstance.ReportBug(ex, "")
+                Connect().ShowException(ex, "")
             End Try
         End If
 
@@ -323,7 +323,7 @@ Friend NotInheritable Class StatisticsResultPane
     ''' <param name="counts">The statistics of the file.</param>
     ''' <param name="mode">The statistics mode.</param>
     ''' <returns>The list view item created or Nothing.</returns>
-    Friend Function CreateFileItem(ByVal item As ProjectItemWrapper, ByVal counts As StatisticsCounts, ByVal mode As Definitions.StatisticsMode) As ListViewItem
+    Friend Function CreateFileItem(ByVal item As ProjectItemWrapper, ByVal counts As StatisticsCounts, ByVal mode As Definitions.StatisticsLevel) As ListViewItem
         Dim fileType As Definitions.ReferenceMessageKind
         Dim blankPercentage As Integer
         Dim codePercentage As Integer
@@ -336,18 +336,18 @@ Friend NotInheritable Class StatisticsResultPane
             Try
                 Dim project As ProjectInfo = item.Project
                 If project IsNot Nothing Then
-                    Dim itemName As String = item.Path
+                    Dim itemName As String = item.FileName
                     If item.IsProject Then
                         fileType = Definitions.ReferenceMessageKind.ProjectFile
                         ' Project files take their icon from the target code. Other files pass
-                        ' ItemId as the image index, where -1 means no icon.
+                        ' GetImageIndex as the image index, where -1 means no icon.
                         fileId = item.GetTargetCode(Definitions.TargetCodeKind.ImageIndex)
                     Else
                         fileType = Definitions.ReferenceMessageKind.File
-                        fileId = item.ItemId
+                        fileId = item.GetImageIndex
                     End If
 
-                    If mode = Definitions.StatisticsMode.WithFolders Then
+                    If mode = Definitions.StatisticsLevel.WithFolders Then
                         ' Always one level deeper than the project row built in the same mode,
                         ' plus the item's folder depth. For example, in flat mode a project with
                         ' no parents sits at 1 and its files at 2.
@@ -357,11 +357,11 @@ Friend NotInheritable Class StatisticsResultPane
                     End If
 
                     ' Create a new StatisticsListItem with text itemName
-                    listViewItem = CreateListItem(itemName, fileType, New SelectOperation(PackageInstance, project, item, ScopeFlags.Scope8), fileId)
+                    listViewItem = CreateListItem(itemName, fileType, New SelectOperation(Connect(), project, item, ScopeFlags.Scope8), fileId)
                     If listViewItem IsNot Nothing Then
                         ' Calculate the percentages and add the counts
                         AdjustPercentages(counts.CodeLines, counts.CommentLines, counts.BlankLines, counts.TotalLines, codePercentage, commentsPercentage, blankPercentage)
-                        AddSubitems(listViewItem, level, item.Language, StringHelpers.FormatThousands(counts.Mode), StringHelpers.FormatThousands(counts.TotalLines), StringHelpers.FormatThousands(counts.CodeLines), StringHelpers.FormatThousands(counts.CommentLines), StringHelpers.FormatThousands(counts.BlankLines), StringHelpers.PercentText(codePercentage), StringHelpers.PercentText(commentsPercentage), StringHelpers.PercentText(blankPercentage), StringHelpers.FormatThousands(counts.ErrorCount), StringHelpers.FormatThousands(counts.WarningCount), StringHelpers.FormatThousands(counts.HintCount), StringHelpers.FormatThousands(counts.NoteCount), StringHelpers.FormatThousands(counts.TaskCount), StringHelpers.FormatThousands(counts.MessageCount), StringHelpers.FormatThousands(counts.OtherCount), StringHelpers.FormatThousands(counts.UnknownCount))
+                        AddSubitems(listViewItem, level, LanguageNameMap.GetDisplayName(Connect(), item.Language, AddInSupport.DisplayScope.FullName), StringHelpers.FormatThousands(counts.Mode), StringHelpers.FormatThousands(counts.TotalLines), StringHelpers.FormatThousands(counts.CodeLines), StringHelpers.FormatThousands(counts.CommentLines), StringHelpers.FormatThousands(counts.BlankLines), StringHelpers.PercentText(codePercentage), StringHelpers.PercentText(commentsPercentage), StringHelpers.PercentText(blankPercentage), StringHelpers.FormatThousands(counts.ErrorCount), StringHelpers.FormatThousands(counts.WarningCount), StringHelpers.FormatThousands(counts.HintCount), StringHelpers.FormatThousands(counts.NoteCount), StringHelpers.FormatThousands(counts.TaskCount), StringHelpers.FormatThousands(counts.MessageCount), StringHelpers.FormatThousands(counts.OtherCount), StringHelpers.FormatThousands(counts.UnknownCount))
                     End If
                 End If
             Catch ex As Exception
@@ -369,7 +369,7 @@ Friend NotInheritable Class StatisticsResultPane
                     Throw
                 End If
 
-                PackageInstance.ReportBug(ex, "")
+                Connect().ShowException(ex, "")
             End Try
         End If
 
@@ -477,7 +477,7 @@ Friend NotInheritable Class StatisticsResultPane
                 Throw
             End If
 
-            PackageInstance.ReportBug(ex, "")
+            Connect().ShowException(ex, "")
         End Try
 
         Return success
@@ -603,7 +603,7 @@ Friend NotInheritable Class StatisticsResultPane
                 Throw
             End If
 
-            PackageInstance.ReportBug(ex, "")
+            Connect().ShowException(ex, "")
         Finally
             ResultsList.EndUpdate()
             Cursor.Current = Cursors.Default
@@ -644,7 +644,7 @@ Friend NotInheritable Class StatisticsResultPane
         ' for Nothing before filling sub-items.
         Dim listViewItem As StatisticsListItem = Nothing
 
-        If ContinueOperation() Then
+        If CanAddResults() Then
             Try
                 ' Create ListviewItem
                 listViewItem = New StatisticsListItem(fileType, builder)
@@ -662,7 +662,7 @@ Friend NotInheritable Class StatisticsResultPane
                     Throw
                 End If
 
-                PackageInstance.ReportBug(ex, "")
+                Connect().ShowException(ex, "")
             End Try
         End If
 
@@ -693,7 +693,7 @@ Friend NotInheritable Class StatisticsResultPane
                 Throw
             End If
 
-            PackageInstance.ReportBug(ex, "")
+            Connect().ShowException(ex, "")
         End Try
 
         Return result
@@ -838,7 +838,7 @@ Friend NotInheritable Class StatisticsResultPane
 #Region " Event Handlers "
 
     Private Sub ResultsList_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles ResultsList.ColumnClick
-        If AbortOperation() = False Then
+        If IsBusy() = False Then
             ' SortOrder.None leaves the direction to ComputeSortOrder.
             SortByColumn(e.Column, SortOrder.None)
         End If
@@ -848,7 +848,7 @@ Friend NotInheritable Class StatisticsResultPane
         Dim p As Point
         Dim itemLine As ListViewItem
 
-        If AbortOperation() = False Then
+        If IsBusy() = False Then
             If e.Button = MouseButtons.Right Then
                 p = New Point(e.X, e.Y)
                 itemLine = ResultsList.GetItemAt(e.X, e.Y)
@@ -858,7 +858,7 @@ Friend NotInheritable Class StatisticsResultPane
                     ListViewHelper.SelectAndFocus(itemLine)
                 End If
 
-                GetPackage().ShowContextMenu(ResultsList.PointToScreen(p))
+                ResultsWindow().ShowContextMenu(ResultsList.PointToScreen(p))
             End If
         End If
     End Sub
@@ -888,7 +888,7 @@ Friend NotInheritable Class StatisticsResultPane
             Case Keys.C
                 ' Copy selected items to clipboard
                 If e.Control Then
-                    DoCopy()
+                    CopyResults()
                 End If
         End Select
     End Sub

@@ -583,11 +583,11 @@ Friend Class StringHelpers
     ''' Formats the message shown while processing an item
     ''' </summary>
     Friend Shared Function BuildMessageItem(ByVal host As AddInHost, _
-                                            ByVal item As AssistantViewHandler, _
+                                            ByVal item As ProjectItemWrapper, _
                                             ByVal total As Integer, _
                                             ByVal current As Integer) As String
 
-        Dim itemName As String = item.GetCaption()
+        Dim itemName As String = item.Name()
         ' Both numbers use thousands separators. The array order is total, then current, then the
         ' item caption.
         Return host.GetString("MsgProcessingItem", New String() {StringHelpers.FormatThousands(total), StringHelpers.FormatThousands(current), itemName})
@@ -667,13 +667,13 @@ Friend Class StringHelpers
         ' FirstLetterLower changes only the first character. Lower and Upper use the current
         ' culture.
         Select Case casing
-            Case AddInSupport.CaseStyle.FirstLetterLower
+            Case AddInSupport.CaseStyle.CamelCase
                 Return StringHelpers.ChangeFirstLetterCase(text, AddInSupport.CaseMode.Lower)
-            Case AddInSupport.CaseStyle.Lower
+            Case AddInSupport.CaseStyle.LowerCase
                 Return text.ToLower()
             Case AddInSupport.CaseStyle.Unchanged
                 Return text
-            Case AddInSupport.CaseStyle.Upper
+            Case AddInSupport.CaseStyle.UpperCase
                 Return text.ToUpper()
         End Select
     End Function

@@ -12,7 +12,7 @@ Partial Class SymbolResolver
 
         If text <> "" AndAlso text.EndsWith(closeText) Then
             text = text.Substring(0, text.Length - closeText.Length)
-            arguments = StringHelpers.TextAfterFirst(text, openText, Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+            arguments = StringHelpers.TextAfterFirst(text, openText, AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
         End If
 
         Return arguments
@@ -114,15 +114,15 @@ Partial Class SymbolResolver
             Dim item As CodeModelItem
             Dim indexerProperty As PropertyInfo
 
-            If symbol.GetDotNetType() IsNot Nothing Then
-                indexerProperty = ReflectionHelper.GetDefaultIndexerProperty(symbol.GetDotNetType())
+            If symbol.SymbolType IsNot Nothing Then
+                indexerProperty = ReflectionHelper.GetDefaultIndexerProperty(symbol.SymbolType)
                 If indexerProperty IsNot Nothing Then
                     indexerName = indexerProperty.Name
                     parameterCount = indexerProperty.GetIndexParameters().GetLength(0)
                     indexerType = New ResolvedSymbol(indexerProperty.PropertyType)
                 End If
-            ElseIf symbol.GetVSCodeModel() IsNot Nothing Then
-                Dim indexer As Object = FindDefaultIndexer(symbol.GetVSCodeModel())
+            ElseIf symbol.CodeItem IsNot Nothing Then
+                Dim indexer As Object = FindDefaultIndexer(symbol.CodeItem)
                 If indexer IsNot Nothing Then
                     If TypeOf indexer Is PropertyInfo Then
                         indexerProperty = DirectCast(indexer, PropertyInfo)
@@ -131,7 +131,7 @@ Partial Class SymbolResolver
                         indexerType = New ResolvedSymbol(indexerProperty.PropertyType)
                     ElseIf TypeOf indexer Is CodeModelItem Then
                         item = DirectCast(indexer, CodeModelItem)
-                        indexerName = item.Name(Definitions.AttributeNameKind.Simple)
+                        indexerName = item.Name(AddInSupport.AttributeNameKind.Simple)
                         parameters = item.Parameters()
                         If parameters IsNot Nothing Then
                             parameterCount = parameters.Count
@@ -152,10 +152,10 @@ Partial Class SymbolResolver
                 '' try the base type
                 Dim baseSymbol As ResolvedSymbol = ResolveFirstBaseType(item)
                 If baseSymbol IsNot Nothing Then
-                    If baseSymbol.GetDotNetType() IsNot Nothing Then
-                        indexer = ReflectionHelper.GetDefaultIndexerProperty(baseSymbol.GetDotNetType())
-                    ElseIf baseSymbol.GetVSCodeModel() IsNot Nothing Then
-                        indexer = FindDefaultIndexer(baseSymbol.GetVSCodeModel())
+                    If baseSymbol.SymbolType IsNot Nothing Then
+                        indexer = ReflectionHelper.GetDefaultIndexerProperty(baseSymbol.SymbolType)
+                    ElseIf baseSymbol.CodeItem IsNot Nothing Then
+                        indexer = FindDefaultIndexer(baseSymbol.CodeItem)
                     End If
                 End If
             End If
@@ -182,7 +182,7 @@ Partial Class SymbolResolver
             Dim assemblyName As String = targetAssembly.GetName().Name
 
             If ReflectionHelper.IsSystemAssemblyFor(assemblyName, expression) Then
-                types = ReflectionHelper.GetExportedTypesSafe(Host(), targetAssembly, Definitions.ErrorPolicy.Report)
+                types = ReflectionHelper.GetExportedTypesSafe(Host(), targetAssembly, Definitions.ErrorPolicy.ShowMessage)
 
                 If types IsNot Nothing Then
                     Dim typeName As String
@@ -252,7 +252,7 @@ Partial Class SymbolResolver
             ByVal mode As Definitions.LookupMode2, _
             ByVal language As ExecutionFlags, _
             ByVal project As ProjectInfo, _
-            ByVal projectItem As AssistantViewHandler) As ResolvedSymbol
+            ByVal projectItem As ProjectItemWrapper) As ResolvedSymbol
 
         Dim elements As List(Of CodeModelItem)
         Dim symbol As ResolvedSymbol = Nothing
@@ -264,7 +264,7 @@ Partial Class SymbolResolver
             If typeName <> "" Then
                 '' first the code of the document, next the code of the project
                 If projectItem IsNot Nothing Then
-                    elements = projectItem.GetCodeElements()
+                    elements = projectItem.CodeElements()
                     symbol = ResolveInCodeElements(typeName, remainder, elements, language)
                 End If
 
@@ -313,20 +313,20 @@ Partial Class SymbolResolver
 
         If elements IsNot Nothing Then
             For Each element As CodeModelItem In elements
-                Dim kind As Definitions.DeclarationKind
+                Dim kind As AddInSupport.DeclarationKind
                 Dim fullName As String = element.FullName()
 
                 If fullName = name Then
                     found = element
                 ElseIf name.StartsWith(fullName & ".") Then
                     kind = element.GetKind()
-                    If kind <> Definitions.DeclarationKind.Delegate Then
-                        children = element.GetChildren(Definitions.SearchScope.Members, Definitions.ChildQuery.All)
+                    If kind <> AddInSupport.DeclarationKind.Delegate Then
+                        children = element.GetChildren(AddInSupport.SearchScope.Members, Definitions.ChildQuery.All)
                     End If
                     If children IsNot Nothing Then
                         found = FindCodeElement(name, children)
                     End If
-                    If found Is Nothing AndAlso kind <> Definitions.DeclarationKind.Namespace Then
+                    If found Is Nothing AndAlso kind <> AddInSupport.DeclarationKind.Namespace Then
                         found = element
                     End If
                 End If
@@ -364,8 +364,8 @@ Partial Class SymbolResolver
         Dim method As MethodInfo
         Dim prop As PropertyInfo
         Dim result As Type = Nothing
-        Dim nextMember As String = StringHelpers.TextBeforeFirst(remainder, ".", Definitions.NotFoundBehavior.ReturnAll, StringComparison.InvariantCulture)
-        Dim rest As String = StringHelpers.TextAfterFirst(remainder, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+        Dim nextMember As String = StringHelpers.TextBeforeFirst(remainder, ".", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
+        Dim rest As String = StringHelpers.TextAfterFirst(remainder, ".", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
 
         For Each member In members
             If member.Name = name Then

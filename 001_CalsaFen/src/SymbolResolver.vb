@@ -20,7 +20,7 @@ Friend Class SymbolResolver
     ''' </summary>
     Friend Function ResolveSymbol( _
             ByVal expression As String, _
-            ByVal projectItem As AssistantViewHandler, _
+            ByVal projectItem As ProjectItemWrapper, _
             ByVal activeMember As CodeModelItem, _
             ByVal previousMember As CodeModelItem, _
             ByVal editPoint As EditPoint) _
@@ -34,8 +34,8 @@ Friend Class SymbolResolver
         Dim head As String = Nothing
 
         If projectItem IsNot Nothing Then
-            language = projectItem.GetLanguage()
-            project = projectItem.GetProject()
+            language = projectItem.Language()
+            project = projectItem.Project()
 
             If project IsNot Nothing Then
                 If activeMember IsNot Nothing Then
@@ -128,7 +128,7 @@ Friend Class SymbolResolver
         Dim baseResult As ResolvedSymbol = Nothing
 
         If symbol IsNot Nothing Then
-            Dim dotNetType As Type = symbol.GetDotNetType()
+            Dim dotNetType As Type = symbol.SymbolType
             If dotNetType IsNot Nothing Then
                 type = dotNetType.BaseType
                 If type Is Nothing Then
@@ -136,8 +136,8 @@ Friend Class SymbolResolver
                 Else
                     baseResult = New ResolvedSymbol(type)
                 End If
-            ElseIf symbol.GetVSCodeModel() IsNot Nothing Then
-                baseResult = ResolveFirstBaseType(symbol.GetVSCodeModel())
+            ElseIf symbol.CodeItem IsNot Nothing Then
+                baseResult = ResolveFirstBaseType(symbol.CodeItem)
             End If
         End If
 
@@ -147,7 +147,7 @@ Friend Class SymbolResolver
     Private Function ResolveLocalSymbol( _
             ByVal head As String, _
             ByVal remainder As String, _
-            ByVal projectItem As AssistantViewHandler, _
+            ByVal projectItem As ProjectItemWrapper, _
             ByVal activeMember As CodeModelItem, _
             ByVal previousMember As CodeModelItem, _
             ByVal editPoint As EditPoint, _
@@ -255,7 +255,7 @@ Friend Class SymbolResolver
     ''' </summary>
     Private Function ResolveCast( _
             ByVal head As String, _
-            ByVal projectItem As AssistantViewHandler, _
+            ByVal projectItem As ProjectItemWrapper, _
             ByVal activeMember As CodeModelItem, _
             ByVal editPoint As EditPoint, _
             ByVal language As ExecutionFlags) As ResolvedSymbol
@@ -267,7 +267,7 @@ Friend Class SymbolResolver
             If head.StartsWith("(") Then
                 Dim typeName As String = StringHelpers.TextBetween(head, "(", ")")
                 If typeName <> "" Then
-                    symbol = ResolveType(typeName, Definitions.DeclarationRole.Declared, projectItem, activeMember, editPoint, Definitions.ErrorPolicy.Ignore)
+                    symbol = ResolveType(typeName, Definitions.DeclarationRole.Declared, projectItem, activeMember, editPoint, Definitions.ErrorPolicy.Silent)
                 End If
             End If
         End If
@@ -281,7 +281,7 @@ Friend Class SymbolResolver
     Private Function ResolveConversionFunction( _
             ByVal head As String, _
             ByVal remainder As String, _
-            ByVal projectItem As AssistantViewHandler, _
+            ByVal projectItem As ProjectItemWrapper, _
             ByVal activeMember As CodeModelItem, _
             ByVal editPoint As EditPoint, _
             ByVal language As ExecutionFlags) As ResolvedSymbol
@@ -301,7 +301,7 @@ Friend Class SymbolResolver
                     Dim typeName As String = head.Substring(pos + 1)
                     If typeName.Length > 0 Then
                         typeName = typeName.Substring(0, typeName.Length - 1).Trim()
-                        symbol = ResolveType(typeName, Definitions.DeclarationRole.Declared, projectItem, activeMember, editPoint, Definitions.ErrorPolicy.Ignore)
+                        symbol = ResolveType(typeName, Definitions.DeclarationRole.Declared, projectItem, activeMember, editPoint, Definitions.ErrorPolicy.Silent)
                         If symbol IsNot Nothing Then
                             symbol = ResolveRemainder(symbol, "", Definitions.ResolutionSource.TypeName, remainder, language)
                         End If
@@ -325,10 +325,10 @@ Friend Class SymbolResolver
 
         Try
             If symbol IsNot Nothing Then
-                If symbol.GetDotNetType() IsNot Nothing Then
-                    result = ResolveDotNetMember(symbol.GetDotNetType(), memberName, remainder)
-                ElseIf symbol.GetVSCodeModel() IsNot Nothing Then
-                    result = ResolveCodeMember(symbol.GetVSCodeModel(), memberName, remainder, language)
+                If symbol.SymbolType IsNot Nothing Then
+                    result = ResolveDotNetMember(symbol.SymbolType, memberName, remainder)
+                ElseIf symbol.CodeItem IsNot Nothing Then
+                    result = ResolveCodeMember(symbol.CodeItem, memberName, remainder, language)
                 End If
 
                 '' try the base type
@@ -352,17 +352,17 @@ Friend Class SymbolResolver
         Dim baseTypes As List(Of CodeModelItem)
         Dim baseType As CodeModelItem
         Dim startPoint As EditPoint
-        Dim context As AssistantViewHandler
+        Dim context As ProjectItemWrapper
         Dim symbol As ResolvedSymbol = Nothing
 
         If item IsNot Nothing Then
-            baseTypes = item.GetBaseTypes(Definitions.ChildQuery.Direct)
+            baseTypes = item.GetBaseTypes(Definitions.ChildQuery.Immediate)
             If baseTypes IsNot Nothing AndAlso baseTypes.Count > 0 Then
                 baseType = baseTypes(0)
                 context = item.GetContext()
                 startPoint = item.FindDeclarationStart(Definitions.ElementKind.Declaration)
                 Dim baseTypeName As String = baseType.FullName()
-                symbol = ResolveType(baseTypeName, Definitions.DeclarationRole.Declared, context, Nothing, startPoint, Definitions.ErrorPolicy.Ignore)
+                symbol = ResolveType(baseTypeName, Definitions.DeclarationRole.Declared, context, Nothing, startPoint, Definitions.ErrorPolicy.Silent)
             End If
         End If
 
@@ -385,7 +385,7 @@ Friend Class SymbolResolver
                 parameters = member.Parameters()
                 If parameters IsNot Nothing Then
                     For Each parameter In parameters
-                        If parameter.Name(Definitions.AttributeNameKind.Simple) = name Then
+                        If parameter.Name(AddInSupport.AttributeNameKind.Simple) = name Then
                             symbol = parameter.GetOrCreateMember(Providers(), Definitions.DeclarationRole.Declared)
                             Exit For
                         End If
@@ -404,7 +404,7 @@ Friend Class SymbolResolver
     Private Function ResolveDeclarationByScan( _
             ByVal head As String, _
             ByVal remainder As String, _
-            ByVal projectItem As AssistantViewHandler, _
+            ByVal projectItem As ProjectItemWrapper, _
             ByVal activeMember As CodeModelItem, _
             ByVal member As CodeModelItem, _
             ByVal point As TextPoint, _
@@ -417,13 +417,13 @@ Friend Class SymbolResolver
         If head <> "" Then
             Dim name As String = GetBaseName(head)
             If member IsNot Nothing Then
-                startPoint = member.GetEditPoint(Definitions.BoundaryKind.Start, Definitions.ElementPart.Body)
+                startPoint = member.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
                 If startPoint IsNot Nothing Then
                     endPoint = EditHelper.CreateEditPoint(Host(), point)
                     If endPoint IsNot Nothing Then
                         Dim typeName As String = LanguageSyntax.FindDeclarationNameByScan(Host(), language, startPoint, endPoint, name)
                         If typeName <> "" Then
-                            symbol = ResolveType(typeName, Definitions.DeclarationRole.Declared, projectItem, activeMember, startPoint, Definitions.ErrorPolicy.Ignore)
+                            symbol = ResolveType(typeName, Definitions.DeclarationRole.Declared, projectItem, activeMember, startPoint, Definitions.ErrorPolicy.Silent)
                         End If
                     End If
                 End If
@@ -440,7 +440,7 @@ Friend Class SymbolResolver
     Private Function ResolveDeclarationByPattern( _
             ByVal head As String, _
             ByVal remainder As String, _
-            ByVal projectItem As AssistantViewHandler, _
+            ByVal projectItem As ProjectItemWrapper, _
             ByVal activeMember As CodeModelItem, _
             ByVal member As CodeModelItem, _
             ByVal point As TextPoint, _
@@ -453,13 +453,13 @@ Friend Class SymbolResolver
         If head <> "" Then
             Dim name As String = GetBaseName(head)
             If LanguageSyntax.IsVbOrCSharp(language) AndAlso member IsNot Nothing Then
-                startPoint = member.GetEditPoint(Definitions.BoundaryKind.Start, Definitions.ElementPart.Body)
+                startPoint = member.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
                 If startPoint IsNot Nothing Then
                     endPoint = EditHelper.CreateEditPoint(Host(), point)
                     If endPoint IsNot Nothing Then
                         Dim typeName As String = LanguageSyntax.FindDeclarationNameByPattern(Host(), language, startPoint, endPoint, name)
                         If typeName <> "" Then
-                            symbol = ResolveType(typeName, Definitions.DeclarationRole.Declared, projectItem, activeMember, startPoint, Definitions.ErrorPolicy.Ignore)
+                            symbol = ResolveType(typeName, Definitions.DeclarationRole.Declared, projectItem, activeMember, startPoint, Definitions.ErrorPolicy.Silent)
                         End If
                     End If
                 End If
@@ -484,7 +484,7 @@ Friend Class SymbolResolver
 
         If head <> "" Then
             Dim name As String = GetBaseName(head)
-            child = member.ResolveChild(Definitions.ReviewState.Recursive, name, Me, Definitions.DeclarationRole.Declared, Nothing)
+            child = member.ResolveChild(AddInSupport.ReviewState.Recursive, name, Me, Definitions.DeclarationRole.Declared, Nothing)
             If child IsNot Nothing Then
                 symbol = child.GetOrCreateMember(Providers(), Definitions.DeclarationRole.Declared)
             End If
@@ -596,7 +596,7 @@ Friend Class SymbolResolver
         matches = False
 
         If item IsNot Nothing AndAlso name <> "" Then
-            If item.Name(Definitions.AttributeNameKind.Simple) = name Then
+            If item.Name(AddInSupport.AttributeNameKind.Simple) = name Then
                 matches = True
             ElseIf item.IsNamedLikeParentType() Then
                 '' indexer: default name or the one given by the IndexerName attribute
@@ -604,7 +604,7 @@ Friend Class SymbolResolver
                 attributes = item.GetAttributes()
                 If attributes IsNot Nothing Then
                     For Each attribute In attributes
-                        If attribute.Name(Definitions.AttributeNameKind.Simple).IndexOf("IndexerName") >= 0 Then
+                        If attribute.Name(AddInSupport.AttributeNameKind.Simple).IndexOf("IndexerName") >= 0 Then
                             indexerName = attribute.GetAttributeValue()
                             If indexerName = "" Then
                                 Exit For
@@ -637,11 +637,11 @@ Friend Class SymbolResolver
 
         If name <> "" Then
             remainder = GetBaseName(remainder)
-            Dim nextMember As String = StringHelpers.TextBeforeFirst(remainder, ".", Definitions.NotFoundBehavior.ReturnAll, StringComparison.InvariantCulture)
-            Dim rest As String = StringHelpers.TextAfterFirst(remainder, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+            Dim nextMember As String = StringHelpers.TextBeforeFirst(remainder, ".", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
+            Dim rest As String = StringHelpers.TextAfterFirst(remainder, ".", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
 
             If item IsNot Nothing Then
-                children = item.GetChildren(Definitions.SearchScope.Members, Definitions.ChildQuery.All)
+                children = item.GetChildren(AddInSupport.SearchScope.Members, Definitions.ChildQuery.All)
                 If children IsNot Nothing Then
                     For Each child In children
                         If child IsNot Nothing AndAlso IsMemberNamed(child, name) Then
@@ -651,11 +651,11 @@ Friend Class SymbolResolver
                                 '' overloaded: the next member must be resolved by the type
                                 symbol = child.GetOrCreateMember(Providers(), Definitions.DeclarationRole.Declared)
                                 If nextMember <> "" AndAlso symbol IsNot Nothing Then
-                                    If symbol.GetDotNetType() IsNot Nothing Then
-                                        If FindMemberType(symbol.GetDotNetType(), nextMember, rest) Is Nothing Then
+                                    If symbol.SymbolType IsNot Nothing Then
+                                        If FindMemberType(symbol.SymbolType, nextMember, rest) Is Nothing Then
                                             symbol = Nothing
                                         End If
-                                    ElseIf symbol.GetVSCodeModel() IsNot Nothing AndAlso ResolveCodeMember(symbol.GetVSCodeModel(), nextMember, rest, language) Is Nothing Then
+                                    ElseIf symbol.CodeItem IsNot Nothing AndAlso ResolveCodeMember(symbol.CodeItem, nextMember, rest, language) Is Nothing Then
                                         symbol = Nothing
                                     End If
                                 End If

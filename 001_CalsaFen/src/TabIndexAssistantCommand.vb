@@ -10,7 +10,7 @@ Friend Class TabIndexAssistantCommand
     ''' Constructor
     ''' </summary>
     Friend Sub New(ByVal addIn As AddInHost)
-        MyBase.New(addIn, "TabIndexAssistant", 120, Definitions.CommandFlags2.ToolBar Or Definitions.CommandFlags2.MenuWindow, Definitions.CommandFlags2.DesignerContext, SearchOptions.Option1, Definitions.CommandCategory.General)
+        MyBase.New(addIn, "TabIndexAssistant", 120, AddInSupport.CommandFlags2.ToolBar Or AddInSupport.CommandFlags2.MenuWindow, AddInSupport.CommandFlags2.DesignerContext, SearchOptions.Option1, AddInSupport.CommandCategory.General)
     End Sub
 
     ''' <summary>
@@ -21,7 +21,7 @@ Friend Class TabIndexAssistantCommand
 
         Cursor.Current = Cursors.WaitCursor
 
-        Dim vs As WindowWrapper = DocumentFactory.GetWindow(Host, Definitions.ElementSource.ActiveWindow, ExecutionFlags.Option1, Definitions.ErrorPolicy.Ignore)
+        Dim vs As WindowWrapper = DocumentFactory.GetWindow(Host, Definitions.ElementSource.ActiveWindow, ExecutionFlags.Option1, Definitions.ErrorPolicy.Silent)
 
         ' One view is created and docked on the right the first time. Later runs reuse it and only
         ' restart its session.
@@ -29,7 +29,7 @@ Friend Class TabIndexAssistantCommand
             mMyUserControl = New TabIndexAssistantView()
 
             Dim t As String = Host.GetString("TextCommandTabIndexAssistant")
-            Host.ShowUserControl(mMyUserControl, AddInInstance, t, Domain, Definitions.DockPosition.Right)
+            Host.CreateToolWindow(mMyUserControl, Name, t, ImageId, Definitions.DockPosition.Right)
         End If
 
         If Not mMyUserControl Is Nothing Then
@@ -56,9 +56,9 @@ Friend Class TabIndexAssistantCommand
     ''' <summary>
     ''' Returns the translated text of the command
     ''' </summary>
-    Protected Overrides ReadOnly Property GetCommandName() As String
+    Protected Overrides ReadOnly Property CommandText() As String
         Get
-            Return Host.GetText("TextCommandTabIndexAssistant")
+            Return Host.GetString("TextCommandTabIndexAssistant")
         End Get
 
     End Property

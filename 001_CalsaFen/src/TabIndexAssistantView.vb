@@ -51,7 +51,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
 #Region "Initialize"
 
     Protected Overrides Sub ApplyCaptions()
-        AutomaticButton.Text = HostProperty.GetText("TextAutomatic")
+        AutomaticButton.Text = HostProperty.GetString("TextAutomatic")
         FormLayout.SetLocalizedCaption(HostProperty, MarkCheckBox, "TextMarkControlsWithWrongTabIndex")
 
         ControlColumn.Text = HostProperty.GetString("TextControl")
@@ -67,8 +67,8 @@ Partial Friend NotInheritable Class TabIndexAssistantView
         _wizardPanel = New ItemMover(HostProperty)
         ' The move buttons and the tooltip are handed to the mover, which raises BeforeMove,
         ' AfterMove, ItemFilter and ItemRenumbered back to this view.
-        _wizardPanel.Initialize(TabIndexList, Me.ToolTip, MoveUpButton, MoveDownButton, HostProperty.UiHelper.GetImageSet(Definitions.ImageKind.Other).ImageList, Definitions.MoverOptions.Standard)
-        TabIndexList.SmallImageList = HostProperty.UiHelper.GetImageSet(Definitions.ImageKind.Small).ImageList
+        _wizardPanel.Initialize(TabIndexList, Me.ToolTip, MoveUpButton, MoveDownButton, HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.MoveableItemsListView).ImageList, Definitions.MoverOptions.Standard)
+        TabIndexList.SmallImageList = HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
     End Sub
 
 #End Region
@@ -113,7 +113,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
     End Sub
 
     Protected Overrides Sub OnDeactivate()
-        HostProperty.UiHelper.ReleaseListView(TabIndexList)
+        HostProperty.ThemeManager.ReleaseListView(TabIndexList)
         ' The mover exists only after LoadOptions has run.
         If _wizardPanel IsNot Nothing Then
             _wizardPanel.Detach()
@@ -167,7 +167,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
                 End If
             End If
         Catch ex As Exception
-            HostProperty.ShowError(ex, "")
+            HostProperty.ShowException(ex, "")
         End Try
     End Sub
 
@@ -187,7 +187,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
 
             Cursor.Current = Cursors.Default
         Catch ex As Exception
-            HostProperty.ShowError(ex, "")
+            HostProperty.ShowException(ex, "")
         End Try
     End Sub
 
@@ -229,7 +229,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
                         Dim value As String = cel2.Note
                         ' The third column shows Note, plus a read-only suffix when the tab index
                         ' can't be written.
-                        If Not cel2.CanWriteTabIndex Then value &= " (" & HostProperty.GetText("TextReadOnly") & ")"
+                        If Not cel2.CanWriteTabIndex Then value &= " (" & HostProperty.GetString("TextReadOnly") & ")"
                         .SubItems.Add(value)
                     End With
                 Next
@@ -243,7 +243,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
 
             _wizardPanel.RefreshButtons()
         Catch ex As Exception
-            HostProperty.ShowError(ex, "")
+            HostProperty.ShowException(ex, "")
         Finally
             TabIndexList.EndUpdate()
         End Try
@@ -255,15 +255,15 @@ Partial Friend NotInheritable Class TabIndexAssistantView
 
         ' Automatic button
         If TabIndexList.Items.Count > 0 Then
-            HostProperty.UiHelper.EnableControl(AutomaticButton, Not canChange)
+            HostProperty.ThemeManager.SetControlEnabled(AutomaticButton, Not canChange)
         Else
-            HostProperty.UiHelper.EnableControl(AutomaticButton, False)
+            HostProperty.ThemeManager.SetControlEnabled(AutomaticButton, False)
         End If
 
         If Not _wizardPanel Is Nothing Then
             ' The mover is suspended whenever the Automatic button could be disabled by
             ' IsWindowActive.
-            _wizardPanel.SetSuspended(canChange)
+            _wizardPanel.IsSuspended = canChange
         End If
     End Sub
 
@@ -388,7 +388,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
             SetBusy(True)
             _wizardPanel.RenumberItems(TabIndexList, 2, 3, 0)
         Catch ex As Exception
-            HostProperty.ShowError(ex, "")
+            HostProperty.ShowException(ex, "")
         Finally
             SetBusy(False)
         End Try

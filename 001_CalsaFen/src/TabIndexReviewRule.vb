@@ -14,20 +14,20 @@ Friend Class TabIndexReviewRule
     Public Sub New()
     End Sub
 
-    Protected Overrides Sub ConfigureOptions(ByVal definition As RuleBuilder)
+    Protected Overrides Sub ConfigureRule(ByVal definition As RuleBuilder)
         With definition
-            .b(TabIndexReviewControl)
-            .a("TextTabIndexReview")
-            .a(ScopeFlags.Scope2)
-            .a(43)
+            .SetName(TabIndexReviewControl)
+            .SetTitleKey("TextTabIndexReview")
+            .SetScope(ScopeFlags.Scope2)
+            .SetImageIndex(43)
         End With
     End Sub
 
-    Protected Overrides Function CreateCheckContext() As SymbolNodeBase
+    Protected Overrides Function CreateContext() As SymbolNodeBase
         Return New TabIndexReviewOptions(Me)
     End Function
 
-    Protected Overrides Sub CheckTabIndex(ByVal options As OptionsPageBase, ByVal item As AssistantViewHandler, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckControl(ByVal options As OptionsPageBase, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByRef cancel As Boolean)
         If control Is Nothing Then Exit Sub
         If Not control.CanHaveTabIndex Then Exit Sub 'Check if we should analyze this control
         If item Is Nothing Then Exit Sub
@@ -42,10 +42,10 @@ Friend Class TabIndexReviewRule
         If shouldReview AndAlso control.SortKey <> control.Position Then
             ' Position is passed first and SortKey second. For example, Position 2 and SortKey 5
             ' give {"2", "5"}.
-            Dim errorText As String = Me.q().a("MsgControlWithWrongTabIndex", New String() {control.Position.ToString(), control.SortKey.ToString()})
+            Dim errorText As String = Me.Host.GetString("MsgControlWithWrongTabIndex", New String() {control.Position.ToString(), control.SortKey.ToString()})
             ' cancel is written only when a control is reported. Otherwise the incoming value is
             ' kept.
-            cancel = Not Me.k().h().a(Me.l(), item, control, errorText, Nothing)
+            cancel = Not Me.Operation.GetState.AddControlResult(Me.Name, item, control, errorText, Nothing)
         End If
     End Sub
 

@@ -57,8 +57,8 @@ Friend Class TabOrderComparer
                     End If
                 ElseIf TypeOf parent1.AsComponent Is ToolStripContainer AndAlso parent2.AsComponent Is parent1.AsComponent Then
                     stripContainer = CType(parent1.AsComponent, ToolStripContainer)
-                    index1 = ReviewOutcome.GetPanelIndex(stripContainer, x.AsComponent)
-                    index2 = ReviewOutcome.GetPanelIndex(stripContainer, y.AsComponent)
+                    index1 = TabReorderer.GetPanelIndex(stripContainer, x.AsComponent)
+                    index2 = TabReorderer.GetPanelIndex(stripContainer, y.AsComponent)
                     If index1 < index2 Then
                         result = -1
                     ElseIf index1 > index2 Then

@@ -4,7 +4,7 @@ Imports System.Xml
 ''' Code header model (documentation for code elements)
 ''' </summary>
 <CategoryNames(New String() {"TextDescription", "TextLanguage"})> _
-Friend Class TemplateInfo
+Partial Friend Class TemplateInfo
     Inherits TemplateBase
     Implements IItemProvider, IToggleable
 
@@ -23,11 +23,11 @@ Friend Class TemplateInfo
         Me.SetActive(True)
     End Sub
 
-    Friend Function IsActive() As Boolean Implements IToggleable.IsEnabled
+    Friend Function IsActive() As Boolean
         Return _active
     End Function
 
-    Friend Sub SetActive(ByVal value As Boolean) Implements IToggleable.IsEnabled
+    Friend Sub SetActive(ByVal value As Boolean)
         _active = value
     End Sub
 
@@ -42,8 +42,8 @@ Friend Class TemplateInfo
     Friend Sub LoadFromXml(ByVal node As XmlNode) Implements IExportable.WriteNode
         MyBase.Load(node)
         ' A missing Active node defaults to True and a missing AppliesTo to 0.
-        Me.SetActive(OptionsPageBase.LoadBoolProperty(node, _nodeActive, True))
-        Me.SetAppliesTo(CType(OptionsPageBase.LoadNumProperty(node, _nodeAppliesTo, 0), AddInSupport.HeaderKinds))
+        Me.SetActive(OptionsPageBase.ReadValue(node, _nodeActive, True))
+        Me.SetAppliesTo(CType(OptionsPageBase.ReadValue(node, _nodeAppliesTo, 0), AddInSupport.HeaderKinds))
     End Sub
 
     Friend Sub SaveToXml(ByVal writer As XmlTextWriter) Implements IExportable.WriteTo
@@ -51,12 +51,12 @@ Friend Class TemplateInfo
         ' integer. LoadFromXml reads them back under the same node names.
         writer.WriteStartElement(_nodeCodeElementHeader)
         MyBase.Save(writer)
-        OptionsPageBase.SaveProperty(writer, _nodeActive, Me.IsActive())
-        OptionsPageBase.SaveProperty(writer, _nodeAppliesTo, CInt(Me.AppliesTo()))
+        OptionsPageBase.WriteValue(writer, _nodeActive, Me.IsActive())
+        OptionsPageBase.WriteValue(writer, _nodeAppliesTo, CInt(Me.AppliesTo()))
         writer.WriteEndElement()
     End Sub
 
-    Friend Function TemplateKind() As Integer Implements IExportable.Level
+    Friend Function TemplateKind() As Integer
         Return 18
     End Function
 
@@ -78,7 +78,7 @@ Friend Class TemplateInfo
     Private Function ToStringBinding() As Object() Implements IItemProvider.IsEnabled
         Dim result(1) As Object
         result(0) = Me.Name()
-        result(1) = Me.Description()
+        result(1) = Me.LanguageName
         Return result
     End Function
 

@@ -60,11 +60,11 @@ Friend Class TextChildCodeElement
     ''' how the rule is saved or compared.
     ''' </summary>
     Private _language As ExecutionFlags
-    Private _kind As Definitions.CodeElementKind
-    Private _accesses As Definitions.AccessLevel
-    Private _context As Definitions.ChildContextKind
+    Private _kind As AddInSupport.CodeElementKind
+    Private _accesses As AddInSupport.AccessLevel
+    Private _context As AddInSupport.ChildContextKind
     Private _name As String
-    Private _sortingCriteria As Definitions.SortingCriteria
+    Private _sortingCriteria As AddInSupport.SortingCriteria
     Private _order As Integer
 
     Friend Sub New(ByVal addIn As AddInHost, ByVal language As ExecutionFlags)
@@ -73,29 +73,29 @@ Friend Class TextChildCodeElement
     End Sub
 
 #Region "Settings"
-    Friend Property Kind() As Definitions.CodeElementKind
+    Friend Property Kind() As AddInSupport.CodeElementKind
         Get
             Return _kind
         End Get
-        Set(ByVal value As Definitions.CodeElementKind)
+        Set(ByVal value As AddInSupport.CodeElementKind)
             _kind = value
         End Set
     End Property
 
-    Friend Property Accesses() As Definitions.AccessLevel
+    Friend Property Accesses() As AddInSupport.AccessLevel
         Get
             Return _accesses
         End Get
-        Set(ByVal value As Definitions.AccessLevel)
+        Set(ByVal value As AddInSupport.AccessLevel)
             _accesses = value
         End Set
     End Property
 
-    Friend Property Contexts() As Definitions.ChildContextKind
+    Friend Property Contexts() As AddInSupport.ChildContextKind
         Get
             Return _context
         End Get
-        Set(ByVal value As Definitions.ChildContextKind)
+        Set(ByVal value As AddInSupport.ChildContextKind)
             _context = value
         End Set
     End Property
@@ -109,11 +109,11 @@ Friend Class TextChildCodeElement
         End Set
     End Property
 
-    Friend Property SortingCriteria() As Definitions.SortingCriteria
+    Friend Property SortingCriteria() As AddInSupport.SortingCriteria
         Get
             Return _sortingCriteria
         End Get
-        Set(ByVal value As Definitions.SortingCriteria)
+        Set(ByVal value As AddInSupport.SortingCriteria)
             _sortingCriteria = value
         End Set
     End Property
@@ -147,28 +147,28 @@ Friend Class TextChildCodeElement
         ' Read the settings from the Xml node and assign them to the member data
         Dim accessValue As Integer
         Dim contextValue As Long
-        Dim kindText As String = OptionsPageBase.a(node, XmlAttribute_Kind, "")
+        Dim kindText As String = OptionsPageBase.ReadValue(node, XmlAttribute_Kind, "")
         Me.Kind = StrToKind(kindText)
         ' A missing Accesses or Contexts attribute falls back to the value 1, cast straight to the
         ' enum. A missing or unknown Kind becomes TextNone through StrToKind.
-        accessValue = OptionsPageBase.a(node, XmlAttribute_Accesses, 1)
-        Me.Accesses = CType(accessValue, Definitions.AccessLevel)
+        accessValue = OptionsPageBase.ReadValue(node, XmlAttribute_Accesses, 1)
+        Me.Accesses = CType(accessValue, AddInSupport.AccessLevel)
         ' Contexts is read and written as a Long (CLng in WriteXml), so flag bits above the
         ' Integer range are kept. Reading it into an Integer would lose those bits.
-        contextValue = OptionsPageBase.a(node, XmlAttribute_Contexts, 1L)
-        Me.Contexts = CType(contextValue, Definitions.ChildContextKind)
-        Me.Name = OptionsPageBase.a(node, XmlAttribute_Name, "")
-        Dim sortText As String = OptionsPageBase.a(node, XmlAttribute_SortingCriteria, "")
+        contextValue = OptionsPageBase.ReadValue(node, XmlAttribute_Contexts, 1L)
+        Me.Contexts = CType(contextValue, AddInSupport.ChildContextKind)
+        Me.Name = OptionsPageBase.ReadValue(node, XmlAttribute_Name, "")
+        Dim sortText As String = OptionsPageBase.ReadValue(node, XmlAttribute_SortingCriteria, "")
         ' Only "TypeRef" and "ExistingOrder" are matched. Any other text selects sorting by name,
         ' including a missing attribute (read as "") and the "Name" value that WriteXml writes. So
         ' all three criteria survive a write and read back.
         Select Case sortText
             Case XmlAttribute_TypeRef_Value
-                Me.SortingCriteria = Definitions.SortingCriteria.SortByTypeRef
+                Me.SortingCriteria = AddInSupport.SortingCriteria.SortByTypeRef
             Case XmlAttribute_ExistingOrder_Value
-                Me.SortingCriteria = Definitions.SortingCriteria.SortByExistingOrder
+                Me.SortingCriteria = AddInSupport.SortingCriteria.SortByExistingOrder
             Case Else
-                Me.SortingCriteria = Definitions.SortingCriteria.SortByNameWithoutPrefixSuffixAndAttributes
+                Me.SortingCriteria = AddInSupport.SortingCriteria.SortByNameWithoutPrefixSuffixAndAttributes
         End Select
     End Sub
 
@@ -182,22 +182,22 @@ Friend Class TextChildCodeElement
         Dim kindText As String
         Dim sort As String
         kindText = KindToName(Me.Kind)
-        OptionsPageBase.a(writer, XmlAttribute_Kind, kindText)
-        OptionsPageBase.a(writer, XmlAttribute_Accesses, CInt(Me.Accesses))
-        OptionsPageBase.a(writer, XmlAttribute_Contexts, CLng(Me.Contexts))
-        OptionsPageBase.a(writer, XmlAttribute_Name, Me.Name)
+        OptionsPageBase.WriteValue(writer, XmlAttribute_Kind, kindText)
+        OptionsPageBase.WriteValue(writer, XmlAttribute_Accesses, CInt(Me.Accesses))
+        OptionsPageBase.WriteValue(writer, XmlAttribute_Contexts, CLng(Me.Contexts))
+        OptionsPageBase.WriteValue(writer, XmlAttribute_Name, Me.Name)
         ' This mirrors the read side. SortByTypeRef, and any other value, is written as "TypeRef".
         ' Changing one of these strings also needs the matching Case in ReadXml, or saved rules
         ' load with a different criterion.
         Select Case Me.SortingCriteria
-            Case Definitions.SortingCriteria.SortByNameWithoutPrefixSuffixAndAttributes
+            Case AddInSupport.SortingCriteria.SortByNameWithoutPrefixSuffixAndAttributes
                 sort = XmlAttribute_Name_Value
-            Case Definitions.SortingCriteria.SortByExistingOrder
+            Case AddInSupport.SortingCriteria.SortByExistingOrder
                 sort = XmlAttribute_ExistingOrder_Value
             Case Else
                 sort = XmlAttribute_TypeRef_Value
         End Select
-        OptionsPageBase.a(writer, XmlAttribute_SortingCriteria, sort)
+        OptionsPageBase.WriteValue(writer, XmlAttribute_SortingCriteria, sort)
         writer.WriteEndElement()
     End Sub
 
@@ -223,34 +223,34 @@ Friend Class TextChildCodeElement
         Dim s As String = ""
         Dim s2 As String
         Dim c As String = ""
-        Dim o As Definitions.ChildContextKind
+        Dim o As AddInSupport.ChildContextKind
         Dim x As String = ""
 
         ' Kind
         s = GetKindDisplayName(_addIn, Me.Kind, _language)
 
         ' Accesses
-        If Me.Accesses = Definitions.AccessLevel.cafAny Then
-            c = _addIn.k("TextChildCodeElementAccessAny")
+        If Me.Accesses = AddInSupport.AccessLevel.NoModifier Then
+            c = _addIn.GetString("TextChildCodeElementAccessAny")
         Else
             ' Each mask is paired with the label of its access level, and labels are appended in
             ' this order: public, friend, private, protected, protected friend. Example: Accesses
             ' = 20 (16 + 4) yields the public label followed by the private one. Keep the mask and
             ' the level in each call in step.
-            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 16L, LanguageSyntax.ResolveContainerPrefix(Definitions.AccessLevel.cafPublic, _language))
-            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 8L, LanguageSyntax.ResolveContainerPrefix(Definitions.AccessLevel.cafFriend, _language))
-            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 4L, LanguageSyntax.ResolveContainerPrefix(Definitions.AccessLevel.cafPrivate, _language))
-            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 32L, LanguageSyntax.ResolveContainerPrefix(Definitions.AccessLevel.cafProtected, _language))
-            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 64L, LanguageSyntax.ResolveContainerPrefix(Definitions.AccessLevel.cafProtectedFriend, _language))
+            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 16L, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.PublicAccess, _language))
+            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 8L, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.FriendAccess, _language))
+            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 4L, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.PrivateAccess, _language))
+            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 32L, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.ProtectedAccess, _language))
+            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 64L, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.ProtectedFriendAccess, _language))
         End If
 
         ' Context
-        If Me.Contexts = Definitions.ChildContextKind.ccfAny Then
-            x = _addIn.k("TextChildCodeElementContextAny")
+        If Me.Contexts = AddInSupport.ChildContextKind.ccfAny Then
+            x = _addIn.GetString("TextChildCodeElementContextAny")
         Else
             ' Labels come out in the order System.Enum.GetValues returns them, which is ascending
             ' order of the underlying values. They do not follow declaration order.
-            For Each o In System.Enum.GetValues(GetType(Definitions.ChildContextKind))
+            For Each o In System.Enum.GetValues(GetType(AddInSupport.ChildContextKind))
                 x = LanguageSyntax.AppendWhenFlagSet(x, CLng(Me.Contexts), CLng(o), GetContextDescription(_addIn, o, _language))
             Next
         End If
@@ -267,12 +267,12 @@ Friend Class TextChildCodeElement
         ' A criterion other than these three leaves y as Nothing, and that Nothing is placed in
         ' the returned array.
         Select Case Me.SortingCriteria
-            Case Definitions.SortingCriteria.SortByNameWithoutPrefixSuffixAndAttributes
-                y = _addIn.k("TextChildCodeElementSortByName")
-            Case Definitions.SortingCriteria.SortByTypeRef
-                y = _addIn.k("TextChildCodeElementSortByTypeRef")
-            Case Definitions.SortingCriteria.SortByExistingOrder
-                y = _addIn.k("TextChildCodeElementSortByExistingOrder")
+            Case AddInSupport.SortingCriteria.SortByNameWithoutPrefixSuffixAndAttributes
+                y = _addIn.GetString("TextChildCodeElementSortByName")
+            Case AddInSupport.SortingCriteria.SortByTypeRef
+                y = _addIn.GetString("TextChildCodeElementSortByTypeRef")
+            Case AddInSupport.SortingCriteria.SortByExistingOrder
+                y = _addIn.GetString("TextChildCodeElementSortByExistingOrder")
         End Select
 
         ' Return an array containing the codeElements settings
@@ -290,52 +290,52 @@ Friend Class TextChildCodeElement
     ''' Turns saved kind text into a kind. Text that matches none of the constants, including "",
     ''' gives TextNone. This must stay the inverse of KindToName.
     ''' </summary>
-    Private Function StrToKind(ByVal kindName As String) As Definitions.CodeElementKind
-        Dim c As Definitions.CodeElementKind
-        c = Definitions.CodeElementKind.TextNone
+    Private Function StrToKind(ByVal kindName As String) As AddInSupport.CodeElementKind
+        Dim c As AddInSupport.CodeElementKind
+        c = AddInSupport.CodeElementKind.None
         Select Case kindName
             Case Enum_Namespace
-                c = Definitions.CodeElementKind.TextNamespace
+                c = AddInSupport.CodeElementKind.Namespace
             Case Enum_Class
-                c = Definitions.CodeElementKind.TextClass
+                c = AddInSupport.CodeElementKind.Class
             Case Enum_Enum
-                c = Definitions.CodeElementKind.TextEnum
+                c = AddInSupport.CodeElementKind.Enum
             Case Enum_Struct
-                c = Definitions.CodeElementKind.TextStruct
+                c = AddInSupport.CodeElementKind.Structure
             Case Enum_Interface
-                c = Definitions.CodeElementKind.TextInterface
+                c = AddInSupport.CodeElementKind.Interface
             Case Enum_Delegate
-                c = Definitions.CodeElementKind.TextDelegate
+                c = AddInSupport.CodeElementKind.Delegate
             Case Enum_Module
-                c = Definitions.CodeElementKind.TextModule
+                c = AddInSupport.CodeElementKind.Module
             Case Enum_Event
-                c = Definitions.CodeElementKind.TextEvent
+                c = AddInSupport.CodeElementKind.Event
             Case Enum_Property
-                c = Definitions.CodeElementKind.TextProperty
+                c = AddInSupport.CodeElementKind.Property
             Case Enum_Indexer
-                c = Definitions.CodeElementKind.TextIndexer
+                c = AddInSupport.CodeElementKind.Indexer
             Case Enum_Method
-                c = Definitions.CodeElementKind.TextMethod
+                c = AddInSupport.CodeElementKind.Method
             Case Enum_Constructor
-                c = Definitions.CodeElementKind.TextConstructor
+                c = AddInSupport.CodeElementKind.Constructor
             Case Enum_Destructor
-                c = Definitions.CodeElementKind.TextDestructor
+                c = AddInSupport.CodeElementKind.Destructor
             Case Enum_Operator
-                c = Definitions.CodeElementKind.TextOperator
+                c = AddInSupport.CodeElementKind.Operator
             Case Enum_Constant
-                c = Definitions.CodeElementKind.TextConstant
+                c = AddInSupport.CodeElementKind.Constant
             Case Enum_Field
-                c = Definitions.CodeElementKind.TextField
+                c = AddInSupport.CodeElementKind.Field
             Case Enum_PropertyGet
-                c = Definitions.CodeElementKind.TextPropertyGet
+                c = AddInSupport.CodeElementKind.PropertyGetter
             Case Enum_PropertySet
-                c = Definitions.CodeElementKind.TextPropertySet
+                c = AddInSupport.CodeElementKind.PropertySetter
             Case Enum_EventAdd
-                c = Definitions.CodeElementKind.TextEventAdd
+                c = AddInSupport.CodeElementKind.TextEventAdd
             Case Enum_EventRemove
-                c = Definitions.CodeElementKind.TextEventRemove
+                c = AddInSupport.CodeElementKind.TextEventRemove
             Case Enum_EventRaiseEvent
-                c = Definitions.CodeElementKind.TextEventRaiseEvent
+                c = AddInSupport.CodeElementKind.TextEventRaiseEvent
         End Select
         Return c
     End Function
@@ -352,101 +352,101 @@ Friend Class TextChildCodeElement
     ''' Gives the text saved for a kind. TextNone and any unlisted kind give "", which StrToKind
     ''' reads back as TextNone.
     ''' </summary>
-    Friend Shared Function KindToName(ByVal elementKind As Definitions.CodeElementKind) As String
+    Friend Shared Function KindToName(ByVal elementKind As AddInSupport.CodeElementKind) As String
         Dim s As String = ""
         Select Case elementKind
-            Case Definitions.CodeElementKind.TextNamespace
+            Case AddInSupport.CodeElementKind.Namespace
                 s = Enum_Namespace
-            Case Definitions.CodeElementKind.TextClass
+            Case AddInSupport.CodeElementKind.Class
                 s = Enum_Class
-            Case Definitions.CodeElementKind.TextEnum
+            Case AddInSupport.CodeElementKind.Enum
                 s = Enum_Enum
-            Case Definitions.CodeElementKind.TextStruct
+            Case AddInSupport.CodeElementKind.Structure
                 s = Enum_Struct
-            Case Definitions.CodeElementKind.TextInterface
+            Case AddInSupport.CodeElementKind.Interface
                 s = Enum_Interface
-            Case Definitions.CodeElementKind.TextDelegate
+            Case AddInSupport.CodeElementKind.Delegate
                 s = Enum_Delegate
-            Case Definitions.CodeElementKind.TextModule
+            Case AddInSupport.CodeElementKind.Module
                 s = Enum_Module
-            Case Definitions.CodeElementKind.TextEvent
+            Case AddInSupport.CodeElementKind.Event
                 s = Enum_Event
-            Case Definitions.CodeElementKind.TextProperty
+            Case AddInSupport.CodeElementKind.Property
                 s = Enum_Property
-            Case Definitions.CodeElementKind.TextIndexer
+            Case AddInSupport.CodeElementKind.Indexer
                 s = Enum_Indexer
-            Case Definitions.CodeElementKind.TextMethod
+            Case AddInSupport.CodeElementKind.Method
                 s = Enum_Method
-            Case Definitions.CodeElementKind.TextConstructor
+            Case AddInSupport.CodeElementKind.Constructor
                 s = Enum_Constructor
-            Case Definitions.CodeElementKind.TextDestructor
+            Case AddInSupport.CodeElementKind.Destructor
                 s = Enum_Destructor
-            Case Definitions.CodeElementKind.TextOperator
+            Case AddInSupport.CodeElementKind.Operator
                 s = Enum_Operator
-            Case Definitions.CodeElementKind.TextConstant
+            Case AddInSupport.CodeElementKind.Constant
                 s = Enum_Constant
-            Case Definitions.CodeElementKind.TextField
+            Case AddInSupport.CodeElementKind.Field
                 s = Enum_Field
-            Case Definitions.CodeElementKind.TextPropertyGet
+            Case AddInSupport.CodeElementKind.PropertyGetter
                 s = Enum_PropertyGet
-            Case Definitions.CodeElementKind.TextPropertySet
+            Case AddInSupport.CodeElementKind.PropertySetter
                 s = Enum_PropertySet
-            Case Definitions.CodeElementKind.TextEventAdd
+            Case AddInSupport.CodeElementKind.TextEventAdd
                 s = Enum_EventAdd
-            Case Definitions.CodeElementKind.TextEventRemove
+            Case AddInSupport.CodeElementKind.TextEventRemove
                 s = Enum_EventRemove
-            Case Definitions.CodeElementKind.TextEventRaiseEvent
+            Case AddInSupport.CodeElementKind.TextEventRaiseEvent
                 s = Enum_EventRaiseEvent
         End Select
         Return s
     End Function
 
     ' The resources are language dependant
-    Friend Shared Function GetKindDisplayName(ByVal addIn As AddInHost, ByVal elementKind As Definitions.CodeElementKind, ByVal language As ExecutionFlags) As String
+    Friend Shared Function GetKindDisplayName(ByVal addIn As AddInHost, ByVal elementKind As AddInSupport.CodeElementKind, ByVal language As ExecutionFlags) As String
         Dim s As String = ""
         Select Case elementKind
-            Case Definitions.CodeElementKind.TextNamespace
-                s = addIn.n("TextCodeElementKindNamespace")
-            Case Definitions.CodeElementKind.TextClass
-                s = addIn.n("TextCodeElementKindClass")
-            Case Definitions.CodeElementKind.TextEnum
-                s = addIn.n("TextCodeElementKindEnum")
-            Case Definitions.CodeElementKind.TextStruct
-                s = addIn.n("TextCodeElementKindStruct")
-            Case Definitions.CodeElementKind.TextInterface
-                s = addIn.n("TextCodeElementKindInterface")
-            Case Definitions.CodeElementKind.TextDelegate
-                s = addIn.n("TextCodeElementKindDelegate")
-            Case Definitions.CodeElementKind.TextModule
-                s = addIn.n("TextCodeElementKindModule")
-            Case Definitions.CodeElementKind.TextEvent
-                s = addIn.n("TextCodeElementKindEvent")
-            Case Definitions.CodeElementKind.TextProperty
-                s = addIn.n("TextCodeElementKindProperty")
-            Case Definitions.CodeElementKind.TextIndexer
-                s = addIn.n("TextCodeElementKindIndexer")
-            Case Definitions.CodeElementKind.TextMethod
-                s = addIn.n("TextCodeElementKindMethod")
-            Case Definitions.CodeElementKind.TextConstructor
-                s = addIn.n("TextConstructorKind")
-            Case Definitions.CodeElementKind.TextDestructor
-                s = addIn.n("TextDestructorKind")
-            Case Definitions.CodeElementKind.TextOperator
-                s = addIn.n("TextOperatorKind")
-            Case Definitions.CodeElementKind.TextConstant
-                s = addIn.n("TextCodeElementKindConstant")
-            Case Definitions.CodeElementKind.TextField
-                s = addIn.n("TextCodeElementKindField")
-            Case Definitions.CodeElementKind.TextPropertyGet
-                s = LanguageSyntax.DeclarationKeyword(language, Definitions.ElementKind2.Procedure, Definitions.MemberKind.PropertyGet)
-            Case Definitions.CodeElementKind.TextPropertySet
-                s = LanguageSyntax.DeclarationKeyword(language, Definitions.ElementKind2.Procedure, Definitions.MemberKind.PropertySet)
-            Case Definitions.CodeElementKind.TextEventAdd
-                s = LanguageSyntax.DeclarationKeyword(language, Definitions.ElementKind2.Procedure, Definitions.MemberKind.EventAdd)
-            Case Definitions.CodeElementKind.TextEventRemove
-                s = LanguageSyntax.DeclarationKeyword(language, Definitions.ElementKind2.Procedure, Definitions.MemberKind.EventRemove)
-            Case Definitions.CodeElementKind.TextEventRaiseEvent
-                s = LanguageSyntax.DeclarationKeyword(language, Definitions.ElementKind2.Procedure, Definitions.MemberKind.EventRaise)
+            Case AddInSupport.CodeElementKind.Namespace
+                s = addIn.GetString("TextCodeElementKindNamespace")
+            Case AddInSupport.CodeElementKind.Class
+                s = addIn.GetString("TextCodeElementKindClass")
+            Case AddInSupport.CodeElementKind.Enum
+                s = addIn.GetString("TextCodeElementKindEnum")
+            Case AddInSupport.CodeElementKind.Structure
+                s = addIn.GetString("TextCodeElementKindStruct")
+            Case AddInSupport.CodeElementKind.Interface
+                s = addIn.GetString("TextCodeElementKindInterface")
+            Case AddInSupport.CodeElementKind.Delegate
+                s = addIn.GetString("TextCodeElementKindDelegate")
+            Case AddInSupport.CodeElementKind.Module
+                s = addIn.GetString("TextCodeElementKindModule")
+            Case AddInSupport.CodeElementKind.Event
+                s = addIn.GetString("TextCodeElementKindEvent")
+            Case AddInSupport.CodeElementKind.Property
+                s = addIn.GetString("TextCodeElementKindProperty")
+            Case AddInSupport.CodeElementKind.Indexer
+                s = addIn.GetString("TextCodeElementKindIndexer")
+            Case AddInSupport.CodeElementKind.Method
+                s = addIn.GetString("TextCodeElementKindMethod")
+            Case AddInSupport.CodeElementKind.Constructor
+                s = addIn.GetString("TextConstructorKind")
+            Case AddInSupport.CodeElementKind.Destructor
+                s = addIn.GetString("TextDestructorKind")
+            Case AddInSupport.CodeElementKind.Operator
+                s = addIn.GetString("TextOperatorKind")
+            Case AddInSupport.CodeElementKind.Constant
+                s = addIn.GetString("TextCodeElementKindConstant")
+            Case AddInSupport.CodeElementKind.Field
+                s = addIn.GetString("TextCodeElementKindField")
+            Case AddInSupport.CodeElementKind.PropertyGetter
+                s = LanguageSyntax.DeclarationKeyword(language, AddInSupport.DeclarationKind.Method, AddInSupport.MemberRole.PropertyGet)
+            Case AddInSupport.CodeElementKind.PropertySetter
+                s = LanguageSyntax.DeclarationKeyword(language, AddInSupport.DeclarationKind.Method, AddInSupport.MemberRole.PropertySet)
+            Case AddInSupport.CodeElementKind.TextEventAdd
+                s = LanguageSyntax.DeclarationKeyword(language, AddInSupport.DeclarationKind.Method, AddInSupport.MemberRole.EventAdd)
+            Case AddInSupport.CodeElementKind.TextEventRemove
+                s = LanguageSyntax.DeclarationKeyword(language, AddInSupport.DeclarationKind.Method, AddInSupport.MemberRole.EventRemove)
+            Case AddInSupport.CodeElementKind.TextEventRaiseEvent
+                s = LanguageSyntax.DeclarationKeyword(language, AddInSupport.DeclarationKind.Method, AddInSupport.MemberRole.EventRaise)
         End Select
         Return s
     End Function
@@ -456,174 +456,174 @@ Friend Class TextChildCodeElement
     ''' destructors and the property and event accessors use the method glyph. Level depends on this
     ''' mapping.
     ''' </summary>
-    Friend Shared Function GetKindGlyph(ByVal addIn As AddInHost, ByVal elementKind As Definitions.CodeElementKind) As Definitions.GlyphKind
-        Dim c As Definitions.GlyphKind = Definitions.GlyphKind.GlyphNone
+    Friend Shared Function GetKindGlyph(ByVal addIn As AddInHost, ByVal elementKind As AddInSupport.CodeElementKind) As AddInSupport.GlyphKind
+        Dim c As AddInSupport.GlyphKind = AddInSupport.GlyphKind.None
         Select Case elementKind
-            Case Definitions.CodeElementKind.TextNamespace
-                c = Definitions.GlyphKind.GlyphNamespace
-            Case Definitions.CodeElementKind.TextClass
-                c = Definitions.GlyphKind.GlyphClass
-            Case Definitions.CodeElementKind.TextEnum
-                c = Definitions.GlyphKind.GlyphEnum
-            Case Definitions.CodeElementKind.TextStruct
-                c = Definitions.GlyphKind.GlyphStructure
-            Case Definitions.CodeElementKind.TextInterface
-                c = Definitions.GlyphKind.GlyphInterface
-            Case Definitions.CodeElementKind.TextDelegate
-                c = Definitions.GlyphKind.GlyphDelegate
-            Case Definitions.CodeElementKind.TextModule
-                c = Definitions.GlyphKind.GlyphModule
-            Case Definitions.CodeElementKind.TextEvent
-                c = Definitions.GlyphKind.GlyphEvent
-            Case Definitions.CodeElementKind.TextProperty
-                c = Definitions.GlyphKind.GlyphProperty
-            Case Definitions.CodeElementKind.TextIndexer
-                c = Definitions.GlyphKind.GlyphProperty
-            Case Definitions.CodeElementKind.TextMethod
-                c = Definitions.GlyphKind.GlyphMethod
-            Case Definitions.CodeElementKind.TextConstructor
-                c = Definitions.GlyphKind.GlyphMethod
-            Case Definitions.CodeElementKind.TextDestructor
-                c = Definitions.GlyphKind.GlyphMethod
-            Case Definitions.CodeElementKind.TextOperator
-                c = Definitions.GlyphKind.GlyphOperator
-            Case Definitions.CodeElementKind.TextConstant
-                c = Definitions.GlyphKind.GlyphConstant
-            Case Definitions.CodeElementKind.TextField
-                c = Definitions.GlyphKind.GlyphField
-            Case Definitions.CodeElementKind.TextPropertyGet, Definitions.CodeElementKind.TextPropertySet
-                c = Definitions.GlyphKind.GlyphMethod
-            Case Definitions.CodeElementKind.TextEventAdd, Definitions.CodeElementKind.TextEventRemove, Definitions.CodeElementKind.TextEventRaiseEvent
-                c = Definitions.GlyphKind.GlyphMethod
+            Case AddInSupport.CodeElementKind.Namespace
+                c = AddInSupport.GlyphKind.Namespace
+            Case AddInSupport.CodeElementKind.Class
+                c = AddInSupport.GlyphKind.Class
+            Case AddInSupport.CodeElementKind.Enum
+                c = AddInSupport.GlyphKind.Enum
+            Case AddInSupport.CodeElementKind.Structure
+                c = AddInSupport.GlyphKind.Structure
+            Case AddInSupport.CodeElementKind.Interface
+                c = AddInSupport.GlyphKind.Interface
+            Case AddInSupport.CodeElementKind.Delegate
+                c = AddInSupport.GlyphKind.Delegate
+            Case AddInSupport.CodeElementKind.Module
+                c = AddInSupport.GlyphKind.Module
+            Case AddInSupport.CodeElementKind.Event
+                c = AddInSupport.GlyphKind.Event
+            Case AddInSupport.CodeElementKind.Property
+                c = AddInSupport.GlyphKind.Property
+            Case AddInSupport.CodeElementKind.Indexer
+                c = AddInSupport.GlyphKind.Property
+            Case AddInSupport.CodeElementKind.Method
+                c = AddInSupport.GlyphKind.Method
+            Case AddInSupport.CodeElementKind.Constructor
+                c = AddInSupport.GlyphKind.Method
+            Case AddInSupport.CodeElementKind.Destructor
+                c = AddInSupport.GlyphKind.Method
+            Case AddInSupport.CodeElementKind.Operator
+                c = AddInSupport.GlyphKind.Operator
+            Case AddInSupport.CodeElementKind.Constant
+                c = AddInSupport.GlyphKind.Constant
+            Case AddInSupport.CodeElementKind.Field
+                c = AddInSupport.GlyphKind.Field
+            Case AddInSupport.CodeElementKind.PropertyGetter, AddInSupport.CodeElementKind.PropertySetter
+                c = AddInSupport.GlyphKind.Method
+            Case AddInSupport.CodeElementKind.TextEventAdd, AddInSupport.CodeElementKind.TextEventRemove, AddInSupport.CodeElementKind.TextEventRaiseEvent
+                c = AddInSupport.GlyphKind.Method
         End Select
         Return c
     End Function
 
     ' The resources are language dependant
-    Friend Shared Function GetContextDescription(ByVal addIn As AddInHost, ByVal context As Definitions.ChildContextKind, ByVal language As ExecutionFlags) As String
+    Friend Shared Function GetContextDescription(ByVal addIn As AddInHost, ByVal context As AddInSupport.ChildContextKind, ByVal language As ExecutionFlags) As String
         ' This default keeps the enum's own name for any value not listed below, such as a
         ' combination of several flags. It also covers the return-type contexts in languages other
         ' than Option4 and Option2.
         Dim s As String = context.ToString()
         Select Case context
-            Case Definitions.ChildContextKind.ccfNone
+            Case AddInSupport.ChildContextKind.ccfNone
                 s = ""
-            Case Definitions.ChildContextKind.ccfAny
-                s = addIn.n("TextChildCodeElementAccessAny")
-            Case Definitions.ChildContextKind.ccfShared
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetStaticModifier(language, Definitions.CasingMode.Normal)})
-            Case Definitions.ChildContextKind.ccfNotShared
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetStaticModifier(language, Definitions.CasingMode.Normal)})
-            Case Definitions.ChildContextKind.ccfReadOnly
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetReadOnlyModifier(language)})
-            Case Definitions.ChildContextKind.ccfNotReadOnly
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetReadOnlyModifier(language)})
-            Case Definitions.ChildContextKind.ccfVolatile
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetVolatileModifier(language)})
-            Case Definitions.ChildContextKind.ccfNotVolatile
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetVolatileModifier(language)})
-            Case Definitions.ChildContextKind.ccfWithEvents
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetWithEventsKeyword(language)})
-            Case Definitions.ChildContextKind.ccfNotWithEvents
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetWithEventsKeyword(language)})
-            Case Definitions.ChildContextKind.ccfDeclare
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetDeclareKeyword(language)})
-            Case Definitions.ChildContextKind.ccfNotDeclare
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetDeclareKeyword(language)})
-            Case Definitions.ChildContextKind.ccfPropertyWithOnlyGet
-                s = addIn.a("TextChildCodeElementContextPropertyWithOnlyMember", New String() {LanguageSyntax.GetKeyword(language)})
-            Case Definitions.ChildContextKind.ccfPropertyWithOnlySet
-                s = addIn.a("TextChildCodeElementContextPropertyWithOnlyMember", New String() {LanguageSyntax.SetKeyword(language)})
-            Case Definitions.ChildContextKind.ccfPropertyWithGetAndSet
-                s = addIn.a("TextChildCodeElementContextPropertyWithGetAndSetMembers", New String() {LanguageSyntax.GetKeyword(language), LanguageSyntax.SetKeyword(language)})
-            Case Definitions.ChildContextKind.ccfAutoProperty
-                s = addIn.n("TextChildCodeElementContextAutoProperty")
-            Case Definitions.ChildContextKind.ccfNotAutoProperty
-                s = addIn.n("TextChildCodeElementContextNotAutoProperty")
-            Case Definitions.ChildContextKind.ccfMethodWithReturnType
+            Case AddInSupport.ChildContextKind.ccfAny
+                s = addIn.GetString("TextChildCodeElementAccessAny")
+            Case AddInSupport.ChildContextKind.ccfShared
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetStaticModifier(language, Definitions.CasingMode.Normal)})
+            Case AddInSupport.ChildContextKind.ccfNotShared
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetStaticModifier(language, Definitions.CasingMode.Normal)})
+            Case AddInSupport.ChildContextKind.ccfReadOnly
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetReadOnlyModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfNotReadOnly
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetReadOnlyModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfVolatile
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetVolatileModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfNotVolatile
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetVolatileModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfWithEvents
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetWithEventsKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfNotWithEvents
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetWithEventsKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfDeclare
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetDeclareKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfNotDeclare
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetDeclareKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfPropertyWithOnlyGet
+                s = addIn.GetString("TextChildCodeElementContextPropertyWithOnlyMember", New String() {LanguageSyntax.GetKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfPropertyWithOnlySet
+                s = addIn.GetString("TextChildCodeElementContextPropertyWithOnlyMember", New String() {LanguageSyntax.SetKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfPropertyWithGetAndSet
+                s = addIn.GetString("TextChildCodeElementContextPropertyWithGetAndSetMembers", New String() {LanguageSyntax.GetKeyword(language), LanguageSyntax.SetKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfAutoProperty
+                s = addIn.GetString("TextChildCodeElementContextAutoProperty")
+            Case AddInSupport.ChildContextKind.ccfNotAutoProperty
+                s = addIn.GetString("TextChildCodeElementContextNotAutoProperty")
+            Case AddInSupport.ChildContextKind.ccfMethodWithReturnType
                 ' Only Option4 and Option2 get a readable text here. Every other language keeps
                 ' the enum name set above.
                 Select Case language
                     Case ExecutionFlags.Option4
-                        s = addIn.n("TextChildCodeElementContextWithReturnValue")
+                        s = addIn.GetString("TextChildCodeElementContextWithReturnValue")
                     Case ExecutionFlags.Option2
-                        s = addIn.n("TextChildCodeElementContextWithReturnValue") & " (" & LanguageSyntax.DeclarationKeyword(language, Definitions.ElementKind2.Procedure, Definitions.MemberKind.FunctionProcedure) & ")"
+                        s = addIn.GetString("TextChildCodeElementContextWithReturnValue") & " (" & LanguageSyntax.DeclarationKeyword(language, AddInSupport.DeclarationKind.Method, AddInSupport.MemberRole.Function) & ")"
                 End Select
-            Case Definitions.ChildContextKind.ccfMethodWithoutReturnType
+            Case AddInSupport.ChildContextKind.ccfMethodWithoutReturnType
                 Select Case language
                     Case ExecutionFlags.Option4
                         ' For Option4 the literal "(void)" is shown. Option2 shows its Sub
                         ' keyword, taken from DeclarationKeyword.
-                        s = addIn.n("TextChildCodeElementContextWithoutReturnValue") & " (void)"
+                        s = addIn.GetString("TextChildCodeElementContextWithoutReturnValue") & " (void)"
                     Case ExecutionFlags.Option2
-                        s = addIn.n("TextChildCodeElementContextWithoutReturnValue") & " (" & LanguageSyntax.DeclarationKeyword(language, Definitions.ElementKind2.Procedure, Definitions.MemberKind.SubProcedure) & ")"
+                        s = addIn.GetString("TextChildCodeElementContextWithoutReturnValue") & " (" & LanguageSyntax.DeclarationKeyword(language, AddInSupport.DeclarationKind.Method, AddInSupport.MemberRole.Sub) & ")"
                 End Select
-            Case Definitions.ChildContextKind.ccfShadows
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.ShadowingKeyword(language)})
-            Case Definitions.ChildContextKind.ccfNotShadows
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.ShadowingKeyword(language)})
-            Case Definitions.ChildContextKind.ccfEventHandler
-                s = addIn.n("TextChildCodeElementContextEventHandler")
-            Case Definitions.ChildContextKind.ccfNotEventHandler
-                s = addIn.n("TextChildCodeElementContextNotEventHandler")
-            Case Definitions.ChildContextKind.ccfGeneric
-                s = addIn.n("TextChildCodeElementContextGeneric")
-            Case Definitions.ChildContextKind.ccfNotGeneric
-                s = addIn.n("TextChildCodeElementContextNotGeneric")
-            Case Definitions.ChildContextKind.ccfOverloaded
+            Case AddInSupport.ChildContextKind.ccfShadows
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.ShadowingKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfNotShadows
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.ShadowingKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfEventHandler
+                s = addIn.GetString("TextChildCodeElementContextEventHandler")
+            Case AddInSupport.ChildContextKind.ccfNotEventHandler
+                s = addIn.GetString("TextChildCodeElementContextNotEventHandler")
+            Case AddInSupport.ChildContextKind.ccfGeneric
+                s = addIn.GetString("TextChildCodeElementContextGeneric")
+            Case AddInSupport.ChildContextKind.ccfNotGeneric
+                s = addIn.GetString("TextChildCodeElementContextNotGeneric")
+            Case AddInSupport.ChildContextKind.ccfOverloaded
                 ' Option4 shows a plain overload description. Every other language shows its
                 ' overloads modifier inside the with-modifier text.
                 Select Case language
                     Case ExecutionFlags.Option4
-                        s = addIn.n("TextChildCodeElementContextOverloaded")
+                        s = addIn.GetString("TextChildCodeElementContextOverloaded")
                     Case Else
-                        s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetOverloadsModifier(language)})
+                        s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetOverloadsModifier(language)})
                 End Select
-            Case Definitions.ChildContextKind.ccfNotOverloaded
+            Case AddInSupport.ChildContextKind.ccfNotOverloaded
                 Select Case language
                     Case ExecutionFlags.Option4
-                        s = addIn.n("TextChildCodeElementContextNotOverloaded")
+                        s = addIn.GetString("TextChildCodeElementContextNotOverloaded")
                     Case Else
-                        s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetOverloadsModifier(language)})
+                        s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetOverloadsModifier(language)})
                 End Select
-            Case Definitions.ChildContextKind.ccfExtern
+            Case AddInSupport.ChildContextKind.ccfExtern
                 ' The label names the DllImportAttribute type itself, so it reads the same in
                 ' every language.
-                s = addIn.a("TextChildCodeElementContextWithAttribute", New String() {GetType(System.Runtime.InteropServices.DllImportAttribute).Name})
-            Case Definitions.ChildContextKind.ccfNotExtern
-                s = addIn.a("TextChildCodeElementContextWithoutAttribute", New String() {GetType(System.Runtime.InteropServices.DllImportAttribute).Name})
-            Case Definitions.ChildContextKind.ccfDefault
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetDefaultKeyword(language)})
-            Case Definitions.ChildContextKind.ccfNotDefault
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetDefaultKeyword(language)})
-            Case Definitions.ChildContextKind.ccfPartial
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetPartialModifier(language)})
-            Case Definitions.ChildContextKind.ccfNotPartial
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetPartialModifier(language)})
-            Case Definitions.ChildContextKind.ccfAbstractClass
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.AbstractClassModifier(language)})
-            Case Definitions.ChildContextKind.ccfNotAbstractClass
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.AbstractClassModifier(language)})
-            Case Definitions.ChildContextKind.ccfSealed
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.SealedModifier(language)})
-            Case Definitions.ChildContextKind.ccfNotSealed
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.SealedModifier(language)})
-            Case Definitions.ChildContextKind.ccfAbstract
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.AbstractModifier(language)})
-            Case Definitions.ChildContextKind.ccfNotAbstract
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.AbstractModifier(language)})
-            Case Definitions.ChildContextKind.ccfVirtual
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.VirtualModifier(language)})
-            Case Definitions.ChildContextKind.ccfNotVirtual
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.VirtualModifier(language)})
-            Case Definitions.ChildContextKind.ccfOverride
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.OverrideModifier(language)})
-            Case Definitions.ChildContextKind.ccfNotOverride
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.OverrideModifier(language)})
-            Case Definitions.ChildContextKind.ccfFinal
-                s = addIn.a("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.FinalModifier(language)})
-            Case Definitions.ChildContextKind.ccfNotFinal
-                s = addIn.a("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.FinalModifier(language)})
+                s = addIn.GetString("TextChildCodeElementContextWithAttribute", New String() {GetType(System.Runtime.InteropServices.DllImportAttribute).Name})
+            Case AddInSupport.ChildContextKind.ccfNotExtern
+                s = addIn.GetString("TextChildCodeElementContextWithoutAttribute", New String() {GetType(System.Runtime.InteropServices.DllImportAttribute).Name})
+            Case AddInSupport.ChildContextKind.ccfDefault
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetDefaultKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfNotDefault
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetDefaultKeyword(language)})
+            Case AddInSupport.ChildContextKind.ccfPartial
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.GetPartialModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfNotPartial
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.GetPartialModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfAbstractClass
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.AbstractClassModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfNotAbstractClass
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.AbstractClassModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfSealed
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.SealedModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfNotSealed
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.SealedModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfAbstract
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.AbstractModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfNotAbstract
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.AbstractModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfVirtual
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.VirtualModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfNotVirtual
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.VirtualModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfOverride
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.OverrideModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfNotOverride
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.OverrideModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfFinal
+                s = addIn.GetString("TextChildCodeElementContextWithModifier", New String() {LanguageSyntax.FinalModifier(language)})
+            Case AddInSupport.ChildContextKind.ccfNotFinal
+                s = addIn.GetString("TextChildCodeElementContextWithoutModifier", New String() {LanguageSyntax.FinalModifier(language)})
         End Select
         Return s
     End Function

@@ -63,8 +63,8 @@ Friend Class TextFindResultPane
     Protected Overrides Sub RegisterCommands()
         MyBase.RegisterCommands()
 
-        Me.ToolWindow.Commands.Define(FindTextCommandId, "TextCommandFindText", 8, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Split, Definitions.CommandFlags.Caption Or Definitions.CommandFlags.DropDown, Definitions.CommandCategory.FindResults)
-        Me.ToolWindow.Commands.Define(ShowReplacePanelCommandId, "TextShowReplacePanel", 9, Definitions.CheckState3.Checked, Definitions.CommandGroup.Standard, Definitions.CommandFlags.Caption, Definitions.CommandCategory.FindResults)
+        Me.ResultsWindow().Commands.AddCommand(FindTextCommandId, "TextCommandFindText", 8, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.Split, Definitions.CommandFlags.Caption Or Definitions.CommandFlags.DropDown, AddInSupport.CommandCategory.FindResults)
+        Me.ResultsWindow().Commands.AddCommand(ShowReplacePanelCommandId, "TextShowReplacePanel", 9, Definitions.CheckState3.Checked, Definitions.CommandGroup.Standard, Definitions.CommandFlags.Caption, AddInSupport.CommandCategory.FindResults)
     End Sub
 
     ' Called when theme has changed
@@ -80,14 +80,14 @@ Friend Class TextFindResultPane
         ' NotifySearchPanelVisibilityChanged for this pane to receive the event and apply its
         ' theme.
         m_Handler = Connect
-        m_WorkspaceSubKey = Connect.GetRegistryPath(Definitions.RegistryArea.Workspace, Connect.Settings.WorkspaceName)
+        m_WorkspaceSubKey = Connect.GetRegistryPath(Definitions.RegistryArea.Workspace, Connect.SolutionManager.GetSolutionName())
 
         ' Visibility is stored per workspace under the current user and defaults to hidden.
         If RegistryHelper.ReadBooleanValue(Connect, RegistryHive.CurrentUser, m_WorkspaceSubKey, "ReplacePanelVisible", False) Then
-            Me.ToolWindow.Commands.GetCommand(ShowReplacePanelCommandId).SetChecked(True)
+            Me.ResultsWindow().Commands.Item(ShowReplacePanelCommandId).Checked = True
             ReplacePanel.Visible = True
         Else
-            Me.ToolWindow.Commands.GetCommand(ShowReplacePanelCommandId).SetChecked(False)
+            Me.ResultsWindow().Commands.Item(ShowReplacePanelCommandId).Checked = False
             ReplacePanel.Visible = False
         End If
 
@@ -157,7 +157,7 @@ Friend Class TextFindResultPane
     End Sub
 
     ' Detach the host before state is saved
-    Protected Overrides Sub BeforeSaveState()
+    Protected Overrides Sub OnDeactivating()
         ' Clearing the WithEvents field unhooks its events. SetupTheme needs m_Handler and must
         ' not run until OnActivated sets it again.
         m_Handler = Nothing
@@ -174,7 +174,7 @@ Friend Class TextFindResultPane
         Else
             enable = Not refreshTheme
         End If
-        m_Handler.Visuals.ApplyTheme(ReplacePanel.Controls, enable)
+        m_Handler.ThemeManager.SetControlsEnabled(ReplacePanel.Controls, enable)
     End Sub
 
     ' Replace wild cards in a text
@@ -185,15 +185,15 @@ Friend Class TextFindResultPane
             ' text and context also pass through the template expansion. On a non-fatal error the
             ' partly replaced text is returned.
             If ReplaceWildCards <> "" Then
-                ReplaceWildCards = ReplaceWildCards.Replace(Connect.ExpressionItems()(Definitions.ExpressionItemId.FoundText).Name, foundText)
-                ReplaceWildCards = ReplaceWildCards.Replace(Connect.ExpressionItems()(Definitions.ExpressionItemId.FoundLines).Name, foundLines)
-                ReplaceWildCards = ReplaceWildCards.Replace(Connect.ExpressionItems()(Definitions.ExpressionItemId.TextBeforeFound).Name, textBefore)
-                ReplaceWildCards = ReplaceWildCards.Replace(Connect.ExpressionItems()(Definitions.ExpressionItemId.TextAfterFound).Name, textAfter)
+                ReplaceWildCards = ReplaceWildCards.Replace(Connect.Placeholders(Definitions.ExpressionItemId.FoundText).Name, foundText)
+                ReplaceWildCards = ReplaceWildCards.Replace(Connect.Placeholders(Definitions.ExpressionItemId.FoundLines).Name, foundLines)
+                ReplaceWildCards = ReplaceWildCards.Replace(Connect.Placeholders(Definitions.ExpressionItemId.TextBeforeFound).Name, textBefore)
+                ReplaceWildCards = ReplaceWildCards.Replace(Connect.Placeholders(Definitions.ExpressionItemId.TextAfterFound).Name, textAfter)
                 ReplaceWildCards = EditHelper.ExpandTemplate(Connect, Definitions.TemplateSource.Default, "", ReplaceWildCards, projectItem, codeElement)
             End If
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
-            Connect.Trace(ex, "")
+            Connect.ShowException(ex, "")
         End Try
     End Function
 
@@ -209,7 +209,7 @@ Friend Class TextFindResultPane
                 ' The cast throws if the owner is not a ScopedOperationBase. The caller's Try
                 ' turns that into a failed node.
                 Dim operation As ScopedOperationBase = CType(owner, ScopedOperationBase)
-                projectItem = operation.ResolveSymbol(Definitions.FileOptions.Load, Definitions.ScopeSelector.Default)
+                projectItem = operation.ResolveSymbol(Definitions.FileOptions.Load, AddInSupport.ScopeSelector.Default)
                 scopeKind = operation.Kind
             End If
         End If
@@ -222,10 +222,10 @@ Friend Class TextFindResultPane
         window = Nothing
         iDocument = Nothing
         If Not projectItem Is Nothing Then
-            ' Must be read before OpenWindow, which opens the document. HandleClose later uses
+            ' Must be read before GetWindow, which opens the document. HandleClose later uses
             ' keepOpen to tell an already open document from one opened just for the replacement.
             keepOpen = projectItem.IsOpen(scopeKind)
-            window = projectItem.OpenWindow(scopeKind, Definitions.ErrorPolicy.Silent, Definitions.LookupMode.Default)
+            window = projectItem.GetWindow(scopeKind, Definitions.ErrorPolicy.Silent, Definitions.LookupMode.Default)
             If Not window Is Nothing Then
                 iDocument = window.ActiveTextDocument
                 If Not iDocument Is Nothing Then
@@ -271,13 +271,13 @@ Friend Class TextFindResultPane
 
     ' Action to open and close the panel
     Private Sub TogglePanel()
-        If Not Me.IsLocked Then
+        If Not Me.IsBusy() Then
             Try
                 ' Persists the new state and syncs the toolbar check before the relayout, so all
                 ' three always agree.
                 ReplacePanel.Visible = Not ReplacePanel.Visible
                 RegistryHelper.WriteBooleanValue(Connect, RegistryHive.CurrentUser, m_WorkspaceSubKey, "ReplacePanelVisible", ReplacePanel.Visible)
-                Me.ToolWindow.Commands.GetCommand(ShowReplacePanelCommandId).SetChecked(ReplacePanel.Visible)
+                Me.ResultsWindow().Commands.Item(ShowReplacePanelCommandId).Checked = ReplacePanel.Visible
                 ResizeControls()
                 ' Focus is given only in new-text mode, because focusing the combo checks
                 ' NewTextRadio and would otherwise switch the user out of new-line mode.
@@ -285,7 +285,7 @@ Friend Class TextFindResultPane
                     ReplaceWithCombo.Focus()
                 End If
             Catch ex As Exception
-                Connect.Trace(ex, "")
+                Connect.ShowException(ex, "")
             End Try
         End If
     End Sub
@@ -293,10 +293,10 @@ Friend Class TextFindResultPane
     ' "Compose new line..." button click
     Private Sub ComposeButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComposeButton.Click
         Try
-            If Not Me.IsLocked Then
+            If Not Me.IsBusy() Then
                 Dim tabSize As Integer = TextEditorSettings.GetTabSize(Connect)
                 Using frm As New ComposeLineForm
-                    If frm.Execute(Connect, Connect.GetString("TextFormComposeNewLine"), Connect.Visuals.GetImageSet(Definitions.ImageKind.Toolbar).ImageList.Images(10), Connect.GetString("TextNewLine"), Definitions.ConditionFlags.FoundText Or Definitions.ConditionFlags.FoundLines Or Definitions.ConditionFlags.TextBefore Or Definitions.ConditionFlags.TextAfter Or Definitions.ConditionFlags.FileName Or Definitions.ConditionFlags.ProjectName Or Definitions.ConditionFlags.SolutionName Or Definitions.ConditionFlags.CodeElement, Definitions.EditFlags.Declaration, tabSize, m_DefaultNewLineText, m_NewText) = System.Windows.Forms.DialogResult.OK Then
+                    If frm.Execute(Connect, Connect.GetString("TextFormComposeNewLine"), Connect.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images(10), Connect.GetString("TextNewLine"), Definitions.ConditionFlags.FoundText Or Definitions.ConditionFlags.FoundLines Or Definitions.ConditionFlags.TextBefore Or Definitions.ConditionFlags.TextAfter Or Definitions.ConditionFlags.FileName Or Definitions.ConditionFlags.ProjectName Or Definitions.ConditionFlags.SolutionName Or Definitions.ConditionFlags.CodeElement, Definitions.EditFlags.Declaration, tabSize, m_DefaultNewLineText, m_NewText) = System.Windows.Forms.DialogResult.OK Then
                         ' Only an OK result switches to new-line mode. A cancel leaves the current
                         ' mode.
                         NewLineRadio.Checked = True
@@ -304,7 +304,7 @@ Friend Class TextFindResultPane
                 End Using
             End If
         Catch ex As Exception
-            Connect.Trace(ex, "")
+            Connect.ShowException(ex, "")
         End Try
     End Sub
 
@@ -317,7 +317,7 @@ Friend Class TextFindResultPane
     ' Replace in the selected node or in all nodes
     Private Sub ButtonReplaceInListNode(ByVal mode As ReplaceScope)
         Try
-            If Not Me.IsLocked Then
+            If Not Me.IsBusy() Then
                 Dim needsCodeElement As Boolean
 
                 ' list
@@ -372,7 +372,7 @@ Friend Class TextFindResultPane
                 End If
             End If
         Catch ex As Exception
-            Connect.Trace(ex, "")
+            Connect.ShowException(ex, "")
         End Try
     End Sub
 
@@ -386,9 +386,9 @@ Friend Class TextFindResultPane
                 If list.Nodes.Count > 0 Then
                     ' Background mode replaces without asking. An empty list or a declined prompt
                     ' returns False.
-                    If Connect.RunningMode = Definitions.CommandDefinition.Background Then
+                    If Connect.RunMode = Definitions.CommandDefinition.Background Then
                         AskForReplacement = True
-                    ElseIf Connect.MessageBox(Connect.GetString("MsgConfirmReplacement"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
+                    ElseIf Connect.ShowMessage(Connect.GetString("MsgConfirmReplacement"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
                         AskForReplacement = True
                     End If
                 End If
@@ -460,7 +460,7 @@ Friend Class TextFindResultPane
                                     ExpandNode(node)
 
                                     ' notify user
-                                    Connect.MessageBox(Connect.GetFormattedString("MsgLineWithTextNotFound", New String() {startLineFound.Trim()}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                    Connect.ShowMessage(Connect.GetString("MsgLineWithTextNotFound", New String() {startLineFound.Trim()}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                 ElseIf EditHelper.TryMoveTo(iEPStart, startLine, startCol) AndAlso EditHelper.TryMoveTo(iEPEnd, endLine, endCol) Then
 
                                     foundText = EditHelper.GetTextRange(Connect, iEPStart, iEPEnd)
@@ -484,7 +484,7 @@ Friend Class TextFindResultPane
                                             ' The enclosing code element is only looked up when
                                             ' the composed text needs it, since the lookup only
                                             ' feeds the template expansion.
-                                            codeElement = CodeModelItem.FindElementAtPoint(Connect, iEPStart, Definitions.ElementKind.Any, Definitions.SearchScope.Enclosing)
+                                            codeElement = CodeModelItem.FindElementAtPoint(Connect, iEPStart, Definitions.ElementKind.Any, AddInSupport.SearchScope.Containing)
                                         End If
                                         ' In new-line mode the composed text replaces the combo
                                         ' text. The \n ranges are filled before the named
@@ -521,7 +521,7 @@ Friend Class TextFindResultPane
         Catch ex As Exception
             ReplaceInNode = False
             If FilterHelper.IsFatalException(ex) Then Throw
-            Connect.Trace(ex, "")
+            Connect.ShowException(ex, "")
         End Try
     End Function
 
@@ -633,9 +633,9 @@ Friend Class TextFindResultPane
                 Select Case traversal
                     Case NodeTraversal.Children ' remove node
                         If node.GetKind() = Definitions.NodeKind.Line Then
-                            ' Each removed line node lowers list.NodesReplaced by one before the
+                            ' Each removed line node lowers list.ResultCount by one before the
                             ' results message is refreshed.
-                            list.NodesReplaced = list.NodesReplaced - 1
+                            list.ResultCount = list.ResultCount - 1
                             UpdateResultsMessage(list)
                         End If
                         node.Remove()
@@ -647,7 +647,7 @@ Friend Class TextFindResultPane
         Catch ex As Exception
             found = False
             If FilterHelper.IsFatalException(ex) Then Throw
-            Connect.Trace(ex, "")
+            Connect.ShowException(ex, "")
         End Try
         Return found
     End Function
@@ -661,7 +661,7 @@ Friend Class TextFindResultPane
     End Sub
 
     Private Sub m_Handler_OnSearchPanelVisibilityChanged() Handles m_Handler.OnSearchPanelVisibilityChanged
-        SetupTheme(Me.IsLocked, Connect.Theme)
+        SetupTheme(Me.IsBusy(), Connect.Theme)
     End Sub
 
     Private Enum ReplaceScope As Integer

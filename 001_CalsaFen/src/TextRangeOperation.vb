@@ -20,7 +20,7 @@ Friend Class TextRangeOperation
     Private mText As String
     Private mLinesText As String
 
-    Friend Sub New(ByVal host As AddInHost, ByVal project As ProjectInfo, ByVal item As AssistantViewHandler, ByVal element As CodeModelItem, ByVal text As String, ByVal startLine As Integer, ByVal startColumn As Integer, ByVal endLine As Integer, ByVal endColumn As Integer, ByVal textRanges As EnvDTE.TextRanges)
+    Friend Sub New(ByVal host As AddInHost, ByVal project As ProjectInfo, ByVal item As ProjectItemWrapper, ByVal element As CodeModelItem, ByVal text As String, ByVal startLine As Integer, ByVal startColumn As Integer, ByVal endLine As Integer, ByVal endColumn As Integer, ByVal textRanges As EnvDTE.TextRanges)
         MyBase.New(host, project, item, ScopeFlags.Scope8)
         ' Columns are 1-based, so a column of 0 is read as column 1.
         If startColumn = 0 Then
@@ -39,7 +39,7 @@ Friend Class TextRangeOperation
         ' are saved only when a document is obtained.
         Dim document As EnvDTE.TextDocument = item.TextDocument()
         If document Is Nothing Then
-            Dim window As WindowWrapper = item.OpenWindow(Me.Kind, AddInSupport.ErrorPolicy.ShowMessage, AddInSupport.LookupMode.Default)
+            Dim window As WindowWrapper = item.GetWindow(Me.Kind, Definitions.ErrorPolicy.ShowMessage, Definitions.LookupMode.Default)
             If window IsNot Nothing Then
                 document = window.ActiveTextDocument()
             End If
@@ -83,9 +83,9 @@ Friend Class TextRangeOperation
                 mEndOffset = 0
                 If element IsNot Nothing Then
                     mElementFullName = element.FullName()
-                    mElementDeclaration = element.GetDeclarationText(AddInSupport.DeclarationTextKind.Full)
+                    mElementDeclaration = element.GetDeclarationText(AddInSupport.DeclarationKind.Complete)
                     Try
-                        point = element.GetEditPoint(AddInSupport.BoundaryKind.Start, AddInSupport.ElementPart.Header)
+                        point = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header)
                         If point IsNot Nothing Then
                             mStartOffset = mStartLine - point.Line
                             mEndOffset = mEndLine - point.Line
@@ -139,12 +139,12 @@ Friend Class TextRangeOperation
     ''' </summary>
     Friend Sub FindTextLocation(ByRef window As WindowWrapper, ByRef startLine As Integer, ByRef startColumn As Integer, ByRef endLine As Integer, ByRef endColumn As Integer, ByRef foundText As String)
         Cursor.Current = Cursors.WaitCursor
-        Dim item As AssistantViewHandler = Nothing
+        Dim item As ProjectItemWrapper = Nothing
         If TryGetSymbol(item, window) Then
-            FindTextLocationIn(item, window, AddInSupport.ComparisonMode.Exact, startLine, startColumn, endLine, endColumn, foundText)
+            FindTextLocationIn(item, window, Definitions.ComparisonMode.Exact, startLine, startColumn, endLine, endColumn, foundText)
             If startLine = 0 Then
                 window.Activate()
-                Me.Host.ShowMessage(Me.Host.GetFormattedText("MsgLineWithTextNotFound", New String() {foundText.Trim()}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Me.Host.ShowMessage(Me.Host.GetString("MsgLineWithTextNotFound", New String() {foundText.Trim()}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         End If
         Cursor.Current = Cursors.Default
@@ -155,7 +155,7 @@ Friend Class TextRangeOperation
     ''' current header. Last, the saved lines are searched in the element body, and the text
     ''' within them. foundText is always the saved text.
     ''' </summary>
-    Friend Sub FindTextLocationIn(ByVal item As AssistantViewHandler, ByVal window As WindowWrapper, ByVal mode As AddInSupport.ComparisonMode, ByRef startLine As Integer, ByRef startColumn As Integer, ByRef endLine As Integer, ByRef endColumn As Integer, ByRef foundText As String)
+    Friend Sub FindTextLocationIn(ByVal item As ProjectItemWrapper, ByVal window As WindowWrapper, ByVal mode As Definitions.ComparisonMode, ByRef startLine As Integer, ByRef startColumn As Integer, ByRef endLine As Integer, ByRef endColumn As Integer, ByRef foundText As String)
         startLine = 0
         startColumn = 0
         endLine = 0
@@ -177,15 +177,15 @@ Friend Class TextRangeOperation
             If document IsNot Nothing AndAlso Not EditHelper.MatchesTextRange(Me.Host, document, mText, mLinesText, mStartLine, mStartColumn, mEndLine, mEndColumn, mode, startLine, startColumn, endLine, endColumn) AndAlso (mElementFullName <> "" And mElementDeclaration <> "") Then
                 element = item.FindCodeElement(mElementFullName, mElementDeclaration)
                 If element IsNot Nothing Then
-                    point = element.GetEditPoint(AddInSupport.BoundaryKind.Start, AddInSupport.ElementPart.Header)
+                    point = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header)
                     If point IsNot Nothing AndAlso Not EditHelper.MatchesTextRange(Me.Host, document, mText, mLinesText, point.Line + mStartOffset, mStartColumn, point.Line + mEndOffset, mEndColumn, mode, startLine, startColumn, endLine, endColumn) Then
                         Dim textRanges As EnvDTE.TextRanges = Nothing
                         ' Both searches match case. The second one is limited to the range
                         ' where the saved lines were found.
-                        If EditHelper.FindPatternInElement(Me.Host, element, AddInSupport.ElementPart.Body, mLinesText, AddInSupport.ParseFlags.MatchCase, AddInSupport.ScanStep.None, AddInSupport.ScanMode.None, rangeStart, rangeEnd, textRanges, found) Then
+                        If EditHelper.FindPatternInElement(Me.Host, element, AddInSupport.ElementPart.Body, mLinesText, AddInSupport.FindOption.MatchCase, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.None, rangeStart, rangeEnd, textRanges, found) Then
                             If found Then
                                 textRanges = Nothing
-                                If EditHelper.FindPatternInRange(Me.Host, rangeStart, rangeEnd, mText, AddInSupport.ParseFlags.MatchCase, AddInSupport.ScanStep.None, AddInSupport.ScanMode.None, item.Language(), matchStart, matchEnd, textRanges, found) Then
+                                If EditHelper.FindPatternInRange(Me.Host, rangeStart, rangeEnd, mText, AddInSupport.FindOption.MatchCase, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.None, item.Language(), matchStart, matchEnd, textRanges, found) Then
                                     If found AndAlso (matchStart IsNot Nothing And matchEnd IsNot Nothing) Then
                                         startLine = matchStart.Line
                                         startColumn = matchStart.LineCharOffset

@@ -10,7 +10,7 @@ Imports System.Drawing
 ''' colours, pens and brushes for the active theme and rebuilds them whenever the shell broadcasts a
 ''' system colour or theme change.
 ''' </summary>
-Friend Class ThemeManager
+Partial Friend Class ThemeManager
     Implements IVsBroadcastMessageEvents
 
     Private Const ScrollbarThemeProperty As String = "VisualStudio.ScrollbarThemeMode"
@@ -64,12 +64,12 @@ Friend Class ThemeManager
 
     Friend Sub New(ByVal host As AddInHost)
         _host = host
-        _shell = CType(_host.GetService(_host.Environment().ServiceProvider(), GetType(IVsShell)), IVsShell)
+        _shell = CType(_host.GetService(_host.Ide().ServiceProvider(), GetType(IVsShell)), IVsShell)
         ' The cookie filled in here is what Shutdown passes to UnadviseBroadcastMessages, so it
         ' must stay unchanged for the lifetime of this object.
         _shell.AdviseBroadcastMessages(Me, _broadcastCookie)
 
-        Dim uiShellService As Object = _host.GetService(_host.Environment().ServiceProvider(), GetType(SVsUIShell))
+        Dim uiShellService As Object = _host.GetService(_host.Ide().ServiceProvider(), GetType(SVsUIShell))
         _uiShell2 = CType(uiShellService, IVsUIShell2)
 
         ' _uiShell5 stays Nothing when the shell does not offer this interface. RecolorBitmap and
@@ -368,7 +368,7 @@ Friend Class ThemeManager
             End If
 
             ' Draw the image
-            itemImage = GetSecondaryImages(Definitions.ImageKind.a).GetImageList().Images(imageIndex)
+            itemImage = GetSecondaryImages(Definitions.ImageKind.General).ImageList.Images(imageIndex)
             ' The image is centred vertically using integer division. For example, bounds of 20
             ' pixels and a 16-pixel image give a 2-pixel top offset.
             e.Graphics.DrawImage(itemImage, x_offset, e.Bounds.Y + (e.Bounds.Height - itemImage.Height) \ 2)
@@ -443,10 +443,10 @@ Friend Class ThemeManager
             End If
         Else
             If Not firstTextBox.ReadOnly Then
-                _host.Highlighter().Highlight(firstTextBox)
+                _host.ThemeManager.Highlight(firstTextBox)
             End If
             If Not secondTextBox.ReadOnly Then
-                _host.Highlighter().Highlight(secondTextBox)
+                _host.ThemeManager.Highlight(secondTextBox)
             End If
         End If
     End Sub
@@ -522,7 +522,7 @@ Friend Class ThemeManager
             ' A collection editor handles its own children, so it is not recursed into.
             If TypeOf child Is CollectionEditorControl Then
                 Dim collectionEditor As CollectionEditorControl = CType(child, CollectionEditorControl)
-                collectionEditor.SetEnabled(enabled)
+                collectionEditor.ShowNewSimpleItemDialog(enabled)
             ElseIf TypeOf child Is UserControl Then
                 SetControlsEnabled(child.Controls, enabled)
             Else
@@ -603,63 +603,63 @@ Friend Class ThemeManager
         Dim darkImageList As ImageList = Nothing
 
         Select Case kind
-            Case Definitions.ImageKind.a
+            Case Definitions.ImageKind.General
                 brightImageList = IconResources.GetGeneralIcons()
                 mediumImageList = IconResources.GetGeneralIconsGray()
                 darkImageList = IconResources.GetGeneralIconsGrayInverted()
-            Case Definitions.ImageKind.b
+            Case Definitions.ImageKind.FavoriteSolutions
                 brightImageList = IconResources.GetFavoriteSolutionsIcons()
                 mediumImageList = IconResources.GetFavoriteSolutionsIconsGray()
                 darkImageList = IconResources.GetFavoriteSolutionsIconsGrayInverted()
-            Case Definitions.ImageKind.c
+            Case Definitions.ImageKind.FavoriteCodeElements
                 brightImageList = IconResources.GetFavoriteCodeElementsIcons()
                 mediumImageList = IconResources.GetFavoriteCodeElementsIconsGray()
                 darkImageList = IconResources.GetFavoriteCodeElementsIconsGrayInverted()
-            Case Definitions.ImageKind.d
+            Case Definitions.ImageKind.TabIndexAssistant
                 brightImageList = IconResources.GetTabIndexAssistantIcons()
                 mediumImageList = IconResources.GetTabIndexAssistantIcons()
                 darkImageList = IconResources.GetTabIndexAssistantIcons()
-            Case Definitions.ImageKind.e
+            Case Definitions.ImageKind.ControlExplorer
                 brightImageList = IconResources.GetControlExplorerIcons()
                 mediumImageList = IconResources.GetControlExplorerIconsGray()
                 darkImageList = IconResources.GetControlExplorerIconsGrayInverted()
-            Case Definitions.ImageKind.f
+            Case Definitions.ImageKind.ToolbarButtonsAndMenus
                 brightImageList = IconResources.GetToolbarButtonsAndMenusIcons()
                 mediumImageList = IconResources.GetToolbarButtonsAndMenusIconsGray()
                 darkImageList = IconResources.GetToolbarButtonsAndMenusIconsGrayInverted()
-            Case Definitions.ImageKind.g
+            Case Definitions.ImageKind.MoveableItemsListView
                 brightImageList = IconResources.GetMoveableItemsListViewIcons()
                 mediumImageList = IconResources.GetMoveableItemsListViewIcons()
                 darkImageList = IconResources.GetMoveableItemsListViewIcons()
-            Case Definitions.ImageKind.h
+            Case Definitions.ImageKind.CollectionEditor
                 brightImageList = IconResources.GetCollectionEditorIcons()
                 mediumImageList = IconResources.GetCollectionEditorIconsGray()
                 darkImageList = IconResources.GetCollectionEditorIconsGrayInverted()
-            Case Definitions.ImageKind.i
+            Case Definitions.ImageKind.ExplanationPanel
                 brightImageList = IconResources.GetExplanationPanelIcons()
                 mediumImageList = IconResources.GetExplanationPanelIconsGray()
                 darkImageList = IconResources.GetExplanationPanelIconsGrayInverted()
-            Case Definitions.ImageKind.j
+            Case Definitions.ImageKind.MessageBoxAssistant
                 brightImageList = IconResources.GetMessageBoxAssistantIcons()
                 mediumImageList = IconResources.GetMessageBoxAssistantIconsGray()
                 darkImageList = IconResources.GetMessageBoxAssistantIconsGrayInverted()
-            Case Definitions.ImageKind.k
+            Case Definitions.ImageKind.ResultWindow
                 brightImageList = IconResources.GetResultWindowIcons()
                 mediumImageList = IconResources.GetResultWindowIconsGray()
                 darkImageList = IconResources.GetResultWindowIconsGrayInverted()
-            Case Definitions.ImageKind.l
+            Case Definitions.ImageKind.TristateTreeView
                 brightImageList = IconResources.GetTristateTreeViewIcons()
                 mediumImageList = IconResources.GetTristateTreeViewIconsGray()
                 darkImageList = IconResources.GetTristateTreeViewIconsGrayInverted()
-            Case Definitions.ImageKind.m
+            Case Definitions.ImageKind.CodeLibrary
                 brightImageList = IconResources.GetCodeLibraryIcons()
                 mediumImageList = IconResources.GetCodeLibraryIconsGray()
                 darkImageList = IconResources.GetCodeLibraryIconsGrayInverted()
-            Case Definitions.ImageKind.n
+            Case Definitions.ImageKind.ColorSelector
                 brightImageList = IconResources.GetColorSelectorIcons()
                 mediumImageList = IconResources.GetColorSelectorIcons()
                 darkImageList = IconResources.GetColorSelectorIcons()
-            Case Definitions.ImageKind.o
+            Case Definitions.ImageKind.UnitTesting
                 brightImageList = IconResources.GetUnitTestingIcons()
                 mediumImageList = IconResources.GetUnitTestingIcons()
                 darkImageList = IconResources.GetUnitTestingIcons()
@@ -810,8 +810,8 @@ Friend Class ThemeManager
         Get
             Dim ret As Boolean = True
 
-            Select Case _host.Environment().Version()
-                Case CodeModelService.b, CodeModelService.c, CodeModelService.d
+            Select Case _host.Ide().Version()
+                Case PageKindRequest.VS2005, PageKindRequest.VS2008, PageKindRequest.VS2010
                     ret = False
             End Select
 

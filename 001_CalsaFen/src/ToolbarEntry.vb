@@ -89,10 +89,10 @@ Friend Class ToolbarEntry
                 _button.Text = value
             End If
             If _primaryMenu IsNot Nothing Then
-                _primaryMenu.SetCaption(value)
+                _primaryMenu.Caption = value
             End If
             If _secondaryMenu IsNot Nothing Then
-                _secondaryMenu.SetCaption(value)
+                _secondaryMenu.Caption = value
             End If
         End Set
     End Property
@@ -123,10 +123,10 @@ Friend Class ToolbarEntry
                 _button.Enabled = value
             End If
             If _primaryMenu IsNot Nothing Then
-                _primaryMenu.SetEnabled(value)
+                _primaryMenu.Enabled = value
             End If
             If _secondaryMenu IsNot Nothing Then
-                _secondaryMenu.SetEnabled(value)
+                _secondaryMenu.Enabled = value
             End If
         End Set
     End Property
@@ -141,10 +141,10 @@ Friend Class ToolbarEntry
                 _button.Visible = value
             End If
             If _primaryMenu IsNot Nothing Then
-                _primaryMenu.SetVisible(value)
+                _primaryMenu.Visible = value
             End If
             If _secondaryMenu IsNot Nothing Then
-                _secondaryMenu.SetVisible(value)
+                _secondaryMenu.Visible = value
             End If
         End Set
     End Property

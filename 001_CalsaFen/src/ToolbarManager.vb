@@ -60,7 +60,7 @@ Friend Class ToolbarManager
         Friend Function AddItem(ByVal name As String, ByVal title As String, ByVal imageIndex As Integer, _
                                 ByVal checkMode As Definitions.CheckState3, ByVal group As Definitions.CommandGroup, _
                                 ByVal flags As Definitions.CommandFlags, _
-                                Optional ByVal display As Definitions.CommandCategory = Definitions.CommandCategory.Icon) As ToolbarEntry
+                                Optional ByVal display As AddInSupport.CommandCategory = AddInSupport.CommandCategory.IconOnly) As ToolbarEntry
             Dim newButton As ToolStripButton = Nothing
 
             ' A toolbar button is created only for entries with the Toolbar flag; other entries
@@ -105,7 +105,7 @@ Friend Class ToolbarManager
         m_imageKind = imageKind
 
         ' Initialize the list of images
-        m_imageList = addIn.GetImageManager().GetMenuImages(imageKind).CreateImageList()
+        m_imageList = addIn.ThemeManager.GetPrimaryImages(imageKind).ImageList
 
         ' The toolbar gets the toolbar image set, while m_imageList holds the menu image set used
         ' for the popups.
@@ -115,7 +115,7 @@ Friend Class ToolbarManager
             toolStrip.GripStyle = ToolStripGripStyle.Hidden
 
             ' Attach the image list
-            toolStrip.ImageList = addIn.GetImageManager().GetToolbarImages(imageKind).CreateImageList()
+            toolStrip.ImageList = addIn.ThemeManager.GetSecondaryImages(imageKind).ImageList
         End If
 
         m_mode = mode
@@ -128,7 +128,7 @@ Friend Class ToolbarManager
 
     Friend Sub RefreshImageList()
         ' Attach the image list
-        m_toolStrip.ImageList = m_addIn.GetImageManager().GetToolbarImages(m_imageKind).CreateImageList()
+        m_toolStrip.ImageList = m_addIn.ThemeManager.GetSecondaryImages(m_imageKind).ImageList
     End Sub
 
     Friend ReadOnly Property GetItems() As ToolbarItemList
@@ -167,7 +167,7 @@ Friend Class ToolbarManager
                 ' Raise the event
                 RaiseEvent ItemStateQuery(item.Name, enabled)
             Catch ex As Exception
-                m_addIn.ShowError(ex, "")
+                m_addIn.ShowException(ex, "")
             End Try
             item.Enabled = enabled
             ' Only in HideDisabled mode does visibility follow the enabled state; otherwise
@@ -213,7 +213,7 @@ Friend Class ToolbarManager
             ' Raise the event
             RaiseEvent ItemClicked(name)
         Catch ex As Exception
-            m_addIn.ShowError(ex, "")
+            m_addIn.ShowException(ex, "")
         End Try
     End Sub
 
@@ -228,7 +228,7 @@ Friend Class ToolbarManager
 
     Private Function CopyToolStripButton(ByVal text As String, ByVal imageIndex As Integer, _
                                          ByVal group As Definitions.CommandGroup, _
-                                         ByVal display As Definitions.CommandCategory) As ToolStripButton
+                                         ByVal display As AddInSupport.CommandCategory) As ToolStripButton
 
         ' The separator goes in before the button, so the order of AddItem calls sets the toolbar
         ' layout.
@@ -240,11 +240,11 @@ Friend Class ToolbarManager
         newButton.ImageIndex = imageIndex
         ' Display values not listed here leave the default DisplayStyle.
         Select Case display
-            Case Definitions.CommandCategory.Icon
+            Case AddInSupport.CommandCategory.IconOnly
                 newButton.DisplayStyle = ToolStripItemDisplayStyle.Image
-            Case Definitions.CommandCategory.Caption
+            Case AddInSupport.CommandCategory.CaptionOnly
                 newButton.DisplayStyle = ToolStripItemDisplayStyle.Text
-            Case Definitions.CommandCategory.IconAndCaption
+            Case AddInSupport.CommandCategory.IconAndCaption
                 newButton.DisplayStyle = ToolStripItemDisplayStyle.ImageAndText
         End Select
         m_toolStrip.Items.Add(newButton)
@@ -267,8 +267,8 @@ Friend Class ToolbarManager
         For Each item As ToolbarEntry In m_items
             ' Bit test: an entry flagged for both contexts appears in both popups.
             If (item.Command And context) <> 0 Then
-                Dim newMenuItem As ToolbarButton = popup.GetButtons().Add( _
-                    m_addIn.GetCommandCaption(item.Title), _
+                Dim newMenuItem As ToolbarButton = popup.Buttons.CreateEntry( _
+                    m_addIn.GetString(item.Title), _
                     item.Name, item.Category, item.Order)
                 ' The new menu item is stored in the slot for its popup, so each entry keeps one
                 ' reference per popup.
@@ -299,16 +299,16 @@ Friend Class ToolbarManager
 
     Private Sub RefreshItems()
         For Each item As ToolbarEntry In m_items
-            item.Caption = m_addIn.GetCommandCaption(item.Title)
-            item.ToolTipText = m_addIn.GetCommandToolTip(item.Title)
+            item.Caption = m_addIn.GetString(item.Title)
+            item.ToolTipText = StringHelpers.RemoveAccelerators(m_addIn.GetString(item.Title))
         Next
     End Sub
 
-    Private Sub OnPopupWithSelectedItemClick(ByVal name As String) Handles m_popupWithSelectedItem.ButtonClick
+    Private Sub OnPopupWithSelectedItemClick(ByVal name As String) Handles m_popupWithSelectedItem.ButtonInvoked
         Me.ExecuteItem(name)
     End Sub
 
-    Private Sub OnPopupWithoutSelectedItemClick(ByVal name As String) Handles m_popupWithoutSelectedItem.ButtonClick
+    Private Sub OnPopupWithoutSelectedItemClick(ByVal name As String) Handles m_popupWithoutSelectedItem.ButtonInvoked
         Me.ExecuteItem(name)
     End Sub
 

@@ -31,7 +31,7 @@ Friend Class ToolbarOptionsPage
     ''' </summary>
     ''' <param name="page"></param>
     ''' <remarks></remarks>
-    Private Sub InitializePropertyPage(ByVal page As OptionsPageBase) Implements IOptionsPage.InitializePropertyPage
+    Private Sub InitializePropertyPage(ByVal page As OptionsPageBase) Implements IOptionsPage.LoadOptions
 
         ' The cast and the image copy below sit outside the Try, so a page of another type or a
         ' failing image set reaches the caller instead of ShowException.
@@ -43,7 +43,7 @@ Friend Class ToolbarOptionsPage
 
         ' The page keeps its own copy of the small image set, so images appended for buttons never
         ' touch the shared set.
-        For Each buttonImage As Image In _host.Utilities.GetImageSet(AddInSupport.ImageListKind.Small).ImageList.Images
+        For Each buttonImage As Image In _host.ThemeManager.GetPrimaryImages(AddInSupport.ImageListKind.Small).ImageList.Images
             Me._imageList.Images.Add(buttonImage)
         Next
 
@@ -85,28 +85,28 @@ Friend Class ToolbarOptionsPage
         End Try
     End Sub
 
-    Private Sub EnableControls(ByVal value As Boolean) Implements IOptionsPage.EnableControls
+    Private Sub EnableControls(ByVal value As Boolean) Implements IOptionsPage.SetReadOnly
         If _host IsNot Nothing Then
             ' DisableControls takes the opposite sense, so value is negated.
-            _host.Utilities.DisableControls(Me.Controls, Not value)
+            _host.ThemeManager.SetControlsEnabled(Me.Controls, Not value)
         End If
     End Sub
 
-    Private ReadOnly Property IOptionsPage_CategoryName() As String Implements IOptionsPage.CategoryName
+    Private ReadOnly Property IOptionsPage_CategoryName() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Toolbars_and_Menus_Options"
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_ExplanationText() As String Implements IOptionsPage.ExplanationText
+    Private ReadOnly Property IOptionsPage_ExplanationText() As String Implements IOptionsPage.Description
         Get
             Return _host.GetString("TextToolbarsAndButtonsAdminOptionsExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_PageKind(ByVal request As PageKindRequest) As AddInSupport.PageKind Implements IOptionsPage.PageKind
+    Private ReadOnly Property IOptionsPage_PageKind(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
-            Return AddInSupport.PageKind.Standard
+            Return Definitions.ConditionTypes.Standard
         End Get
     End Property
 
@@ -237,7 +237,7 @@ Friend Class ToolbarOptionsPage
             ' added. Only past its end is a bitmap fetched and appended.
             If _imageIndex > images.Images.Count - 1 Then
                 buttonBitmap = _host.GetBitmap(command.ImageId)
-                maskedBitmap = _host.Utilities.PrepareBitmap(buttonBitmap, ImageUtilities.GetChromaKeyColor())
+                maskedBitmap = _host.ThemeManager.RecolorBitmap(buttonBitmap, ImageUtilities.GetChromaKeyColor())
                 images.Images.Add(maskedBitmap)
                 node.ImageIndex = images.Images.Count - 1
             Else
@@ -257,7 +257,7 @@ Friend Class ToolbarOptionsPage
         End If
     End Sub
 
-    Private Sub OptionsToProperties(ByVal page As OptionsPageBase, ByRef propertyValuesChanged As Boolean, ByRef refreshLanguageElements As String) Implements IOptionsPage.OptionsToProperties
+    Private Sub OptionsToProperties(ByVal page As OptionsPageBase, ByRef propertyValuesChanged As Boolean, ByRef refreshLanguageElements As String) Implements IOptionsPage.SaveOptions
         Dim childNode As ToolbarTreeNode
         Dim entry As CommandBarEntry
         Dim options As ToolbarsAndMenusOptions = CType(page, ToolbarsAndMenusOptions)
@@ -267,7 +267,7 @@ Friend Class ToolbarOptionsPage
         ' children therefore lists every child.
         For Each barNode In Me.OptionsTree.Nodes
             entry = options.BarEntries(barNode.Kind)
-            entry.SetVisible(barNode.Checked)
+            entry.Visible = barNode.Checked
             entry.Buttons.Clear()
 
             For Each childNode In barNode.Nodes
@@ -278,13 +278,13 @@ Friend Class ToolbarOptionsPage
         Next
     End Sub
 
-    Private Sub RefreshPage() Implements IOptionsPage.RefreshPage
+    Private Sub RefreshPage() Implements IOptionsPage.DisposePage
     End Sub
 
     Private Sub SetPageHosts(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub SetContext(ByVal context As Object) Implements IOptionsPage.SetContext
+    Private Sub SetContext(ByVal context As Object) Implements IOptionsPage.Navigate
     End Sub
 
 #End Region

@@ -14,34 +14,34 @@ Friend Class ToolbarsAndMenusOptions
     Private Const CodeWindowContextMenu = "CodeWindowContextMenu"
 
     ' The collection of toolbars
-    Private _toolbars As SortedList(Of Definitions.CommandFlags2, CommandBarEntry)
+    Private _toolbars As SortedList(Of AddInSupport.CommandFlags2, CommandBarEntry)
 
     ' Constructor
     Friend Sub New(ByVal addin As AddInHost, ByVal resources As Definitions.ResourceProvider)
-        MyBase.New(addin, OptionsKey, resources, "", "TextToolbarsAndMenus", 33, Definitions.OptionsCategory.General)
+        MyBase.New(addin, OptionsKey, resources, "", "TextToolbarsAndMenus", 33, AddInSupport.OptionsCategory.General)
 
         ' Init the _toolbars collection
-        _toolbars = New SortedList(Of Definitions.CommandFlags2, CommandBarEntry)
+        _toolbars = New SortedList(Of AddInSupport.CommandFlags2, CommandBarEntry)
         ' Entries are keyed by flag. A second AddToolbar with the same flag throws, and
         ' WriteSettings follows key order, not call order.
-        AddToolbar(Definitions.CommandFlags2.MainToolbar, MainToolbarName, "TextMainToolbar", Definitions.BarScope.Toolbar)
-        AddToolbar(Definitions.CommandFlags2.OtherUtilitiesToolbar, OtherUtilitiesToolbarName, "TextOtherUtilitiesToolbar", Definitions.BarScope.Toolbar)
-        AddToolbar(Definitions.CommandFlags2.CodeWindowContextMenu, CodeWindowContextMenu, "TextCodeWindowContextMenu", Definitions.BarScope.Menu)
+        AddToolbar(AddInSupport.CommandFlags2.MainToolbar, MainToolbarName, "TextMainToolbar", Definitions.BarScope.Toolbar)
+        AddToolbar(AddInSupport.CommandFlags2.OtherUtilitiesToolbar, OtherUtilitiesToolbarName, "TextOtherUtilitiesToolbar", Definitions.BarScope.Toolbar)
+        AddToolbar(AddInSupport.CommandFlags2.CodeWindowContextMenu, CodeWindowContextMenu, "TextCodeWindowContextMenu", Definitions.BarScope.Menu)
     End Sub
 
     ' Add a toolbar to the list
-    Private Sub AddToolbar(ByVal key As Definitions.CommandFlags2, ByVal name As String, ByVal label As String, ByVal category As Definitions.BarScope)
+    Private Sub AddToolbar(ByVal key As AddInSupport.CommandFlags2, ByVal name As String, ByVal label As String, ByVal category As Definitions.BarScope)
         Dim toolbar = New CommandBarEntry(key, name, label, category)
         _toolbars.Add(key, toolbar)
     End Sub
 
     ' Create a new Options Page for setting the visibility of menu and toolbars
-    Protected Overrides Function CreatePanel() As UserControl
+    Protected Overrides Function CreateOptionsControl() As UserControl
         Return New ToolbarOptionsPage()
     End Function
 
     ' Load the options page
-    Protected Overrides Sub ReadSettings(ByVal optionsNode As Xml.XmlNode)
+    Protected Overrides Sub LoadSettings(ByVal optionsNode As Xml.XmlNode)
         ' Load the visible status
         Dim nodes = optionsNode.SelectNodes(NodeCommandBar)
         If nodes IsNot Nothing Then
@@ -81,7 +81,7 @@ Friend Class ToolbarsAndMenusOptions
     End Sub
 
     ' Save the options page
-    Protected Overrides Sub WriteSettings(ByVal writer As Xml.XmlTextWriter)
+    Protected Overrides Sub SaveSettings(ByVal writer As Xml.XmlTextWriter)
         For Each toolbar In _toolbars.Values
             WriteCommandBar(writer, toolbar)
         Next
@@ -104,7 +104,7 @@ Friend Class ToolbarsAndMenusOptions
     End Sub
 
     ' Return the list of toolbars
-    Friend ReadOnly Property BarEntries() As SortedList(Of Definitions.CommandFlags2, CommandBarEntry)
+    Friend ReadOnly Property BarEntries() As SortedList(Of AddInSupport.CommandFlags2, CommandBarEntry)
         Get
             ' This is the live list, so callers that change Visible or Buttons change what
             ' WriteSettings saves.
@@ -112,7 +112,7 @@ Friend Class ToolbarsAndMenusOptions
         End Get
     End Property
 
-    Protected Overrides ReadOnly Property ShowsAdminMenu() As Boolean
+    Protected Overrides ReadOnly Property IsEnabled() As Boolean
         Get
             Return True
         End Get
@@ -121,7 +121,7 @@ End Class
 
 ' Used to store name and visible status
 Friend Class CommandBarEntry
-    Private _key As Definitions.CommandFlags2
+    Private _key As AddInSupport.CommandFlags2
     Private _name As String
     Private _label As String
     Private _category As Definitions.BarScope
@@ -136,13 +136,13 @@ Friend Class CommandBarEntry
     ''' </summary>
     Private Sub New()
     End Sub
-    Friend Sub New(ByVal key As Definitions.CommandFlags2, ByVal barName As String, ByVal label As String, ByVal category As Definitions.BarScope)
+    Friend Sub New(ByVal key As AddInSupport.CommandFlags2, ByVal barName As String, ByVal label As String, ByVal category As Definitions.BarScope)
         _key = key
         _name = barName
         _label = label
         _category = category
     End Sub
-    Friend ReadOnly Property Kind() As Definitions.CommandFlags2
+    Friend ReadOnly Property Kind() As AddInSupport.CommandFlags2
         Get
             Return _key
         End Get

@@ -51,7 +51,7 @@ Friend Class TreeViewController
                     End If
             End Select
         Catch ex As Exception
-            p_ElementHost.a(ex, "")
+            p_ElementHost.ShowException(ex, "")
         End Try
     End Sub
 
@@ -65,7 +65,7 @@ Friend Class TreeViewController
                 RaiseEvent NodeActivated(o_Node)
             End If
         Catch ex As Exception
-            p_ElementHost.a(ex, "")
+            p_ElementHost.ShowException(ex, "")
         End Try
     End Sub
 
@@ -76,7 +76,7 @@ Friend Class TreeViewController
                 p_MemberContextMenu.QueryItemStates()
             End If
         Catch ex As Exception
-            p_ElementHost.a(ex, "")
+            p_ElementHost.ShowException(ex, "")
         End Try
     End Sub
 
@@ -105,7 +105,7 @@ Friend Class TreeViewController
                 End If
             End If
         Catch ex As Exception
-            p_ElementHost.a(ex, "")
+            p_ElementHost.ShowException(ex, "")
         End Try
     End Sub
 

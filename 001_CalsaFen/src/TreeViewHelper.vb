@@ -644,7 +644,7 @@ Friend Class TreeViewHelper
         Dim result As SymbolTreeNode = Nothing
 
         If tree IsNot Nothing AndAlso item IsNot Nothing Then
-            itemProject = item.ContainingProject()
+            itemProject = item.Project()
             If itemProject IsNot Nothing Then
                 parent = item.ParentObject()
                 If parent IsNot Nothing Then
@@ -806,7 +806,7 @@ Friend Class TreeViewHelper
             ' nodeText empty, and nothing is added.
             Select Case nodeKind
                 Case Definitions.NodeKind.Solution
-                    GetSolutionNodeInfo(host.Solution(), nodes, key, nodeText, imageIndex, selectedImageIndex, existingNode)
+                    GetSolutionNodeInfo(host.SolutionManager(), nodes, key, nodeText, imageIndex, selectedImageIndex, existingNode)
                 Case Definitions.NodeKind.BuildConfigurations
                     GetBuildConfigurationsNodeInfo(host, nodes, key, nodeText, imageIndex, selectedImageIndex, existingNode)
                 Case Definitions.NodeKind.BuildConfiguration
@@ -921,7 +921,7 @@ Friend Class TreeViewHelper
         key = "Build_Configurations"
         existingNode = FindChildByKey(nodes, key)
         If existingNode Is Nothing Then
-            nodeText = host.GetText("TextBuildConfigurationNames")
+            nodeText = host.GetString("TextBuildConfigurationNames")
             imageIndex = 52
             selectedImageIndex = imageIndex
         End If
@@ -955,7 +955,7 @@ Friend Class TreeViewHelper
         key = "Build_Platforms"
         existingNode = FindChildByKey(nodes, key)
         If existingNode Is Nothing Then
-            nodeText = host.GetText("TextBuildPlatformNames")
+            nodeText = host.GetString("TextBuildPlatformNames")
             imageIndex = 54
             selectedImageIndex = imageIndex
         End If
@@ -1009,7 +1009,7 @@ Friend Class TreeViewHelper
             key = proj.ProjectKeyName() & "_Build_Configuration_Names"
             existingNode = FindChildByKey(nodes, key)
             If existingNode Is Nothing Then
-                nodeText = host.GetText("TextBuildConfigurationNames")
+                nodeText = host.GetString("TextBuildConfigurationNames")
                 imageIndex = 52
                 selectedImageIndex = imageIndex
             End If
@@ -1048,7 +1048,7 @@ Friend Class TreeViewHelper
             key = proj.ProjectKeyName() & "_Build_Platform_Names"
             existingNode = FindChildByKey(nodes, key)
             If existingNode Is Nothing Then
-                nodeText = host.GetText("TextBuildPlatformNames")
+                nodeText = host.GetString("TextBuildPlatformNames")
                 imageIndex = 54
                 selectedImageIndex = imageIndex
             End If
@@ -1086,7 +1086,7 @@ Friend Class TreeViewHelper
             key = proj.ProjectKeyName() & "_Build_Configurations"
             existingNode = FindChildByKey(nodes, key)
             If existingNode Is Nothing Then
-                nodeText = host.GetText("TextBuildConfigurations")
+                nodeText = host.GetString("TextBuildConfigurations")
                 imageIndex = 56
                 selectedImageIndex = imageIndex
             End If
@@ -1149,7 +1149,7 @@ Friend Class TreeViewHelper
             key = item.ItemKeyName()
             existingNode = FindChildByKey(nodes, key)
             If existingNode Is Nothing Then
-                nodeText = item.ItemName()
+                nodeText = item.Name()
                 selectedImageIndex = item.GetTargetCode(Definitions.TargetCodeKind.Selected)
                 imageIndex = item.GetTargetCode(Definitions.TargetCodeKind.Normal)
             End If
@@ -1175,7 +1175,7 @@ Friend Class TreeViewHelper
             key = item.ItemKeyName()
             existingNode = FindChildByKey(nodes, key)
             If existingNode Is Nothing Then
-                nodeText = item.ItemName()
+                nodeText = item.Name()
                 imageIndex = item.GetImageIndex()
                 selectedImageIndex = imageIndex
             End If
@@ -1194,13 +1194,13 @@ Friend Class TreeViewHelper
             ' get distinct text and keys. Other elements use the default name, or the full name
             ' when that is empty.
             Select Case element.GetKind()
-                Case Definitions.ElementKind2.Method, _
-                     Definitions.ElementKind2.Constructor, _
-                     Definitions.ElementKind2.Indexer, _
-                     Definitions.ElementKind2.Destructor
-                    nodeText = element.GetDeclarationText(Definitions.DeclarationKind.Signature)
+                Case AddInSupport.DeclarationKind.Method, _
+                     AddInSupport.DeclarationKind.Constructor, _
+                     AddInSupport.DeclarationKind.Indexer, _
+                     AddInSupport.DeclarationKind.Destructor
+                    nodeText = element.GetDeclarationText(AddInSupport.DeclarationKind.Signature)
                 Case Else
-                    nodeText = element.Name(Definitions.AttributeNameKind.Default)
+                    nodeText = element.Name(AddInSupport.AttributeNameKind.Default)
                     If nodeText = "" Then
                         nodeText = element.FullName()
                     End If
@@ -1235,7 +1235,7 @@ Friend Class TreeViewHelper
             key = item.ItemKeyName() & nodeText
             existingNode = FindChildByKey(nodes, key)
             If existingNode Is Nothing Then
-                imageIndex = host.ImageManager().GetImageList(Definitions.ImageKind.Controls).GetImageIndex(ctrl)
+                imageIndex = host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).GetImageIndex(ctrl)
                 selectedImageIndex = imageIndex
             End If
         End If
@@ -1567,7 +1567,7 @@ Friend Class TreeViewHelper
 
         If nodes IsNot Nothing Then
             For Each node As TaggedTreeNode In nodes
-                If node.GetKey() = key Then
+                If node.Key = key Then
                     result = node
                 Else
                     result = FindNodeByKey(node.Nodes, key)

@@ -348,7 +348,7 @@ Friend MustInherit Class TypeResolver
                 If parent Is Nothing Then
                     Exit Do
                 End If
-                If parent.GetKind() <> Definitions.ElementKind2.CodeNamespace Then
+                If parent.GetKind() <> AddInSupport.DeclarationKind.Namespace Then
                     Exit Do
                 End If
 
@@ -462,10 +462,10 @@ Friend MustInherit Class TypeResolver
             If current Is Nothing Then Exit Do
 
             Select Case current.GetKind()
-                Case Definitions.ElementKind2.CodeClass, Definitions.ElementKind2.CodeModule
+                Case AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Module
                     AddUniqueMemberInfo(entries, current.FullName, "")
                     current = current.GetParent()
-                Case Definitions.ElementKind2.CodeStructure, Definitions.ElementKind2.CodeInterface, Definitions.ElementKind2.CodeEnum, Definitions.ElementKind2.CodeDelegate
+                Case AddInSupport.DeclarationKind.Structure, AddInSupport.DeclarationKind.Interface, AddInSupport.DeclarationKind.Enum, AddInSupport.DeclarationKind.Delegate
                     Exit Do
                 Case Else
                     Exit Do
@@ -725,16 +725,16 @@ Friend MustInherit Class TypeResolver
     ''' modules are not visited.
     ''' </summary>
     Private Sub GetImportedClasses(ByVal elements As List(Of CodeModelItem), ByVal modules As List(Of CodeModelItem))
-        Dim kind As Definitions.ElementKind2
+        Dim kind As AddInSupport.DeclarationKind
         Dim element As CodeModelItem
 
         If elements IsNot Nothing Then
             For Each element In elements
                 kind = element.GetKind()
                 Select Case kind
-                    Case Definitions.ElementKind2.CodeNamespace
-                        GetImportedClasses(element.GetChildren(Definitions.SearchScope.DirectChildren, Definitions.ChildQuery.All), modules)
-                    Case Definitions.ElementKind2.CodeModule
+                    Case AddInSupport.DeclarationKind.Namespace
+                        GetImportedClasses(element.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.All), modules)
+                    Case AddInSupport.DeclarationKind.Module
                         modules.Add(element)
                 End Select
             Next

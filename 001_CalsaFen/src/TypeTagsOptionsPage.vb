@@ -25,8 +25,8 @@ Friend Class TypeTagsOptionsPage
     ''' This overload only pushes pending edits from the collection editor into its items. The
     ''' overload that takes options writes the values back to the editor object.
     ''' </summary>
-    Private Sub ApplyChanges() Implements IOptionsPage.ApplyChanges
-        CollectionEditor.UpdateItems()
+    Private Sub ApplyChanges() Implements IOptionsPage.DisposePage
+        CollectionEditor.ClearCollection()
     End Sub
 
     Private ReadOnly Property HelpKeyword1() As String Implements IOptionsPage.HelpKeyword
@@ -35,25 +35,25 @@ Friend Class TypeTagsOptionsPage
         End Get
     End Property
 
-    Private ReadOnly Property Header() As String Implements IOptionsPage.Header
+    Private ReadOnly Property Header() As String Implements IOptionsPage.Description
         Get
-            Return _addinModel.GetFormattedString("TextTypeTagsExplanation", _addinModel.GetStringWithoutMnemonic("TextCommandNewMethodAssistant"), _addinModel.GetStringWithoutMnemonic("TextNomenclatureRulesReview"))
+            Return _addinModel.GetString("TextTypeTagsExplanation", StringHelpers.RemoveAccelerators(_addinModel.GetString("TextCommandNewMethodAssistant")), StringHelpers.RemoveAccelerators(_addinModel.GetString("TextNomenclatureRulesReview")))
         End Get
     End Property
 
-    Private ReadOnly Property Status(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.Status
+    Private ReadOnly Property Status(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.NotApplicable
         End Get
     End Property
 
-    Private Sub LoadControls(ByVal options As OptionsPageBase) Implements IOptionsPage.LoadControls
+    Private Sub LoadControls(ByVal options As OptionsPageBase) Implements IOptionsPage.LoadOptions
         ' Throws InvalidCastException unless options is a TypeTagsEditor. This page works with no
         ' other options type.
         Dim editor As TypeTagsEditor = DirectCast(options, TypeTagsEditor)
         ' Must be assigned before any localized string lookup below. SetState does nothing until
         ' it is set.
-        _addinModel = editor.AddinModel
+        _addinModel = editor.Host
 
         GeneralGroupBox.Text = _addinModel.GetString("TextGeneralTypeTags")
         FormLayout.SetLocalizedCaption(_addinModel, ClassLabel, "TextClass")
@@ -70,8 +70,8 @@ Friend Class TypeTagsOptionsPage
         InterfaceTextBox.Text = editor.InterfaceTypeTag
         DelegateTextBox.Text = editor.DelegateTypeTag
 
-        CollectionEditor.Init( _
-            editor.AddinModel, _
+        CollectionEditor.DisplayCollection( _
+            editor.Host, _
             ExecutionFlags.Option1, _
             Me, _
             "FormTypeTag", _
@@ -79,30 +79,30 @@ Friend Class TypeTagsOptionsPage
             _addinModel.GetString("TextTypeTagExplanation"), _
             GetType(ItemTypeTag), _
             "TypeTags", "TypeTags", _
-            Definitions.EditorStyle.None, _
+            Definitions.EditorStyle.List, _
             editor.TypeTags, _
             Definitions.ConditionTypes.NotApplicable, _
-            editor.AddinModel.GetUIServices().GetImageList(Definitions.ImageKind.Default).GetImages(), _
+            editor.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList, _
             GetType(ItemTypeTagEditorForm), _
-            GetType(RuleEditorType), _
-            GetType(RuleEditorType), _
+            GetType(FileFilterControl), _
+            GetType(FileFilterControl), _
             AddressOf ItemTypeTag.Create)
 
         ' Both names are lowercased so they read as ordinary words inside the formatted checkbox
         ' sentence.
-        Dim msg1 As String = _addinModel.GetStringWithoutMnemonic("TextControlTags").ToLower()
-        Dim msg2 As String = _addinModel.GetStringWithoutMnemonic("TextTypeTags").ToLower()
-        FormLayout.SetCaption(ComponentTagsCheckBox, _addinModel.GetFormattedString("TextUseControlTags", msg1, msg2))
+        Dim msg1 As String = StringHelpers.RemoveAccelerators(_addinModel.GetString("TextControlTags")).ToLower()
+        Dim msg2 As String = StringHelpers.RemoveAccelerators(_addinModel.GetString("TextTypeTags")).ToLower()
+        FormLayout.SetCaption(ComponentTagsCheckBox, _addinModel.GetString("TextUseControlTags", msg1, msg2))
         ComponentTagsCheckBox.Checked = editor.UseComponentsTags
     End Sub
 
-    Private Sub SetState(ByVal state As Boolean) Implements IOptionsPage.SetState
+    Private Sub SetState(ByVal state As Boolean) Implements IOptionsPage.SetReadOnly
         ' SetState can arrive before LoadControls. Without the model there is nothing to switch.
         If _addinModel Is Nothing Then Return
-        _addinModel.GetUIServices().SetControlsState(Me.Controls, Not state)
+        _addinModel.ThemeManager.SetControlsEnabled(Me.Controls, Not state)
     End Sub
 
-    Private Sub ApplyChanges(ByVal options As OptionsPageBase, ByRef handled As Boolean, ByRef result As String) Implements IOptionsPage.ApplyChanges
+    Private Sub ApplyChanges(ByVal options As OptionsPageBase, ByRef handled As Boolean, ByRef result As String) Implements IOptionsPage.SaveOptions
         Dim editor As TypeTagsEditor = DirectCast(options, TypeTagsEditor)
 
         editor.ClassTypeTag = ClassTextBox.Text
@@ -112,13 +112,13 @@ Friend Class TypeTagsOptionsPage
         editor.DelegateTypeTag = DelegateTextBox.Text
         editor.UseComponentsTags = ComponentTagsCheckBox.Checked
 
-        CollectionEditor.UpdateCollection(editor.TypeTags, Definitions.ItemRemoval.None)
+        CollectionEditor.FilterCollectionItems(editor.TypeTags, Definitions.ItemRemoval.None)
     End Sub
 
     ''' <summary>
     ''' Does nothing, because this page does not use the other pages.
     ''' </summary>
-    Private Sub SetPages(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPages
+    Private Sub SetPages(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
     ''' <summary>

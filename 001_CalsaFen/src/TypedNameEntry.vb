@@ -8,7 +8,7 @@ Class TypedNameEntry
     ''' <summary>
     ''' Both values are fixed at construction, since the class has no setters.
     ''' </summary>
-    Friend Sub New(ByVal name As String, ByVal kind As Definitions.YesNoValue)
+    Friend Sub New(ByVal name As String, ByVal kind As AddInSupport.YesNoValue)
         _name = name
         _kind = kind
     End Sub
@@ -21,14 +21,14 @@ Class TypedNameEntry
         Return _name
     End Function
 
-    Friend ReadOnly Property Kind() As Definitions.YesNoValue
+    Friend ReadOnly Property Kind() As AddInSupport.YesNoValue
         Get
             Return _kind
         End Get
     End Property
 
 #Region "Private variables"
-    Private _kind As Definitions.YesNoValue
+    Private _kind As AddInSupport.YesNoValue
     Private _name As String
 #End Region
 

@@ -2,7 +2,7 @@
 ''' Wraps the DTE object. The constructor fixes the version from the registry root, then the edition
 ''' and service pack, and throws for an unrecognized version.
 ''' </summary>
-Friend Class VisualStudioEnvironment
+Partial Friend Class VisualStudioEnvironment
 
     Private m_Dte As EnvDTE.DTE
     Private m_EditionCode As Definitions.ProductEdition = Definitions.ProductEdition.Unknown

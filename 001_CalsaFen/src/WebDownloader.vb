@@ -115,7 +115,7 @@ Friend Class WebDownloader
 
             request = DirectCast(System.Net.WebRequest.Create(URL), System.Net.HttpWebRequest)
 
-            options = project.GetOptionsStore().GetPage(Of CheckForUpdatesOptions)()
+            options = project.OptionsManager.GetPage(Of CheckForUpdatesOptions)()
             ConfigureProxy(request, options.ProxyServer(), options.ProxyPort(), options.ProxyUser(), options.ProxyPassword())
 
             response = DirectCast(request.GetResponse(), System.Net.HttpWebResponse)

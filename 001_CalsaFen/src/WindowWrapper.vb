@@ -64,8 +64,8 @@ Friend Class WindowWrapper
 			' The main window is never counted. Document windows always count. Tool windows count
 			' only when not linkable, not floating and visible. A failed query gives False.
 			Select Case Kind
-				Case WindowKind.MainWindow ' main window
-				Case WindowKind.Document ' document window
+				Case Definitions.WindowKind.MainWindow ' main window
+				Case Definitions.WindowKind.Document ' document window
 					retValue = True
 				Case Else ' tool or other window
 					Try
@@ -114,7 +114,7 @@ Friend Class WindowWrapper
 		Activate()
 		Dim f As DocumentWrapper = Document
 		If f IsNot Nothing Then
-			EditHelper.SelectRange(_ide, f, x, y, cx, cy, FieldState.Centered)
+			EditHelper.SelectRange(_ide, f, x, y, cx, cy, Definitions.FieldState.b)
 		End If
 		Cursor.Current = oldCursor
 	End Sub
@@ -196,18 +196,18 @@ Friend Class WindowWrapper
     ''' <summary>
     ''' Gets the type of this window
     ''' </summary>
-    Friend ReadOnly Property Kind() As WindowKind
+    Friend ReadOnly Property Kind() As Definitions.WindowKind
         Get
             Try
                 Select Case _window.Type
                     Case EnvDTE.vsWindowType.vsWindowTypeMainWindow
-                        Return WindowKind.MainWindow
+                        Return Definitions.WindowKind.MainWindow
                     Case EnvDTE.vsWindowType.vsWindowTypeDocument
-                        Return WindowKind.Document
+                        Return Definitions.WindowKind.Document
                     Case EnvDTE.vsWindowType.vsWindowTypePreview, EnvDTE.vsWindowType.vsWindowTypeToolWindow
-                        Return WindowKind.Other
+                        Return Definitions.WindowKind.Other
                     Case Else
-                        Return WindowKind.Other
+                        Return Definitions.WindowKind.Other
                 End Select
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
@@ -292,7 +292,7 @@ Friend Class WindowWrapper
 			If retValue <> "" Then
 				' Example: "C:\Src\Form1.vb" gives "Form1.vb". A caption with no "\" is returned
 				' whole, and an empty caption stays empty.
-				retValue = StringHelpers.TextAfterLast(retValue, "\", SplitOptions.WholeTextIfNotFound, StringComparison.InvariantCulture)
+				retValue = StringHelpers.TextAfterLast(retValue, "\", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
 			End If
 			Return retValue
 		End Get
@@ -301,14 +301,14 @@ Friend Class WindowWrapper
 	' Finds and selects a Designer control
 	Friend Function FindControl(ByVal controlName As String) As ControlWrapper
 		Dim retValue As ControlWrapper = Nothing
-		If SupportsView(DocumentFlag.DesignView) Then
+		If SupportsView(Definitions.DocumentFlag.DesignView) Then
 			Dim designer As DesignerContext = Me.Context()
 			' An empty name or no designer returns Nothing with no message.
 			If designer IsNot Nothing AndAlso controlName <> "" Then
 				retValue = designer.FindComponent(controlName)
 				If retValue Is Nothing Then
 					' A name that is not found shows a timed message and returns Nothing.
-					_ide.TimedMessageBox(_ide.GetString("MsgControlNotFound", New String() {controlName}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+					_ide.ShowMessage(_ide.GetString("MsgControlNotFound", New String() {controlName}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 				Else
 					' A found control is selected as well as returned.
 					designer.SelectComponent(retValue)
@@ -425,7 +425,7 @@ Friend Class WindowWrapper
     ''' <param name="searchType"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-	Friend ReadOnly Property SupportsView(ByVal searchType As DocumentFlag) As Boolean
+	Friend ReadOnly Property SupportsView(ByVal searchType As Definitions.DocumentFlag) As Boolean
 		Get
 
 			Dim hasDesigInWindow As Boolean = False
@@ -435,10 +435,10 @@ Friend Class WindowWrapper
 				Dim projItem As ProjectItemWrapper = Me.ProjectItem
 				If projItem IsNot Nothing Then
 
-	                Dim it As ItemKind = projItem.ItemTemplate()
+	                Dim it As Definitions.ItemKind = projItem.ItemKind()
 	                Select Case it
 	                    ' Folder items never have a designer.
-	                    Case ItemKind.Folder, ItemKind.VirtualFolder, ItemKind.SolutionFolder
+	                    Case Definitions.ItemKind.Folder, Definitions.ItemKind.VirtualFolder, Definitions.ItemKind.SolutionFolder
 
 	                    Case Else
 
@@ -452,7 +452,7 @@ Friend Class WindowWrapper
 	                            ElseIf TypeOf obj Is EnvDTE.HTMLWindow AndAlso ASPXWindow() Then
 	                                ' An HTML window counts for DesignView only while its Design
 	                                ' tab is current. For other search types any tab counts.
-	                                If searchType = DocumentFlag.DesignView Then
+	                                If searchType = Definitions.DocumentFlag.DesignView Then
 	                                    Dim html As EnvDTE.HTMLWindow = DirectCast(obj, EnvDTE.HTMLWindow)
 	                                    If html.CurrentTab = EnvDTE.vsHTMLTabs.vsHTMLTabsDesign Then
 	                                        hasDesigInWindow = True
@@ -538,14 +538,14 @@ Friend Class WindowWrapper
     ''' <param name="saveAction">The save action to do</param>
     ''' <returns>The success status</returns>
     ''' <remarks></remarks>
-    Friend Function CloseWindow(ByVal saveAction As CloseMode) As Boolean
+    Friend Function CloseWindow(ByVal saveAction As AddInSupport.CloseMode) As Boolean
 
         Dim retValue As Boolean = True
         Try
             ' For XAML, the Save mode saves the document itself and then closes with no save.
             ' Other modes, and non-XAML windows, pass the mode to Close through ToSaveChanges.
             If IsXaml Then
-                If saveAction = CloseMode.Save Then
+                If saveAction = AddInSupport.CloseMode.Save Then
                     _window.Document.Save("")
                     _window.Close(EnvDTE.vsSaveChanges.vsSaveChangesNo)
                 Else
@@ -598,26 +598,26 @@ Friend Class WindowWrapper
 					' In Compact mode unsaved changes are saved on close. The window is never left
 					' open.
 					If IsUnsaved() Then
-						success = CloseWindow(CloseMode.Save)
+						success = CloseWindow(AddInSupport.CloseMode.Save)
 					Else
-						success = CloseWindow(CloseMode.DoNotSave)
+						success = CloseWindow(AddInSupport.CloseMode.DoNotSave)
 					End If
 				Case DisplayMode.Full
 					Dim doClose As Boolean = True
 					' In Full mode a project item that is open keeps the window, and nothing is
 					' saved or discarded.
-					If projItem IsNot Nothing AndAlso projItem.Open Then
+					If projItem IsNot Nothing AndAlso projItem.IsOpen Then
 						doClose = False
 					End If
 					If doClose Then
-						success = CloseWindow(CloseMode.DoNotSave)
+						success = CloseWindow(AddInSupport.CloseMode.DoNotSave)
 					End If
 				Case DisplayMode.Default
 					' In Default mode an unsaved window is kept and shown, and counts as success.
 					If IsUnsaved() Then
 						Me.Visible = True
 					Else
-						success = CloseWindow(CloseMode.DoNotSave)
+						success = CloseWindow(AddInSupport.CloseMode.DoNotSave)
 					End If
 			End Select
 		End If
@@ -701,7 +701,7 @@ Friend Class WindowWrapper
 		Dim host As System.ComponentModel.Design.IDesignerHost = Nothing
 		Try
 			' Only the IDesignerHost branch yields a host. Every other case returns Nothing.
-			If SupportsView(DocumentFlag.Any) AndAlso _window IsNot Nothing Then
+			If SupportsView(Definitions.DocumentFlag.Any) AndAlso _window IsNot Nothing Then
 				Dim obj As Object = _window.Object
 				If obj IsNot Nothing Then
 					If TypeOf obj Is System.ComponentModel.Design.IDesignerHost Then
@@ -735,7 +735,7 @@ Friend Class WindowWrapper
 		Else
 			Dim rtl As ExecutionFlags = ExecutionFlags.None
 			' ProjectItem builds a new wrapper on each read, so this creates two wrappers.
-			If ProjectItem IsNot Nothing Then rtl = ProjectItem.RecordsetType()
+			If ProjectItem IsNot Nothing Then rtl = ProjectItem.Language()
 			Return New DesignerContext(_ide, host, rtl)
 		End If
 

@@ -37,11 +37,11 @@ Friend Class WordSpellChecker
 
     ' Related to UI
 
-    Protected Overrides Sub Configure(ByVal builder As RuleBuilder)
-        builder.DefineSectionName(SECTION_NAME)
-        builder.DefineResourceName("TextSpellChecker")
-        builder.DefineScope(ScopeFlags.Scope2 Or ScopeFlags.Scope4)
-        builder.DefineImageIndex(42)
+    Protected Overrides Sub ConfigureRule(ByVal builder As RuleBuilder)
+        builder.SetName(SECTION_NAME)
+        builder.SetTitleKey("TextSpellChecker")
+        builder.SetScope(ScopeFlags.Scope2 Or ScopeFlags.Scope4)
+        builder.SetImageIndex(42)
     End Sub
 
     Protected Overrides Function CreateContext() As SymbolNodeBase
@@ -69,7 +69,7 @@ Friend Class WordSpellChecker
             End If
         Catch ex As Exception
             Cancel = True
-            Me.Addin.Host.LogError(ex, "")
+            Me.Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -85,7 +85,7 @@ Friend Class WordSpellChecker
         TerminateWord()
     End Sub
 
-    Protected Overrides Sub CheckMessageBoxCalls(ByVal page As OptionsPageBase, ByVal item As AssistantViewHandler, ByRef Cancel As Boolean)
+    Protected Overrides Sub CheckItemPath(ByVal page As OptionsPageBase, ByVal item As ProjectItemWrapper, ByRef Cancel As Boolean)
         Try
             Dim document As DocumentWrapper
             Dim startPoint As EditPoint
@@ -93,31 +93,31 @@ Friend Class WordSpellChecker
             Dim settings As SpellCheckContext = DirectCast(page, SpellCheckContext)
 
             ' Texts inside MessageBox calls
-            If settings.LookInMessageBox AndAlso item.MatchesScope(ScopeFlags.Scope4, AddInSupport.AvailabilityKind.CodeFiles, AddInSupport.FileOptions.SkipGenerated) Then
-                document = item.GetDocument()
+            If settings.LookInMessageBox AndAlso item.MatchesScope(ScopeFlags.Scope4, Definitions.AvailabilityKind.CodeFiles, Definitions.FileOptions.SkipGenerated) Then
+                document = item.Document()
                 If document IsNot Nothing Then
                     startPoint = document.GetStartEditPoint()
                     endPoint = document.GetEndEditPoint()
                     If Not startPoint Is Nothing And Not endPoint Is Nothing Then
                         Dim regexString As String = "MessageBox.Show\("".*""\)"
-                        Cancel = Not EditHelper.ForEachMatch(Me.Addin.Host, startPoint, endPoint, item, page, Nothing, regexString, AddInSupport.ParseFlags.RegularExpression, AddInSupport.ScanStep.SkipComments, AddInSupport.ScanMode.All, AddInSupport.InsertMode.Keep, AddressOf ProcessTextFromMessageBox)
+                        Cancel = Not EditHelper.ForEachMatch(Me.Host, startPoint, endPoint, item, page, Nothing, regexString, AddInSupport.FindOption.RegularExpression, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.None, AddInSupport.InsertMode.Keep, AddressOf ProcessTextFromMessageBox)
 
                         ' MsgBox literals are only searched when the language is
                         ' ExecutionFlags.Option2 and the MessageBox scan was not cancelled.
-                        If Not Cancel AndAlso item.GetLanguage() = ExecutionFlags.Option2 Then
+                        If Not Cancel AndAlso item.Language() = ExecutionFlags.Option2 Then
                             regexString = "MsgBox\("".*""\)"
-                            Cancel = Not EditHelper.ForEachMatch(Me.Addin.Host, startPoint, endPoint, item, page, Nothing, regexString, AddInSupport.ParseFlags.RegularExpression, AddInSupport.ScanStep.SkipComments, AddInSupport.ScanMode.All, AddInSupport.InsertMode.Keep, AddressOf ProcessTextFromMessageBox)
+                            Cancel = Not EditHelper.ForEachMatch(Me.Host, startPoint, endPoint, item, page, Nothing, regexString, AddInSupport.FindOption.RegularExpression, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.None, AddInSupport.InsertMode.Keep, AddressOf ProcessTextFromMessageBox)
                         End If
                     End If
                 End If
             End If
         Catch ex As Exception
             Cancel = True
-            Me.Addin.Host.LogError(ex, "")
+            Me.Host.ShowException(ex, "")
         End Try
     End Sub
 
-    Protected Overrides Sub ProcessLocalizable(ByVal page As OptionsPageBase, ByVal item As AssistantViewHandler, ByVal designer As DesignerContext, ByVal components As NamedItemList, ByRef Cancel As Boolean)
+    Protected Overrides Sub CheckElementFilter(ByVal page As OptionsPageBase, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal components As NamedItemList, ByRef Cancel As Boolean)
         Dim mustContinue As Boolean = True
         ' This is reset for each designer, so one form's Localizable setting never carries over to
         ' the next.
@@ -137,7 +137,7 @@ Friend Class WordSpellChecker
                     culture = designer.GetCulture
                     If culture IsNot Nothing Then
                         Me.LCID = culture.LCID
-                        CheckControlCaption(page, item, designer, rootControl, Cancel)
+                        CheckControl(page, item, designer, rootControl, Cancel)
                     End If
                 End If
             End If
@@ -148,8 +148,8 @@ Friend Class WordSpellChecker
 
     End Sub
 
-    Protected Overrides Sub CheckControlCaption(ByVal page As OptionsPageBase, _
-                                                ByVal item As AssistantViewHandler, _
+    Protected Overrides Sub CheckControl(ByVal page As OptionsPageBase, _
+                                                ByVal item As ProjectItemWrapper, _
                                                 ByVal designer As DesignerContext, _
                                                 ByVal control As ControlWrapper, _
                                                 ByRef Cancel As Boolean)
@@ -188,18 +188,18 @@ Friend Class WordSpellChecker
                     Dim message As String
                     Dim languageName As String
                     languageName = SpellingDictionaries(languageId)
-                    message = Me.Host.FormatString("MsgTextWithSpellingErrors", New String() {text, languageName})
-                    Cancel = Not Me.Addin.Results.AddResult(Me.Definition, item, control, message, languageId)
+                    message = Me.Host.GetString("MsgTextWithSpellingErrors", New String() {text, languageName})
+                    Cancel = Not Me.Operation.GetState.AddControlResult(Me.Name, item, control, message, languageId)
                 End If
             End If
 
         Catch ex As Exception
             Cancel = True
-            Me.Addin.Host.LogError(ex, "")
+            Me.Host.ShowException(ex, "")
         End Try
     End Sub
 
-    Protected Overrides Sub CheckDescriptionAttribute(ByVal page As OptionsPageBase, ByVal item As AssistantViewHandler, ByVal element As CodeModelItem, ByVal parentElement As CodeModelItem, ByRef Cancel As Boolean)
+    Protected Overrides Sub CheckElement(ByVal page As OptionsPageBase, ByVal item As ProjectItemWrapper, ByVal element As CodeModelItem, ByVal parentElement As CodeModelItem, ByRef Cancel As Boolean)
         Dim textFound As Boolean
         Dim languageId As Integer
         Dim editPointEnd As EditPoint
@@ -223,14 +223,14 @@ Friend Class WordSpellChecker
                             languageId = settings.LanguageId
                             If Not ValidateText(text, languageId) Then
                                 ' Search the position of the text
-                                If EditHelper.FindPatternInElement(Me.Addin.Host, element, AddInSupport.ElementPart.Arguments, text, AddInSupport.ParseFlags.MatchCase, AddInSupport.ScanStep.SkipComments, AddInSupport.ScanMode.First, editPointStart, editPointEnd, Nothing, textFound) Then
+                                If EditHelper.FindPatternInElement(Me.Host, element, AddInSupport.ElementPart.Arguments, text, AddInSupport.FindOption.MatchCase, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.First, editPointStart, editPointEnd, Nothing, textFound) Then
                                     If textFound Then
-                                        Dim activePoint As String = EditHelper.GetTextRange(Me.Addin.Host, editPointStart, editPointEnd)
+                                        Dim activePoint As String = EditHelper.GetTextRange(Me.Host, editPointStart, editPointEnd)
                                         Dim message As String
                                         Dim languageName As String
                                         languageName = SpellingDictionaries(languageId)
-                                        message = Me.Host.FormatString("MsgTextWithSpellingErrors", New String() {text, languageName})
-                                        Cancel = Not Me.Addin.Results.AddResult(Me.Definition, item, element, message, AddInSupport.CommandVisibility.Normal, activePoint, editPointStart.Line, editPointStart.LineCharOffset, editPointEnd.Line, editPointEnd.LineCharOffset, Nothing, languageId)
+                                        message = Me.Host.GetString("MsgTextWithSpellingErrors", New String() {text, languageName})
+                                        Cancel = Not Me.Operation.GetState.AddTextResult(Me.Name, item, element, message, Definitions.CommandVisibility.Normal, activePoint, editPointStart.Line, editPointStart.LineCharOffset, editPointEnd.Line, editPointEnd.LineCharOffset, Nothing, languageId)
                                     End If
                                 End If
                             End If
@@ -241,7 +241,7 @@ Friend Class WordSpellChecker
 
         Catch ex As Exception
             Cancel = True
-            Me.Addin.Host.LogError(ex, "")
+            Me.Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -261,15 +261,15 @@ Friend Class WordSpellChecker
                 If value <> oldValue Then
                     Try
                         ' Replace Text
-                        control.SetTextValue(value, AddInSupport.UpdateMode.Transaction)
-                        Me.Addin.Results.Refresh()
+                        control.SetTextValue(value, Definitions.UpdateMode.Transaction)
+                        Me.Operation.GetState.Refresh()
                     Catch
                         ' Ignore
                     End Try
                 End If
             End If
         Catch ex As Exception
-            Me.Addin.Host.LogError(ex, "")
+            Me.Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -283,15 +283,15 @@ Friend Class WordSpellChecker
             If value <> oldValue Then
                 Try
                     ' The replacement is undoable. The results refresh only when it succeeds.
-                    If EditHelper.ReplaceInRange(Me.Addin.Host, Document, startLine, startColumn, endLine, endColumn, value, AddInSupport.ReplaceFlags.Undoable) Then
-                        Me.Addin.Results.Refresh()
+                    If EditHelper.ReplaceInRange(Me.Host, Document, startLine, startColumn, endLine, endColumn, value, Definitions.ReplaceFlags.Undoable) Then
+                        Me.Operation.GetState.Refresh()
                     End If
                 Catch
                     ' Nothing to do
                 End Try
             End If
         Catch ex As Exception
-            Me.Addin.Host.LogError(ex, "")
+            Me.Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -337,7 +337,7 @@ Friend Class WordSpellChecker
                 End If
             Catch ex As Exception
                 Result = False
-                Me.Addin.Host.LogError(ex, "")
+                Me.Host.ShowException(ex, "")
             End Try
         End If
         Return Result
@@ -403,7 +403,7 @@ Friend Class WordSpellChecker
                     CheckedText = CheckedText.Substring(0, CheckedText.Length - 1)
                 End If
             Catch ex As Exception
-                Me.Addin.Host.LogError(ex, "")
+                Me.Host.ShowException(ex, "")
             Finally
                 TerminateWord()
             End Try
@@ -412,7 +412,7 @@ Friend Class WordSpellChecker
         Return CheckedText
     End Function
 
-    Private Function ProcessTextFromMessageBox(ByVal page As OptionsPageBase, ByVal command As CommandResult, ByVal item As AssistantViewHandler, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal pattern As String, ByVal findOption As AddInSupport.ParseFlags, ByVal commentHandling As AddInSupport.ScanStep, ByVal mode As AddInSupport.ScanMode, ByVal codeData As String, ByVal ranges As TextRanges, ByVal replaceText As String, ByVal element As CodeModelItem, ByVal indentation As String, ByVal visibility As AddInSupport.CommandVisibility) As Boolean
+    Private Function ProcessTextFromMessageBox(ByVal page As OptionsPageBase, ByVal command As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal pattern As String, ByVal findOption As AddInSupport.FindOption, ByVal commentHandling As AddInSupport.CommentHandling, ByVal mode As AddInSupport.ContentFilter, ByVal codeData As String, ByVal ranges As TextRanges, ByVal replaceText As String, ByVal element As CodeModelItem, ByVal indentation As String, ByVal visibility As Definitions.CommandVisibility) As Boolean
         Dim Result As Boolean
 
         Result = True
@@ -454,11 +454,11 @@ Friend Class WordSpellChecker
                             EndColumn = endPoint.LineCharOffset
 
                             Dim languageName As String = SpellingDictionaries(languageId)
-                            message = Me.Host.FormatString("MsgTextWithSpellingErrors", New String() {literal, languageName})
+                            message = Me.Host.GetString("MsgTextWithSpellingErrors", New String() {literal, languageName})
 
                             ' A False result stops the ForEachMatch scan, and CheckMessageBoxCalls
                             ' then sets Cancel.
-                            Result = Me.Addin.Results.AddResult(Me.Definition, item, element, message, AddInSupport.CommandVisibility.Normal, literal, StartLine, StartColumn, EndLine, EndColumn, Nothing, languageId)
+                            Result = Me.Operation.GetState.AddTextResult(Me.Name, item, element, message, Definitions.CommandVisibility.Normal, literal, StartLine, StartColumn, EndLine, EndColumn, Nothing, languageId)
                         End If
                     End If
                 End If
@@ -477,7 +477,7 @@ Friend Class WordSpellChecker
             WordAppType = Type.GetTypeFromProgID(PROGID_WORD)
             If WordAppType Is Nothing Then
                 Dim message As String = Me.Host.GetString("MsgMicrosoftWordNotInstalled")
-                Me.Addin.Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Me.Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Else
 
                 ' Start Word
@@ -522,7 +522,7 @@ Friend Class WordSpellChecker
                 Result = True
             End If
         Catch ex As Exception
-            Me.Addin.Host.LogError(ex, "")
+            Me.Host.ShowException(ex, "")
         End Try
         Return Result
     End Function
@@ -612,8 +612,8 @@ Friend Class WordSpellChecker
             ' Nothing to do
         End Try
 
-        message = Me.Host.FormatString("MsgMicrosoftWordLanguageNotInstalled", New String() {name})
-        Me.Addin.Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        message = Me.Host.GetString("MsgMicrosoftWordLanguageNotInstalled", New String() {name})
+        Me.Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub
 
     Private Sub TerminateWord()
@@ -646,7 +646,7 @@ Friend Class WordSpellChecker
                  WordApp, _
                  Nothing)
             Catch ex As Exception
-                Me.Addin.Host.LogError(ex, "")
+                Me.Host.ShowException(ex, "")
             Finally
                 ' This is set in Finally so a failed Quit still leaves WordApp as Nothing. Later
                 ' calls then skip the close and quit. WordAppType is kept.

@@ -21,7 +21,7 @@ Friend NotInheritable Class XmlDocumentationGenerator
         If o.Encoding <> "" Then textEncoding = System.Text.Encoding.GetEncoding(o.Encoding)
 
         ' The folder argument is empty here, while the HTML writer passes the output folder.
-        BeginExport("", o.OnlyPublicDeclarations, textEncoding, xmlOptions.OutputFileName, xmlOptions.Target, isErrorOrCancel)
+        BeginExport("", o.OnlyPublicDeclarations, textEncoding, xmlOptions.OutputFileName, xmlOptions.Kind, isErrorOrCancel)
     End Sub
 
     Protected Overrides Sub PrepareCommand(ByVal operation As ContextualOperation, ByVal command As CodeCommand)
@@ -47,10 +47,10 @@ Friend NotInheritable Class XmlDocumentationGenerator
         settings.Pattern = "XMLGenerationDocumentation"
         settings.Index = 114
         settings.MatchMode = SearchOptions.Option1
-        settings.Includes = Definitions.CommandFlags2.Projects Or Definitions.CommandFlags2.ProjectItems
+        settings.Includes = AddInSupport.CommandFlags2.Project Or AddInSupport.CommandFlags2.ProjectItems
         ' Unlike the HTML command, web sites are not excluded.
-        settings.Excludes = Definitions.CommandFlags2.None
-        settings.Replacement = Host.GetText("TextCommandXMLGenerationDocumentation")
+        settings.Excludes = AddInSupport.CommandFlags2.None
+        settings.Replacement = Host.GetString("TextCommandXMLGenerationDocumentation")
     End Sub
 
     Protected Overrides Function CreateCommand(ByVal operation As ContextualOperation) As CodeCommand
@@ -91,9 +91,9 @@ Friend Class XmlOutputOptions
         Return New XmlOptionsControl
     End Function
 
-    Protected Overrides ReadOnly Property OutputFileCaption() As String
+    Protected Overrides ReadOnly Property Title() As String
         Get
-            Return Me.Host.GetText("TextOutputFile")
+            Return Me.Host.GetString("TextOutputFile")
         End Get
     End Property
 

@@ -8,7 +8,7 @@ Friend Class XmlDocumentationOptionsPage
     Private host As AddInHost
     Private originalExePath As String
 
-    Private Sub IOptionsPage_SetObjects(ByVal obj As PageSettings) Implements IOptionsPage.SetObjects
+    Private Sub IOptionsPage_SetObjects(ByVal obj As OptionsPageBase) Implements IOptionsPage.LoadOptions
         Dim o As XmlSettings = obj
 
         host = o.Host
@@ -38,18 +38,18 @@ Friend Class XmlDocumentationOptionsPage
     End Sub
 
     Private Sub IOptionsPage_SetReadOnly(ByVal value As Boolean) Implements IOptionsPage.SetReadOnly
-        If host IsNot Nothing Then host.EnablingManager.Enable(Me.Controls, Not value)
+        If host IsNot Nothing Then host.ThemeManager.SetControlsEnabled(Me.Controls, Not value)
     End Sub
 
     Private Sub SetText()
-        Me.FileGroupBox.Text = host.GetText("TextExecutableAfterXMLDocumentation")
-        Me.ExecutableLabel.Text = host.GetText("TextExecutableAfterXMLDocumentationExplanation")
+        Me.FileGroupBox.Text = host.GetString("TextExecutableAfterXMLDocumentation")
+        Me.ExecutableLabel.Text = host.GetString("TextExecutableAfterXMLDocumentationExplanation")
 
         FormLayout.AlignVerticallyTo(Me.BrowseButton, Me.FileTextBox)
 
         Me.OptionsEditor.Refresh()
 
-        Me.OtherGroupBox.Text = host.GetText("TextOtherDocumentationGenerationOptions")
+        Me.OtherGroupBox.Text = host.GetString("TextOtherDocumentationGenerationOptions")
         FormLayout.SetLocalizedCaption(host, Me.EncodingLabel, "TextDocumentationGenerationEncoding")
         ' The combo box is placed 10 pixels right of the label after its localized caption is set.
         ' With the designer label (Left 10, Width 71), Right is 81 and Left becomes 91.
@@ -61,7 +61,7 @@ Friend Class XmlDocumentationOptionsPage
     ''' <summary>
     ''' error and message are never set, so this page never rejects its input.
     ''' </summary>
-    Private Sub IOptionsPage_GetObjects(ByVal obj As PageSettings, ByRef [error] As Boolean, ByRef [message] As String) Implements IOptionsPage.GetObjects
+    Private Sub IOptionsPage_GetObjects(ByVal obj As OptionsPageBase, ByRef [error] As Boolean, ByRef [message] As String) Implements IOptionsPage.SaveOptions
         Dim priv As Boolean
         Dim o As XmlSettings = obj
 
@@ -94,23 +94,23 @@ Friend Class XmlDocumentationOptionsPage
 
     End Sub
 
-    Private Sub IOptionsPage_GetDefaultSettings(ByVal defaultSettings As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.GetDefaultSettings
+    Private Sub IOptionsPage_GetDefaultSettings(ByVal defaultSettings As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub IOptionsPage_OnApply(ByVal o As Object) Implements IOptionsPage.OnApply
+    Private Sub IOptionsPage_OnApply(ByVal o As Object) Implements IOptionsPage.Navigate
     End Sub
 
-    Private Sub IOptionsPage_Close() Implements IOptionsPage.Close
+    Private Sub IOptionsPage_Close() Implements IOptionsPage.DisposePage
         Me.OptionsEditor.UpdateHelper()
     End Sub
 
-    Private ReadOnly Property PageType(ByVal modelService As CodeModelService) As Definitions.ConditionTypes Implements IOptionsPage.PageType
+    Private ReadOnly Property PageType(ByVal modelService As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.XmlDocumentationGeneration
         End Get
     End Property
 
-    Private ReadOnly Property PageOptionKey() As String Implements IOptionsPage.PageOptionKey
+    Private ReadOnly Property PageOptionKey() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "XML_Documentation_Options"
         End Get
@@ -118,7 +118,7 @@ Friend Class XmlDocumentationOptionsPage
 
     Private ReadOnly Property Description() As String Implements IOptionsPage.Description
         Get
-            Return host.GetText("TextXMLDocumentationGenerationExplanation")
+            Return host.GetString("TextXMLDocumentationGenerationExplanation")
         End Get
     End Property
 
@@ -126,9 +126,9 @@ Friend Class XmlDocumentationOptionsPage
         Dim filter, file As String
 
         ' The localized EXE and all-files entries are joined with "|" into one dialog filter.
-        filter = host.GetText("TextEXEFiles")
-        filter = filter & "|" & host.GetText("TextAllFiles")
-        file = FileHelper.SelectFile(host, Me.Handle, host.GetText("TextSelectFile"), "", filter, originalExePath)
+        filter = host.GetString("TextEXEFiles")
+        filter = filter & "|" & host.GetString("TextAllFiles")
+        file = FileHelper.SelectFile(host, Me.Handle, host.GetString("TextSelectFile"), "", filter, originalExePath)
         If file <> "" Then
             FileTextBox.Text = file
         End If

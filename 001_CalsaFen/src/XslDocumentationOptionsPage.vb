@@ -7,7 +7,7 @@ Friend Class XslDocumentationOptionsPage
 
 #Region "IOptionsPage interface"
 
-    Private Sub IOptionsPage_SetObjects(ByVal obj As PageSettings) Implements IOptionsPage.SetObjects
+    Private Sub IOptionsPage_SetObjects(ByVal obj As OptionsPageBase) Implements IOptionsPage.LoadOptions
 
         Dim options As HtmlSettings = obj
         host = options.Host
@@ -34,7 +34,7 @@ Friend Class XslDocumentationOptionsPage
 
     Private Sub IOptionsPage_SetReadOnly(ByVal value As Boolean) Implements IOptionsPage.SetReadOnly
         If host IsNot Nothing Then
-            host.EnablingManager.Enable(Me.Controls, Not value)
+            host.ThemeManager.SetControlsEnabled(Me.Controls, Not value)
         End If
     End Sub
 
@@ -42,8 +42,8 @@ Friend Class XslDocumentationOptionsPage
     ''' SetText reads host, so it must run after SetObjects has assigned host.
     ''' </summary>
     Private Sub SetText()
-        Me.FileGroupBox.Text = host.GetText("TextXSLFile")
-        Me.ExplanationLabel.Text = host.GetText("TextXSLFileExplanation")
+        Me.FileGroupBox.Text = host.GetString("TextXSLFile")
+        Me.ExplanationLabel.Text = host.GetString("TextXSLFileExplanation")
 
         FormLayout.AlignVerticallyTo(Me.BrowseButton, Me.FileTextBox)
 
@@ -53,7 +53,7 @@ Friend Class XslDocumentationOptionsPage
     ''' <summary>
     ''' error and message are never set here, so this page never rejects its input.
     ''' </summary>
-    Private Sub IOptionsPage_GetObjects(ByVal obj As PageSettings, ByRef [error] As Boolean, ByRef [message] As String) Implements IOptionsPage.GetObjects
+    Private Sub IOptionsPage_GetObjects(ByVal obj As OptionsPageBase, ByRef [error] As Boolean, ByRef [message] As String) Implements IOptionsPage.SaveOptions
         Dim priv As Boolean
         Dim options As HtmlSettings = obj
 
@@ -68,23 +68,23 @@ Friend Class XslDocumentationOptionsPage
         options.Location = bookmarkPath
     End Sub
 
-    Private Sub IOptionsPage_GetDefaultSettings(ByVal defaultSettings As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.GetDefaultSettings
+    Private Sub IOptionsPage_GetDefaultSettings(ByVal defaultSettings As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub IOptionsPage_OnApply(ByVal o As Object) Implements IOptionsPage.OnApply
+    Private Sub IOptionsPage_OnApply(ByVal o As Object) Implements IOptionsPage.Navigate
     End Sub
 
-    Private Sub IOptionsPage_Close() Implements IOptionsPage.Close
+    Private Sub IOptionsPage_Close() Implements IOptionsPage.DisposePage
         Me.OptionsEditor.UpdateHelper()
     End Sub
 
-    Private ReadOnly Property PageType(ByVal modelService As CodeModelService) As Definitions.ConditionTypes Implements IOptionsPage.PageType
+    Private ReadOnly Property PageType(ByVal modelService As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.HtmlDocumentationGeneration
         End Get
     End Property
 
-    Private ReadOnly Property PageOptionKey() As String Implements IOptionsPage.PageOptionKey
+    Private ReadOnly Property PageOptionKey() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "HTML_Documentation_Options"
         End Get
@@ -93,7 +93,7 @@ Friend Class XslDocumentationOptionsPage
     Private ReadOnly Property Description() As String Implements IOptionsPage.Description
         Get
             ' Reads host, so this is valid only after SetObjects has run.
-            Return host.GetText("TextHTMLDocumentationGenerationExplanation")
+            Return host.GetString("TextHTMLDocumentationGenerationExplanation")
         End Get
     End Property
 #End Region
@@ -102,8 +102,8 @@ Friend Class XslDocumentationOptionsPage
         Dim filter, file As String
 
         ' The localized XSL and all-files entries are joined with "|" into one dialog filter.
-        filter = host.GetText("TextXSLFiles") & "|" & host.GetText("TextAllFiles")
-        file = FileHelper.SelectFile(host, Me.Handle, host.GetText("TextSelectFile"), "", filter, originalXslFilePath)
+        filter = host.GetString("TextXSLFiles") & "|" & host.GetString("TextAllFiles")
+        file = FileHelper.SelectFile(host, Me.Handle, host.GetString("TextSelectFile"), "", filter, originalXslFilePath)
         ' An empty result leaves the current path in the text box.
         If file <> "" Then
             FileTextBox.Text = file

@@ -1,0 +1,31 @@
+''' <summary>
+''' Steps through the results of the active results pane: the pane that last received results
+''' or the focus.
+''' </summary>
+Friend NotInheritable Class FindManager
+
+    Private _activeResults As ResultsTreeViewNoTabs
+
+    Friend Sub SetActiveResults(ByVal pane As ResultsTreeViewNoTabs)
+        _activeResults = pane
+    End Sub
+
+    ''' <summary>
+    ''' Selects the next or previous result of the active pane and goes to it in the code.
+    ''' Nothing happens while no pane is active or its window is gone.
+    ''' </summary>
+    Friend Sub Find(ByVal direction As Definitions.NodeDirection)
+        If _activeResults Is Nothing OrElse _activeResults.IsDisposed Then Return
+
+        ' Next and Previous are the directions of the commands, Forward and Backward those of
+        ' the tree.
+        Select Case direction
+            Case Definitions.NodeDirection.Forward
+                direction = Definitions.NodeDirection.Forward
+            Case Definitions.NodeDirection.Backward
+                direction = Definitions.NodeDirection.Backward
+        End Select
+        _activeResults.SelectNode(direction)
+    End Sub
+
+End Class
