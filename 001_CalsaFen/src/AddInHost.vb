@@ -10,6 +10,7 @@ Imports Microsoft.VisualStudio.CommandBars
 ''' below (texts, messages, error reports, services, tool windows, solution events).
 ''' </summary>
 Friend NotInheritable Partial Class AddInHost
+    Implements IWin32Window
 
     Private Const ToolsMenuName As String = "Tools"
     Private Const MenuBarName As String = "MenuBar"
@@ -75,7 +76,12 @@ Friend NotInheritable Partial Class AddInHost
         CreateCommands()
         RegisterCommands()
         AddBars()
-        AttachEvents()
+        Try
+            AttachEvents()
+        Catch ex As Exception
+            If FilterHelper.IsFatalException(ex) Then Throw
+            ShowException(ex, "IDE events")
+        End Try
         _connected = True
         OnSessionStarted()
         CheckUpdatesOnStartup()
@@ -848,27 +854,18 @@ Friend NotInheritable Partial Class AddInHost
     End Sub
 
     Private Function MainWindowOwner() As IWin32Window
-        If _ide Is Nothing Then Return Nothing
-        Dim handle As IntPtr = MainWindowHandle
-        If handle = IntPtr.Zero Then Return Nothing
-        Return New WindowOwner(handle)
+        If _ide Is Nothing OrElse MainWindowHandle = IntPtr.Zero Then Return Nothing
+        Return Me
     End Function
 
-    Private NotInheritable Class WindowOwner
-        Implements IWin32Window
-
-        Private ReadOnly _handle As IntPtr
-
-        Friend Sub New(ByVal handle As IntPtr)
-            _handle = handle
-        End Sub
-
-        Private ReadOnly Property Handle() As IntPtr Implements IWin32Window.Handle
-            Get
-                Return _handle
-            End Get
-        End Property
-    End Class
+    ''' <summary>
+    ''' The host stands for the IDE's main window as the owner of the add-in's dialogs.
+    ''' </summary>
+    Private ReadOnly Property Handle() As IntPtr Implements IWin32Window.Handle
+        Get
+            Return MainWindowHandle
+        End Get
+    End Property
 
 #End Region
 

@@ -24,10 +24,6 @@ Namespace AddInSupport
         ReplaceCurrentResults = 5
     End Enum
 
-    Friend Enum AddItemMode As Integer
-        SelectItem = 0
-    End Enum
-
     Friend Enum ApplyTarget As Integer
         a = 0
         ExistingControls = 1
@@ -149,10 +145,6 @@ Namespace AddInSupport
         TextEventRaiseEvent = 24
         TextEventRemove = 25
         Variable = 26
-    End Enum
-
-    Friend Enum CommandBarFlags As Integer
-        None = 0
     End Enum
 
     Friend Enum CommandCategory As Integer
@@ -384,6 +376,27 @@ Namespace AddInSupport
         NoLink = 6
     End Enum
 
+    Friend Enum DocumentationMode As Integer
+        Normal = 0
+        WithoutDocumentation = 1
+    End Enum
+
+    Friend Enum EditAction As Integer
+        CharLeft = 0
+        CharRight = 1
+        EndOfDocument = 2
+        EndOfLine = 3
+        EndOfNextLine = 4
+        EndOfPreviousLine = 5
+        FirstNonBlank = 6
+        NextLineStart = 7
+        PreviousLineStart = 8
+        StartOfDocument = 9
+        StartOfLine = 10
+        WordLeft = 11
+        WordRight = 12
+    End Enum
+
     Friend Enum ElementPart As Integer
         Arguments = 0
         b = 1
@@ -396,10 +409,6 @@ Namespace AddInSupport
         Whole = 8
     End Enum
 
-    Friend Enum ErrorMode As Integer
-        Report = 0
-    End Enum
-
     Friend Enum EscapeMode As Integer
         None = 0
         Escape = 1
@@ -409,10 +418,6 @@ Namespace AddInSupport
 
     Friend Enum ExpandMode As Integer
         [Default] = 0
-    End Enum
-
-    Friend Enum ExpandScope As Integer
-        All = 0
     End Enum
 
     <Flags()>
@@ -620,10 +625,6 @@ Namespace AddInSupport
         WriteOnlyProperty = &H40000000000L
     End Enum
 
-    Friend Enum ImageListKind As Integer
-        Small = 0
-    End Enum
-
     Friend Enum InsertMode As Integer
         Normal = 0
         b = 1
@@ -646,12 +647,8 @@ Namespace AddInSupport
     End Enum
 
     Friend Enum ItemLevelMode As Integer
-        Indentation = 0
-    End Enum
-
-    Friend Enum ItemPosition As Integer
-        Normal = 0
-        First = 1
+        Standard = 0
+        Indentation = 1
     End Enum
 
     Friend Enum LinkTarget As Integer
@@ -659,10 +656,6 @@ Namespace AddInSupport
         Folder = 1
         OpenFolder = 2
         SelectFile = 3
-    End Enum
-
-    Friend Enum ListInsertMode As Integer
-        AddAndSelect = 0
     End Enum
 
     Friend Enum MemberRole As Integer
@@ -703,24 +696,9 @@ Namespace AddInSupport
         VirtualMethod = 34
     End Enum
 
-    Friend Enum MoveMode As Integer
-        UpDown = 0
-    End Enum
-
     Friend Enum NavigationPoint As Integer
         Beginning = 0
         Ending = 1
-    End Enum
-
-    Friend Enum NotFoundBehavior As Integer
-        Standard = 0
-        ReturnEmpty = 1
-        ReturnText = 2
-        ReturnWhole = 3
-    End Enum
-
-    Friend Enum OpenMode As Integer
-        Normal = 0
     End Enum
 
     Friend Enum OperationScope As Integer
@@ -752,10 +730,6 @@ Namespace AddInSupport
     Friend Enum OptionsScope As Integer
         AllUsers = 0
         CurrentUser = 1
-    End Enum
-
-    Friend Enum OutputStyle As Integer
-        Standard = 0
     End Enum
 
     Friend Enum PropertyKind As Integer
@@ -864,32 +838,8 @@ Namespace AddInSupport
         Enabled = 1
     End Enum
 
-    Friend Enum TextPart As Integer
-        EndOfDocument = 0
-        EndOfLine = 1
-        EndOfPreviousLine = 2
-        i = 3
-        l = 4
-        LineDown = 5
-        LineStartToPoint = 6
-        LineUp = 7
-        PointToLineEnd = 8
-        StartOfCode = 9
-        StartOfLine = 10
-    End Enum
-
-    Friend Enum ToolWindowState As Integer
-        Created = 0
-        Existing = 1
-    End Enum
-
     Friend Enum TreeBuildMode As Integer
         Full = 0
-    End Enum
-
-    Friend Enum UpdateContentState As Integer
-        eUpdateContentState_ContentInitializationNeeded = 0
-        eUpdateContentState_NoAction = 1
     End Enum
 
     Friend Enum YesNoValue As Integer

@@ -677,7 +677,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                 ' Moving to column 1 of the next line makes a range up to here include the
                 ' line break. On the last line it falls back to the document end, and returns
                 ' Nothing only when both moves fail.
-                If Not EditHelper.MoveCursor(host, result, AddInSupport.TextPart.LineDown) AndAlso Not EditHelper.MoveCursor(host, result, AddInSupport.TextPart.EndOfDocument) Then
+                If Not EditHelper.MoveCursor(host, result, AddInSupport.EditAction.NextLineStart) AndAlso Not EditHelper.MoveCursor(host, result, AddInSupport.EditAction.EndOfDocument) Then
                     result = Nothing
                 End If
             End If
@@ -713,13 +713,13 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                     ' Skip members declared on the same line as the previous one
                     Success = Not IsOnSameLine(m, ceLast)
                     If Success Then
-                        Dim position As AddInSupport.ItemPosition
+                        Dim position As AddInSupport.DocumentationMode
                         ' Only the first item added directly under the document root is marked
                         ' First.
                         If TypeOf (node.Source()) Is ProjectItemWrapper AndAlso node.Children().Count = 0 Then
-                            position = AddInSupport.ItemPosition.First
+                            position = AddInSupport.DocumentationMode.WithoutDocumentation
                         Else
-                            position = AddInSupport.ItemPosition.Normal
+                            position = AddInSupport.DocumentationMode.Normal
                         End If
                         Dim toAdd As New SortItem(m, position)
 

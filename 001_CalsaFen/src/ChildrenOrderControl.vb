@@ -57,7 +57,7 @@ Friend Class ChildrenOrderControl
         Dim itemsListView As ListView = DirectCast(ChildrenEditor.CollectionEditor.TreeView, ListView)
         ' Language Relative Editor
         mLanguageRelativeEditor = New ItemMover(mApplication)
-        mLanguageRelativeEditor.Initialize(itemsListView, Me.ToolTip, MoveUpButton, MoveDownButton, optionsForm.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.MoveableItemsListView).ImageList, AddInSupport.MoveMode.UpDown)
+        mLanguageRelativeEditor.Initialize(itemsListView, Me.ToolTip, MoveUpButton, MoveDownButton, optionsForm.Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.MoveableItemsListView).ImageList, AddInSupport.ItemLevelMode.Standard)
 
         Translate()
 

@@ -109,7 +109,7 @@ Friend MustInherit Class CodeTemplateBase
                     ' its casing. When the end point is on the closing line, it moves up one line
                     ' first.
                     If isEndLine Then
-                        EditHelper.MoveCursor(Host, point, AddInSupport.TextPart.LineUp)
+                        EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.PreviousLineStart)
                     End If
                     ' Blank lines are passed going upward. The first non-blank line ends the loop,
                     ' and the point moves to its start only if it begins with the return keyword.
@@ -117,17 +117,17 @@ Friend MustInherit Class CodeTemplateBase
                         lineText = EditHelper.GetLineText(Host, doc, point.Line)
                         trimmedText = lineText.Trim().ToLower()
                         If trimmedText = "" Then
-                            EditHelper.MoveCursor(Host, point, AddInSupport.TextPart.LineUp)
+                            EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.PreviousLineStart)
                         Else
                             If Not trimmedText.StartsWith(returnKeyword) Then
                                 Exit Do
                             End If
-                            EditHelper.MoveCursor(Host, point, AddInSupport.TextPart.StartOfLine)
+                            EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.StartOfLine)
                             lineText = EditHelper.GetLineText(Host, doc, point.Line - 1)
                             ' When the line above the return is blank, the end moves to the end of
                             ' that blank line.
                             If lineText.Trim() = "" Then
-                                EditHelper.MoveCursor(Host, point, AddInSupport.TextPart.EndOfPreviousLine)
+                                EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.EndOfPreviousLine)
                             End If
                             Exit Do
                         End If
@@ -148,12 +148,12 @@ Friend MustInherit Class CodeTemplateBase
                 Dim lineText As String = EditHelper.GetLineText(Host, doc, point.Line)
                 lineText = lineText.Trim()
                 If lineText = "" Then
-                    EditHelper.MoveCursor(Host, point, AddInSupport.TextPart.LineDown)
+                    EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.NextLineStart)
                 Else
                     If Not lineText.ToLower().StartsWith(baseCall) Then
                         Exit Do
                     End If
-                    EditHelper.MoveCursor(Host, point, AddInSupport.TextPart.LineDown)
+                    EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.NextLineStart)
                     Exit Do
                 End If
             Loop
@@ -180,12 +180,12 @@ Friend MustInherit Class CodeTemplateBase
                 End If
                 ' A blank first body line is stepped over so it stays outside the wrapped range.
                 If EditHelper.GetLineText(Host, doc, startPoint.Line).Trim() = "" Then
-                    EditHelper.MoveCursor(Host, startPoint, AddInSupport.TextPart.LineDown)
+                    EditHelper.MoveCursor(Host, startPoint, AddInSupport.EditAction.NextLineStart)
                 End If
                 ' The end moves to its line start and then above the closing line and any return
                 ' statement, so for functions, property getters and operators the return stays
                 ' after the wrapped code.
-                EditHelper.MoveCursor(Host, endPoint, AddInSupport.TextPart.StartOfLine)
+                EditHelper.MoveCursor(Host, endPoint, AddInSupport.EditAction.StartOfLine)
                 SkipReturnStatement(role, doc, endPoint)
             End If
         End If

@@ -50,7 +50,7 @@ Friend Class ComboBoxHelper
     ''' <summary>
     ''' Update the third combo box from the item selected in the second one.
     ''' </summary>
-    Friend Shared Sub RefreshTwoLevelCombo(ByVal VBE As AddInHost, ByVal cmbFramework As ComboBox, ByVal cmbAssembly As ComboBox, ByVal cmbNamespace As ComboBox, ByVal filterType As Definitions.ElementKindFilter, ByVal mode As Definitions.LoadMode, ByVal filterNamespace As Definitions.NamespaceFilter)
+    Friend Shared Sub RefreshTwoLevelCombo(ByVal VBE As AddInHost, ByVal cmbFramework As ComboBox, ByVal cmbAssembly As ComboBox, ByVal cmbNamespace As ComboBox, ByVal filterType As Definitions.TabIndexMode, ByVal mode As Definitions.PropertyScope, ByVal filterNamespace As Definitions.ExpansionMode)
 
         Try
             Cursor.Current = Cursors.WaitCursor()
@@ -104,11 +104,11 @@ Friend Class ComboBoxHelper
     ''' Clears the target itself. Exceptions are not caught here and reach the caller; a Nothing
     ''' dictionary leaves the combo empty.
     ''' </summary>
-    Friend Shared Sub FillComboFromSource(ByVal vbe As AddInHost, ByVal cmbTypesOrNamespace As ComboBox, ByVal FrameworkType As ComboSource, ByVal filterType As Definitions.ElementKindFilter, ByVal mode As Definitions.LoadMode, ByVal filterNamespace As Definitions.NamespaceFilter)
+    Friend Shared Sub FillComboFromSource(ByVal vbe As AddInHost, ByVal cmbTypesOrNamespace As ComboBox, ByVal FrameworkType As ComboSource, ByVal filterType As Definitions.TabIndexMode, ByVal mode As Definitions.PropertyScope, ByVal filterNamespace As Definitions.ExpansionMode)
         cmbTypesOrNamespace.Items.Clear()
 
         'Load members
-        Dim aDic As Dictionary(Of String, PropertyDescriptorItem) = FrameworkType.GetProperties(mode, Definitions.FilterClassElements.TypesAndMember, Definitions.SortOrder.Ascending, filterType, filterNamespace)
+        Dim aDic As Dictionary(Of String, PropertyDescriptorItem) = FrameworkType.GetProperties(mode, Definitions.PropertyFilter.All, Definitions.NamesMode.Include, filterType, filterNamespace)
 
         If Not aDic Is Nothing Then
             For Each aItem As PropertyDescriptorItem In aDic.Values

@@ -21,7 +21,7 @@ Friend Class ComboBoxHelper2
     ''' Adds All, Any and None in that order, each carrying its ConditionsOperator, and selects All.
     ''' </summary>
     Friend Shared Sub FillGenderOptions(ByVal application As AddInHost, ByVal combo As ComboBox, _
-        ByVal caseStyle As Definitions.CaseStyle2)
+        ByVal caseStyle As AddInSupport.CaseMode)
 
         combo.Items.Clear()
         combo.Items.Add(New NameValuePair(StringHelpers.ChangeFirstLetterCase(application.GetString("TextFemaleAll"), caseStyle), AddInSupport.ConditionsOperator.All))

@@ -407,8 +407,8 @@ Friend Class ComboSource
     Dim result As Type = Nothing
     If typeName <> "" Then
       Dim designerAssemblyName As String
-      Dim designerTypeName As String = StringHelpers.TextBeforeFirst(typeName, ",", Definitions.SplitOptions.None, StringComparison.InvariantCulture)
-      designerAssemblyName = StringHelpers.TextAfterFirst(typeName, ",", Definitions.SplitOptions.None, StringComparison.InvariantCulture)
+      Dim designerTypeName As String = StringHelpers.TextBeforeFirst(typeName, ",", Definitions.NotFoundBehavior.Standard, StringComparison.InvariantCulture)
+      designerAssemblyName = StringHelpers.TextAfterFirst(typeName, ",", Definitions.NotFoundBehavior.Standard, StringComparison.InvariantCulture)
       If designerAssemblyName <> "" And designerTypeName <> "" Then
         Dim assembly As System.Reflection.Assembly = AssemblyScanner.LoadAssemblyByName(designerAssemblyName)
         If assembly IsNot Nothing Then

@@ -700,7 +700,7 @@ Friend Class CommandBarHelper
 
         ' Text after the last ".". For example, "TalsaLin.Edit.Copy" gives "Copy". An empty name
         ' gives "".
-        If name <> "" Then clean = StringHelpers.TextAfterLast(name, ".", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
+        If name <> "" Then clean = StringHelpers.TextAfterLast(name, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
 
         Return clean
     End Function
@@ -977,8 +977,8 @@ Friend Class CommandBarHelper
                 ' Each binding is split at the first "::". For example, "Global::Ctrl+S" gives
                 ' scope "Global" and keys "Ctrl+S", which are then rebuilt as scope & "::" &
                 ' translated keys.
-                Dim scope As String = StringHelpers.TextBeforeFirst(s, "::", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
-                Dim tab As String = StringHelpers.TextAfterFirst(s, "::", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
+                Dim scope As String = StringHelpers.TextBeforeFirst(s, "::", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+                Dim tab As String = StringHelpers.TextAfterFirst(s, "::", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                 Dim convertedTab As String = ToEnglishKeyNames(context, tab)
                 l.Add(scope & "::" & convertedTab)
             Next

@@ -12,7 +12,6 @@ Friend MustInherit Class CommandBase
     Private ReadOnly _imageId As Integer
     Private _barFlags As AddInSupport.CommandFlags2
     Private ReadOnly _commandFlags As AddInSupport.CommandFlags2
-    Private ReadOnly _searchOptions As SearchOptions
     Private ReadOnly _category As AddInSupport.CommandCategory
     Private _dteCommand As EnvDTE.Command
     Private ReadOnly _buttons As New List(Of CommandBarButton)
@@ -28,7 +27,6 @@ Friend MustInherit Class CommandBase
         _imageId = bitmapId
         _barFlags = barFlags
         _commandFlags = commandFlags
-        _searchOptions = searchOptions
         _category = category
     End Sub
 
@@ -93,12 +91,6 @@ Friend MustInherit Class CommandBase
     Friend ReadOnly Property Category() As AddInSupport.CommandCategory
         Get
             Return _category
-        End Get
-    End Property
-
-    Friend ReadOnly Property SearchOptions() As SearchOptions
-        Get
-            Return _searchOptions
         End Get
     End Property
 

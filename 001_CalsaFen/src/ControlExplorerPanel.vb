@@ -442,7 +442,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
         Dim v_0 As ProjectItemWrapper = Me.ViewHandler
         If v_0 IsNot Nothing Then
-            Dim v_1 As WindowWrapper = v_0.GetWindow(ScopeFlags.Scope4, Definitions.ErrorPolicy.b, Definitions.LookupMode.a)
+            Dim v_1 As WindowWrapper = v_0.GetWindow(ScopeFlags.Scope4, Definitions.ErrorPolicy.ShowMessage, Definitions.LookupMode.a)
             If v_1 IsNot Nothing Then
                 v_1.Activate()
             End If
@@ -480,7 +480,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             ' What gets cut is whatever is selected in the designer; the list here only checks
             ' that something is selected.
             Me.DocumentWindowProperty.Activate()
-            CommandBarHelper.ExecuteCommandByName(Me.HostProperty, "Edit.Cut", Definitions.ErrorPolicy.b)
+            CommandBarHelper.ExecuteCommandByName(Me.HostProperty, "Edit.Cut", Definitions.ErrorPolicy.ShowMessage)
             Me.ReleaseDocument()
         End If
 
@@ -492,7 +492,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
         If v_0 IsNot Nothing AndAlso v_0.Count > 0 Then
             ' Edit.Copy acts on the active window, so the designer document is activated first.
             Me.DocumentWindowProperty.Activate()
-            CommandBarHelper.ExecuteCommandByName(Me.HostProperty, "Edit.Copy", Definitions.ErrorPolicy.b)
+            CommandBarHelper.ExecuteCommandByName(Me.HostProperty, "Edit.Copy", Definitions.ErrorPolicy.ShowMessage)
             Me.ReleaseDocument()
         End If
 
@@ -513,7 +513,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
         ' Activates the designer first so the paste lands in that document.
         Me.DocumentWindowProperty.Activate()
-        CommandBarHelper.ExecuteCommandByName(Me.HostProperty, "Edit.Paste", Definitions.ErrorPolicy.b)
+        CommandBarHelper.ExecuteCommandByName(Me.HostProperty, "Edit.Paste", Definitions.ErrorPolicy.ShowMessage)
 
     End Sub
 

@@ -443,7 +443,7 @@ Friend Class ControlNameAssistantCommand
 
         Cursor.Current = Cursors.WaitCursor
 
-        Dim activeWindow As WindowWrapper = DocumentFactory.GetWindow(Me.Host, Definitions.ElementSource.a, ExecutionFlags.Option1, Definitions.ErrorPolicy.a)
+        Dim activeWindow As WindowWrapper = DocumentFactory.GetWindow(Me.Host, Definitions.ElementSource.ActiveDesigner, ExecutionFlags.Option1, Definitions.ErrorPolicy.Silent)
 
         ' Initialise the control the first time we call it only
         If _controlNameAssistant Is Nothing Then

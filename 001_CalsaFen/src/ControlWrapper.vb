@@ -1318,8 +1318,8 @@ Friend Class ControlWrapper
                     propertyName2 = propertyName
                     propertyPath = ""
                 Else
-                    propertyName2 = StringHelpers.TextBeforeFirst(propertyName, ".", Definitions.SplitOptions.None, StringComparison.InvariantCulture)
-                    propertyPath = StringHelpers.TextAfterFirst(propertyName, ".", Definitions.SplitOptions.None, StringComparison.InvariantCulture)
+                    propertyName2 = StringHelpers.TextBeforeFirst(propertyName, ".", Definitions.NotFoundBehavior.Standard, StringComparison.InvariantCulture)
+                    propertyPath = StringHelpers.TextAfterFirst(propertyName, ".", Definitions.NotFoundBehavior.Standard, StringComparison.InvariantCulture)
                 End If
 
                 pd = FindProperty(propertyName2)
@@ -1928,7 +1928,7 @@ Friend Class ControlWrapper
             ' The first letter is lowered only for C-style languages and only when the access kind
             ' is not Exact.
             If access <> Definitions.AccessKind.Exact AndAlso sTypeName <> "" AndAlso LanguageSyntax.IsCStyleBlockLanguage(language) Then
-                sTypeName = StringHelpers.ChangeFirstLetterCase(sTypeName, Definitions.CaseStyle2.LowerCase)
+                sTypeName = StringHelpers.ChangeFirstLetterCase(sTypeName, AddInSupport.CaseMode.Lower)
             End If
         End If
         Return sTypeName

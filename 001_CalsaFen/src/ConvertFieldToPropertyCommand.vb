@@ -105,7 +105,7 @@ Friend Class ConvertFieldToPropertyCommand
                 Do
                     ' Starting at column one lets the lookup find the declaration containing the
                     ' line, wherever the selection began.
-                    EditHelper.MoveCursor(Host, point, Definitions.EditAction.StartOfLine)
+                    EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.StartOfLine)
                     field = CodeModelItem.FindElementInDocument(Host, point, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Any, AddInSupport.SearchScope.Containing, _
                         New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Variable, AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.Event, _
                                                         AddInSupport.DeclarationKind.WithEventsVariable, AddInSupport.DeclarationKind.SharedVariable, AddInSupport.DeclarationKind.ArrayVariable})
@@ -121,7 +121,7 @@ Friend Class ConvertFieldToPropertyCommand
                     End If
                     res.Add(field)
                     ' MoveCursor returns False when there is no next line, which ends the scan.
-                    If Not EditHelper.MoveCursor(Host, point, Definitions.EditAction.LineDown) Then
+                    If Not EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.NextLineStart) Then
                         Exit Do
                     End If
                 Loop While EditHelper.ComparePoints(point, endPoint) < 0
@@ -204,11 +204,11 @@ Friend Class ConvertFieldToPropertyCommand
             ' The field prefix is the pattern text before the first PropertyName placeholder.
             ' PropertyNameLower is tried only when PropertyName is absent.
             If prefix.Contains(marker) Then
-                fieldPrefix = StringHelpers.TextBeforeFirst(prefix, marker, Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
+                fieldPrefix = StringHelpers.TextBeforeFirst(prefix, marker, Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
             Else
                 marker = Host.Placeholders()(Definitions.ExpressionItemId.PropertyNameLower).Name
                 If prefix.Contains(marker) Then
-                    fieldPrefix = StringHelpers.TextBeforeFirst(prefix, marker, Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
+                    fieldPrefix = StringHelpers.TextBeforeFirst(prefix, marker, Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                 End If
             End If
 
@@ -232,7 +232,7 @@ Friend Class ConvertFieldToPropertyCommand
                     res = res.Substring(2)
                 End If
 
-                res = StringHelpers.ChangeFirstLetterCase(res, Definitions.CaseStyle2.Pascal)
+                res = StringHelpers.ChangeFirstLetterCase(res, AddInSupport.CaseMode.Upper)
             End If
         End If
 
@@ -252,7 +252,7 @@ Friend Class ConvertFieldToPropertyCommand
         ' "Integer()" becomes "Integer". ReturnWhole keeps the full text when no bracket occurs.
         Dim bracket As String = LanguageSyntax.GetOpenBracket(field.GetLanguage())
         If bracket <> "" Then
-            declaredType = StringHelpers.TextBeforeFirst(declaredType, bracket, Definitions.SplitOptions.WholeIfNotFound, StringComparison.InvariantCulture)
+            declaredType = StringHelpers.TextBeforeFirst(declaredType, bracket, Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
         End If
 
         typeName = ""

@@ -721,7 +721,7 @@ Friend Class DeadCodeRule
 
 
 	Private Function RemoveGenericArguments(ByVal sName As String, ByVal sGenericOpen As String) As String
-		Dim sResult As String = StringHelpers.TextBeforeFirst(sName, sGenericOpen, AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
+		Dim sResult As String = StringHelpers.TextBeforeFirst(sName, sGenericOpen, Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
 		Return sResult
 	End Function
 
@@ -1293,7 +1293,7 @@ Friend Class DeadCodeRule
 		Dim bCaseSensitive As Boolean
 		Dim bResult As Boolean = False
 		Dim sPrefix, sSeparator As String
-		Dim sText As String = EditHelper.GetTextMoved(Me.Host, oPoint, AddInSupport.TextPart.PointToLineEnd)
+		Dim sText As String = EditHelper.GetTextMoved(Me.Host, oPoint, AddInSupport.EditAction.EndOfLine)
 
 		If sText <> "" Then
 			sSeparator = LanguageSyntax.DeclarationSeparator(eLanguage)
@@ -1318,7 +1318,7 @@ Friend Class DeadCodeRule
 
 	Private Function IsQualifiedReference(ByVal oPoint As EditPoint) As Boolean
 		Dim bResult As Boolean = False
-		Dim sText As String = EditHelper.GetTextMoved(Me.Host, oPoint, AddInSupport.TextPart.LineStartToPoint)
+		Dim sText As String = EditHelper.GetTextMoved(Me.Host, oPoint, AddInSupport.EditAction.StartOfLine)
 
 		' Only a dot directly before the name counts as qualified. "obj.Name" is rejected, but
 		' "obj. Name" is not.

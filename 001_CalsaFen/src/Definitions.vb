@@ -99,23 +99,9 @@ Namespace Global.Definitions
         StartPoint = 4
     End Enum
 
-    Friend Enum BrowsableFilter As Integer
-        All = 0
-    End Enum
-
-    Friend Enum BuildKind As Integer
-        Full = 0
-    End Enum
-
     Friend Enum BuildOption As Integer
         [Default] = 0
         Verbose = 1
-    End Enum
-
-    Friend Enum CaseStyle2 As Integer
-        ConditionOperators = 0
-        LowerCase = 1
-        Pascal = 2
     End Enum
 
     Friend Enum CasingMode As Integer
@@ -283,13 +269,6 @@ Namespace Global.Definitions
     End Enum
 
     <Flags()>
-    Friend Enum ComponentFilter As Integer
-        Components = 1
-        Controls = 2
-        Visible = 4
-    End Enum
-
-    <Flags()>
     Friend Enum ConditionFlags As Long
         None = 0
         [And] = 1
@@ -393,10 +372,6 @@ Namespace Global.Definitions
         Folders = 0
     End Enum
 
-    Friend Enum DesignerFilter As Integer
-        Visible = 0
-    End Enum
-
     Friend Enum DesignerKind As Integer
         None = 0
         Reports = 1
@@ -407,14 +382,6 @@ Namespace Global.Definitions
         Workflow = 6
     End Enum
 
-    Friend Enum DockPosition As Integer
-        Right = 0
-    End Enum
-
-    Friend Enum DocumentationMode As Integer
-        WithoutDocumentation = 0
-    End Enum
-
     Friend Enum DocumentFlag As Integer
         Any = 0
         Designer = 1
@@ -423,30 +390,6 @@ Namespace Global.Definitions
 
     Friend Enum e2 As Integer
         a = 0
-    End Enum
-
-    Friend Enum EditAction As Integer
-        a = 0
-        b = 1
-        c = 2
-        CharRight = 3
-        d = 4
-        e = 5
-        EndOfDocument = 6
-        EndOfLine = 7
-        f = 8
-        FirstNonBlank = 9
-        g = 10
-        h = 11
-        i = 12
-        j = 13
-        k = 14
-        l = 15
-        LineDown = 16
-        m = 17
-        NextLineStart = 18
-        StartOfLine = 19
-        Word = 20
     End Enum
 
     <Flags()>
@@ -496,38 +439,28 @@ Namespace Global.Definitions
         WithoutAttributes = 10
     End Enum
 
-    Friend Enum ElementKindFilter As Integer
-        None = 0
-    End Enum
-
     Friend Enum ElementQuery As Integer
         Standard = 0
         b = 1
     End Enum
 
     Friend Enum ElementSource As Integer
-        a = 0
-        Active = 1
-        ActiveCodeDocument = 2
-        ActiveCodeWindow = 3
-        ActiveDesigner = 4
-        ActiveDocument = 5
-        ActiveTextDocument = 6
-        ActiveWindow = 7
-        b = 8
-        d = 9
-        SolutionExplorer = 10
+        Active = 0
+        ActiveCodeDocument = 1
+        ActiveCodeWindow = 2
+        ActiveDesigner = 3
+        ActiveDocument = 4
+        ActiveTextDocument = 5
+        ActiveWindow = 6
+        SolutionExplorer = 7
     End Enum
 
     Friend Enum ErrorPolicy As Integer
         Normal = 0
-        a = 1
-        b = 2
-        bTrue = 3
-        Log = 4
-        Parameters = 5
-        ShowMessage = 6
-        Silent = 7
+        Log = 1
+        Parameters = 2
+        ShowMessage = 3
+        Silent = 4
     End Enum
 
     Friend Enum ExpansionMode As Integer
@@ -647,10 +580,6 @@ Namespace Global.Definitions
         SkipGenerated = 13
     End Enum
 
-    Friend Enum FilterClassElements As Integer
-        TypesAndMember = 0
-    End Enum
-
     Friend Enum FilterMode As Integer
         DotNetRegex = 0
         LegacyRegex = 1
@@ -708,10 +637,6 @@ Namespace Global.Definitions
     Friend Enum ImplementationKind As Integer
         None = 0
         ThrowException = 1
-    End Enum
-
-    Friend Enum InheritanceFilter As Integer
-        Include = 0
     End Enum
 
     Friend Enum InsertScope As Integer
@@ -807,10 +732,6 @@ Namespace Global.Definitions
         Spanish = 8
     End Enum
 
-    Friend Enum LoadMode As Integer
-        None = 0
-    End Enum
-
     Friend Enum LookupMode As Integer
         [Default] = 0
         a = 1
@@ -845,16 +766,8 @@ Namespace Global.Definitions
         PublicConstructor = 2
     End Enum
 
-    Friend Enum MemberScope As Integer
-        Instance = 0
-    End Enum
-
     Friend Enum MessageBoxSource As Integer
         FullReplace = 0
-    End Enum
-
-    Friend Enum MoverOptions As Integer
-        Standard = 0
     End Enum
 
     Friend Enum NameKind As Integer
@@ -868,8 +781,8 @@ Namespace Global.Definitions
     End Enum
 
     Friend Enum NamesMode As Integer
-        Include = 0
-        Exclude = 1
+        Exclude = 0
+        Include = 1
     End Enum
 
     Friend Enum NameSource As Integer
@@ -888,10 +801,6 @@ Namespace Global.Definitions
         Unknown = 12
         UnknownType = 13
         ValueType = 14
-    End Enum
-
-    Friend Enum NamespaceFilter As Integer
-        None = 0
     End Enum
 
     Friend Enum NodeDirection As Integer
@@ -924,6 +833,15 @@ Namespace Global.Definitions
         t = 21
         Text = 22
         WebProjectOrItem = 23
+    End Enum
+
+    Friend Enum NotFoundBehavior As Integer
+        Standard = 0
+        After = 1
+        Before = 2
+        ReturnEmpty = 3
+        ReturnText = 4
+        WithoutModuleName = 5
     End Enum
 
     Friend Enum OpenOptions As Integer
@@ -1029,10 +947,6 @@ Namespace Global.Definitions
         Add = 1
         Edit = 2
         GetValue = 3
-    End Enum
-
-    Friend Enum ReadOnlyFilter As Integer
-        Include = 0
     End Enum
 
     Friend Enum RecurseMode As Integer
@@ -1351,19 +1265,6 @@ Namespace Global.Definitions
         c = 7
     End Enum
 
-    Friend Enum SortOrder As Integer
-        Ascending = 0
-    End Enum
-
-    Friend Enum SplitOptions As Integer
-        None = 0
-        After = 1
-        Before = 2
-        EmptyIfNotFound = 3
-        WholeIfNotFound = 4
-        WithoutModuleName = 5
-    End Enum
-
     Friend Enum StatisticsLevel As Integer
         Flat = 0
         WithFolders = 1
@@ -1377,8 +1278,8 @@ Namespace Global.Definitions
     End Enum
 
     Friend Enum TabIndexMode As Integer
-        Include = 0
-        Exclude = 1
+        Exclude = 0
+        Include = 1
     End Enum
 
     Friend Enum TargetCodeKind As Integer
@@ -1420,15 +1321,6 @@ Namespace Global.Definitions
         b = 0
         Dockable = 1
         eWindowPosition_Floating = 2
-    End Enum
-
-    Friend Enum TreeMode As Integer
-        Copy = 0
-        Current = 1
-    End Enum
-
-    Friend Enum TreeNodeKinds As Integer
-        All = 0
     End Enum
 
     Friend Enum TypeFilter As Integer

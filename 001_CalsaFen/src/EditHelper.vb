@@ -26,7 +26,7 @@ Friend Class EditHelper
             Dim nNbBlankLine As Integer = 0
             bIsFirstEmptyLine = True
             Do While Not oEp.Line = 1
-                If MoveCursor(fm, oEp, Definitions.EditAction.e) = False Then Exit Do
+                If MoveCursor(fm, oEp, AddInSupport.EditAction.PreviousLineStart) = False Then Exit Do
 
                 Dim sLine As String = GetLines(oEp, 1).TrimStart()
                 If sLine = "" And bIsFirstEmptyLine Then
@@ -84,7 +84,7 @@ Friend Class EditHelper
                         Exit Do
                     End If
                 End If
-            Loop While MoveCursor(fm, oEpCurrent, Definitions.EditAction.d)
+            Loop While MoveCursor(fm, oEpCurrent, AddInSupport.EditAction.NextLineStart)
         End If
         Return oList
     End Function
@@ -242,7 +242,7 @@ Friend Class EditHelper
             Dim oCurrent As EditPoint = CreateEditPoint(fm, ep)
             If oCurrent IsNot Nothing Then
                 Do
-                    bOk = MoveCursor(fm, oCurrent, Definitions.EditAction.e)
+                    bOk = MoveCursor(fm, oCurrent, AddInSupport.EditAction.PreviousLineStart)
                     If bOk Then
                         Dim sLine As String = GetLines(oCurrent, 1).TrimEnd()
                         If sLine.EndsWith(sSuffix) Then
@@ -265,7 +265,7 @@ Friend Class EditHelper
         Dim bOk As Boolean = False
         oMethod = FindMethodForDocument(fm, oLang, ePolicy, Definitions.ElementKind.a, Definitions.LookupMode3.b)
         If oMethod IsNot Nothing Then
-            oFile = DocumentFactory.GetDocument(fm, Definitions.ElementSource.b, oLang, ePolicy)
+            oFile = DocumentFactory.GetDocument(fm, Definitions.ElementSource.ActiveCodeDocument, oLang, ePolicy)
             If oFile Is Nothing Then
                 oMethod = Nothing
             Else
@@ -283,7 +283,7 @@ Friend Class EditHelper
         Dim bOk As Boolean = False
         oMethod = CodeModelItem.FindElementAt(fm, oLang, ePolicy, Definitions.ElementKind.a, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Module, AddInSupport.DeclarationKind.Structure, AddInSupport.DeclarationKind.Interface})
         If oMethod IsNot Nothing Then
-            oFile = DocumentFactory.GetDocument(fm, Definitions.ElementSource.b, oLang, ePolicy)
+            oFile = DocumentFactory.GetDocument(fm, Definitions.ElementSource.ActiveCodeDocument, oLang, ePolicy)
             If oFile Is Nothing Then
                 oMethod = Nothing
             Else
@@ -344,7 +344,7 @@ Friend Class EditHelper
     ''' so moves in either direction work. Example: EditAction.c gives the line up to ep,
     ''' EditAction.l the next character. Returns "" when the move fails; ep is not moved.
     ''' </summary>
-    Friend Shared Function GetTextMoved(ByVal fm As AddInHost, ByVal ep As EditPoint, ByVal eAction As Definitions.EditAction) As String
+    Friend Shared Function GetTextMoved(ByVal fm As AddInHost, ByVal ep As EditPoint, ByVal eAction As AddInSupport.EditAction) As String
         Dim oMoved As EditPoint
         Dim sText As String = ""
         If ep IsNot Nothing Then
@@ -367,7 +367,7 @@ Friend Class EditHelper
             Dim sText As String
             oElement = CodeModelItem.FindElementInList(oItem.GetChildren(AddInSupport.SearchScope.a, Definitions.ChildQuery.b), ep, Definitions.ElementKind.a, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.ClassConstant, AddInSupport.DeclarationKind.ClassField, AddInSupport.DeclarationKind.StructConstant, AddInSupport.DeclarationKind.StructField, AddInSupport.DeclarationKind.ModuleConstant, AddInSupport.DeclarationKind.ModuleField})
             If oElement IsNot Nothing Then
-                sText = GetTextMoved(fm, ep, Definitions.EditAction.c)
+                sText = GetTextMoved(fm, ep, AddInSupport.EditAction.StartOfLine)
                 If sText <> "" AndAlso sText.IndexOf("=") >= 0 Then
                     bResult = True
                 End If
@@ -413,7 +413,7 @@ Friend Class EditHelper
     Friend Shared Function IsInStringLiteral(ByVal fm As AddInHost, ByVal ep As EditPoint, ByVal oLang As ExecutionFlags) As Boolean
         Dim bResult As Boolean = False
         Dim sPrefix As String
-        Dim sText As String = GetTextMoved(fm, ep, Definitions.EditAction.c)
+        Dim sText As String = GetTextMoved(fm, ep, AddInSupport.EditAction.StartOfLine)
         If sText <> "" Then
             sText = StringHelpers.ReplaceLastBetween(sText, """", """", "")
             sPrefix = LanguageSyntax.GetLineCommentPrefix(oLang)
@@ -453,7 +453,7 @@ Friend Class EditHelper
             Dim sStartTag As String = LanguageSyntax.GetBlockCommentStart(oLang)
             If sStartTag <> "" Then
                 oDocStart = CreateEditPoint(fm, ep)
-                If oDocStart IsNot Nothing AndAlso MoveCursor(fm, oDocStart, Definitions.EditAction.a) Then
+                If oDocStart IsNot Nothing AndAlso MoveCursor(fm, oDocStart, AddInSupport.EditAction.StartOfDocument) Then
                     Dim sEndTag As String
                     Dim oRanges As TextRanges = Nothing
                     ' CommentHandling.a keeps this search from calling IsInsideComment again.
@@ -464,7 +464,7 @@ Friend Class EditHelper
                             sEndTag = LanguageSyntax.GetBlockCommentEnd(oLang)
                             If sEndTag <> "" Then
                                 oDocEnd = CreateEditPoint(fm, ep)
-                                If MoveCursor(fm, oDocEnd, Definitions.EditAction.b) Then
+                                If MoveCursor(fm, oDocEnd, AddInSupport.EditAction.EndOfDocument) Then
                                     oRanges = Nothing
                                     If FindPatternInRange(fm, oOpenEnd, oDocEnd, sEndTag, AddInSupport.FindOption.None, AddInSupport.CommentHandling.None, AddInSupport.ContentFilter.SkipStrings, oLang, oCloseStart, oCloseEnd, oRanges, bFound) Then
                                         ' Both comparisons are strict: a point right at the
@@ -494,7 +494,7 @@ Friend Class EditHelper
         Dim bResult As Boolean = False
         bCheckEscapes = True
         Dim sEscape As String
-        Dim sText As String = GetTextMoved(fm, ep, Definitions.EditAction.c)
+        Dim sText As String = GetTextMoved(fm, ep, AddInSupport.EditAction.StartOfLine)
         If sText <> "" Then
             sEscape = LanguageSyntax.EscapeCharacter(oLang)
             Dim sVerbatim As String = LanguageSyntax.VerbatimPrefix(oLang)
@@ -556,12 +556,12 @@ Friend Class EditHelper
         Dim bOk As Boolean
         Dim epBefore As EditPoint = CreateEditPoint(fm, ep)
         Dim epAfter As EditPoint = CreateEditPoint(fm, ep)
-        bOk = MoveCursor(fm, epBefore, Definitions.EditAction.c)
+        bOk = MoveCursor(fm, epBefore, AddInSupport.EditAction.StartOfLine)
         If bOk Then
-            bOk = MoveCursor(fm, epAfter, Definitions.EditAction.f)
+            bOk = MoveCursor(fm, epAfter, AddInSupport.EditAction.EndOfLine)
             If bOk Then
                 If Not epAfter.AtEndOfDocument Then
-                    bOk = MoveCursor(fm, epAfter, Definitions.EditAction.d)
+                    bOk = MoveCursor(fm, epAfter, AddInSupport.EditAction.NextLineStart)
                 End If
             End If
             If bOk Then
@@ -819,13 +819,13 @@ Friend Class EditHelper
         Dim ep As EditPoint
         Dim oFile As DocumentWrapper
         Try
-            oFile = DocumentFactory.GetDocument(fm, eSource, oLang, Definitions.ErrorPolicy.b)
+            oFile = DocumentFactory.GetDocument(fm, eSource, oLang, Definitions.ErrorPolicy.ShowMessage)
             If oFile IsNot Nothing Then
                 ep = GetSelectionStart(fm, oFile)
                 If ep IsNot Nothing Then
                     bOk = True
                     If ePlacement = Definitions.Placement.b Then
-                        If CodeModelItem.FindElementInDocument(fm, ep, Definitions.ErrorPolicy.b, Definitions.ElementKind.a, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Method}) Is Nothing Then
+                        If CodeModelItem.FindElementInDocument(fm, ep, Definitions.ErrorPolicy.ShowMessage, Definitions.ElementKind.a, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Method}) Is Nothing Then
                             bOk = False
                         End If
                     End If
@@ -921,7 +921,7 @@ Friend Class EditHelper
                     If ePlacement <> AddInSupport.InsertPlacement.b Then
                         oCursor = CreateEditPoint(fm, oEp)
                         Do While GetLineText(fm, oFile, oCursor.Line) = ""
-                            MoveCursor(fm, oCursor, Definitions.EditAction.d)
+                            MoveCursor(fm, oCursor, AddInSupport.EditAction.NextLineStart)
                         Loop
                     End If
                     oEp.SmartFormat(oInsertPoint)
@@ -936,7 +936,7 @@ Friend Class EditHelper
                     End If
                     ' Spaces and tabs after the cursor are skipped so it lands on the first
                     ' character of code.
-                    MoveCursor(fm, oCursor, Definitions.EditAction.m)
+                    MoveCursor(fm, oCursor, AddInSupport.EditAction.FirstNonBlank)
                     oSelection.MoveToPoint(oCursor, False)
                     bResult = True
                 Catch ex As Exception
@@ -1248,7 +1248,7 @@ Friend Class EditHelper
             If oFile IsNot Nothing Then
                 sText = GetLinesText(fm, oFile.GetTextDocument(), 1, oFile.GetEndEditPoint().Line)
             Else
-                oWindow = oItem.GetWindow(ScopeFlags.Scope8, Definitions.ErrorPolicy.a, Definitions.LookupMode.a)
+                oWindow = oItem.GetWindow(ScopeFlags.Scope8, Definitions.ErrorPolicy.Silent, Definitions.LookupMode.a)
                 oFile = oWindow.Document()
                 sText = GetLinesText(fm, oFile.GetTextDocument(), 1, oFile.GetEndEditPoint().Line)
                 oWindow.CloseWindow(AddInSupport.CloseMode.a)
@@ -1284,7 +1284,7 @@ Friend Class EditHelper
     Friend Shared Function FindMethodForDocument(ByVal fm As AddInHost, ByVal oLang As ExecutionFlags, ByVal ePolicy As Definitions.ErrorPolicy, ByVal eHow As Definitions.ElementKind, ByVal eMode As Definitions.LookupMode3) As CodeModelItem
         Dim p As TextPoint
         Dim oMethod As CodeModelItem = Nothing
-        Dim oFile As DocumentWrapper = DocumentFactory.GetDocument(fm, Definitions.ElementSource.b, oLang, ePolicy)
+        Dim oFile As DocumentWrapper = DocumentFactory.GetDocument(fm, Definitions.ElementSource.ActiveCodeDocument, oLang, ePolicy)
         If oFile IsNot Nothing Then
             p = GetSelectionStart(fm, oFile)
             If p IsNot Nothing Then
@@ -1333,79 +1333,79 @@ Friend Class EditHelper
 
     ''' <summary>
     ''' LookupMode3.b also accepts kinds k and j besides l, and the element must pass
-    ''' IsMemberLike. With ErrorPolicy.b a missing method is reported to the user.
+    ''' IsMemberLike. With ErrorPolicy.ShowMessage a missing method is reported to the user.
     ''' </summary>
     Friend Shared Function FindMethodAtPoint(ByVal fm As AddInHost, ByVal p As TextPoint, ByVal ePolicy As Definitions.ErrorPolicy, ByVal eHow As Definitions.ElementKind, ByVal eMode As Definitions.LookupMode3) As CodeModelItem
         Dim oElement As CodeModelItem
         Dim oMethod As CodeModelItem = Nothing
         If p IsNot Nothing Then
             If eMode = Definitions.LookupMode3.b Then
-                oElement = CodeModelItem.FindElementInDocument(fm, p, Definitions.ErrorPolicy.a, eHow, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Property, AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.Event})
+                oElement = CodeModelItem.FindElementInDocument(fm, p, Definitions.ErrorPolicy.Silent, eHow, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Property, AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.Event})
             Else
-                oElement = CodeModelItem.FindElementInDocument(fm, p, Definitions.ErrorPolicy.a, eHow, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Method})
+                oElement = CodeModelItem.FindElementInDocument(fm, p, Definitions.ErrorPolicy.Silent, eHow, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Method})
             End If
             If oElement IsNot Nothing AndAlso oElement.IsMemberLike() Then
                 oMethod = oElement
             End If
         End If
-        If oMethod Is Nothing AndAlso ePolicy = Definitions.ErrorPolicy.b Then
+        If oMethod Is Nothing AndAlso ePolicy = Definitions.ErrorPolicy.ShowMessage Then
             fm.ShowMessage(fm.GetString("MsgLineDoesNotBelongToMethod"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             ShowPoint(p, Definitions.FieldState.a)
         End If
         Return oMethod
     End Function
 
-    Friend Shared Function MoveCursor(ByVal fm As AddInHost, ByVal ep As EditPoint, ByVal eAction As Definitions.EditAction) As Boolean
+    Friend Shared Function MoveCursor(ByVal fm As AddInHost, ByVal ep As EditPoint, ByVal eAction As AddInSupport.EditAction) As Boolean
         Dim bOk As Boolean = False
         Dim sChar As String
         Try
             Select Case eAction
-                Case Definitions.EditAction.a
+                Case AddInSupport.EditAction.StartOfDocument
                     ep.StartOfDocument()
                     bOk = True
-                Case Definitions.EditAction.b
+                Case AddInSupport.EditAction.EndOfDocument
                     ep.EndOfDocument()
                     bOk = True
-                Case Definitions.EditAction.c
+                Case AddInSupport.EditAction.StartOfLine
                     ep.StartOfLine()
                     bOk = True
-                Case Definitions.EditAction.d
+                Case AddInSupport.EditAction.NextLineStart
                     bOk = TryMoveTo(ep, ep.Line + 1, 1)
-                Case Definitions.EditAction.e
+                Case AddInSupport.EditAction.PreviousLineStart
                     bOk = TryMoveTo(ep, ep.Line - 1, 1)
-                Case Definitions.EditAction.f
+                Case AddInSupport.EditAction.EndOfLine
                     ep.EndOfLine()
                     bOk = True
-                Case Definitions.EditAction.h
+                Case AddInSupport.EditAction.EndOfNextLine
                     bOk = TryMoveTo(ep, ep.Line + 1, 1)
                     If bOk Then
-                        bOk = MoveCursor(fm, ep, Definitions.EditAction.f)
+                        bOk = MoveCursor(fm, ep, AddInSupport.EditAction.EndOfLine)
                     End If
-                Case Definitions.EditAction.g
+                Case AddInSupport.EditAction.EndOfPreviousLine
                     bOk = TryMoveTo(ep, ep.Line - 1, 1)
                     If bOk Then
-                        bOk = MoveCursor(fm, ep, Definitions.EditAction.f)
+                        bOk = MoveCursor(fm, ep, AddInSupport.EditAction.EndOfLine)
                     End If
-                Case Definitions.EditAction.k
+                Case AddInSupport.EditAction.CharLeft
                     ep.CharLeft(1)
                     bOk = True
-                Case Definitions.EditAction.l
+                Case AddInSupport.EditAction.CharRight
                     ep.CharRight(1)
                     bOk = True
-                Case Definitions.EditAction.i
+                Case AddInSupport.EditAction.WordLeft
                     ep.WordLeft(1)
                     bOk = True
-                Case Definitions.EditAction.j
+                Case AddInSupport.EditAction.WordRight
                     ep.WordRight(1)
                     bOk = True
                 ' Skips spaces and tabs forward and stops on any other character or at the
                 ' document end; this case always returns False.
-                Case Definitions.EditAction.m
+                Case AddInSupport.EditAction.FirstNonBlank
                     Do
-                        sChar = GetTextMoved(fm, ep, Definitions.EditAction.l)
+                        sChar = GetTextMoved(fm, ep, AddInSupport.EditAction.CharRight)
                         Select Case sChar
                             Case " ", vbTab
-                                MoveCursor(fm, ep, Definitions.EditAction.l)
+                                MoveCursor(fm, ep, AddInSupport.EditAction.CharRight)
                             Case Else
                                 Exit Do
                         End Select
@@ -1714,7 +1714,7 @@ Friend Class EditHelper
 
     ''' <summary>
     ''' ExecutionFlags.Option1 as eAllowed allows every language, and ExecutionFlags.None as the
-    ''' language is never allowed; otherwise any shared bit allows it. With ErrorPolicy.b a
+    ''' language is never allowed; otherwise any shared bit allows it. With ErrorPolicy.ShowMessage a
     ''' refusal lists the allowed languages, one per line as "- name".
     ''' </summary>
     Friend Shared Function IsLanguageAllowed(ByVal fm As AddInHost, ByVal eLanguage As ExecutionFlags, ByVal eAllowed As ExecutionFlags, ByVal sFeature As String, ByVal ePolicy As Definitions.ErrorPolicy) As Boolean
@@ -1735,7 +1735,7 @@ Friend Class EditHelper
                     End If
             End Select
         End If
-        If Not bAllowed AndAlso ePolicy = Definitions.ErrorPolicy.b Then
+        If Not bAllowed AndAlso ePolicy = Definitions.ErrorPolicy.ShowMessage Then
             sLanguageName = LanguageNameMap.GetDisplayName(fm, eLanguage, AddInSupport.DisplayScope.b)
             For Each eFlag As ExecutionFlags In [Enum].GetValues(eAllowed.GetType())
                 If eFlag <> ExecutionFlags.None AndAlso (eAllowed And eFlag) = eFlag Then

@@ -25,7 +25,7 @@ Friend Class ExpandKeywordCommand
         ' A Nothing edit point gives False.
         Dim result As Boolean = False
         If wordInsertPoint IsNot Nothing Then
-            Dim previousCharacter As String = EditHelper.GetTextMoved(Host, wordInsertPoint, AddInSupport.TextPart.l)
+            Dim previousCharacter As String = EditHelper.GetTextMoved(Host, wordInsertPoint, AddInSupport.EditAction.CharRight)
             Select Case previousCharacter
                 ' An empty result counts as a boundary, so a word at the edge of the document
                 ' still qualifies.
@@ -45,7 +45,7 @@ Friend Class ExpandKeywordCommand
     Protected NotOverridable Overrides Function Execute() As Boolean
 
         Dim found As Boolean = False
-        Dim activeDocument As DocumentWrapper = DocumentFactory.GetDocument(Host, Definitions.ElementSource.d, ExecutionFlags.Option1, Definitions.ErrorPolicy.b)
+        Dim activeDocument As DocumentWrapper = DocumentFactory.GetDocument(Host, Definitions.ElementSource.ActiveCodeDocument, ExecutionFlags.Option1, Definitions.ErrorPolicy.ShowMessage)
         If activeDocument IsNot Nothing Then
 
             ' Determine if the cursor points to a keyword
@@ -60,7 +60,7 @@ Friend Class ExpandKeywordCommand
             End If
             Dim wordEndPoint As EditPoint = EditHelper.CreateEditPoint(Host, wordInsertPoint)
             ' If the cursor cannot be moved to the word end, found stays False.
-            If wordEndPoint IsNot Nothing AndAlso EditHelper.MoveCursor(Host, wordEndPoint, AddInSupport.TextPart.i) Then
+            If wordEndPoint IsNot Nothing AndAlso EditHelper.MoveCursor(Host, wordEndPoint, AddInSupport.EditAction.WordLeft) Then
                 Dim wordAtInsertPoint As String = EditHelper.GetTextRange(Host, wordInsertPoint, wordEndPoint)
                 ' An empty word never reaches the keyword lookup.
                 If wordAtInsertPoint <> "" Then

@@ -26,7 +26,7 @@ Friend Class FavoriteCodeElementsCommand
     ''' </summary>
     Protected Overrides Function Execute() As Boolean
         Dim Success As Boolean = False
-        Dim State As AddInSupport.UpdateContentState = AddInSupport.UpdateContentState.eUpdateContentState_NoAction
+        Dim State As AddInSupport.RefreshMode = AddInSupport.RefreshMode.KeepSort
 
         ' The wait cursor covers panel creation and loading and is restored before returning.
         Cursor.Current = Cursors.WaitCursor
@@ -36,7 +36,7 @@ Friend Class FavoriteCodeElementsCommand
             Dim CommandName As String = Host.GetString("TextCommandFavoriteCodeElements")
             Host.CreateToolWindow(m_UserControlFavoriteCodeElements, Name, CommandName, ImageId, Definitions.ToolWindowKind.eWindowPosition_Floating)
 
-            State = AddInSupport.UpdateContentState.eUpdateContentState_ContentInitializationNeeded
+            State = AddInSupport.RefreshMode.Full
         End If
 
         If Not m_UserControlFavoriteCodeElements Is Nothing Then

@@ -207,13 +207,13 @@ Friend NotInheritable Class FavoriteCodeElementsPanel
 #Region "Events"
 
     Private Sub OnFavoriteCodeElementAdded(ByVal CodeElement As FavoriteItem) Handles m_AddinContext.FavoriteCodeElementAdded
-        AddItemToList(CodeElement, AddInSupport.ListInsertMode.AddAndSelect)
+        AddItemToList(CodeElement, AddInSupport.ForceDisplay.Force)
     End Sub
 
     Private Sub OnSolutionChanged() Handles m_AddinContext.SolutionOpened, m_AddinContext.SolutionClosed
         ' Reloading on both open and close re-filters the favourites against the projects of the
         ' current solution.
-        LoadItems(AddInSupport.UpdateContentState.eUpdateContentState_NoAction)
+        LoadItems(AddInSupport.RefreshMode.KeepSort)
     End Sub
 
 #End Region

@@ -15,7 +15,7 @@ Friend Class FavoriteSolutionsCommand
         Dim ret As Boolean = False
         ' Stays Existing unless the window is created below. This tells LoadItemsAndFocus whether
         ' this is the first show.
-        Dim windowState As AddInSupport.ToolWindowState = AddInSupport.ToolWindowState.Existing
+        Dim windowState As AddInSupport.RefreshMode = AddInSupport.RefreshMode.KeepSort
 
         Cursor.Current = Cursors.WaitCursor
 
@@ -24,7 +24,7 @@ Friend Class FavoriteSolutionsCommand
             _userControl = New FavoriteSolutionsControl
             Dim caption As String = Host.GetString("TextCommandFavoriteSolutions")
             Host.CreateToolWindow(_userControl, Name, caption, ImageId, Definitions.ToolWindowKind.Dockable)
-            windowState = AddInSupport.ToolWindowState.Created
+            windowState = AddInSupport.RefreshMode.Full
         End If
 
         ' Show form

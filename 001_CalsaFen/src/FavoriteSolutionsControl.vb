@@ -289,9 +289,9 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
     ''' </summary>
     Private Sub App_FavoriteSolutionAdded(ByVal solutionFileName As String, ByVal scope As AddInSupport.OptionsScope) Handles App.FavoriteSolutionAdded
         If scope = AddInSupport.OptionsScope.AllUsers Then
-            LoadItems(AddInSupport.ToolWindowState.Existing)
+            LoadItems(AddInSupport.RefreshMode.KeepSort)
         Else
-            MyBase.AddItemToList(solutionFileName, AddInSupport.AddItemMode.SelectItem)
+            MyBase.AddItemToList(solutionFileName, AddInSupport.ForceDisplay.Force)
         End If
     End Sub
 
@@ -307,7 +307,7 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
     Private Sub App_WindowShown(ByVal window As WindowWrapper) Handles App.WindowShown
         ' Reloads only when the window shown is this tool window.
         If MyBase.CommandState.IsSameWindow(window) Then
-            LoadItems(AddInSupport.ToolWindowState.Existing)
+            LoadItems(AddInSupport.RefreshMode.KeepSort)
         End If
     End Sub
 

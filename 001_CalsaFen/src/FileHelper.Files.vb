@@ -65,7 +65,7 @@ Partial Friend NotInheritable Class FileHelper
     ''' Creates (or empties) a UTF-8 text file; Nothing when it cannot be created, which is
     ''' reported.
     ''' </summary>
-    Friend Shared Function CreateTextFile(ByVal host As AddInHost, ByVal fileName As String, ByVal mode As AddInSupport.ErrorMode) As StreamWriter
+    Friend Shared Function CreateTextFile(ByVal host As AddInHost, ByVal fileName As String, ByVal mode As Definitions.ErrorPolicy) As StreamWriter
         Try
             Return New StreamWriter(fileName, False, System.Text.Encoding.UTF8)
         Catch ex As Exception

@@ -901,7 +901,7 @@ Friend Class FilterHelper
                 Return enumerable.GetEnumerator
             Catch ex As Exception
                 If IsFatalException(ex) Then Throw
-                If errorPolicy = Definitions.ErrorPolicy.bTrue Then
+                If errorPolicy = Definitions.ErrorPolicy.ShowMessage Then
                     addinObject.ShowException(ex, "")
                 End If
             End Try
@@ -939,7 +939,7 @@ Friend Class FilterHelper
     End Function
 
     Friend Shared Sub OpenPath(ByVal addinObject As AddInHost, ByVal targetPath As String)
-        Call FileHelper.StartProcess(addinObject, targetPath, "open", "", ProcessWindowStyle.Normal, Definitions.OpenOptions.Failed, Definitions.ErrorPolicy.bTrue)
+        Call FileHelper.StartProcess(addinObject, targetPath, "open", "", ProcessWindowStyle.Normal, Definitions.OpenOptions.Failed, Definitions.ErrorPolicy.ShowMessage)
     End Sub
 
     Friend Shared Sub ShowDialogForm(ByVal addinObject As AddInHost)
@@ -1125,7 +1125,7 @@ Friend Class FilterHelper
         ' Nothing is returned for a missing resource even when the message is shown. The caller
         ' owns any returned stream and must dispose it.
         result = addinObject.Assembly.GetManifestResourceStream(resource)
-        If result Is Nothing AndAlso errorPolicy = Definitions.ErrorPolicy.bTrue Then
+        If result Is Nothing AndAlso errorPolicy = Definitions.ErrorPolicy.ShowMessage Then
             addinObject.ShowMessage("The assembly has not embedded the resource file '" & fileName & "'.", MessageBoxButtons.OK, MessageBoxIcon.Hand)
         End If
         Return result

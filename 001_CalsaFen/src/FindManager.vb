@@ -17,14 +17,6 @@ Friend NotInheritable Class FindManager
     Friend Sub Find(ByVal direction As Definitions.NodeDirection)
         If _activeResults Is Nothing OrElse _activeResults.IsDisposed Then Return
 
-        ' Next and Previous are the directions of the commands, Forward and Backward those of
-        ' the tree.
-        Select Case direction
-            Case Definitions.NodeDirection.Forward
-                direction = Definitions.NodeDirection.Forward
-            Case Definitions.NodeDirection.Backward
-                direction = Definitions.NodeDirection.Backward
-        End Select
         _activeResults.SelectNode(direction)
     End Sub
 

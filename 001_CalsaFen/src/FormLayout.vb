@@ -188,7 +188,7 @@ Friend Class FormLayout
          Cursor.Current = Cursors.WaitCursor
 
          ' Copy the control into the file
-         lStream = FileHelper.CreateTextFile(pCommand, lFileName, AddInSupport.ErrorMode.Report)
+         lStream = FileHelper.CreateTextFile(pCommand, lFileName, Definitions.ErrorPolicy.ShowMessage)
          If lStream Is Nothing = False Then
             If lTreeView Is Nothing = False Then
                TreeViewHelper.WriteNodesToStream(pCommand, lTreeView.Nodes, lStream, 1)
@@ -208,7 +208,7 @@ Friend Class FormLayout
       If pCommand.IsUnitTestingEnabled = AddInSupport.TestingMode.Disabled Then
 
          ' Open the file
-         FileHelper.StartProcess(pCommand, lFileName, "open", "", System.Diagnostics.ProcessWindowStyle.Normal, AddInSupport.OpenMode.Normal, AddInSupport.ErrorMode.Report)
+         FileHelper.StartProcess(pCommand, lFileName, "open", "", System.Diagnostics.ProcessWindowStyle.Normal, Definitions.OpenOptions.Normal, Definitions.ErrorPolicy.ShowMessage)
       End If
    End Sub
 

@@ -184,7 +184,7 @@ Friend Class InsertCodeElementHeaderCommand
                     If headerEndPoint IsNot Nothing Then
                         result = EditHelper.CreateEditPoint(Me.Host, headerEndPoint)
                         ' Moves the insertion point to the start of code on that position.
-                        EditHelper.MoveCursor(Me.Host, result, TextPart.StartOfCode)
+                        EditHelper.MoveCursor(Me.Host, result, EditAction.FirstNonBlank)
                     End If
                 End If
         End Select

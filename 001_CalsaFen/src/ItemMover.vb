@@ -568,7 +568,7 @@ Friend Class ItemMover
                         temp2 = j1.SubItems(index).Text
                         ' Only the first word of the cell is replaced. The text after the
                         ' first space is kept.
-                        temp = StringHelpers.TextAfterFirst(temp2, " ", AddInSupport.NotFoundBehavior.Standard, System.StringComparison.InvariantCulture)
+                        temp = StringHelpers.TextAfterFirst(temp2, " ", Definitions.NotFoundBehavior.Standard, System.StringComparison.InvariantCulture)
                         ' When nothing follows, the cell holds only the number.
                         If temp = "" Then
                             temp = nbr_noeud

@@ -583,7 +583,7 @@ Partial Friend Class LanguageSyntax
                         ' Only a non-attribute element in Option4 whose start point is followed by
                         ' "[" is scanned. Every other case returns a copy of containerStartPoint
                         ' unchanged, and Nothing when containerStartPoint is Nothing.
-                        If element.GetKind() <> AddInSupport.DeclarationKind.Attribute AndAlso EditHelper.GetTextMoved(host, containerStartPoint, Definitions.EditAction.CharRight) = "[" Then
+                        If element.GetKind() <> AddInSupport.DeclarationKind.Attribute AndAlso EditHelper.GetTextMoved(host, containerStartPoint, AddInSupport.EditAction.CharRight) = "[" Then
                             searchStart = EditHelper.CreateEditPoint(host, containerStartPoint)
                             If searchStart IsNot Nothing Then
                                 ' Each pass works on the rest of one line only, because lineEnd is
@@ -591,14 +591,14 @@ Partial Friend Class LanguageSyntax
                                 ' moves searchStart past a "]" on that line.
                                 Do While True
                                     lineEnd = EditHelper.CreateEditPoint(host, searchStart)
-                                    EditHelper.MoveCursor(host, lineEnd, Definitions.EditAction.EndOfLine)
+                                    EditHelper.MoveCursor(host, lineEnd, AddInSupport.EditAction.EndOfLine)
 
                                     If Not EditHelper.FindPatternInRange(host, searchStart, lineEnd, "[", AddInSupport.FindOption.MatchInHiddenText Or AddInSupport.FindOption.MatchCase Or AddInSupport.FindOption.SkipComments, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, element.GetLanguage(), matchStart, matchEnd, Nothing, found) Then
                                         Exit Do
                                     End If
                                     ' A "[" whose word reads "this" is treated as an indexer, not
                                     ' as the opening of an attribute list, so it ends the scan.
-                                    If found AndAlso EditHelper.GetTextMoved(host, matchStart, Definitions.EditAction.Word) = "this" Then
+                                    If found AndAlso EditHelper.GetTextMoved(host, matchStart, AddInSupport.EditAction.WordRight) = "this" Then
                                         found = False
                                     End If
                                     If found Then
@@ -612,7 +612,7 @@ Partial Friend Class LanguageSyntax
                                         ' Step past the "]" so the next search for "[" starts
                                         ' after this attribute list. Otherwise the same list would
                                         ' be found again.
-                                        EditHelper.MoveCursor(host, matchEnd, Definitions.EditAction.CharRight)
+                                        EditHelper.MoveCursor(host, matchEnd, AddInSupport.EditAction.CharRight)
                                         searchStart = EditHelper.CreateEditPoint(host, matchEnd)
                                     Else
                                         ' Once no more attribute lists are found, the declaration
@@ -620,12 +620,12 @@ Partial Friend Class LanguageSyntax
                                         ' the line empty, it starts at the first non-blank of the
                                         ' next line.
                                         result = EditHelper.CreateEditPoint(host, searchStart)
-                                        EditHelper.MoveCursor(host, result, Definitions.EditAction.FirstNonBlank)
+                                        EditHelper.MoveCursor(host, result, AddInSupport.EditAction.FirstNonBlank)
                                         If Not result.AtEndOfLine Then
                                             Exit Do
                                         End If
-                                        EditHelper.MoveCursor(host, result, Definitions.EditAction.LineDown)
-                                        EditHelper.MoveCursor(host, result, Definitions.EditAction.FirstNonBlank)
+                                        EditHelper.MoveCursor(host, result, AddInSupport.EditAction.NextLineStart)
+                                        EditHelper.MoveCursor(host, result, AddInSupport.EditAction.FirstNonBlank)
                                         Exit Do
                                     End If
                                 Loop
@@ -658,9 +658,9 @@ Partial Friend Class LanguageSyntax
                     ' single following space is stepped over. Result is Nothing when no brace is
                     ' found.
                     If text.StartsWith("{") Then
-                        EditHelper.MoveCursor(host, result, Definitions.EditAction.NextLineStart)
-                    ElseIf EditHelper.GetTextMoved(host, result, Definitions.EditAction.CharRight) = " " Then
-                        EditHelper.MoveCursor(host, result, Definitions.EditAction.CharRight)
+                        EditHelper.MoveCursor(host, result, AddInSupport.EditAction.NextLineStart)
+                    ElseIf EditHelper.GetTextMoved(host, result, AddInSupport.EditAction.CharRight) = " " Then
+                        EditHelper.MoveCursor(host, result, AddInSupport.EditAction.CharRight)
                     End If
                 End If
             End If

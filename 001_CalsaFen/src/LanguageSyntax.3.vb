@@ -1389,15 +1389,15 @@ Partial Friend Class LanguageSyntax
         ' Any other ContainerKind yields "".
         Select Case nAccess
             Case AddInSupport.AccessLevel.PrivateAccess
-                Return GetPrivateModifier(nLanguage, AddInSupport.OutputStyle.Standard)
+                Return GetPrivateModifier(nLanguage, Definitions.CasingMode.Normal)
             Case AddInSupport.AccessLevel.FriendAccess
-                Return GetInternalModifier(nLanguage, AddInSupport.OutputStyle.Standard)
+                Return GetInternalModifier(nLanguage, Definitions.CasingMode.Normal)
             Case AddInSupport.AccessLevel.ProtectedFriendAccess
-                Return GetProtectedInternalModifier(nLanguage, AddInSupport.OutputStyle.Standard)
+                Return GetProtectedInternalModifier(nLanguage, Definitions.CasingMode.Normal)
             Case AddInSupport.AccessLevel.PublicAccess
-                Return GetPublicModifier(nLanguage, AddInSupport.OutputStyle.Standard)
+                Return GetPublicModifier(nLanguage, Definitions.CasingMode.Normal)
             Case AddInSupport.AccessLevel.ProtectedAccess
-                Return GetProtectedModifier(nLanguage, AddInSupport.OutputStyle.Standard)
+                Return GetProtectedModifier(nLanguage, Definitions.CasingMode.Normal)
         End Select
 
         Return ""

@@ -459,7 +459,7 @@ Partial Friend Class LanguageSyntax
                 ' parameter name. The name is the text after the first space of parameters: "int
                 ' index" with field "_items" gives "_items[index]".
                 If name = "this" Then
-                    indexName = StringHelpers.TextAfterFirst(parameters, " ", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture).Trim()
+                    indexName = StringHelpers.TextAfterFirst(parameters, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture).Trim()
                     fieldName = fieldName & "[" & indexName & "]"
                 End If
                 If canRead Then

@@ -314,7 +314,7 @@ Partial Friend Class LanguageSyntax
                                 item = item.Trim
                                 If item <> "" Then
 
-                                    declarationText = StringHelpers.TextBeforeFirst(item, "=", Definitions.SplitOptions.Before, StringComparison.InvariantCulture)
+                                    declarationText = StringHelpers.TextBeforeFirst(item, "=", Definitions.NotFoundBehavior.Before, StringComparison.InvariantCulture)
 
                                     ' The last ">" ends a generic type, so "List<int> items"
                                     ' splits into "List<int>" and " items". The name is
@@ -325,16 +325,16 @@ Partial Friend Class LanguageSyntax
                                         itemName = declarationText.Substring(bracketIndex + 1)
 
                                     ElseIf itemIndex = 0 Then
-                                        itemName = StringHelpers.TextAfterFirst(declarationText, " ", Definitions.SplitOptions.After, StringComparison.InvariantCulture)
-                                        typeName = StringHelpers.TextBeforeFirst(declarationText, " ", Definitions.SplitOptions.After, StringComparison.InvariantCulture)
+                                        itemName = StringHelpers.TextAfterFirst(declarationText, " ", Definitions.NotFoundBehavior.After, StringComparison.InvariantCulture)
+                                        typeName = StringHelpers.TextBeforeFirst(declarationText, " ", Definitions.NotFoundBehavior.After, StringComparison.InvariantCulture)
 
                                     ElseIf declarationText.IndexOf(" ") > 0 Then
-                                        itemName = StringHelpers.TextAfterFirst(declarationText, " ", Definitions.SplitOptions.After, StringComparison.InvariantCulture)
-                                        typeName = StringHelpers.TextBeforeFirst(declarationText, " ", Definitions.SplitOptions.After, StringComparison.InvariantCulture)
+                                        itemName = StringHelpers.TextAfterFirst(declarationText, " ", Definitions.NotFoundBehavior.After, StringComparison.InvariantCulture)
+                                        typeName = StringHelpers.TextBeforeFirst(declarationText, " ", Definitions.NotFoundBehavior.After, StringComparison.InvariantCulture)
 
                                     ElseIf declarationText.IndexOf(ControlChars.Tab) > 0 Then
-                                        itemName = StringHelpers.TextAfterFirst(declarationText, vbTab, Definitions.SplitOptions.After, StringComparison.InvariantCulture)
-                                        typeName = StringHelpers.TextBeforeFirst(declarationText, vbTab, Definitions.SplitOptions.After, StringComparison.InvariantCulture)
+                                        itemName = StringHelpers.TextAfterFirst(declarationText, vbTab, Definitions.NotFoundBehavior.After, StringComparison.InvariantCulture)
+                                        typeName = StringHelpers.TextBeforeFirst(declarationText, vbTab, Definitions.NotFoundBehavior.After, StringComparison.InvariantCulture)
 
                                     Else
                                         ' With no separator the item is a bare name, and
@@ -565,10 +565,10 @@ Partial Friend Class LanguageSyntax
                         item = item.Trim
 
                         'declarationText = the declaration without its initial value
-                        declarationText = StringHelpers.TextBeforeFirst(item, "=", Definitions.SplitOptions.Before, StringComparison.InvariantCulture)
+                        declarationText = StringHelpers.TextBeforeFirst(item, "=", Definitions.NotFoundBehavior.Before, StringComparison.InvariantCulture)
 
                         'itemName = the name, before "As"
-                        itemName = StringHelpers.TextBeforeFirst(declarationText, " As ", Definitions.SplitOptions.Before, StringComparison.InvariantCultureIgnoreCase)
+                        itemName = StringHelpers.TextBeforeFirst(declarationText, " As ", Definitions.NotFoundBehavior.Before, StringComparison.InvariantCultureIgnoreCase)
 
                         'if the name contains a "(", it is an array
                         If itemName.IndexOf("(") >= 0 Then
@@ -666,7 +666,7 @@ Partial Friend Class LanguageSyntax
             Dim typeName As String
 
             'get the type, after "As"
-            typeName = StringHelpers.TextAfterFirst(declarationText, " As ", Definitions.SplitOptions.After, StringComparison.InvariantCulture)
+            typeName = StringHelpers.TextAfterFirst(declarationText, " As ", Definitions.NotFoundBehavior.After, StringComparison.InvariantCulture)
             ' Without an "As" clause, the type inherited from a later item is used and no
             ' resolution is attempted, so resolvedType stays Nothing. In Detailed mode the
             ' check below then drops the item.
@@ -779,7 +779,7 @@ Partial Friend Class LanguageSyntax
 
                             If found Then Exit Do
 
-                            If Not EditHelper.MoveCursor(host, startPoint, Definitions.EditAction.LineDown) Then Exit Do
+                            If Not EditHelper.MoveCursor(host, startPoint, AddInSupport.EditAction.NextLineStart) Then Exit Do
 
                         Loop
                     End If
@@ -932,12 +932,12 @@ Partial Friend Class LanguageSyntax
             If result Then
                 ' When the text before the first "=", or before the first "(", holds no space
                 ' or tab, the line is not treated as a declaration.
-                Dim beforeText As String = StringHelpers.TextBeforeFirst(text, "=", Definitions.SplitOptions.After, StringComparison.InvariantCulture)
+                Dim beforeText As String = StringHelpers.TextBeforeFirst(text, "=", Definitions.NotFoundBehavior.After, StringComparison.InvariantCulture)
                 If beforeText <> "" AndAlso beforeText.IndexOf(" ") = -1 AndAlso beforeText.IndexOf(ControlChars.Tab) = -1 Then
                     result = False
                 End If
                 If result Then
-                    beforeText = StringHelpers.TextBeforeFirst(text, "(", Definitions.SplitOptions.After, StringComparison.InvariantCulture)
+                    beforeText = StringHelpers.TextBeforeFirst(text, "(", Definitions.NotFoundBehavior.After, StringComparison.InvariantCulture)
                     If beforeText <> "" AndAlso beforeText.IndexOf(" ") = -1 AndAlso beforeText.IndexOf(ControlChars.Tab) = -1 Then
                         result = False
                     End If
@@ -960,7 +960,7 @@ Partial Friend Class LanguageSyntax
                 If language = ExecutionFlags.Option2 Then
                     'join the continued lines
                     Do While text.EndsWith(" _")
-                        If Not EditHelper.MoveCursor(host, point, Definitions.EditAction.LineDown) Then
+                        If Not EditHelper.MoveCursor(host, point, AddInSupport.EditAction.NextLineStart) Then
                             Exit Do
                         End If
                         nextText = EditHelper.GetLines(point, 1)

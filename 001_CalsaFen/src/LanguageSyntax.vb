@@ -661,7 +661,7 @@ Partial Friend Class LanguageSyntax
 
       ' Only the text from the line start to the caret is examined, so text after the caret cannot
       ' change the result.
-      Dim line As String = EditHelper.GetTextMoved(host, caretPos, AddInSupport.TextPart.LineStartToPoint)
+      Dim line As String = EditHelper.GetTextMoved(host, caretPos, AddInSupport.EditAction.StartOfLine)
 
       If line <> "" Then
          Dim line2 As String = line.Trim()
@@ -712,7 +712,7 @@ Partial Friend Class LanguageSyntax
                      intPos = StringHelpers.IndexOfWord(rest, "As")
                      If intPos >= 0 Then
                         result = rest.Substring(intPos + "As".Length).Trim()
-                        result = StringHelpers.TextBeforeFirst(result, "=", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)  ' remove default value
+                        result = StringHelpers.TextBeforeFirst(result, "=", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)  ' remove default value
                         result = result.Trim()
                      End If
                   End If
@@ -742,7 +742,7 @@ Partial Friend Class LanguageSyntax
                            ' in rest.
                            typeName = StringHelpers.ReplaceLastBetween(typeName, "<", ">", "")
                            If typeName <> "" Then
-                              typeName = StringHelpers.TextAfterLast(typeName, ".", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
+                              typeName = StringHelpers.TextAfterLast(typeName, ".", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
                               If typeName <> "" Then
                                  intPos = rest.IndexOf(typeName)
                                  ' intPos > 0 keeps the Substring(intPos - 1, 1) check inside
@@ -821,7 +821,7 @@ Partial Friend Class LanguageSyntax
             If Not EditHelper.FindPatternInRange(host, startPoint, endPoint, pattern, flags, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, language, matchStart, matchEnd, ranges, found) Then Exit Do
             If Not found Then Exit Do
 
-            line1 = EditHelper.GetTextMoved(host, matchEnd, AddInSupport.TextPart.PointToLineEnd)
+            line1 = EditHelper.GetTextMoved(host, matchEnd, AddInSupport.EditAction.EndOfLine)
 
             ' Examples: C-style " (Exception ex)" becomes "Exception ex". VB " ex As Exception"
             ' becomes "ex Exception" after the " As " removal below. Both leave two words, with
@@ -836,14 +836,14 @@ Partial Friend Class LanguageSyntax
 
             ' With no space, as in "catch (Exception)" with no variable, line4 is "" and this
             ' match is skipped.
-            line4 = StringHelpers.TextBeforeFirst(line1, " ", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+            line4 = StringHelpers.TextBeforeFirst(line1, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
             If line4 <> "" Then
-               line1 = StringHelpers.TextAfterFirst(line1, " ", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+               line1 = StringHelpers.TextAfterFirst(line1, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                If line1 <> "" Then
                   line1 = line1.Trim(" "c, ChrW(9))
                   ' The second word may end the line, so the whole text is kept when no space
                   ' follows. Any further words, such as a VB When filter, are ignored.
-                  line6 = StringHelpers.TextBeforeFirst(line1, " ", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
+                  line6 = StringHelpers.TextBeforeFirst(line1, " ", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
                   If line6 <> "" Then
                      ' VB: "Catch ex As Exception", C-style: "catch (Exception ex)"
                      Select Case language
@@ -896,7 +896,7 @@ Partial Friend Class LanguageSyntax
             If Not EditHelper.FindPatternInRange(host, startPoint, endPoint, pattern, flags, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, language, matchStart, matchEnd, ranges, found) Then Exit Do
             If Not found Then Exit Do
 
-            line1 = EditHelper.GetTextMoved(host, matchEnd, AddInSupport.TextPart.PointToLineEnd)
+            line1 = EditHelper.GetTextMoved(host, matchEnd, AddInSupport.EditAction.EndOfLine)
 
             ' The leading "(" of a C-style foreach is trimmed so the first word is the type.
             line1 = line1.Trim(" "c, ChrW(9), "("c)
@@ -906,26 +906,26 @@ Partial Friend Class LanguageSyntax
             Select Case language
                Case ExecutionFlags.Option4, ExecutionFlags.Option8, ExecutionFlags.Option32, ExecutionFlags.Option16
                   ' foreach (Type item in list)
-                  typeName = StringHelpers.TextBeforeFirst(line1, " ", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+                  typeName = StringHelpers.TextBeforeFirst(line1, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                   ' If no space follows the type, typeName is "" and this match gives no result.
                   If typeName <> "" Then
-                     line1 = StringHelpers.TextAfterFirst(line1, " ", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+                     line1 = StringHelpers.TextAfterFirst(line1, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                      If line1 <> "" Then
                         line1 = line1.Trim(" "c, ChrW(9))
-                        variableName = StringHelpers.TextBeforeFirst(line1, " ", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+                        variableName = StringHelpers.TextBeforeFirst(line1, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                      End If
                   End If
 
                Case ExecutionFlags.Option2
                   ' For Each item As Type In list
-                  variableName = StringHelpers.TextBeforeFirst(line1, " As ", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+                  variableName = StringHelpers.TextBeforeFirst(line1, " As ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                   ' The " As " search is case-sensitive, and "For Each item In list" without a
                   ' type gives an empty variableName, so it is skipped. Example: " item As Integer
                   ' In list" gives variableName "item" and typeName "Integer".
                   If variableName <> "" Then
-                     line1 = StringHelpers.TextAfterFirst(line1, " As ", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+                     line1 = StringHelpers.TextAfterFirst(line1, " As ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                      line1 = line1.Trim(" "c, ChrW(9))
-                     typeName = StringHelpers.TextBeforeFirst(line1, " ", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+                     typeName = StringHelpers.TextBeforeFirst(line1, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                   End If
             End Select
 

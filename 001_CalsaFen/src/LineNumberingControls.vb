@@ -212,10 +212,10 @@ Friend MustInherit Class LineNumberingCommandBase
 
             If Not startPoint Is Nothing And Not endPoint Is Nothing Then
 
-                result = EditHelper.MoveCursor(Me.Host, startPoint, AddInSupport.TextPart.StartOfLine)
+                result = EditHelper.MoveCursor(Me.Host, startPoint, AddInSupport.EditAction.StartOfLine)
 
                 If result Then
-                    result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.TextPart.StartOfLine)
+                    result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.EditAction.StartOfLine)
                 End If
 
                 If result Then
@@ -263,7 +263,7 @@ Friend MustInherit Class LineNumberingCommandBase
         Dim lineNumbered As Boolean
         Dim result As Boolean = True
 
-        EditHelper.MoveCursor(Me.Host, startPoint, AddInSupport.TextPart.StartOfLine)
+        EditHelper.MoveCursor(Me.Host, startPoint, AddInSupport.EditAction.StartOfLine)
 
         Dim currentInsertPoint As EditPoint
         Dim lastNumberedLine As String
@@ -620,7 +620,7 @@ Friend MustInherit Class LineJoiningCommandBase
                 ' A comment line breaks any run. The next run starts on the following line.
                 If LanguageSyntax.IsCommentLine(language, textLine) Then
 
-                    If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.LineDown) Then
+                    If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.EditAction.NextLineStart) Then
                         Exit Do
                     End If
 
@@ -630,7 +630,7 @@ Friend MustInherit Class LineJoiningCommandBase
 
                     processedText = AddString(processedText, textLine, nextLinePrefix)
 
-                    If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.LineDown) Then
+                    If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.EditAction.NextLineStart) Then
                         Exit Do
                     End If
 
@@ -639,7 +639,7 @@ Friend MustInherit Class LineJoiningCommandBase
                     ' reached last line of code block to combine
                     If processedText <> "" Then
                         processedText = AddString(processedText, textLine, nextLinePrefix)
-                        result = EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.EndOfLine)
+                        result = EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.EditAction.EndOfLine)
                         If result Then
                             result = EditHelper.ReplaceTextBetween(Me.Host, matchStartPoint, currentPoint, processedText, Definitions.ReplaceFlags.None)
                         End If
@@ -648,7 +648,7 @@ Friend MustInherit Class LineJoiningCommandBase
 
                     If result Then
 
-                        If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.TextPart.LineDown) Then
+                        If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.EditAction.NextLineStart) Then
                             Exit Do
                         End If
 
@@ -693,11 +693,11 @@ Friend MustInherit Class LineJoiningCommandBase
 
         If item IsNot Nothing Then
 
-            result = EditHelper.MoveCursor(Me.Host, startPoint, AddInSupport.TextPart.StartOfLine)
+            result = EditHelper.MoveCursor(Me.Host, startPoint, AddInSupport.EditAction.StartOfLine)
 
             ' A selection ending at column 0 does not take in that line.
             If result AndAlso Not endPoint.AtStartOfLine Then
-                result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.TextPart.EndOfLine)
+                result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.EditAction.EndOfLine)
             End If
 
             If result Then

@@ -345,7 +345,7 @@ Friend NotInheritable Class MethodCallersCommand
                 Do
                     caller = New CallerItem(typeElement.FullName, prefix & " " & typeName, AddInSupport.CallerItemKind.Declared)
                     callers.Add(caller)
-                    typeName = StringHelpers.TextAfterFirst(typeName, ".", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+                    typeName = StringHelpers.TextAfterFirst(typeName, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                     If typeName = "" Then
                         Exit Do
                     End If
@@ -415,7 +415,7 @@ Friend NotInheritable Class MethodCallersCommand
                 declarationPoint = memberElement.FindDeclarationStart(Definitions.ElementKind.Whole)
                 For Each implementedName In implementedNames
                     displayName = StringHelpers.RemoveQualifierBefore(implementedName, itemLanguage)
-                    interfaceName = StringHelpers.TextBeforeLast(implementedName, ".", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+                    interfaceName = StringHelpers.TextBeforeLast(implementedName, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                     resolver = Me.GetResultFor(project)
                     resolved = resolver.ResolveType(interfaceName, Definitions.DeclarationRole.TypeName, item, typeElement, declarationPoint, Definitions.ErrorPolicy.Silent)
                     If resolved IsNot Nothing Then
@@ -762,7 +762,7 @@ Friend NotInheritable Class MethodCallersCommand
     ''' </summary>
     Private Function GetTextBefore(ByVal point As EditPoint) As String
         Dim index As Integer
-        Dim text As String = EditHelper.GetTextMoved(Me.Host, point, AddInSupport.TextPart.StartOfLine)
+        Dim text As String = EditHelper.GetTextMoved(Me.Host, point, AddInSupport.EditAction.StartOfLine)
 
         If text <> "" Then
             Dim separators As Char() = New Char() {ControlChars.Tab, " "c, "!"c, "#"c, "$"c, "%"c, "&"c, "'"c, "("c, "*"c, ","c, "+"c, _
@@ -784,7 +784,7 @@ Friend NotInheritable Class MethodCallersCommand
     ''' </summary>
     Private Function GetTextAfter(ByVal point As EditPoint) As String
         Dim index As Integer
-        Dim text As String = EditHelper.GetTextMoved(Me.Host, point, AddInSupport.TextPart.EndOfLine)
+        Dim text As String = EditHelper.GetTextMoved(Me.Host, point, AddInSupport.EditAction.EndOfLine)
 
         If text <> "" Then
             Dim separators As Char() = New Char() {ControlChars.Tab, " "c, "!"c, "#"c, "$"c, "%"c, "&"c, "'"c, "("c, ")"c, "*"c, ","c, "+"c, _

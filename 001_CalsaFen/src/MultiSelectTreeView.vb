@@ -437,7 +437,7 @@ Friend Class MultiSelectTreeView
             ' after EndUpdate.
             Me.BeginUpdate()
             For Each n1 As TreeNode In Me.SelectionList
-                TreeViewHelper.ExpandNodeRecursive(Hote, n1, AddInSupport.ExpandScope.All, -1)
+                TreeViewHelper.ExpandNodeRecursive(Hote, n1, Definitions.InsertScope.All, -1)
             Next
         Finally
             Me.EndUpdate()

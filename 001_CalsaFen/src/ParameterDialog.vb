@@ -87,9 +87,14 @@ Friend Class ParameterDialog
         tab.UseVisualStyleBackColor = True
         Dim top As Integer = 6
         Dim explanation As String = page.Caption
-        If explanation <> "" Then
+        Dim icon As Image = page.Icon
+        ' A run with a picture of its own (CommandButtonBase) shows it over a page that has none.
+        If icon Is Nothing AndAlso TypeOf _command Is CommandButtonBase Then
+            icon = DirectCast(_command, CommandButtonBase).Image
+        End If
+        If explanation <> "" OrElse icon IsNot Nothing Then
             Dim left As Integer = 6
-            Dim icon As Image = page.Icon
+            Dim bottom As Integer = top
             If icon IsNot Nothing Then
                 Dim picture As New PictureBox()
                 picture.SizeMode = PictureBoxSizeMode.AutoSize
@@ -97,6 +102,7 @@ Friend Class ParameterDialog
                 picture.Location = New Point(6, top)
                 tab.Controls.Add(picture)
                 left = picture.Right + 6
+                bottom = picture.Bottom
                 _tabs.ImageList.Images.Add(icon)
                 tab.ImageIndex = _tabs.ImageList.Images.Count - 1
             End If
@@ -106,7 +112,7 @@ Friend Class ParameterDialog
             label.MaximumSize = New Size(Math.Max(control.Width - left, 200), 0)
             label.AutoSize = True
             tab.Controls.Add(label)
-            top = Math.Max(label.Bottom, top + 32) + 6
+            top = Math.Max(label.Bottom, bottom) + 6
         End If
         control.Location = New Point(0, top)
         tab.Controls.Add(control)
@@ -151,7 +157,12 @@ Friend Class ParameterDialog
 
     Private Sub ParameterDialog_HelpRequested(ByVal sender As Object, ByVal hlpevent As HelpEventArgs) Handles Me.HelpRequested
         If _tabs.SelectedIndex >= 0 AndAlso _tabs.SelectedIndex < _pages.Count Then
-            HelpService.HandleHelpRequested(_host, _pages(_tabs.SelectedIndex).Tooltip, hlpevent)
+            Dim topic As String = _pages(_tabs.SelectedIndex).Tooltip
+            ' A page without a topic of its own uses the run's (CommandButtonBase).
+            If topic = "" AndAlso TypeOf _command Is CommandButtonBase Then
+                topic = DirectCast(_command, CommandButtonBase).HelpKeyword
+            End If
+            HelpService.HandleHelpRequested(_host, topic, hlpevent)
         End If
     End Sub
 

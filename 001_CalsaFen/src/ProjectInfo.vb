@@ -1160,7 +1160,7 @@ Friend Class ProjectInfo
                                     If value.StartsWith("""") And value.EndsWith("""") Then
                                         value = StringHelpers.TrimEnclosing(value, """"c, """"c)
                                     End If
-                                    value = StringHelpers.TextBeforeFirst(value, ",", Definitions.SplitOptions.WholeIfNotFound, StringComparison.InvariantCulture)
+                                    value = StringHelpers.TextBeforeFirst(value, ",", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
                                     result.Add(value)
                                 End If
                             Next

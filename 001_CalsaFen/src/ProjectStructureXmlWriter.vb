@@ -178,7 +178,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         Me._imagesFolder = imagesFolder
         Me._simplifyOutput = simplifyOutput
         ' The fields above are set even when the writer cannot be created.
-        Me._writer = FileHelper.CreateXmlWriter(Me.Host, filePath, encoding, Definitions.ErrorPolicy.b)
+        Me._writer = FileHelper.CreateXmlWriter(Me.Host, filePath, encoding, Definitions.ErrorPolicy.ShowMessage)
 
         ' Exit if the file could not be created
         If Me._writer Is Nothing Then
@@ -1659,7 +1659,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         If Not (properties Is Nothing) Then
 
             ' Get properties and exclude unreadable properties
-            If FilterHelper.GetEnumeratorSafe(Me.Host, properties, Definitions.ErrorPolicy.a) IsNot Nothing Then
+            If FilterHelper.GetEnumeratorSafe(Me.Host, properties, Definitions.ErrorPolicy.Silent) IsNot Nothing Then
 
                 Dim feasible As Boolean
 

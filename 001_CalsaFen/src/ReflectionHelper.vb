@@ -875,11 +875,11 @@ Friend Class ReflectionHelper
                 If type Is Nothing Then
                     ' Check the case of nested types
                     ' Get the outer type first
-                    nestedTypeRef = StringHelpers.TextBeforeLast(name, ".", Definitions.SplitOptions.None, StringComparison.InvariantCulture)
+                    nestedTypeRef = StringHelpers.TextBeforeLast(name, ".", Definitions.NotFoundBehavior.Standard, StringComparison.InvariantCulture)
                     If nestedTypeRef <> "" Then
                         outerType = ReflectionHelper.FindType(project, assembly, nestedTypeRef, Definitions.LookupMode2.FullName)
                         If outerType IsNot Nothing Then
-                            nestedName = StringHelpers.TextAfterLast(name, ".", Definitions.SplitOptions.None, StringComparison.InvariantCulture)
+                            nestedName = StringHelpers.TextAfterLast(name, ".", Definitions.NotFoundBehavior.Standard, StringComparison.InvariantCulture)
                             ' Nested types declared on a base class are also found. Each miss
                             ' moves to the base type, and the loop ends at the first match or when
                             ' the chain runs out.

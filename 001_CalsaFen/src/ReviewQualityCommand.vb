@@ -147,7 +147,7 @@ Friend NotInheritable Class ReviewQualityCommand
         If build Then
             ' A failed build cancels the review in both modes after the error message is
             ' shown.
-            If Not Host.SolutionManager.BuildSolution(Definitions.BuildKind.Full) Then
+            If Not Host.SolutionManager.BuildSolution(Definitions.BuildOption.Default) Then
                 result = False
                 Host.ShowMessage(Host.GetString("MsgSolutionWithBuildErrors"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
             End If
@@ -1151,7 +1151,7 @@ Friend NotInheritable Class ReviewQualityCommand
 
                     If checkControls Then
                         designer = New DesignerContext(Host, designerHost, language)
-                        controls = designer.CollectComponents(Definitions.ChildScope.All, Definitions.ComponentFilter.Controls Or Definitions.ComponentFilter.Components, Definitions.ArrangeFlags.Recursive, Definitions.SortMode.ByName)
+                        controls = designer.CollectComponents(Definitions.ChildScope.All, Definitions.SelectionSource.Root Or Definitions.SelectionSource.Selection, Definitions.ArrangeFlags.Recursive, Definitions.SortMode.ByName)
                     End If
 
                     If checkCode Then

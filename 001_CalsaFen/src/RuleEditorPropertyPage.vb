@@ -34,7 +34,7 @@ Partial Friend Class RuleEditorPropertyPage
             Definitions.ConditionFlags.PropertyEditor Or Definitions.ConditionFlags.OperatorEditor Or Definitions.ConditionFlags.Value _
             Or Definitions.ConditionFlags.[Not] Or Definitions.ConditionFlags.[And] Or Definitions.ConditionFlags.[Or] _
             Or Definitions.ConditionFlags.Parentheses)
-        ComboBoxHelper2.FillGenderOptions(_extension, CollectionItemOperator, Definitions.CaseStyle2.ConditionOperators)
+        ComboBoxHelper2.FillGenderOptions(_extension, CollectionItemOperator, AddInSupport.CaseMode.Lower)
         ComboBoxHelper2.FillByCategory(_extension, CollectionCountOperator, AddInSupport.PropertyKind.Number)
 
         Return success

@@ -1152,8 +1152,8 @@ Partial Friend MustInherit Class RuleNode
             ' "Properties", then "Item(""Name"")" with the argument "Name", then "Value". A dot
             ' inside a quoted argument is also taken as a separator, so paths must not carry "."
             ' inside an argument.
-            Dim remainingPath As String = StringHelpers.TextAfterFirst(name, ".", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
-            memberName = StringHelpers.TextBeforeFirst(name, ".", Definitions.SplitOptions.WholeIfNotFound, StringComparison.InvariantCulture)
+            Dim remainingPath As String = StringHelpers.TextAfterFirst(name, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+            memberName = StringHelpers.TextBeforeFirst(name, ".", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
 
             ' Get optional method argument
             Me.SplitMethodArgument(memberName, memberName, argument)
@@ -1225,10 +1225,10 @@ Partial Friend MustInherit Class RuleNode
             If text.EndsWith(endDelimiter) Then
                 text = text.Substring(0, text.Length - endDelimiter.Length)
 
-                Dim arguments As String = StringHelpers.TextAfterFirst(text, startDelimiter, Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
+                Dim arguments As String = StringHelpers.TextAfterFirst(text, startDelimiter, Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                 ' name keeps the text before "(". For "Item(""Path"")" this gives the name "Item",
                 ' and once the quotes are trimmed the argument is "Path".
-                name = StringHelpers.TextBeforeFirst(text, startDelimiter, Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
+                name = StringHelpers.TextBeforeFirst(text, startDelimiter, Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                 ' Only double-quoted string arguments are recognised. An unquoted argument such as
                 ' Item(1) leaves argument empty, and GetPropertyValue then does not invoke the
                 ' method at all.
@@ -2490,7 +2490,7 @@ Partial Friend MustInherit Class RuleNode
 
         If targetType IsNot Nothing Then
             source = New ComboSource(host, targetType)
-            descriptors = source.GetProperties(Definitions.MemberScope.Instance, Definitions.BrowsableFilter.All, Definitions.DesignerFilter.Visible, Definitions.ReadOnlyFilter.Include, Definitions.InheritanceFilter.Include)
+            descriptors = source.GetProperties(Definitions.PropertyScope.All, Definitions.PropertyFilter.All, Definitions.NamesMode.Include, Definitions.TabIndexMode.Include, Definitions.ExpansionMode.Expanded)
             If descriptors IsNot Nothing Then
                 For Each descriptor As PropertyDescriptorItem In descriptors.Values
                     If filter Is Nothing OrElse Not filter.Invoke(descriptor.Name) Then

@@ -13,14 +13,14 @@ Friend Class SortItem
     Private m_BeforeCodeComments As String = ""
     Private m_AfterComment As String = ""
 
-    Friend Sub New(ByVal C As CodeModelItem, ByVal Where As Definitions.DocumentationMode)
+    Friend Sub New(ByVal C As CodeModelItem, ByVal Where As AddInSupport.DocumentationMode)
 
         Me.m_Ref = C
         Me.m_Name = C.Name(AddInSupport.AttributeNameKind.VarName)
         Me.m_AnchorName = C.GetDeclarationText(AddInSupport.DeclarationKind.FullAnchorName)
 
         Dim StartWay As Definitions.ElementKind
-        If Where = Definitions.DocumentationMode.WithoutDocumentation Then
+        If Where = AddInSupport.DocumentationMode.WithoutDocumentation Then
             StartWay = Definitions.ElementKind.WithDocumentation
         Else
             StartWay = Definitions.ElementKind.WithoutAttributes

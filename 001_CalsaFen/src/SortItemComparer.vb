@@ -62,8 +62,8 @@ Friend Class SortItemComparer
         I = CaseInsensitiveComparer.CompareIgnoreCase(F1.Name, F2.Name)
 
         If I = 0 Then
-            Uc1 = StringHelpers.TextAfterFirst(F1.SortName, F1.Name, Definitions.SplitOptions.WithoutModuleName, StringComparison.InvariantCulture)
-            Uc2 = StringHelpers.TextAfterFirst(F2.SortName, F2.Name, Definitions.SplitOptions.WithoutModuleName, StringComparison.InvariantCulture)
+            Uc1 = StringHelpers.TextAfterFirst(F1.SortName, F1.Name, Definitions.NotFoundBehavior.WithoutModuleName, StringComparison.InvariantCulture)
+            Uc2 = StringHelpers.TextAfterFirst(F2.SortName, F2.Name, Definitions.NotFoundBehavior.WithoutModuleName, StringComparison.InvariantCulture)
             I = CaseInsensitiveComparer.CompareIgnoreCase(Uc1, Uc2)
         End If
 

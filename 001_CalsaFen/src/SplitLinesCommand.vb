@@ -97,7 +97,7 @@ Friend NotInheritable Class SplitLinesCommand
             ' Get the text of the current line and move to its end
             curLine = EditHelper.GetLines(endPoint, 1)
             ' On an empty line the cursor is not moved and result keeps its previous value.
-            If curLine <> "" Then result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.TextPart.EndOfLine)
+            If curLine <> "" Then result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.EditAction.EndOfLine)
             ' Blank lines and lines holding only a comment are never split.
             If result AndAlso curLine.Trim.Length > 0 AndAlso Not LanguageSyntax.IsCommentLine(scope, curLine.Trim) Then
 
@@ -193,7 +193,7 @@ Friend NotInheritable Class SplitLinesCommand
                 ' Only a result of -1 keeps the loop going; it is checked at the end of the
                 ' current line and again after moving to the next one.
                 If EditHelper.ComparePoints(endPoint, selectionEnd) <> -1 Then Exit While
-                result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.TextPart.LineDown)
+                result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.EditAction.NextLineStart)
                 If result Then
                     If EditHelper.ComparePoints(endPoint, selectionEnd) <> -1 Then Exit While
                     ' startPoint follows endPoint onto the next line before that line is read.

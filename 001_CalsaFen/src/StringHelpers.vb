@@ -398,7 +398,7 @@ Friend Class StringHelpers
     ''' </summary>
     Friend Shared Function TextBeforeLast(ByVal text As String, _
                                           ByVal search As String, _
-                                          ByVal notFound As AddInSupport.NotFoundBehavior, _
+                                          ByVal notFound As Definitions.NotFoundBehavior, _
                                           Optional ByVal comparison As StringComparison = StringComparison.InvariantCulture) As String
 
         Dim position As Integer
@@ -411,7 +411,7 @@ Friend Class StringHelpers
             If position > 0 Then
                 result = text.Substring(0, position)
                 result = result.TrimEnd()
-            ElseIf notFound = AddInSupport.NotFoundBehavior.ReturnText Then
+            ElseIf notFound = Definitions.NotFoundBehavior.ReturnText Then
                 result = text
             End If
         End If
@@ -423,7 +423,7 @@ Friend Class StringHelpers
     ''' </summary>
     Friend Shared Function TextAfterLast(ByVal text As String, _
                                          ByVal search As String, _
-                                         ByVal notFound As AddInSupport.NotFoundBehavior, _
+                                         ByVal notFound As Definitions.NotFoundBehavior, _
                                          Optional ByVal comparison As StringComparison = StringComparison.InvariantCulture) As String
 
         Dim position As Integer
@@ -435,7 +435,7 @@ Friend Class StringHelpers
             If position >= 0 Then
                 result = text.Substring(position + search.Length)
                 result = result.TrimStart()
-            ElseIf notFound = AddInSupport.NotFoundBehavior.ReturnText Then
+            ElseIf notFound = Definitions.NotFoundBehavior.ReturnText Then
                 result = text
             End If
         End If
@@ -447,7 +447,7 @@ Friend Class StringHelpers
     ''' </summary>
     Friend Shared Function TextBeforeFirst(ByVal text As String, _
                                            ByVal search As String, _
-                                           ByVal notFound As AddInSupport.NotFoundBehavior, _
+                                           ByVal notFound As Definitions.NotFoundBehavior, _
                                            Optional ByVal comparison As StringComparison = StringComparison.InvariantCulture) As String
 
         Dim position As Integer
@@ -459,7 +459,7 @@ Friend Class StringHelpers
             If position > 0 Then
                 result = text.Substring(0, position)
                 result = result.TrimEnd()
-            ElseIf notFound = AddInSupport.NotFoundBehavior.ReturnText Then
+            ElseIf notFound = Definitions.NotFoundBehavior.ReturnText Then
                 result = text
             End If
         End If
@@ -471,7 +471,7 @@ Friend Class StringHelpers
     ''' </summary>
     Friend Shared Function TextAfterFirst(ByVal text As String, _
                                           ByVal search As String, _
-                                          ByVal notFound As AddInSupport.NotFoundBehavior, _
+                                          ByVal notFound As Definitions.NotFoundBehavior, _
                                           Optional ByVal comparison As StringComparison = StringComparison.InvariantCulture) As String
 
         Dim position As Integer
@@ -482,7 +482,7 @@ Friend Class StringHelpers
             If position >= 0 Then
                 result = text.Substring(position + search.Length)
                 result = result.TrimStart()
-            ElseIf notFound = AddInSupport.NotFoundBehavior.ReturnText Then
+            ElseIf notFound = Definitions.NotFoundBehavior.ReturnText Then
                 result = text
             End If
         End If

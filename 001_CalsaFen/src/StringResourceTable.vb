@@ -9,7 +9,7 @@ Friend Class StringResourceTable
         _fullName = fullName
         ' Text after the last dot, or the whole name when there is none, e.g. "A.B.Strings" gives
         ' "Strings".
-        _shortName = StringHelpers.TextAfterLast(fullName, ".", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
+        _shortName = StringHelpers.TextAfterLast(fullName, ".", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
     End Sub
 
     Friend Sub AddValue(ByVal flags As ExecutionFlags, ByVal value As String)

@@ -12,7 +12,7 @@ Partial Class SymbolResolver
 
         If text <> "" AndAlso text.EndsWith(closeText) Then
             text = text.Substring(0, text.Length - closeText.Length)
-            arguments = StringHelpers.TextAfterFirst(text, openText, AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+            arguments = StringHelpers.TextAfterFirst(text, openText, Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
         End If
 
         Return arguments
@@ -364,8 +364,8 @@ Partial Class SymbolResolver
         Dim method As MethodInfo
         Dim prop As PropertyInfo
         Dim result As Type = Nothing
-        Dim nextMember As String = StringHelpers.TextBeforeFirst(remainder, ".", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
-        Dim rest As String = StringHelpers.TextAfterFirst(remainder, ".", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+        Dim nextMember As String = StringHelpers.TextBeforeFirst(remainder, ".", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
+        Dim rest As String = StringHelpers.TextAfterFirst(remainder, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
 
         For Each member In members
             If member.Name = name Then

@@ -637,8 +637,8 @@ Friend Class SymbolResolver
 
         If name <> "" Then
             remainder = GetBaseName(remainder)
-            Dim nextMember As String = StringHelpers.TextBeforeFirst(remainder, ".", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
-            Dim rest As String = StringHelpers.TextAfterFirst(remainder, ".", AddInSupport.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+            Dim nextMember As String = StringHelpers.TextBeforeFirst(remainder, ".", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
+            Dim rest As String = StringHelpers.TextAfterFirst(remainder, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
 
             If item IsNot Nothing Then
                 children = item.GetChildren(AddInSupport.SearchScope.Members, Definitions.ChildQuery.All)

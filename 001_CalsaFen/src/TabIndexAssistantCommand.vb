@@ -29,7 +29,7 @@ Friend Class TabIndexAssistantCommand
             mMyUserControl = New TabIndexAssistantView()
 
             Dim t As String = Host.GetString("TextCommandTabIndexAssistant")
-            Host.CreateToolWindow(mMyUserControl, Name, t, ImageId, Definitions.DockPosition.Right)
+            Host.CreateToolWindow(mMyUserControl, Name, t, ImageId, Definitions.ToolWindowKind.Dockable)
         End If
 
         If Not mMyUserControl Is Nothing Then

@@ -67,7 +67,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
         _wizardPanel = New ItemMover(HostProperty)
         ' The move buttons and the tooltip are handed to the mover, which raises BeforeMove,
         ' AfterMove, ItemFilter and ItemRenumbered back to this view.
-        _wizardPanel.Initialize(TabIndexList, Me.ToolTip, MoveUpButton, MoveDownButton, HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.MoveableItemsListView).ImageList, Definitions.MoverOptions.Standard)
+        _wizardPanel.Initialize(TabIndexList, Me.ToolTip, MoveUpButton, MoveDownButton, HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.MoveableItemsListView).ImageList, AddInSupport.ItemLevelMode.Standard)
         TabIndexList.SmallImageList = HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
     End Sub
 
@@ -199,7 +199,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
         Dim context As DesignerContext = Session
 
         If Not context Is Nothing Then
-            Return context.CollectComponents(Definitions.ChildScope.All, Definitions.ComponentFilter.Visible, Definitions.ArrangeFlags.Enabled Or Definitions.ArrangeFlags.Visible, sortMode)
+            Return context.CollectComponents(Definitions.ChildScope.All, Definitions.SelectionSource.Root, Definitions.ArrangeFlags.Enabled Or Definitions.ArrangeFlags.Visible, sortMode)
         End If
 
         Return Nothing

@@ -94,7 +94,8 @@ Friend MustInherit Class TemplateBase
         _description = ReadString(node, _nodeDescription, _description)
         _language = CType(CInt(ReadString(node, _nodeLanguage, CInt(_language).ToString())), ExecutionFlags)
         _category = ReadString(node, _nodeCategory, _category)
-        _text = ReadString(node, _nodeText, _text)
+        ' XML reading turns CR LF into LF; the template text keeps CR LF line ends.
+        _text = ReadString(node, _nodeText, _text).Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf)
         _notes = ReadString(node, _nodeNotes, _notes)
     End Sub
 

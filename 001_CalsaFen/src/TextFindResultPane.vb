@@ -251,7 +251,7 @@ Friend Class TextFindResultPane
             Dim iEPStart As EditPoint = EditHelper.CreateStartEditPoint(Connect, iDocument)
             If Not iEPStart Is Nothing Then
                 Dim iEPEnd As EditPoint = EditHelper.CreateStartEditPoint(Connect, iDocument)
-                If Not iEPEnd Is Nothing AndAlso EditHelper.MoveCursor(Connect, iEPEnd, Definitions.EditAction.EndOfDocument) Then
+                If Not iEPEnd Is Nothing AndAlso EditHelper.MoveCursor(Connect, iEPEnd, AddInSupport.EditAction.EndOfDocument) Then
                     Try
                         Dim s As String = EditHelper.GetTextRange(Connect, iEPStart, iEPEnd)
                         ' Replaces the whole document with its own text, keeping markers. A
@@ -497,8 +497,8 @@ Friend Class TextFindResultPane
                                         text = ReplaceWildCards(text, foundText, foundLines, textBefore, textAfter, projectItem, codeElement)
 
                                         ' replace whole lines
-                                        If EditHelper.MoveCursor(Connect, iEPStart, Definitions.EditAction.StartOfLine) Then
-                                            If EditHelper.MoveCursor(Connect, iEPEnd, Definitions.EditAction.EndOfLine) Then
+                                        If EditHelper.MoveCursor(Connect, iEPStart, AddInSupport.EditAction.StartOfLine) Then
+                                            If EditHelper.MoveCursor(Connect, iEPEnd, AddInSupport.EditAction.EndOfLine) Then
                                                 ReplaceInNode = EditHelper.ReplaceTextBetween(Connect, iEPStart, iEPEnd, text, Definitions.ReplaceFlags.PreserveEmptyLines)
                                             End If
                                         End If

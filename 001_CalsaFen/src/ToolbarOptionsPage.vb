@@ -43,7 +43,7 @@ Friend Class ToolbarOptionsPage
 
         ' The page keeps its own copy of the small image set, so images appended for buttons never
         ' touch the shared set.
-        For Each buttonImage As Image In _host.ThemeManager.GetPrimaryImages(AddInSupport.ImageListKind.Small).ImageList.Images
+        For Each buttonImage As Image In _host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList.Images
             Me._imageList.Images.Add(buttonImage)
         Next
 
@@ -143,12 +143,12 @@ Friend Class ToolbarOptionsPage
     End Function
 
     Private Sub AddButtonNodes(ByVal options As ToolbarsAndMenusOptions, ByVal images As ImageList)
-        Dim flags As New List(Of AddInSupport.CommandBarFlags)
+        Dim flags As New List(Of AddInSupport.CommandFlags2)
         ' Indexes 0 to 2 are taken: bar nodes use their Scope as the image index, and popup nodes
         ' use 2. Button images start at 3.
         _imageIndex = 3
 
-        Dim flag, popupFlag, barFlag, ownerFlag As AddInSupport.CommandBarFlags
+        Dim flag, popupFlag, barFlag, ownerFlag As AddInSupport.CommandFlags2
         Dim index As Integer
         Dim command As CommandBase
         Dim popupBar As CommandBar
@@ -168,7 +168,7 @@ Friend Class ToolbarOptionsPage
 
                 ' Collects every flag owned by this bar. These are the popups that can appear
                 ' under it.
-                For Each flag In [Enum].GetValues(GetType(AddInSupport.CommandBarFlags))
+                For Each flag In [Enum].GetValues(GetType(AddInSupport.CommandFlags2))
                     ownerFlag = _host.GetOwnerBar(flag)
                     If ownerFlag = barFlag Then
                         flags.Add(flag)
@@ -211,7 +211,7 @@ Friend Class ToolbarOptionsPage
         ' agree.
         Dim key As String = CommandBarHelper.GetCommandShortName(popupName)
 
-        node = New ToolbarTreeNode(AddInSupport.CommandBarFlags.None, key)
+        node = New ToolbarTreeNode(AddInSupport.CommandFlags2.None, key)
         node.Text = StringHelpers.RemoveAccelerators(caption)
         node.ImageIndex = 2
         node.SelectedImageIndex = node.ImageIndex
@@ -230,7 +230,7 @@ Friend Class ToolbarOptionsPage
         ' Commands without an image get no node and use up no image index.
         If command.ImageId <> -1 Then
             Dim buttonBitmap, maskedBitmap As Bitmap
-            Dim node As New ToolbarTreeNode(AddInSupport.CommandBarFlags.None, command.Name)
+            Dim node As New ToolbarTreeNode(AddInSupport.CommandFlags2.None, command.Name)
             node.Text = StringHelpers.RemoveAccelerators(command.Caption)
 
             ' Indexes from 3 on are used as-is from the copied set, in the order button nodes are
@@ -343,9 +343,9 @@ Friend Class ToolbarOptionsPage
         Inherits TreeNode
 
         Private _key As String
-        Private _kind As AddInSupport.CommandBarFlags
+        Private _kind As AddInSupport.CommandFlags2
 
-        Friend Sub New(ByVal kind As AddInSupport.CommandBarFlags, ByVal key As String)
+        Friend Sub New(ByVal kind As AddInSupport.CommandFlags2, ByVal key As String)
             _kind = kind
             _key = key
         End Sub
@@ -356,7 +356,7 @@ Friend Class ToolbarOptionsPage
             End Get
         End Property
 
-        Friend ReadOnly Property Kind() As AddInSupport.CommandBarFlags
+        Friend ReadOnly Property Kind() As AddInSupport.CommandFlags2
             Get
                 Return _kind
             End Get

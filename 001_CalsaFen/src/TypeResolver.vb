@@ -274,7 +274,7 @@ Friend MustInherit Class TypeResolver
                 ' IO.File gives System.IO.File.
                 If aliasName <> "" AndAlso identifier.StartsWith(aliasName + ".") Then
                     '' the identifier uses an alias: replace it by its target, with priority
-                    rest = StringHelpers.TextAfterFirst(identifier, ".", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
+                    rest = StringHelpers.TextAfterFirst(identifier, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
                     ' Inserted at the front, so a later alias match goes ahead of an earlier one.
                     candidates.Insert(0, target + "." + rest)
                 Else
@@ -427,7 +427,7 @@ Friend MustInherit Class TypeResolver
 
                 ' Each turn drops the last part: A.B.C, then A.B, then A. When no dot is left, the
                 ' empty result ends the loop.
-                namespaceName = StringHelpers.TextBeforeLast(namespaceName, ".", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
+                namespaceName = StringHelpers.TextBeforeLast(namespaceName, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
             Loop
 
         End If
@@ -586,8 +586,8 @@ Friend MustInherit Class TypeResolver
                 result = name
             Else
                 Dim rest As String = name.Substring("My.".Length)
-                head = StringHelpers.TextBeforeFirst(rest, ".", Definitions.SplitOptions.WholeIfNotFound, StringComparison.InvariantCulture)
-                tail = StringHelpers.TextAfterFirst(rest, ".", Definitions.SplitOptions.EmptyIfNotFound, StringComparison.InvariantCulture)
+                head = StringHelpers.TextBeforeFirst(rest, ".", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
+                tail = StringHelpers.TextAfterFirst(rest, ".", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
 
                 Select Case head
                     Case "Application" : result = GetType(VB.ApplicationServices.ApplicationBase).FullName

@@ -292,7 +292,7 @@ Friend Class WindowWrapper
 			If retValue <> "" Then
 				' Example: "C:\Src\Form1.vb" gives "Form1.vb". A caption with no "\" is returned
 				' whole, and an empty caption stays empty.
-				retValue = StringHelpers.TextAfterLast(retValue, "\", AddInSupport.NotFoundBehavior.ReturnWhole, StringComparison.InvariantCulture)
+				retValue = StringHelpers.TextAfterLast(retValue, "\", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
 			End If
 			Return retValue
 		End Get

@@ -2,7 +2,8 @@
 // solution, creates the add-in from its ProgId, connects it, and shows the main window; or, like
 // devenv's /edit and /command, runs a job from the command line and exits.
 //   DevEnv [solution.sln] [/addin CalsaFen.dll] [/edit FILE] [/goto LINE[,COL]] [/select FIRST-LAST]
-//          [/design FILE] [/command "NAME [ARGS]"]... [/saveall] [/exit]
+//          [/design FILE] [/command "NAME [ARGS]"]... [/saveall] [/answer BUTTON]... [/screenshot FILE.png] [/exit]
+// With /exit or /answer, every modal dialog is answered without a person (see VisualStudio.DialogAnswerer).
 using System;
 using System.IO;
 using System.Linq;
@@ -23,11 +24,14 @@ static class Program
         string Arg(string name) { int i = Array.FindIndex(args, a => a.Equals(name, StringComparison.OrdinalIgnoreCase)); return i >= 0 && i + 1 < args.Length ? args[i + 1] : null; }
         bool Flag(string name) => args.Any(a => a.Equals(name, StringComparison.OrdinalIgnoreCase));
 
+        if (Flag("/exit") || Flag("/answer"))
+            DialogAnswerer.Start(args.Select((a, i) => i > 0 && args[i - 1].Equals("/answer", StringComparison.OrdinalIgnoreCase) ? a : null).Where(a => a != null));
         var sln = args.FirstOrDefault(a => a.EndsWith(".sln", StringComparison.OrdinalIgnoreCase));
         if (sln != null) dte.SolutionX.Open(sln);
         string Resolve(string f) => File.Exists(f) || sln == null ? f : Path.Combine(Path.GetDirectoryName(Path.GetFullPath(sln)), f);
 
         var addIn = Connect(dte, Arg("/addin") ?? FindAddIn());
+        if (Flag("/exit")) ReportAddIn(dte);
         if (Arg("/design") is string form) dte.OpenIn(Resolve(form), Constants.vsViewKindDesigner);
         if (Arg("/edit") is string file)
         {
@@ -51,16 +55,27 @@ static class Program
             {
                 var parts = args[i + 1].Split(new[] { ' ' }, 2);
                 var name = dte.CommandsX.Find(parts[0]) != null ? parts[0] : ProgId + "." + parts[0];
-                try { dte.ExecuteCommand(name, parts.Length > 1 ? parts[1] : ""); }
+                try { dte.ExecuteCommand(name, parts.Length > 1 ? parts[1] : ""); Console.WriteLine("command " + name + " done"); }
                 catch (Exception ex) { Console.Error.WriteLine("command " + name + ": " + ex); }
             }
         if (Flag("/saveall")) dte.RunBuiltIn("File.SaveAll");
 
         dte.MainForm.FormClosed += (s, e) => Disconnect(addIn);
+        if (Arg("/screenshot") is string shot)
+        {
+            dte.MainForm.Show();
+            Application.DoEvents();
+            using (var bitmap = new System.Drawing.Bitmap(dte.MainForm.Width, dte.MainForm.Height))
+            {
+                Draw(dte.MainForm, bitmap, System.Drawing.Point.Empty);
+                bitmap.Save(shot, System.Drawing.Imaging.ImageFormat.Png);
+            }
+        }
         if (Flag("/exit"))
         {
             Report(dte);
             Disconnect(addIn);
+            ReportAddIn(dte);
             return 0;
         }
         dte.MainForm.Shown += (s, e) => { foreach (var w in dte.WindowList.Where(w => w.Doc != null || w.Caption == "Solution Explorer")) w.Visible = true; };
@@ -98,9 +113,35 @@ static class Program
         var addIn = new AddInX(dte, ProgId, instance);
         dte.AddInsX.Items.Add(addIn);
         Array custom = new object[0];
+        addIn.Connected = true; // as in Visual Studio, already while OnConnection runs
         ((IDTExtensibility2)instance).OnConnection(dte.Face, ext_ConnectMode.ext_cm_AfterStartup, Host.Wrap<AddIn>(addIn), ref custom);
-        addIn.Connected = true;
         return addIn;
+    }
+
+    /// <summary>Mono's DrawToBitmap paints one control without its children, so they are painted over it.</summary>
+    static void Draw(Control c, System.Drawing.Bitmap bitmap, System.Drawing.Point at)
+    {
+        // Each control is painted at the origin of a bitmap of its own (a tool strip paints its items there).
+        using (var own = new System.Drawing.Bitmap(Math.Max(1, c.Width), Math.Max(1, c.Height)))
+        using (var g = System.Drawing.Graphics.FromImage(bitmap))
+        {
+            c.DrawToBitmap(own, new System.Drawing.Rectangle(System.Drawing.Point.Empty, c.Size));
+            g.DrawImage(own, at);
+        }
+        var client = c is Form f ? f.PointToScreen(System.Drawing.Point.Empty) - (System.Drawing.Size)f.Location : System.Drawing.Point.Empty;
+        foreach (var child in c.Controls.Cast<Control>().Where(x => x.Visible).Reverse())
+            Draw(child, bitmap, new System.Drawing.Point(at.X + client.X + child.Left, at.Y + client.Y + child.Top));
+    }
+
+    /// <summary>What the add-in has on the main window: its named commands, its tool bars, and its menus.</summary>
+    static void ReportAddIn(DteX dte)
+    {
+        Console.WriteLine("commands " + dte.CommandsX.Items.Count(c => c.AddIn != null) + ", their buttons " + dte.Bars.All.Sum(b => b.Items.Count(c => c.Command?.AddIn != null)));
+        foreach (var bar in dte.Bars.All.Where(b => !b.BuiltIn && b.Popup == null))
+            Console.WriteLine("bar \"" + bar.Name + "\" " + (bar.Visible ? "shown" : "hidden") + ", " + bar.Items.Count + " controls");
+        foreach (var item in dte.MainForm.MenuBar.Items.OfType<ToolStripMenuItem>())
+            foreach (var sub in item.DropDownItems.OfType<ToolStripMenuItem>())
+                Console.WriteLine("menu " + item.Text.Replace("&", "") + " > " + sub.Text.Replace("&", "") + ", " + sub.DropDownItems.Count + " items");
     }
 
     static void Disconnect(AddInX addIn)

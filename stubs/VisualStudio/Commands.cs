@@ -115,7 +115,9 @@ namespace VisualStudio
             var position = Position is int p ? (MsoBarPosition)p : Position is MsoBarPosition mp ? mp : MsoBarPosition.msoBarTop;
             ToolStrip strip = position == MsoBarPosition.msoBarPopup ? (ToolStrip)new ContextMenuStrip() : new ToolStrip { Visible = false };
             if (position != MsoBarPosition.msoBarPopup) dte.MainForm.AddToolStrip(strip);
-            return Host.Wrap<CommandBar>(Make((string)Name ?? "Custom " + All.Count, position == MsoBarPosition.msoBarPopup ? MsoBarType.msoBarTypePopup : MsoBarType.msoBarTypeNormal, position, false, strip));
+            var bar = Make((string)Name ?? "Custom " + All.Count, position == MsoBarPosition.msoBarPopup ? MsoBarType.msoBarTypePopup : MsoBarType.msoBarTypeNormal, position, false, strip);
+            if (position != MsoBarPosition.msoBarPopup) bar.Visible = false;
+            return Host.Wrap<CommandBar>(bar);
         }
     }
 
@@ -142,10 +144,12 @@ namespace VisualStudio
         public int Top { get => Strip?.Top ?? 0; set { if (Strip != null) Strip.Top = value; } }
         public int Width { get => Strip?.Width ?? 0; set { if (Strip != null) Strip.Width = value; } }
         public int Height { get => Strip?.Height ?? 0; set { if (Strip != null) Strip.Height = value; } }
+        // Kept apart from the strip's, which reads False while the main window is not shown.
+        bool visible = true;
         public bool Visible
         {
-            get => Type == MsoBarType.msoBarTypeNormal ? Strip.Visible : true;
-            set { if (Type == MsoBarType.msoBarTypeNormal) Strip.Visible = value; }
+            get => Type != MsoBarType.msoBarTypeNormal || visible;
+            set { if (Type == MsoBarType.msoBarTypeNormal) Strip.Visible = visible = value; }
         }
         public object Parent => Popup != null ? Host.Wrap(Popup) : dte.Face;
         public CommandBarControls Controls => Host.Wrap<CommandBarControls>(new CommandBarControlsX(this));

@@ -209,7 +209,8 @@ namespace VisualStudio
     {
         public readonly MenuStrip MenuBar = new MenuStrip();
         public readonly ToolStripStatusLabel Status = new ToolStripStatusLabel("Ready");
-        readonly ToolStripPanel bars = new ToolStripPanel { Dock = DockStyle.Top };
+        // One row per tool bar (Mono's ToolStripPanel lays several bars over one another).
+        readonly Panel bars = new Panel { Dock = DockStyle.Top, Height = 0 };
 
         public MainFormX(DteX dte)
         {
@@ -222,9 +223,17 @@ namespace VisualStudio
             Controls.Add(MenuBar);
             Controls.Add(strip);
             MainMenuStrip = MenuBar;
+            // The window is as high as its bars: tool bars shown or hidden make it grow or shrink.
+            bars.Layout += (s, e) => bars.Height = bars.Controls.Cast<Control>().Where(c => c.Visible).Sum(c => c.Height);
+            bars.SizeChanged += (s, e) => ClientSize = new Size(ClientSize.Width, MenuBar.Height + bars.Height + strip.Height);
         }
 
-        public void AddToolStrip(ToolStrip strip) => bars.Join(strip, bars.Rows.Length);
+        public void AddToolStrip(ToolStrip strip)
+        {
+            strip.Dock = DockStyle.Top;
+            bars.Controls.Add(strip);
+            strip.BringToFront();
+        }
     }
 
     [As(typeof(Documents))]

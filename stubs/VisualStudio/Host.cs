@@ -45,9 +45,10 @@ namespace VisualStudio
 
         public string TypeName { get => types[0].FullName; set { } }
 
-        // Interfaces declared again elsewhere (the add-in's own ComImports) are matched by their IID.
+        // Interfaces declared again elsewhere (the add-in's own ComImports) are matched by their IID (event
+        // interfaces and others without one have an empty GUID, which matches nothing).
         public bool CanCastTo(Type t, object o) =>
-            t.IsInstanceOfType(target) || types.Any(x => t.IsAssignableFrom(x) || t.IsInterface && x.IsInterface && t.GUID == x.GUID);
+            t.IsInstanceOfType(target) || types.Any(x => t.IsAssignableFrom(x) || t.IsInterface && x.IsInterface && t.GUID == x.GUID && t.GUID != Guid.Empty);
 
         public override IMessage Invoke(IMessage msg)
         {
@@ -56,7 +57,7 @@ namespace VisualStudio
             try
             {
                 object r = Call(call.MethodName, args);
-                if (r is IEnumerator e) r = new Enumerator(e);
+                if (!RemotingServices.IsTransparentProxy(r) && r is IEnumerator e) r = new Enumerator(e);
                 return new ReturnMessage(Wrap(r), args.Select(Wrap).ToArray(), args.Length, call.LogicalCallContext, call);
             }
             catch (TargetInvocationException ex) { return new ReturnMessage(ex.InnerException, call); }

@@ -288,6 +288,8 @@ namespace VisualStudio
         public DTE DTE => Project.DTE;
         public Project ContainingProject => Host.Wrap<Project>(Project);
         public Project SubProject => Host.Wrap<Project>(SubProjectX);
+        /// <summary>A solution folder's project; a file's VSProjectItem is never read by the add-in.</summary>
+        public object Object => Host.Wrap(SubProjectX);
         public ProjectItems Collection => Host.Wrap<ProjectItems>(collection);
         public ProjectItems ProjectItems => Host.Wrap<ProjectItems>(Children);
         public Properties Properties => Host.Wrap<Properties>(new PropertiesX(Props));
