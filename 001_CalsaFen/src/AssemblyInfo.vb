@@ -31,3 +31,4 @@ Imports System.Runtime.InteropServices
 
 <Assembly: AssemblyVersion("7.0.0.0")> 
 <Assembly: AssemblyFileVersion("7.0.0.0")> 
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("CalsaFen.Tests")> 

@@ -336,10 +336,9 @@ Friend Class MessageBoxDialog
         Try
             Dim selection As EnvDTE.TextSelection = _document.GetTextSelection()
             If selection IsNot Nothing Then
-                Dim lineStart As EnvDTE.EditPoint = selection.TopPoint.CreateEditPoint()
-                lineStart.StartOfLine()
-                Dim lineText As String = lineStart.GetText(lineStart.LineLength)
-                Dim indent As String = lineText.Substring(0, lineText.Length - lineText.TrimStart().Length)
+                Dim caret As EnvDTE.EditPoint = selection.TopPoint.CreateEditPoint()
+                Dim lineText As String = caret.GetLines(caret.Line, caret.Line + 1)
+                Dim indent As String = System.Text.RegularExpressions.Regex.Match(lineText, "^[ \t]*").Value
                 Dim settings As TextEditorSettings = TextEditorSettings.Create(_host, _language)
                 Dim indentUnit As String = If(settings.InsertTabs, vbTab, New String(" "c, settings.IndentSize))
 

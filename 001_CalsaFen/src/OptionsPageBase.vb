@@ -140,10 +140,12 @@ Friend MustInherit Class OptionsPageBase
             Return False
         End If
         _loadedVersion = store.Version
+        ' A page without a stored element loads from an empty one, which gives its defaults.
         Dim node As XmlNode = FindNode(store)
-        If node IsNot Nothing Then
-            LoadSettings(node)
+        If node Is Nothing Then
+            node = New XmlDocument().CreateElement(_xmlKey)
         End If
+        LoadSettings(node)
         Return True
     End Function
 

@@ -197,7 +197,7 @@ Friend Class OptionsStore
                 writer.WriteStartDocument()
                 writer.WriteStartElement(AppConstants.PersonalOptionsKey)
                 For Each page As OptionsPageBase In _pages
-                    page.WritePage(writer)
+                    WritePage(writer, page, previousRoot)
                 Next
                 If previousRoot IsNot Nothing Then
                     For Each node As XmlNode In previousRoot.ChildNodes
@@ -223,6 +223,28 @@ Friend Class OptionsStore
             Return False
         End Try
     End Function
+
+    ''' <summary>
+    ''' Writes one page. A page that fails to write is reported and keeps the element it had in
+    ''' the file, so the other pages are still saved.
+    ''' </summary>
+    Private Sub WritePage(ByVal writer As XmlTextWriter, ByVal page As OptionsPageBase, ByVal previousRoot As XmlNode)
+        Dim buffer As New StringWriter()
+        Try
+            Using pageWriter As New XmlTextWriter(buffer)
+                pageWriter.Formatting = Formatting.Indented
+                page.WritePage(pageWriter)
+            End Using
+        Catch ex As Exception
+            If FilterHelper.IsFatalException(ex) Then Throw
+            _host.ShowException(ex, page.XmlKey)
+            If previousRoot IsNot Nothing AndAlso previousRoot.SelectSingleNode(page.XmlKey) IsNot Nothing Then
+                previousRoot.SelectSingleNode(page.XmlKey).WriteTo(writer)
+            End If
+            Return
+        End Try
+        writer.WriteRaw(buffer.ToString())
+    End Sub
 
     Private Function IsRegistered(ByVal xmlKey As String) As Boolean
         For Each page As OptionsPageBase In _pages

@@ -393,10 +393,8 @@ Friend Class RefactorDialog
     End Sub
 
     Private Shared Function LineIndent(ByVal point As EnvDTE.EditPoint) As String
-        Dim lineStart As EnvDTE.EditPoint = point.CreateEditPoint()
-        lineStart.StartOfLine()
-        Dim text As String = lineStart.GetText(lineStart.LineLength)
-        Return text.Substring(0, text.Length - text.TrimStart().Length)
+        Dim text As String = point.GetLines(point.Line, point.Line + 1)
+        Return Regex.Match(text, "^[ \t]*").Value
     End Function
 
     Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles _okButton.Click

@@ -80,6 +80,7 @@ static class Program
         }
         dte.MainForm.Shown += (s, e) => { foreach (var w in dte.WindowList.Where(w => w.Doc != null || w.Caption == "Solution Explorer")) w.Visible = true; };
         Application.Run(dte.MainForm);
+        ReportAddIn(dte);
         return 0;
     }
 

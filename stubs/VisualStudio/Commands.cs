@@ -113,7 +113,7 @@ namespace VisualStudio
         public CommandBar Add(object Name, object Position, object MenuBar, object Temporary)
         {
             var position = Position is int p ? (MsoBarPosition)p : Position is MsoBarPosition mp ? mp : MsoBarPosition.msoBarTop;
-            ToolStrip strip = position == MsoBarPosition.msoBarPopup ? (ToolStrip)new ContextMenuStrip() : new ToolStrip { Visible = false };
+            ToolStrip strip = position == MsoBarPosition.msoBarPopup ? (ToolStrip)new ContextMenuStrip() : new ToolStrip { Visible = false, LayoutStyle = ToolStripLayoutStyle.Flow };
             if (position != MsoBarPosition.msoBarPopup) dte.MainForm.AddToolStrip(strip);
             var bar = Make((string)Name ?? "Custom " + All.Count, position == MsoBarPosition.msoBarPopup ? MsoBarType.msoBarTypePopup : MsoBarType.msoBarTypeNormal, position, false, strip);
             if (position != MsoBarPosition.msoBarPopup) bar.Visible = false;

@@ -9,13 +9,16 @@ namespace VisualStudio
     /// <summary>
     /// For runs without a person: answers every modal form (Mono's MessageBox is one too) as a person
     /// would. Prints its caption and text to standard output, then clicks the button named by the next
-    /// answer given, or else its AcceptButton, or else its CancelButton, or else closes it.
+    /// answer given, or else its AcceptButton, or else its CancelButton, or else closes it. The same
+    /// dialog coming back a third time in a row gets its CancelButton, as a person would end a loop.
     /// </summary>
     public static class DialogAnswerer
     {
         static readonly Queue<string> answers = new Queue<string>();
         static readonly HashSet<Form> answered = new HashSet<Form>();
         static Timer timer;
+        static string lastPrompt;
+        static int repeats;
 
         /// <summary>Starts answering on the calling (UI) thread; each answer is used by one dialog, in order.</summary>
         public static void Start(IEnumerable<string> buttonTexts)
@@ -30,6 +33,7 @@ namespace VisualStudio
         static void AnswerOne()
         {
             var form = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Modal && f.Visible);
+            answered.RemoveWhere(f => f.IsDisposed || !f.Visible);
             if (form == null) return;
             if (!answered.Add(form))
             {
@@ -38,10 +42,13 @@ namespace VisualStudio
                 return;
             }
             var buttons = All(form).OfType<Button>().Where(b => b.Visible && b.Enabled).ToList();
-            Console.WriteLine("dialog \"" + form.Text + "\": " + string.Join(" | ", Texts(form)));
+            var prompt = "dialog \"" + form.Text + "\": " + string.Join(" | ", Texts(form));
+            Console.WriteLine(prompt);
+            repeats = prompt == lastPrompt ? repeats + 1 : 0;
+            lastPrompt = prompt;
             var wanted = answers.Count > 0 ? answers.Dequeue() : null;
             var button = (IButtonControl)buttons.FirstOrDefault(b => wanted != null && Plain(b.Text).Equals(Plain(wanted), StringComparison.OrdinalIgnoreCase))
-                ?? form.AcceptButton ?? form.CancelButton;
+                ?? (repeats >= 2 ? form.CancelButton ?? form.AcceptButton : form.AcceptButton ?? form.CancelButton);
             Console.WriteLine("answer " + (button != null ? "\"" + Plain(((Control)button).Text) + "\"" : "close"));
             if (button != null) button.PerformClick();
             else form.Close();

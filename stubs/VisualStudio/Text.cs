@@ -161,6 +161,7 @@ namespace VisualStudio
         public bool AtEndOfDocument => Offset == B.Text.Length;
         public bool AtStartOfLine => Offset == B.LineStart(Line);
         public bool AtEndOfLine => Offset == B.LineEnd(Line);
+        public int LineLength => B.LineEnd(Line) - B.LineStart(Line);
 
         public CodeElement CodeElement(vsCMElement scope)
         {

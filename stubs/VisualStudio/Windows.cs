@@ -141,7 +141,9 @@ namespace VisualStudio
         public int Width { get => Form.Width; set => Form.Width = value; }
         public int Height { get => Form.Height; set => Form.Height = value; }
         public bool AutoHides { get; set; }
-        public bool IsFloating => WType != vsWindowType.vsWindowTypeMainWindow;
+        // Every window here is a form of its own; a window set to dock only remembers it.
+        bool floating = true;
+        public bool IsFloating { get => WType != vsWindowType.vsWindowTypeMainWindow && floating; set => floating = value; }
         public bool Linkable => false;
         public IntPtr HWnd => Form.Handle;
 

@@ -1,0 +1,53 @@
+''' <summary>
+''' Runs the README's start (stubs/DevEnv under mono) in job mode on a fresh copy of the sample
+''' solution, as a person would from the command line, and keeps what it printed.
+''' </summary>
+Friend NotInheritable Class Start
+
+    Friend ReadOnly Folder As String
+    Friend Output As String = ""
+
+    Friend Sub New()
+        Folder = Path.Combine(Path.GetTempPath(), "CalsaFenTest" & Guid.NewGuid().ToString("N"))
+        CopyFolder(Path.Combine(RepositoryRoot(), "stubs", "Sample"), Folder)
+    End Sub
+
+    Friend Shared Function RepositoryRoot() As String
+        Dim folder As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        While Not File.Exists(Path.Combine(folder.FullName, "CalsaFen.sln"))
+            folder = folder.Parent
+        End While
+        Return folder.FullName
+    End Function
+
+    ''' <summary>Runs the start with these arguments (after the solution) and /exit; returns its output.</summary>
+    Friend Function Run(ByVal ParamArray args() As String) As String
+        Dim info As New ProcessStartInfo("mono", "--debug """ & Path.Combine(RepositoryRoot(), "stubs", "DevEnv", "bin", "Debug", "DevEnv.exe") & """ """ & Path.Combine(Folder, "Sample.sln") & """ " & String.Join(" ", args.Select(Function(a) """" & a & """")) & " /exit")
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        info.WorkingDirectory = Folder
+        Using process As Process = Process.Start(info)
+            Dim errors = process.StandardError.ReadToEndAsync()
+            Output = process.StandardOutput.ReadToEnd()
+            Assert.True(process.WaitForExit(120000), "the start did not exit")
+            Output &= errors.Result
+        End Using
+        Return Output
+    End Function
+
+    Friend Function ReadFile(ByVal relativePath As String) As String
+        Return File.ReadAllText(Path.Combine(Folder, relativePath))
+    End Function
+
+    Private Shared Sub CopyFolder(ByVal source As String, ByVal target As String)
+        Directory.CreateDirectory(target)
+        For Each file As String In Directory.GetFiles(source)
+            IO.File.Copy(file, Path.Combine(target, Path.GetFileName(file)))
+        Next
+        For Each child As String In Directory.GetDirectories(source)
+            Dim name As String = Path.GetFileName(child)
+            If name <> "bin" AndAlso name <> "obj" Then CopyFolder(child, Path.Combine(target, name))
+        Next
+    End Sub
+End Class
