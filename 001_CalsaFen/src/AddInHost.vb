@@ -50,6 +50,7 @@ Friend NotInheritable Partial Class AddInHost
     Private _windowEvents As EnvDTE.WindowEvents
     Private _documentEvents As EnvDTE.DocumentEvents
     Private _debuggerEvents As EnvDTE.DebuggerEvents
+    Private _buildEvents As EnvDTE.BuildEvents
 
 #Region "Connection"
 
@@ -74,6 +75,16 @@ Friend NotInheritable Partial Class AddInHost
         End Try
 
         CreateCommands()
+        If Not IO.File.Exists(OptionsManager.FilePath) Then
+            ' First start: old options are imported, and the file is written.
+            Try
+                Call New OptionsUpgrade(Me).CheckOldOptions()
+            Catch ex As Exception
+                If FilterHelper.IsFatalException(ex) Then Throw
+                ShowException(ex, "OptionsUpgrade")
+            End Try
+            OptionsManager.Save()
+        End If
         RegisterCommands()
         AddBars()
         Try
@@ -140,11 +151,13 @@ Friend NotInheritable Partial Class AddInHost
         AddCommand(Function() New ApplyDefaultPropertiesCommand(Me))
         AddCommand(Function() New ControlNameAssistantCommand(Me))
         AddCommand(Function() New TabIndexAssistantCommand(Me))
+        AddCommand(Function() New ControlExplorerCommand(Me))
         AddCommand(Function() New CollapseSolutionProjectsCommand(Me))
         AddCommand(Function() New OpenBuildOutputFolderCommand(Me))
         AddCommand(Function() New OpenFolderOnDiskCommand(Me, AddInSupport.CommandFlags2.Solution Or AddInSupport.CommandFlags2.Project Or AddInSupport.CommandFlags2.ProjectItems))
         AddCommand(Function() New ReloadActiveDocumentFromDiskCommand(Me))
         AddCommand(Function() New HelpCommand(Me))
+        AddCommand(Function() New OptionsCommand(Me))
         AddCommand(Function() New NextResultCommand(Me))
         AddCommand(Function() New PreviousResultCommand(Me))
         AddCommand(Function() New ExpandKeywordCommand(Me))
@@ -362,11 +375,11 @@ Friend NotInheritable Partial Class AddInHost
     End Function
 
     ''' <summary>
-    ''' The bar flag a flag's buttons live under: the flag itself for a bar the add-in filled,
-    ''' None otherwise.
+    ''' The bar flag a flag's buttons live under: the flag itself for the bar of a popup control
+    ''' (a context menu of the IDE is a bar of its own, not a popup), None otherwise.
     ''' </summary>
     Friend Function GetOwnerBar(ByVal kind As AddInSupport.CommandFlags2) As AddInSupport.CommandFlags2
-        If kind <> AddInSupport.CommandFlags2.None AndAlso _bars.ContainsKey(kind) AndAlso _bars(kind).Type = MsoBarType.msoBarTypePopup Then
+        If kind <> AddInSupport.CommandFlags2.None AndAlso _bars.ContainsKey(kind) AndAlso TypeOf _bars(kind).Parent Is CommandBarPopup Then
             Return kind
         End If
         Return AddInSupport.CommandFlags2.None
@@ -550,8 +563,9 @@ Friend NotInheritable Partial Class AddInHost
     End Property
 
     ''' <summary>
-    ''' Replaces the word between startPoint and endPoint by the code template whose expansion
-    ''' keyword it is, for the language of its document. False when no template has that keyword.
+    ''' Replaces the word between startPoint and endPoint by the code template (or active
+    ''' exception handler) whose expansion keyword it is, for the language of its document. False
+    ''' when none has that keyword.
     ''' </summary>
     Friend Function ExpandKeyword(ByVal keyword As String, ByVal startPoint As EnvDTE.EditPoint, ByVal endPoint As EnvDTE.EditPoint) As Boolean
         Dim templates As CodeTemplatesOptions = OptionsManager.GetPage(Of CodeTemplatesOptions)()
@@ -561,13 +575,16 @@ Friend NotInheritable Partial Class AddInHost
         Dim item As ProjectItemWrapper = New DocumentWrapper(Me, startPoint.Parent.Parent).GetProjectItem()
         Dim language As ExecutionFlags = ExecutionFlags.None
         If item IsNot Nothing Then language = item.Language
-        For Each template As SnippetItem In templates.Templates
+        Dim candidates As New List(Of ItemBase)(templates.Templates)
+        For Each handler As ExceptionHandlerItem In OptionsManager.GetPage(Of ExceptionHandlersOptions)().Handlers
+            If handler.IsEnabled Then candidates.Add(handler)
+        Next
+        For Each template As ItemBase In candidates
             If String.Equals(template.ExpansionKeyword, keyword, StringComparison.OrdinalIgnoreCase) AndAlso (language = ExecutionFlags.None OrElse (template.Language And language) <> 0) Then
                 Dim text As String = EditHelper.ExpandTemplate(Me, Definitions.TemplateSource.CodeTemplate, template.Name, template.Text, item, Nothing)
                 If text = "" Then Return False
                 startPoint.Delete(endPoint)
-                startPoint.Insert(text)
-                Return True
+                Return EditHelper.InsertCodeAtSelection(Me, New DocumentWrapper(Me, startPoint.Parent.Parent), startPoint, text, AddInSupport.InsertPlacement.Inline, StringHelpers.RemoveAccelerators(GetString("TextCommandExpandKeyword")))
             End If
         Next
         Return False
@@ -874,7 +891,7 @@ Friend NotInheritable Partial Class AddInHost
     ''' <summary>
     ''' Puts control in a new IDE tool window named name (its command name) with caption as title.
     ''' The window hosts the add-in's ToolWindowControl, created by the IDE, and control fills it;
-    ''' a control that is an IAssistantHost is initialized with the window. The window is shown
+    ''' a control that is an IAssistantHost is initialized with the window and gets its texts. The window is shown
     ''' (floating for eWindowPosition_Floating) unless kind is b, which creates it hidden. Returns
     ''' False when the IDE gives no window.
     ''' </summary>
@@ -892,6 +909,7 @@ Friend NotInheritable Partial Class AddInHost
         Dim wrapper As New WindowWrapper(Me, window)
         If TypeOf control Is IAssistantHost Then
             DirectCast(control, IAssistantHost).Initialize(Me, wrapper)
+            DirectCast(control, IAssistantHost).RefreshCaptions()
         End If
         If kind <> Definitions.ToolWindowKind.b Then
             If kind = Definitions.ToolWindowKind.eWindowPosition_Floating Then window.IsFloating = True
@@ -954,6 +972,10 @@ Friend NotInheritable Partial Class AddInHost
         If _documentEvents IsNot Nothing Then
             AddHandler _documentEvents.DocumentSaved, AddressOf Document_Saved
         End If
+        _buildEvents = events.BuildEvents
+        If _buildEvents IsNot Nothing Then
+            AddHandler _buildEvents.OnBuildBegin, AddressOf Build_Begin
+        End If
         _debuggerEvents = events.DebuggerEvents
         If _debuggerEvents IsNot Nothing Then
             AddHandler _debuggerEvents.OnEnterRunMode, AddressOf Debugger_EnterRunMode
@@ -976,6 +998,10 @@ Friend NotInheritable Partial Class AddInHost
             RemoveHandler _documentEvents.DocumentSaved, AddressOf Document_Saved
             _documentEvents = Nothing
         End If
+        If _buildEvents IsNot Nothing Then
+            RemoveHandler _buildEvents.OnBuildBegin, AddressOf Build_Begin
+            _buildEvents = Nothing
+        End If
         If _debuggerEvents IsNot Nothing Then
             RemoveHandler _debuggerEvents.OnEnterRunMode, AddressOf Debugger_EnterRunMode
             RemoveHandler _debuggerEvents.OnEnterDesignMode, AddressOf Debugger_EnterDesignMode
@@ -986,6 +1012,17 @@ Friend NotInheritable Partial Class AddInHost
     Private Sub Solution_Opened()
         _openingSolution = False
         RaiseEvent SolutionOpened()
+    End Sub
+
+    ''' <summary>
+    ''' The documentation generators write their files again when "generate on build" is set
+    ''' (their FindCommand), over the solution's projects.
+    ''' </summary>
+    Private Sub Build_Begin(ByVal scope As EnvDTE.vsBuildScope, ByVal action As EnvDTE.vsBuildAction)
+        Dim projects As List(Of ProjectInfo) = _solutionManager.GetProjects(ExecutionFlags.Option1)
+        For Each operation As CodeOperationBase In _operations.ToArray()
+            If TypeOf operation Is ProjectStructureXmlWriter Then operation.RunCommandForItems(Definitions.CommandKind.Solution, projects)
+        Next
     End Sub
 
     Private Sub Solution_AfterClosing()

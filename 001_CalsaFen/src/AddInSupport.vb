@@ -251,7 +251,7 @@ Namespace AddInSupport
         None = 0
         CompleteApproachCustom = 1
         CompleteApproachDefault = 2
-        Line = 3
+        Line = 4
         SkipComments = 4
     End Enum
 
@@ -399,7 +399,7 @@ Namespace AddInSupport
 
     Friend Enum ElementPart As Integer
         Arguments = 0
-        b = 1
+        b = 2
         Body = 2
         c = 3
         Declaration = 4
@@ -577,6 +577,10 @@ Namespace AddInSupport
         Workspace = 125
     End Enum
 
+    ''' <summary>
+    ''' The kinds of element a header is for: Kind1..Kind20 are the same bits as the named kinds
+    ''' (File first); Type, Method and Property group them.
+    ''' </summary>
     <Flags()>
     Friend Enum HeaderKinds As Long
         None = 0
@@ -600,29 +604,29 @@ Namespace AddInSupport
         Kind18 = 131072
         Kind19 = 262144
         Kind20 = 524288
-        ClassType = 1048576
-        Constant = 2097152
-        EnumType = 4194304
-        EventMember = 8388608
-        ExternalDeclaration = 16777216
-        Field = 33554432
-        File = 67108864
-        FunctionDelegate = 134217728
-        FunctionProcedure = 268435456
-        InterfaceType = 536870912
-        Method = 1073741824
-        ModuleType = &H80000000L
-        [Property] = &H100000000L
-        ReadOnlyIndexer = &H200000000L
-        ReadOnlyProperty = &H400000000L
-        ReadWriteIndexer = &H800000000L
-        ReadWriteProperty = &H1000000000L
-        StructureType = &H2000000000L
-        SubDelegate = &H4000000000L
-        Subroutine = &H8000000000L
-        Type = &H10000000000L
-        WriteOnlyIndexer = &H20000000000L
-        WriteOnlyProperty = &H40000000000L
+        ClassType = Kind2
+        Constant = Kind11
+        EnumType = Kind6
+        EventMember = Kind9
+        ExternalDeclaration = Kind10
+        Field = Kind12
+        File = Kind1
+        FunctionDelegate = Kind8
+        FunctionProcedure = Kind20
+        InterfaceType = Kind5
+        Method = Subroutine Or FunctionProcedure Or ExternalDeclaration
+        ModuleType = Kind4
+        [Property] = ReadWriteProperty Or ReadOnlyProperty Or WriteOnlyProperty Or ReadWriteIndexer Or ReadOnlyIndexer Or WriteOnlyIndexer
+        ReadOnlyIndexer = Kind17
+        ReadOnlyProperty = Kind14
+        ReadWriteIndexer = Kind16
+        ReadWriteProperty = Kind13
+        StructureType = Kind3
+        SubDelegate = Kind7
+        Subroutine = Kind19
+        Type = ClassType Or StructureType Or ModuleType Or InterfaceType Or EnumType Or SubDelegate Or FunctionDelegate
+        WriteOnlyIndexer = Kind18
+        WriteOnlyProperty = Kind15
     End Enum
 
     Friend Enum InsertMode As Integer

@@ -318,7 +318,7 @@ Friend Class AnchorLayout
     End Sub
 
     ''' <summary>
-    ''' Collects all children ordered by tab index without moving them. Only children reporting
+    ''' Collects all children in tab order (by position) without moving them. Only children reporting
     ''' IsWebOrReportControl with a writable TabIndex get their SortKey written back as the tab
     ''' index.
     ''' </summary>
@@ -327,7 +327,7 @@ Friend Class AnchorLayout
         Dim child As ControlWrapper
         If control IsNot Nothing Then
             children = New NamedItemList()
-            control.ArrangeChildren(Nothing, Nothing, Definitions.ChildScope.All, Definitions.ArrangeFlags.CollectOnly, Definitions.SortMode.ByTabIndex, recurseMode, "", 0, children)
+            control.ArrangeChildren(Nothing, Nothing, Definitions.ChildScope.All, Definitions.ArrangeFlags.CollectOnly, Definitions.SortMode.ByTabOrder, recurseMode, "", 0, children)
             For Each child In children
                 If child.IsWebOrReportControl() AndAlso child.CanWriteTabIndex() Then
                     child.SetTabIndex(child.SortKey, updateMode)

@@ -6,12 +6,13 @@ Imports System.Xml
 Friend Class CheckForUpdatesOptions
     Inherits OptionsPageBase
 
+    ' The first commit held placeholders here; this build's own TripleDES key (24) and vector (8).
     ''' <summary>
     ''' Key and vector must stay the same as when passwords were saved, or stored passwords no
     ''' longer decrypt.
     ''' </summary>
-    Private Const SECRETKEY = "<ENCRYPTION_KEY>"
-    Private Const SECRETVECTOR = "<ENCRYPTION_VECTOR>"
+    Private Const SECRETKEY = "km4AzozRLGJmZPhs5PaHLJRY"
+    Private Const SECRETVECTOR = "L9dTIZ6K"
 
     ''' <summary>
     ''' These names are the XML setting keys; renaming one loses the value saved under it.

@@ -240,6 +240,8 @@ Friend Class CodeModelItem
                     Return AddInSupport.AccessLevel.PrivateAccess
                 ElseIf TypeOf _element Is CodeType OrElse TypeOf _element Is CodeDelegate Then
                     Return AddInSupport.AccessLevel.FriendAccess
+                ElseIf TypeOf _element Is CodeNamespace Then
+                    Return AddInSupport.AccessLevel.NoModifier
                 ElseIf LanguageSyntax.IsCSharpLanguage(Me.GetLanguage()) Then
                     Return AddInSupport.AccessLevel.PrivateAccess
                 ElseIf TypeOf _element Is CodeFunction OrElse TypeOf _element Is CodeProperty OrElse TypeOf _element Is CodeEvent Then
@@ -437,7 +439,8 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' Children of the element (parameters and attributes excepted). Scope All walks the
     ''' whole subtree; any other scope gives the direct children. Query Types keeps types and
-    ''' namespaces, Members keeps the others, Inherited adds the members of the base types.
+    ''' namespaces, Members (nested types included) and All keep every child, Inherited adds the
+    ''' members of the base types.
     ''' </summary>
     Friend Function GetChildren(ByVal scope As AddInSupport.SearchScope, ByVal query As Definitions.ChildQuery) As List(Of CodeModelItem)
         Dim result As New List(Of CodeModelItem)
@@ -451,8 +454,6 @@ Friend Class CodeModelItem
             Dim isType As Boolean = child.IsCodeTypeElement() OrElse child.GetKind() = AddInSupport.DeclarationKind.Namespace
             If query = Definitions.ChildQuery.Types Then
                 If isType Then result.Add(child)
-            ElseIf query = Definitions.ChildQuery.Members Then
-                If Not isType Then result.Add(child)
             Else
                 result.Add(child)
             End If
@@ -674,6 +675,8 @@ Friend Class CodeModelItem
                 Return child
             End If
         Next
+        ' A method's children are also its local declarations (found with the resolver).
+        If resolver IsNot Nothing Then Return LanguageSyntax.FindFirstDeclaration(_host, Me, Definitions.SearchMode.Detailed, childName, resolver, role, point)
         Return Nothing
     End Function
 
@@ -742,20 +745,21 @@ Friend Class CodeModelItem
 
     ''' <summary>
     ''' The start of the line the declaration (attributes included) begins on. WithDocumentation
-    ''' also takes in the comment and blank lines directly above it, so that consecutive members
-    ''' cover every line between them.
+    ''' also takes in the documentation comment lines directly above it (the first item of a file:
+    ''' a file header stays where it is); WithoutAttributes takes in every comment and blank line
+    ''' above it, so that consecutive members of the sort tree cover every line between them.
     ''' </summary>
     Friend Function FindDeclarationStart(ByVal kind As Definitions.ElementKind) As EditPoint
         Dim start As EditPoint = Me.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
         If start IsNot Nothing Then
             start.StartOfLine()
-            If kind = Definitions.ElementKind.WithDocumentation Then
+            If kind = Definitions.ElementKind.WithDocumentation OrElse kind = Definitions.ElementKind.WithoutAttributes Then
                 Dim language As ExecutionFlags = Me.GetLanguage()
                 Dim above As EditPoint = start.CreateEditPoint()
                 Do While above.Line > 1
                     above.LineUp(1)
                     Dim lineText As String = above.GetLines(above.Line, above.Line + 1).Trim()
-                    If lineText = "" OrElse LanguageSyntax.IsCommentLine(language, lineText) Then
+                    If lineText.StartsWith(LanguageSyntax.GetDocCommentPrefix(language)) OrElse (kind = Definitions.ElementKind.WithoutAttributes AndAlso (lineText = "" OrElse LanguageSyntax.IsCommentLine(language, lineText))) Then
                         start.MoveToLineAndOffset(above.Line, 1)
                     Else
                         Exit Do
@@ -930,12 +934,19 @@ Friend Class CodeModelItem
     End Function
 
     ''' <summary>
-    ''' The comment lines written above the element.
+    ''' The comment lines written directly above the element (attributes included); with
+    ''' ClearMode.Extended, when there are none, those at the start of its body (a header below
+    ''' the declaration).
     ''' </summary>
     Friend Function GetTextLines(ByVal query As Definitions.ElementQuery, Optional ByVal mode As Definitions.ClearMode = Definitions.ClearMode.Standard, Optional ByVal lastCount As Integer = -1) As List(Of String)
         Dim start As EditPoint = Me.FindDeclarationStart(Definitions.ElementKind.Declaration)
         If start Is Nothing Then Return New List(Of String)
-        Return EditHelper.CollectBlockLines(_host, start, Me.GetLanguage(), query, mode, lastCount)
+        Dim result As List(Of String) = EditHelper.CollectLinesAbove(_host, start.CreateEditPoint(), Me.GetLanguage(), query, lastCount)
+        Dim body As EditPoint = Me.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
+        If result.Count = 0 AndAlso mode = Definitions.ClearMode.Extended AndAlso body IsNot Nothing AndAlso body.Line > start.Line Then
+            result = EditHelper.CollectBlockLines(_host, body, Me.GetLanguage(), query, mode, lastCount)
+        End If
+        Return result
     End Function
 
     Friend Function GetComment() As String
@@ -1369,7 +1380,7 @@ Friend Class CodeModelItem
 #Region "Lookup"
 
     Private Shared Function MatchesKinds(ByVal item As CodeModelItem, ByVal kinds() As AddInSupport.DeclarationKind) As Boolean
-        If kinds Is Nothing OrElse kinds.Length = 0 Then Return True
+        If kinds Is Nothing OrElse kinds.Length = 0 OrElse Array.IndexOf(kinds, AddInSupport.DeclarationKind.All) >= 0 Then Return True
         Return Array.IndexOf(kinds, item.GetKind()) >= 0
     End Function
 
@@ -1412,7 +1423,7 @@ Friend Class CodeModelItem
             End If
         End If
         If result Is Nothing AndAlso ShowsMessage(policy) Then
-            host.ShowMessage(host.GetString("MsgCursorPositionDoesNotBelongToCodeElementDeclaration"), MessageBoxButtons.OK, MessageBoxIcon.Information)
+            host.ShowMessage(host.GetString("MsgCursorPositionDoesNotBelongToCodeElementDeclaration", If(point Is Nothing, "<null>", "(" & point.Line & ", " & point.LineCharOffset & ")")), MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
         Return result
     End Function

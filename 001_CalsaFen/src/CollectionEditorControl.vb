@@ -326,10 +326,10 @@ Friend Class CollectionEditorControl
         ' Each button is added only when its type is set. Export starts a new group; 4 and 5 are
         ' image indexes.
         If Me.m_ExportType IsNot Nothing Then
-            Me.m_Toolbar.GetItems().AddItem(CommandTextExport, "TextExport", 4, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.BeginGroup, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.Toolbar)
+            Me.m_Toolbar.GetItems().AddItem(CommandTextExport, "TextExport", 4, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.BeginGroup, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.Toolbar)
         End If
         If Me.m_ImportType IsNot Nothing Then
-            Me.m_Toolbar.GetItems().AddItem(CommandTextImport, "TextImport", 5, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.Toolbar)
+            Me.m_Toolbar.GetItems().AddItem(CommandTextImport, "TextImport", 5, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Visible, AddInSupport.CommandCategory.Toolbar)
         End If
         ' Done before EndToolbarSetup so the toolbar is complete when the grid finishes setup.
         Me.m_Toolbar.DetachMenus()

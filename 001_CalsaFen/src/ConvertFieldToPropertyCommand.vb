@@ -103,12 +103,13 @@ Friend Class ConvertFieldToPropertyCommand
                 ' The body runs at least once, so the line at the selection start is examined even
                 ' when start and end coincide.
                 Do
-                    ' Starting at column one lets the lookup find the declaration containing the
-                    ' line, wherever the selection began.
+                    ' Starting at the line's first non-blank lets the lookup find the declaration
+                    ' on the line, wherever the selection began.
                     EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.StartOfLine)
+                    EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.FirstNonBlank)
                     field = CodeModelItem.FindElementInDocument(Host, point, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Any, AddInSupport.SearchScope.Containing, _
-                        New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Variable, AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.Event, _
-                                                        AddInSupport.DeclarationKind.WithEventsVariable, AddInSupport.DeclarationKind.SharedVariable, AddInSupport.DeclarationKind.ArrayVariable})
+                        New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.Event, _
+                                                        AddInSupport.DeclarationKind.ModuleConstant, AddInSupport.DeclarationKind.ModuleField})
                     ' The scan stops at the first line without a field, so only the unbroken run
                     ' of field lines from the selection start is collected.
                     If field Is Nothing Then

@@ -476,7 +476,7 @@ Friend Class DeadCodeRule
 				Else
 					bResult = True
 				End If
-			Case AddInSupport.MemberRole.Method
+			Case AddInSupport.MemberRole.Method, AddInSupport.MemberRole.Sub, AddInSupport.MemberRole.Function
 				If IsComRegistrationMethod(oCodeElement, eKind) Then
 					bResult = False
 				ElseIf IsEventHandler(oFile, oCodeElement, sFullName, eLanguage) Then
@@ -822,7 +822,7 @@ Friend Class DeadCodeRule
 						AddIlReference(colReferences, sTypeName, "get_" & sMemberName)
 					Case AddInSupport.MemberRole.PropertySet
 						AddIlReference(colReferences, sTypeName, "set_" & sMemberName)
-					Case AddInSupport.MemberRole.Method, AddInSupport.MemberRole.SharedMethod, AddInSupport.MemberRole.OverridingMethod, AddInSupport.MemberRole.ImplementingMethod, AddInSupport.MemberRole.VirtualMethod, AddInSupport.MemberRole.InterfaceMethod
+					Case AddInSupport.MemberRole.Method, AddInSupport.MemberRole.Sub, AddInSupport.MemberRole.Function, AddInSupport.MemberRole.SharedMethod, AddInSupport.MemberRole.OverridingMethod, AddInSupport.MemberRole.ImplementingMethod, AddInSupport.MemberRole.VirtualMethod, AddInSupport.MemberRole.InterfaceMethod
 						AddIlReference(colReferences, sTypeName, sMemberName)
 				End Select
 
@@ -954,7 +954,7 @@ Friend Class DeadCodeRule
 
 			' Disassemble the output assembly
 			oStartInfo = New ProcessStartInfo()
-			oStartInfo.FileName = """" & m_sIldasmFileFullName & """"
+			oStartInfo.FileName = m_sIldasmFileFullName
 			' /QUOTEALLNAMES makes every name appear in single quotes, which all the references
 			' built here depend on. Both paths are quoted so spaces in them survive.
 			oStartInfo.Arguments = " /NOBAR /QUOTEALLNAMES /UTF8 /OUT:""" & sIlFileFullName & """ """ & sOutputFileFullName & """"

@@ -92,8 +92,8 @@ Namespace Global.Definitions
     End Enum
 
     Friend Enum BoundaryKind As Integer
-        a = 0
-        b = 1
+        a = 4
+        b = 3
         Body = 2
         EndPoint = 3
         StartPoint = 4
@@ -123,7 +123,7 @@ Namespace Global.Definitions
         Checked = 0
         eButtonPosition_Left = 1
         NotCheckable = 2
-        Toggle = 3
+        Toggle = 4 ' = Unchecked: the first commit's reuse button (Unchecked) is the one ToolbarManager flips (Toggle)
         Unchecked = 4
     End Enum
 
@@ -146,12 +146,12 @@ Namespace Global.Definitions
 
     Friend Enum ChildScope As Integer
         a = 0
-        All = 1
+        All = 4
         b = 2
-        Children = 3
+        Children = 5
         Flat = 4
         Nested = 5
-        Selected = 6
+        Selected = 4
     End Enum
 
     Friend Enum ClearMode As Integer
@@ -206,7 +206,7 @@ Namespace Global.Definitions
         ContextMenu = 8
         DropDown = 16
         eCheckbox_Selected = 32
-        Enabled = 64
+        Enabled = 8192 ' = Toolbar: the favorites, control explorer and collection editor bars pass it for their tool bar buttons
         FaceOrCaption = 128
         NeedsActiveDocument = 256
         NeedsSourceCodeDocument = 512
@@ -235,23 +235,25 @@ Namespace Global.Definitions
     End Enum
 
     Friend Enum CommandKind As Integer
+        ' The scope page sets the kind under one name and the run reads it under another: the
+        ' same kinds share one value.
         CodeElement = 0
-        CurrentClass = 1
+        CurrentClass = CodeElement
         CurrentFile = 2
-        CurrentMethod = 3
-        d = 4
-        e = 5
-        f = 6
-        Files = 7
-        Interactive = 8
+        CurrentMethod = Member
+        d = ProjectItems
+        e = Projects
+        f = Solution
+        Files = ProjectItems
+        Interactive = Selection
         Member = 9
         PartialFiles = 10
         ProjectItems = 11
         Projects = 12
-        SelectedText = 13
+        SelectedText = Selection
         Selection = 14
         Solution = 15
-        Statistics = 16
+        Statistics = WithParameters
         WithParameters = 17
     End Enum
 
@@ -359,13 +361,13 @@ Namespace Global.Definitions
         BaseType = 1
         Compiled = 2
         Declaration = 3
-        Declared = 4
+        Declared = 8
         Member = 5
         Property_Get = 6
         Property_Set = 7
         Source = 8
         Type = 9
-        TypeName = 10
+        TypeName = 8
     End Enum
 
     Friend Enum DepthKind As Integer
@@ -567,7 +569,8 @@ Namespace Global.Definitions
         None = 0
         a = 1
         b = 2
-        [Default] = 3
+        ' The help file and reference assemblies are looked up with Default: a missing one is reported.
+        [Default] = ShowMessage
         Editable = 4
         English = 5
         Internal = 6
@@ -816,8 +819,8 @@ Namespace Global.Definitions
         BuildPlatforms = 4
         CodeElement = 5
         Control = 6
-        File = 7
-        Line = 8
+        File = 14
+        Line = 22
         Project = 9
         ProjectConfiguration = 10
         ProjectConfigurationName = 11
@@ -828,9 +831,9 @@ Namespace Global.Definitions
         ProjectPlatformNames = 16
         Reference = 17
         References = 18
-        Result = 19
+        Result = 22
         Solution = 20
-        t = 21
+        t = 22
         Text = 22
         WebProjectOrItem = 23
     End Enum
@@ -838,7 +841,7 @@ Namespace Global.Definitions
     Friend Enum NotFoundBehavior As Integer
         Standard = 0
         After = 1
-        Before = 2
+        Before = 4
         ReturnEmpty = 3
         ReturnText = 4
         WithoutModuleName = 5
@@ -950,7 +953,7 @@ Namespace Global.Definitions
     End Enum
 
     Friend Enum RecurseMode As Integer
-        All = 0
+        All = 2
         b = 1
         Recursive = 2
     End Enum
@@ -1211,8 +1214,8 @@ Namespace Global.Definitions
     End Enum
 
     Friend Enum SearchDirection As Integer
-        a = 0
-        b = 1
+        a = 3
+        b = 2
         Backward = 2
         Forward = 3
     End Enum
@@ -1257,10 +1260,10 @@ Namespace Global.Definitions
     Friend Enum SortMode As Integer
         None = 0
         a = 1
-        ByName = 2
-        ByPosition = 3
+        ByName = 6
+        ByPosition = 6
         BySortKey = 4
-        ByTabIndex = 5
+        ByTabIndex = 4
         ByTabOrder = 6
         c = 7
     End Enum
@@ -1367,7 +1370,8 @@ Namespace Global.Definitions
     End Enum
 
     Friend Enum WindowKind As Integer
-        Designer = 0
+        ' A designer's window is a document window (AssistantUserControlBase tests Designer, WindowWrapper.Kind gives Document).
+        Designer = 1
         Document = 1
         MainWindow = 2
         Other = 3

@@ -8,9 +8,9 @@ Friend NotInheritable Class DocumentFactory
     Private Sub New()
     End Sub
 
-    Private Shared Sub Report(ByVal host As AddInHost, ByVal policy As Definitions.ErrorPolicy, ByVal key As String)
+    Private Shared Sub Report(ByVal host As AddInHost, ByVal policy As Definitions.ErrorPolicy, ByVal key As String, ByVal ParamArray args() As Object)
         If policy = Definitions.ErrorPolicy.ShowMessage Then
-            host.ShowMessage(host.GetString(key), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            host.ShowMessage(host.GetString(key, args), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
     End Sub
 
@@ -41,7 +41,7 @@ Friend NotInheritable Class DocumentFactory
             Return Nothing
         End If
         If languages <> ExecutionFlags.None AndAlso languages <> ExecutionFlags.Option1 AndAlso (result.GetProjectKind() And languages) = 0 Then
-            Report(host, policy, "MsgFileNotSupported")
+            Report(host, policy, "MsgFileNotSupported", IO.Path.GetFileName(result.GetFullName()))
             Return Nothing
         End If
         Return result

@@ -140,12 +140,12 @@ Friend MustInherit Class GridView
 
     Friend Sub BeginToolbarSetup()
         Dim flags As Definitions.CommandFlags = Definitions.CommandFlags.Enabled Or Definitions.CommandFlags.Toolbar Or Definitions.CommandFlags.PopupWithSelection
-        _toolbar.GetItems().AddItem(CommandAdd, "TextAdd", 0, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.None, flags Or Definitions.CommandFlags.PopupWithoutSelection)
-        _toolbar.GetItems().AddItem(CommandEdit, "TextEdit", 1, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.None, flags)
-        _toolbar.GetItems().AddItem(CommandRemove, "TextRemove", 2, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.None, flags)
+        _toolbar.GetItems().AddItem(CommandAdd, "TextAdd", 0, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, flags Or Definitions.CommandFlags.PopupWithoutSelection)
+        _toolbar.GetItems().AddItem(CommandEdit, "TextEdit", 1, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, flags)
+        _toolbar.GetItems().AddItem(CommandRemove, "TextRemove", 2, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, flags)
         If _style <> Definitions.EditorStyle.SortedList Then
-            _toolbar.GetItems().AddItem(CommandMoveUp, "TextMoveUp", 3, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.BeginGroup, flags)
-            _toolbar.GetItems().AddItem(CommandMoveDown, "TextMoveDown", 6, Definitions.CheckState3.Unchecked, Definitions.CommandGroup.None, flags)
+            _toolbar.GetItems().AddItem(CommandMoveUp, "TextMoveUp", 3, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.BeginGroup, flags)
+            _toolbar.GetItems().AddItem(CommandMoveDown, "TextMoveDown", 6, Definitions.CheckState3.NotCheckable, Definitions.CommandGroup.None, flags)
         End If
     End Sub
 

@@ -126,7 +126,7 @@ Friend Class HelpService
    ''' </summary>
    Friend Shared Sub ShowHelp(ByVal a_Globals As AddInHost)
 
-      ' A missing help file makes this call do nothing, with no message.
+      ' A missing help file is reported (GetHelpFilePath) and nothing is opened.
       Dim l_Help As String = GetHelpFilePath(a_Globals)
       If l_Help <> "" Then
          ' Opens the whole file through the "open" verb in a maximized window. Failures are shown

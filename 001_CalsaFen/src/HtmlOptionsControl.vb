@@ -10,4 +10,8 @@ Friend Class HtmlOptionsControl
         End Get
     End Property
 
+    Protected Overrides Function DefaultFileName(ByVal operation As CodeOperationBase, ByVal page As OptionsPageBase) As String
+        Return CType(operation, HtmlDocumentationGenerator).GetOutputFileName(CType(page, HtmlSettings))
+    End Function
+
 End Class

@@ -305,17 +305,17 @@ Friend Class InsertCodeElementHeaderCommand
                         If activeCodeElement.IsWriteOnlyProperty() Then
                             result = HeaderKinds.WriteOnlyIndexer
                         ElseIf activeCodeElement.IsReadWriteProperty() Then
-                            result = HeaderKinds.ReadOnlyIndexer
-                        Else
                             result = HeaderKinds.ReadWriteIndexer
+                        Else
+                            result = HeaderKinds.ReadOnlyIndexer
                         End If
                     Else
                         If activeCodeElement.IsWriteOnlyProperty() Then
                             result = HeaderKinds.WriteOnlyProperty
                         ElseIf activeCodeElement.IsReadWriteProperty() Then
-                            result = HeaderKinds.ReadOnlyProperty
-                        Else
                             result = HeaderKinds.ReadWriteProperty
+                        Else
+                            result = HeaderKinds.ReadOnlyProperty
                         End If
                     End If
 

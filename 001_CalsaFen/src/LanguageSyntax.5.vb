@@ -425,9 +425,9 @@ Partial Friend Class LanguageSyntax
 
                     Dim kind As AddInSupport.DeclarationKind
                     If isConst Then
-                        kind = AddInSupport.DeclarationKind.Constant
+                        kind = AddInSupport.DeclarationKind.LocalConstant
                     Else
-                        kind = AddInSupport.DeclarationKind.Field
+                        kind = AddInSupport.DeclarationKind.LocalVariable
                     End If
 
                     ' The resolved symbol is stored as the get or the set symbol according to
@@ -692,9 +692,9 @@ Partial Friend Class LanguageSyntax
 
                     Dim kind As AddInSupport.DeclarationKind
                     If isConst Then
-                        kind = AddInSupport.DeclarationKind.Constant
+                        kind = AddInSupport.DeclarationKind.LocalConstant
                     Else
-                        kind = AddInSupport.DeclarationKind.Field
+                        kind = AddInSupport.DeclarationKind.LocalVariable
                     End If
 
                     Select Case role

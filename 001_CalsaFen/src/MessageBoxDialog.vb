@@ -330,7 +330,8 @@ Friend Class MessageBoxDialog
     End Sub
 
     ''' <summary>
-    ''' Replaces the selection with the composed code, indented like the line of the caret.
+    ''' Replaces the selection with the composed code, indented like the line of the caret, as a
+    ''' statement of its own: code before or after the caret on that line goes to other lines.
     ''' </summary>
     Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles _okButton.Click
         Try
@@ -345,7 +346,19 @@ Friend Class MessageBoxDialog
                 If _replaceMode = Definitions.MessageBoxSource.FullReplace AndAlso Not selection.IsEmpty Then
                     selection.Delete()
                 End If
-                selection.Insert(ComposeCode(indent, indentUnit))
+                Dim first As EnvDTE.EditPoint = selection.ActivePoint.CreateEditPoint()
+                Dim last As EnvDTE.EditPoint = first.CreateEditPoint()
+                first.StartOfLine()
+                last.EndOfLine()
+                Dim before As String = first.GetText(selection.ActivePoint)
+                Dim after As String = last.GetText(selection.ActivePoint)
+                first.CharRight(before.TrimEnd().Length)
+                last.CharLeft(after.TrimStart().Length)
+                selection.MoveToPoint(first)
+                selection.MoveToPoint(last, True)
+                Dim code As String = If(before.Trim() = "", "", vbCrLf) & indent & ComposeCode(indent, indentUnit) & If(after.Trim() = "", "", vbCrLf & indent)
+                If Not selection.IsEmpty Then selection.Delete()
+                selection.Insert(code)
             End If
             Me.DialogResult = DialogResult.OK
         Catch ex As Exception

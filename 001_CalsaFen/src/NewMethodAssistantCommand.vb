@@ -40,7 +40,7 @@ Friend Class NewMethodAssistantCommand
         Dim result As Boolean = False
         ' For any other command source, Execute reuses what SetSettings supplied. If nothing was
         ' supplied, it returns False without showing the dialog.
-        If Me.Host().CommandSource() = Definitions.CommandDefinition.Default Then
+        If Me.Host().CommandSource() = Definitions.CommandDefinition.Normal Then
             _settings = CreateContext(ExecutionFlags.Option2 Or ExecutionFlags.Option4)
             If _settings IsNot Nothing Then
                 Dim selection As EnvDTE.TextSelection = EditHelper.GetSelection(Me.Host(), _settings._document)

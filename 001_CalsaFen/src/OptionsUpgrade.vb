@@ -49,10 +49,10 @@ Friend Class OptionsUpgrade
         directory = Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData)
 
         ' Add final separator
-        If Not directory.EndsWith("\") Then directory += "\"
+        If Not directory.EndsWith(Path.DirectorySeparatorChar) Then directory += Path.DirectorySeparatorChar
 
         ' Path to personal option file
-        directory += "CalsaFen Software\CalsaFen6\"
+        directory += "CalsaFen Software" & Path.DirectorySeparatorChar & "CalsaFen6" & Path.DirectorySeparatorChar
 
         Return directory
     End Function

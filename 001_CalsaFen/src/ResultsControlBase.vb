@@ -334,6 +334,8 @@ Friend MustInherit Class ResultsControlBase
         OnCommandEnd(_runText)
         RefreshSelection()
         _window.UpdateCommandStates()
+        ' The panes enable again what they disabled while busy (the text find replace panel).
+        If Connect() IsNot Nothing Then Connect().NotifySearchPanelVisibilityChanged()
     End Sub
 
 #End Region

@@ -61,7 +61,6 @@ Friend Class ReviewContext
 
     Private Sub SetDefaults()
         _reviewsBeforeBuild.Clear()
-        _reviewsBeforeBuild.AddRange(_command.GetRules().Keys)
     End Sub
 
     Protected Overrides Function CreateOptionsControl() As UserControl
@@ -71,7 +70,7 @@ Friend Class ReviewContext
     Protected Overrides Sub LoadSettings(ByVal node As XmlNode)
         Dim listNode As XmlNode = node.SelectSingleNode(ReviewsBeforeBuildElement)
         If listNode Is Nothing Then
-            ' An empty element (a reset) gives the defaults: every review runs before a build.
+            ' An empty element (a reset) gives the defaults: no review runs on a build.
             SetDefaults()
         Else
             _reviewsBeforeBuild.Clear()

@@ -163,12 +163,19 @@ Friend MustInherit Class ReviewItem
         CheckItemCondition(page, project, reference, cancel)
     End Sub
 
+    ''' <summary>
+    ''' A code or designer file (opened in its windows): the file hook, whose rules read the
+    ''' document (spelling of message boxes, order of code elements, file names).
+    ''' </summary>
     Friend Sub ReviewProjectItem(ByVal page As OptionsPageBase, ByVal item As ProjectItemWrapper, ByRef cancel As Boolean)
-        CheckProjectItems(page, item, cancel)
+        CheckItemPath(page, item, cancel)
     End Sub
 
+    ''' <summary>
+    ''' An item that is not a code file (not opened): the project item hook.
+    ''' </summary>
     Friend Sub ReviewFile(ByVal page As OptionsPageBase, ByVal item As ProjectItemWrapper, ByRef cancel As Boolean)
-        CheckItemPath(page, item, cancel)
+        CheckProjectItems(page, item, cancel)
     End Sub
 
     Friend Sub ReviewDesigner(ByVal page As OptionsPageBase, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal controls As NamedItemList, ByRef cancel As Boolean)

@@ -17,7 +17,8 @@ Friend NotInheritable Class SelectedLinesHelper
     ''' <summary>
     ''' The whole lines the selection touches (a selection ending at the start of a line leaves
     ''' that line out) are given to callback and replaced by what it leaves in the list; the
-    ''' lines stay selected. False without a selection or when the text cannot be replaced.
+    ''' lines stay selected, re-indented by the IDE. False without a selection or when the text
+    ''' cannot be replaced.
     ''' </summary>
     Friend Shared Function ProcessSelectedLines(ByVal host As AddInHost, ByVal document As DocumentWrapper, ByVal callback As LinesCallback) As Boolean
         Dim result As Boolean = False
@@ -50,7 +51,7 @@ Friend NotInheritable Class SelectedLinesHelper
                 undo.Open(undoText, False)
                 openedUndo = True
             End If
-            startPoint.ReplaceText(endPoint, String.Join(lineBreak, lines.ToArray()), CInt(vsEPReplaceTextOptions.vsEPReplaceTextKeepMarkers))
+            startPoint.ReplaceText(endPoint, String.Join(lineBreak, lines.ToArray()), CInt(vsEPReplaceTextOptions.vsEPReplaceTextKeepMarkers Or vsEPReplaceTextOptions.vsEPReplaceTextAutoformat))
             result = True
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw

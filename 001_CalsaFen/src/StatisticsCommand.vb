@@ -234,8 +234,8 @@ Friend NotInheritable Class StatisticsCommand
 
     ''' <summary>
     ''' Descends only into namespaces, classes, structures, interfaces and modules. Methods,
-    ''' properties, enums and events are counted as leaves; other kinds are neither counted nor
-    ''' searched.
+    ''' properties, enums and delegates are counted as leaves; other kinds are neither counted nor
+    ''' searched. Each kind goes into the field the pane shows in its column (UpdateTotals).
     ''' </summary>
     Private Sub AddElementCounts(ByVal elements As List(Of CodeModelItem), ByVal counts As StatisticsCounts)
         Dim hasChildren As Boolean
@@ -253,21 +253,21 @@ Friend NotInheritable Class StatisticsCommand
                         counts.ErrorCount += 1
                         hasChildren = True
                     Case AddInSupport.DeclarationKind.[Structure]
-                        counts.WarningCount += 1
-                        hasChildren = True
-                    Case AddInSupport.DeclarationKind.[Interface]
                         counts.MessageCount += 1
                         hasChildren = True
-                    Case AddInSupport.DeclarationKind.Method
-                        counts.NoteCount += 1
-                    Case AddInSupport.DeclarationKind.[Property]
-                        counts.HintCount += 1
-                    Case AddInSupport.DeclarationKind.[Module]
+                    Case AddInSupport.DeclarationKind.[Interface]
                         counts.TaskCount += 1
+                        hasChildren = True
+                    Case AddInSupport.DeclarationKind.Method
+                        counts.HintCount += 1
+                    Case AddInSupport.DeclarationKind.[Property]
+                        counts.NoteCount += 1
+                    Case AddInSupport.DeclarationKind.[Module]
+                        counts.WarningCount += 1
                         hasChildren = True
                     Case AddInSupport.DeclarationKind.[Enum]
                         counts.OtherCount += 1
-                    Case AddInSupport.DeclarationKind.[Event]
+                    Case AddInSupport.DeclarationKind.[Delegate]
                         counts.UnknownCount += 1
                 End Select
                 If hasChildren Then

@@ -311,7 +311,7 @@ Friend Class WordSpellChecker
                 ' Prepare object to check
                 params(0) = text
                 Me.DocType.InvokeMember("Text", _
-                                        BindingFlags.PutDispProperty, _
+                                        BindingFlags.SetProperty, _
                                         Nothing, _
                                         Me.DocObj, _
                                         params)
@@ -321,7 +321,7 @@ Friend Class WordSpellChecker
                 ' placed in the range.
                 params(0) = languageId
                 Me.DocType.InvokeMember("LanguageID", _
-                                        BindingFlags.PutDispProperty, _
+                                        BindingFlags.SetProperty, _
                                         Nothing, _
                                         Me.DocObj, _
                                         params)
@@ -359,21 +359,21 @@ Friend Class WordSpellChecker
                 ' CheckSpelling to show its dialog.
                 params(0) = 2
                 WordAppType.InvokeMember("WindowState", _
-                        BindingFlags.PutDispProperty, _
+                        BindingFlags.SetProperty, _
                         Nothing, _
                         WordApp, _
                         params)
 
                 params(0) = 1
                 WordAppType.InvokeMember("Visible", _
-                        BindingFlags.PutDispProperty, _
+                        BindingFlags.SetProperty, _
                         Nothing, _
                         WordApp, _
                         params)
                 ' Prepare object to check
                 params(0) = text
                 DocType.InvokeMember("Text", _
-                                     BindingFlags.PutDispProperty, _
+                                     BindingFlags.SetProperty, _
                                      Nothing, _
                                      DocObj, _
                                      params)
@@ -381,7 +381,7 @@ Friend Class WordSpellChecker
 
                 params(0) = languageId
                 DocType.InvokeMember("LanguageID", _
-                                     BindingFlags.PutDispProperty, _
+                                     BindingFlags.SetProperty, _
                                      Nothing, _
                                      DocObj, _
                                      params)
@@ -472,16 +472,13 @@ Friend Class WordSpellChecker
 
         Result = False
         Try
-            ' GetTypeFromProgID returns Nothing when Word is not registered. The user is told, and
-            ' False is returned.
-            WordAppType = Type.GetTypeFromProgID(PROGID_WORD)
+            ' Word is started by its ProgId through the VB runtime (Type.GetTypeFromProgID needs COM).
+            ' WordAppType stays Nothing when Word is not there. The user is told, and False is returned.
+            WordAppType = Nothing : Try : WordApp = CreateObject(PROGID_WORD) : WordAppType = WordApp.GetType() : Catch ex As Exception : End Try
             If WordAppType Is Nothing Then
                 Dim message As String = Me.Host.GetString("MsgMicrosoftWordNotInstalled")
                 Me.Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Else
-
-                ' Start Word
-                WordApp = Activator.CreateInstance(WordAppType)
 
                 'Get a reference to the Documents collection.
 

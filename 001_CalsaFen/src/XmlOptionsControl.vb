@@ -45,7 +45,13 @@ Friend Class XmlOptionsControl
         _host = operation.Host()
         _fileLabel.Text = _host.GetString("TextOutputFile")
         _fileTextBox.Text = CType(command, GeneratorOptionsBase).OutputFileName
+        ' Without a file yet, the one the options' location gives (beside the solution by default).
+        If _fileTextBox.Text = "" Then _fileTextBox.Text = DefaultFileName(operation, page)
     End Sub
+
+    Protected Overridable Function DefaultFileName(ByVal operation As CodeOperationBase, ByVal page As OptionsPageBase) As String
+        Return CType(operation, XmlDocumentationGenerator).GetOutputPath(CType(page, XmlSettings))
+    End Function
 
     Private Sub Disconnect(ByVal operation As CodeOperationBase, ByVal page As OptionsPageBase, ByVal command As CodeCommand) Implements ICommandHost.Disconnect
     End Sub

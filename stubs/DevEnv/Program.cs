@@ -2,9 +2,12 @@
 // solution, creates the add-in from its ProgId, connects it, and shows the main window; or, like
 // devenv's /edit and /command, runs a job from the command line and exits.
 //   DevEnv [solution.sln] [/addin CalsaFen.dll] [/edit FILE] [/goto LINE[,COL]] [/select FIRST-LAST]
-//          [/design FILE] [/command "NAME [ARGS]"]... [/saveall] [/answer BUTTON]... [/screenshot FILE.png] [/exit]
+//          [/design FILE] [/item PATH] [/command "NAME [ARGS]"]... [/activate N] [/report] [/saveall] [/answer BUTTON]... [/screenshot FILE.png] [/tree] [/exit]
+// /exit also prints what the add-in's tool windows show (tree nodes, list rows) before disconnecting.
+// /report prints the active document, caret and selection at that step (as /exit does at the end).
 // With /exit or /answer, every modal dialog is answered without a person (see VisualStudio.DialogAnswerer).
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -20,6 +23,11 @@ static class Program
     static int Main(string[] args)
     {
         Application.EnableVisualStyles();
+        // Windows Explorer's stand-in (stubs/Explorer, copied beside the start) is found on PATH, as Explorer is on Windows.
+        Environment.SetEnvironmentVariable("PATH", AppDomain.CurrentDomain.BaseDirectory + Path.PathSeparator + Environment.GetEnvironmentVariable("PATH"));
+        // The Windows SDK of Visual Studio 2008 (DTE.Version 9.0), as its setup registers it: ildasm's stand-in (stubs/Ildasm) in WindowsSdk/bin.
+        try { Microsoft.Win32.Registry.SetValue(@"HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Microsoft SDKs\Windows\v6.0A", "InstallationFolder", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WindowsSdk")); }
+        catch (Exception e) { Console.Error.WriteLine("Windows SDK not registered: " + e.Message); }
         var dte = new DteX(string.Join(" ", args));
         string Arg(string name) { int i = Array.FindIndex(args, a => a.Equals(name, StringComparison.OrdinalIgnoreCase)); return i >= 0 && i + 1 < args.Length ? args[i + 1] : null; }
         bool Flag(string name) => args.Any(a => a.Equals(name, StringComparison.OrdinalIgnoreCase));
@@ -45,18 +53,33 @@ static class Program
             if (Arg("/select") is string lines)
             {
                 var p = lines.Split('-');
+                if (lines.Contains(",")) // L,C-L,C: from a character to another
+                {
+                    var a = p[0].Split(','); var b = p[p.Length - 1].Split(',');
+                    sel.MoveToLineAndOffset(int.Parse(a[0]), int.Parse(a[1]));
+                    sel.MoveToLineAndOffset(int.Parse(b[0]), int.Parse(b[1]), true);
+                }
+                else
+                {
                 sel.MoveToLineAndOffset(int.Parse(p[0]), 1);
                 sel.MoveToLineAndOffset(int.Parse(p[p.Length - 1]), 1, true);
                 sel.EndOfLine(true);
+                }
             }
         }
+        if (Arg("/item") is string itemPath) SelectInExplorer(dte, itemPath);
         for (int i = 0; i < args.Length - 1; i++)
-            if (args[i].Equals("/command", StringComparison.OrdinalIgnoreCase))
+            if (args[i].Equals("/click", StringComparison.OrdinalIgnoreCase)) Click(dte, args[i + 1]);
+            else if (args[i].Equals("/activate", StringComparison.OrdinalIgnoreCase)) Activate(dte, int.Parse(args[i + 1]));
+            else if (args[i].Equals("/report", StringComparison.OrdinalIgnoreCase)) Report(dte);
+            else if (args[i].Equals("/command", StringComparison.OrdinalIgnoreCase))
             {
                 var parts = args[i + 1].Split(new[] { ' ' }, 2);
                 var name = dte.CommandsX.Find(parts[0]) != null ? parts[0] : ProgId + "." + parts[0];
                 try { dte.ExecuteCommand(name, parts.Length > 1 ? parts[1] : ""); Console.WriteLine("command " + name + " done"); }
                 catch (Exception ex) { Console.Error.WriteLine("command " + name + ": " + ex); }
+                // As a person would, the next step waits for a build the command started.
+                while (dte.SolutionX.SolutionBuildX.BuildState == vsBuildState.vsBuildStateInProgress) { Application.DoEvents(); System.Threading.Thread.Sleep(50); }
             }
         if (Flag("/saveall")) dte.RunBuiltIn("File.SaveAll");
 
@@ -74,6 +97,9 @@ static class Program
         if (Flag("/exit"))
         {
             Report(dte);
+            if (Flag("/tree")) ReportExplorer(dte.Explorer.Tree.Nodes, "");
+            ReportToolWindows(dte);
+            ReportDesigners(dte);
             Disconnect(addIn);
             ReportAddIn(dte);
             return 0;
@@ -139,10 +165,52 @@ static class Program
     {
         Console.WriteLine("commands " + dte.CommandsX.Items.Count(c => c.AddIn != null) + ", their buttons " + dte.Bars.All.Sum(b => b.Items.Count(c => c.Command?.AddIn != null)));
         foreach (var bar in dte.Bars.All.Where(b => !b.BuiltIn && b.Popup == null))
-            Console.WriteLine("bar \"" + bar.Name + "\" " + (bar.Visible ? "shown" : "hidden") + ", " + bar.Items.Count + " controls");
+            Console.WriteLine("bar \"" + bar.Name + "\" " + (bar.Visible ? "shown" : "hidden") + ", " + bar.Items.Count + " controls"
+                + (bar.Items.Any(c => !c.Visible) ? " (hidden: " + string.Join(", ", bar.Items.Where(c => !c.Visible).Select(c => c.Caption)) + ")" : ""));
         foreach (var item in dte.MainForm.MenuBar.Items.OfType<ToolStripMenuItem>())
             foreach (var sub in item.DropDownItems.OfType<ToolStripMenuItem>())
                 Console.WriteLine("menu " + item.Text.Replace("&", "") + " > " + sub.Text.Replace("&", "") + ", " + sub.DropDownItems.Count + " items");
+    }
+
+    /// <summary>What the add-in's tool windows show: the nodes of their trees, the rows of their lists (indented by level).</summary>
+    static void ReportToolWindows(DteX dte)
+    {
+        IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
+        void Nodes(TreeNodeCollection nodes, string indent)
+        {
+            foreach (TreeNode n in nodes) { Console.WriteLine(indent + n.Text); Nodes(n.Nodes, indent + "  "); }
+        }
+        foreach (var w in dte.WindowList.Where(w => w.WType == vsWindowType.vsWindowTypeToolWindow && w.Doc == null && w.Caption != "Solution Explorer" && w.Caption != "Toolbox").ToList())
+        {
+            Console.WriteLine("toolwindow \"" + w.Caption + "\"");
+            foreach (var c in All(w.Form))
+                if (c is Label label && label.Text != "" && Shown(label, w.Form)) Console.WriteLine("  label \"" + label.Text.Replace("\r", "").Replace("\n", " / ") + "\"");
+                else if (c is TreeView tree) Nodes(tree.Nodes, "  ");
+                else if (c is ListView list)
+                {
+                    Console.WriteLine("  columns " + string.Join(" | ", list.Columns.Cast<ColumnHeader>().Select(h => h.Text)));
+                    foreach (ListViewItem i in list.Items)
+                        Console.WriteLine("  " + new string(' ', 2 * i.IndentCount) + string.Join(" | ", i.SubItems.Cast<ListViewItem.ListViewSubItem>().Select(x => x.Text)));
+                }
+        }
+    }
+
+    /// <summary>A control not hidden by itself or by a parent below top (the windows of job mode are never shown).</summary>
+    static bool Shown(Control c, Control top)
+    {
+        var own = typeof(Control).GetField("is_visible", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
+        for (; c != null && c != top; c = c.Parent) if (own != null && !(bool)own.GetValue(c)) return false;
+        return true;
+    }
+
+    /// <summary>Each open designer: its components' Name, Text and TabIndex, and the properties changed since it was loaded.</summary>
+    static void ReportDesigners(DteX dte)
+    {
+        foreach (var w in dte.WindowList.Where(w => w.Designer != null).ToList())
+        {
+            Console.WriteLine("designer \"" + w.Caption + "\"");
+            foreach (var line in w.Designer.Describe()) Console.WriteLine("  " + line);
+        }
     }
 
     static void Disconnect(AddInX addIn)
@@ -153,6 +221,86 @@ static class Program
         ext.OnBeginShutdown(ref custom);
         ext.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, ref custom);
         addIn.Connected = false;
+    }
+
+    /// <summary>"CAPTION|ROW|BUTTON": in the add-in's tool window CAPTION, selects the list row (or tree node) whose text starts with ROW
+    /// (none when empty) and clicks the tool bar button whose text or tool tip starts with BUTTON, as a person would; prints the open solution after.</summary>
+    /// <summary>/activate N: double-clicks the Nth node (from 1, depth first) of the trees in the add-in's tool windows, as a person would.</summary>
+    static void Activate(DteX dte, int n)
+    {
+        IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
+        IEnumerable<TreeNode> Nodes(TreeNodeCollection c) => c.Cast<TreeNode>().SelectMany(x => new[] { x }.Concat(Nodes(x.Nodes)));
+        var node = dte.WindowList.Where(w => w.WType == vsWindowType.vsWindowTypeToolWindow && w.Doc == null && w.Form != null && w.Caption != "Solution Explorer" && w.Caption != "Toolbox")
+            .SelectMany(w => All(w.Form)).OfType<TreeView>().SelectMany(t => Nodes(t.Nodes)).Skip(n - 1).FirstOrDefault();
+        if (node == null) { Console.Error.WriteLine("activate: no node " + n); return; }
+        var tree = node.TreeView;
+        tree.FindForm().Show();
+        node.EnsureVisible();
+        Application.DoEvents();
+        Cursor.Position = tree.PointToScreen(new System.Drawing.Point(node.Bounds.X + 2, node.Bounds.Y + node.Bounds.Height / 2));
+        Console.WriteLine("activate \"" + node.Text + "\"");
+        typeof(Control).GetMethod("OnDoubleClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(tree, new object[] { EventArgs.Empty });
+        Application.DoEvents();
+    }
+
+    static void Click(DteX dte, string step)
+    {
+        IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
+        bool Starts(string text, string start) => (text ?? "").Replace("&", "").StartsWith(start, StringComparison.OrdinalIgnoreCase);
+        var p = step.Split('|');
+        var window = dte.WindowList.FirstOrDefault(w => w.Caption == p[0] && w.Form != null);
+        if (window == null) { Console.Error.WriteLine("click: no tool window \"" + p[0] + "\""); return; }
+        var controls = All(window.Form).ToList();
+        if (p.Length > 2 && p[1] != "")
+        {
+            var list = controls.OfType<ListView>().FirstOrDefault(l => l.Items.Cast<ListViewItem>().Any(i => Starts(i.Text, p[1])));
+            var tree = controls.OfType<TreeView>().FirstOrDefault();
+            if (list != null)
+            {
+                list.Focus();
+                foreach (ListViewItem i in list.Items) i.Selected = false;
+                var row = list.Items.Cast<ListViewItem>().First(i => Starts(i.Text, p[1]));
+                row.Selected = true; row.Focused = true;
+            }
+            else if (tree != null) tree.SelectedNode = tree.Nodes.Cast<TreeNode>().FirstOrDefault(n => Starts(n.Text, p[1]));
+            else { Console.Error.WriteLine("click: no row " + p[1]); return; }
+            Application.DoEvents();
+        }
+        var name = p[p.Length - 1];
+        var button = controls.OfType<ToolStrip>().SelectMany(t => t.Items.Cast<ToolStripItem>()).FirstOrDefault(b => Starts(b.Text, name) || Starts(b.ToolTipText, name));
+        // A button of the window itself (not on its tool bar) is clicked the same way.
+        if (button == null && controls.OfType<Button>().FirstOrDefault(b => b.Visible && Starts(b.Text, name)) is Button plain)
+        {
+            Console.WriteLine("click \"" + plain.Text.Replace("&", "") + "\"" + (plain.Enabled ? "" : " (disabled)"));
+            plain.PerformClick();
+            Application.DoEvents();
+            return;
+        }
+        if (button == null) { Console.Error.WriteLine("click: no button " + name); return; }
+        Console.WriteLine("click \"" + (button.ToolTipText ?? button.Text) + "\"" + (button.Enabled ? "" : " (disabled)"));
+        button.PerformClick();
+        Application.DoEvents();
+        Console.WriteLine("solution " + dte.SolutionX.FullName);
+    }
+
+    /// <summary>Selects in Solution Explorer the node at PATH ("VbSample", "VbSample/Customer.vb"; the solution when empty), as a click does.</summary>
+    static void SelectInExplorer(DteX dte, string path)
+    {
+        var node = dte.Explorer.Tree.Nodes[0];
+        foreach (var name in path.Split(new[] { '/' }, StringSplitOptions.RemoveEmptyEntries))
+            node = node.Nodes.Cast<TreeNode>().FirstOrDefault(n => n.Text == name) ?? throw new ArgumentException("No item " + path + " in Solution Explorer");
+        node.EnsureVisible();
+        dte.Explorer.Tree.SelectedNode = node;
+    }
+
+    /// <summary>Solution Explorer's tree: "-" expanded, "+" collapsed, ">" the selected node.</summary>
+    static void ReportExplorer(TreeNodeCollection nodes, string indent)
+    {
+        foreach (TreeNode n in nodes)
+        {
+            Console.WriteLine("tree " + indent + (n.Nodes.Count == 0 ? " " : n.IsExpanded ? "-" : "+") + (n.IsSelected ? ">" : " ") + n.Text);
+            ReportExplorer(n.Nodes, indent + "  ");
+        }
     }
 
     /// <summary>What a job left: the caret and selection of the active document.</summary>

@@ -41,6 +41,7 @@ namespace VisualStudio
         public readonly bool IsVB;
         int version = -1;
         List<ElementX> top;
+        SyntaxNode root;
         public TextDocumentX Doc => Item.Project.Solution.Dte.Open(Item.Path, Item).Text;
 
         CodeModelX(ProjectItemX item) { Item = item; IsVB = item.Path.EndsWith(".vb", StringComparison.OrdinalIgnoreCase); }
@@ -54,10 +55,16 @@ namespace VisualStudio
                 var buffer = Doc.Buffer;
                 if (version == buffer.Version) return top;
                 version = buffer.Version;
-                var root = IsVB ? VB.VisualBasicSyntaxTree.ParseText(buffer.Text).GetRoot() : CS.CSharpSyntaxTree.ParseText(buffer.Text).GetRoot();
+                root = IsVB ? VB.VisualBasicSyntaxTree.ParseText(buffer.Text).GetRoot() : CS.CSharpSyntaxTree.ParseText(buffer.Text).GetRoot();
                 return top = Elements(root, null).ToList();
             }
         }
+
+        /// <summary>A point that follows the edits from the start of a node of the current parse of a loaded document, else null.</summary>
+        public EditPointX Anchor(SyntaxNode n) => root != null && n.SyntaxTree == root.SyntaxTree && Item.Project.Solution.Dte.DocumentList.Any(d => d.FullName == System.IO.Path.GetFullPath(Item.Path)) ? new EditPointX(Doc, n.SpanStart) : null;
+
+        /// <summary>The syntax of the text as it is now while the document is loaded, else null.</summary>
+        public SyntaxNode Root => Item.Project.Solution.Dte.DocumentList.Any(d => d.FullName == System.IO.Path.GetFullPath(Item.Path)) && Top != null ? root : null;
 
         public IEnumerable<ElementX> Elements(SyntaxNode owner, ElementX parent)
         {
@@ -118,6 +125,10 @@ namespace VisualStudio
                 int line = tree.GetLineSpan(token.Span).StartLinePosition.Line + 1;
                 if (depths.ContainsKey(line) || token.Span.IsEmpty) continue;
                 depths[line] = token.Parent.AncestorsAndSelf().Count(n => language == "Basic" ? VbIndents(n, token) : CsIndents(n, token));
+                // Comment lines above a token are indented as the token's line.
+                foreach (var trivia in token.LeadingTrivia.Where(x => x.ToString().Trim() != ""))
+                    for (int l = tree.GetLineSpan(trivia.Span).StartLinePosition.Line + 1; l <= tree.GetLineSpan(trivia.Span).EndLinePosition.Line + 1; l++)
+                        if (!depths.ContainsKey(l)) depths[l] = depths[line];
             }
             return depths;
         }
@@ -172,14 +183,44 @@ namespace VisualStudio
     public class ElementX
     {
         public readonly CodeModelX Model;
-        public readonly SyntaxNode Node;
+        readonly SyntaxNode parsed;
+        readonly SyntaxToken? parsedName;
         public readonly ElementX ParentElement;
-        protected readonly SyntaxToken? NameToken;
         List<ElementX> kids;
 
         public ElementX(CodeModelX model, vsCMElement kind, SyntaxNode node, ElementX parent, SyntaxToken? name = null)
         {
-            Model = model; Kind = kind; Node = node; ParentElement = parent; NameToken = name;
+            Model = model; Kind = kind; parsed = node; ParentElement = parent; parsedName = name; anchor = model.Anchor(node);
+        }
+        readonly EditPointX anchor;
+
+        /// <summary>
+        /// As in Visual Studio, an element follows later edits of the text: its node is found again at the same
+        /// place in the tree of the text as it is now (the one it was parsed from when the tree's shape changed).
+        /// </summary>
+        public SyntaxNode Node
+        {
+            get
+            {
+                var node = Model.Root;
+                if (node == null || node.SyntaxTree == parsed.SyntaxTree) return parsed;
+                // Found by where its start moved with the edits; else (its own text was replaced) by its place in the tree.
+                var moved = anchor == null ? null : node.FindToken(anchor.Offset).Parent?.AncestorsAndSelf().FirstOrDefault(a => a.SpanStart == anchor.Offset && a.RawKind == parsed.RawKind);
+                if (moved != null) return moved;
+                foreach (var n in parsed.AncestorsAndSelf().Reverse().Skip(1))
+                    if ((node = node.ChildNodes().ElementAtOrDefault(n.Parent.ChildNodes().ToList().IndexOf(n))) == null) return parsed;
+                return node.RawKind == parsed.RawKind ? node : parsed;
+            }
+        }
+
+        protected SyntaxToken? NameToken
+        {
+            get
+            {
+                if (!(parsedName is SyntaxToken t)) return null;
+                var node = Node;
+                return node == parsed ? t : node.FindToken(node.SpanStart + t.SpanStart - parsed.SpanStart);
+            }
         }
 
         /// <summary>The statement that opens a VB block (or the node itself).</summary>
@@ -207,7 +248,8 @@ namespace VisualStudio
                 return (GetValue(Head, "OperatorToken") as SyntaxToken?)?.ValueText ?? Head.ToString();
             }
         }
-        public string FullName => ParentElement == null ? Name : ParentElement.FullName + "." + Name;
+        // As in Visual Studio, a VB project's root namespace heads the full names of its top-level elements.
+        public string FullName => ParentElement == null ? (Model.IsVB && Kind != vsCMElement.vsCMElementImportStmt && Model.Item.Project.Props.TryGetValue("RootNamespace", out var ns) && ns as string != "" ? ns + "." : "") + Name : ParentElement.FullName + "." + Name;
         public bool IsCodeType => Kind == vsCMElement.vsCMElementClass || Kind == vsCMElement.vsCMElementModule || Kind == vsCMElement.vsCMElementStruct
             || Kind == vsCMElement.vsCMElementInterface || Kind == vsCMElement.vsCMElementEnum || Kind == vsCMElement.vsCMElementDelegate;
         public vsCMInfoLocation InfoLocation => vsCMInfoLocation.vsCMInfoLocationProject;
@@ -232,6 +274,7 @@ namespace VisualStudio
                     : m.Contains("friend") || m.Contains("internal") ? vsCMAccess.vsCMAccessProject : m.Contains("protected") ? vsCMAccess.vsCMAccessProtected
                     : ParentElement == null || ParentElement.Kind == vsCMElement.vsCMElementNamespace ? vsCMAccess.vsCMAccessProject
                     : ParentElement.Kind == vsCMElement.vsCMElementInterface || ParentElement.Kind == vsCMElement.vsCMElementEnum ? vsCMAccess.vsCMAccessPublic
+                    : ParentElement.Kind == vsCMElement.vsCMElementProperty ? ParentElement.Access // an accessor without a modifier
                     : Model.IsVB && Kind != vsCMElement.vsCMElementVariable ? vsCMAccess.vsCMAccessPublic : vsCMAccess.vsCMAccessPrivate;
                 return m.Contains("withevents") ? access | vsCMAccess.vsCMAccessWithEvents : access;
             }

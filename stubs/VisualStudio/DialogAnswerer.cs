@@ -11,6 +11,8 @@ namespace VisualStudio
     /// would. Prints its caption and text to standard output, then clicks the button named by the next
     /// answer given, or else its AcceptButton, or else its CancelButton, or else closes it. The same
     /// dialog coming back a third time in a row gets its CancelButton, as a person would end a loop.
+    /// An answer naming a radio button or check box of the dialog picks that choice before the default button;
+    /// "|" splits an answer into several steps (see AnswerOne).
     /// </summary>
     public static class DialogAnswerer
     {
@@ -44,14 +46,83 @@ namespace VisualStudio
             var buttons = All(form).OfType<Button>().Where(b => b.Visible && b.Enabled).ToList();
             var prompt = "dialog \"" + form.Text + "\": " + string.Join(" | ", Texts(form));
             Console.WriteLine(prompt);
+            var pages = All(form).OfType<TreeView>().Where(t => t.Visible && !t.CheckBoxes).ToList(); // e.g. the pages of an options dialog
+            if (pages.Count > 0) Console.WriteLine("tree " + string.Join(" | ", Nodes(form).Where(n => pages.Contains(n.TreeView)).Select(n => n.FullPath)));
             repeats = prompt == lastPrompt ? repeats + 1 : 0;
             lastPrompt = prompt;
             var wanted = answers.Count > 0 ? answers.Dequeue() : null;
+            // An answer naming a choice (radio button or check box; its text may go on, e.g. "Current file (A.vb)")
+            // clicks it, then the default button. An answer may hold several steps split by "|", done in order:
+            // "LABEL=TEXT" types TEXT in the text box right of that label, an item of a combo box selects it,
+            // an item of a check-box list view toggles its check, a tree node (e.g. an options page) selects it (toggles its check in a check-box tree),
+            // a button named before the last step is clicked at once (its own dialogs take the next answers).
+            var steps = wanted == null ? new string[0] : wanted.Split('|');
+            wanted = null;
+            for (int n = 0; n < steps.Length; n++)
+            {
+                var step = steps[n];
+                int eq = step.IndexOf('=');
+                var label = eq <= 0 ? null : All(form).OfType<Label>().FirstOrDefault(l => l.Visible && Plain(l.Text).Equals(Plain(step.Substring(0, eq)), StringComparison.OrdinalIgnoreCase));
+                // The text box (or up-down box) right of the label, or else the one under it; beside the label first (pages of a dialog overlap).
+                Control Box(Control within) => All(within).Where(c => (c is TextBoxBase || c is UpDownBase) && c.Visible).Where(t => Math.Abs(t.Top - label.Top) < 10 && t.Left > label.Left).OrderBy(t => t.Left).FirstOrDefault()
+                    ?? All(within).OfType<TextBoxBase>().Where(t => t.Top > label.Top && Math.Abs(t.Left - label.Left) < 10).OrderBy(t => t.Top).FirstOrDefault();
+                var box = label == null ? null : Box(label.Parent) ?? Box(form);
+                var combo = All(form).OfType<ComboBox>().FirstOrDefault(c => c.Visible && c.Enabled && c.Items.Cast<object>().Any(i => Plain(i.ToString()).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)));
+                var choice = All(form).OfType<ButtonBase>().Where(b => !(b is Button) && b.Visible && b.Enabled)
+                    .FirstOrDefault(b => Plain(b.Text).StartsWith(Plain(step), StringComparison.OrdinalIgnoreCase));
+                var item = All(form).OfType<ListView>().Where(l => l.CheckBoxes).SelectMany(l => l.Items.Cast<ListViewItem>())
+                    .FirstOrDefault(i => Plain(i.Text).StartsWith(Plain(step), StringComparison.OrdinalIgnoreCase));
+                if (box != null)
+                {
+                    box.Text = step.Substring(eq + 1);
+                    // As on leaving the box: an up-down box checks the text typed against its bounds.
+                    if (box is UpDownBase) typeof(UpDownBase).GetMethod("ValidateEditText", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(box, null);
+                    Console.WriteLine("typed \"" + box.Text + "\"");
+                }
+                else if (combo != null)
+                {
+                    combo.SelectedIndex = combo.Items.Cast<object>().ToList().FindIndex(i => Plain(i.ToString()).Equals(Plain(step), StringComparison.OrdinalIgnoreCase));
+                    Console.WriteLine("choice \"" + combo.Text + "\"");
+                }
+                else if (choice != null)
+                {
+                    Console.WriteLine("choice \"" + Plain(choice.Text) + "\"");
+                    if (choice is RadioButton radio) radio.Checked = true; else ((CheckBox)choice).Checked = !((CheckBox)choice).Checked;
+                }
+                else if (item != null)
+                {
+                    item.Checked = !item.Checked;
+                    Console.WriteLine("choice \"" + Plain(item.Text) + "\"");
+                }
+                else if (Nodes(form).FirstOrDefault(t => Plain(t.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is TreeNode node)
+                {
+                    if (node.TreeView.CheckBoxes) node.Checked = !node.Checked; else node.TreeView.SelectedNode = node;
+                    Console.WriteLine((node.TreeView.CheckBoxes ? "choice \"" : "page \"") + node.Text + "\"");
+                }
+                else if (n < steps.Length - 1 && buttons.Concat(All(form).OfType<Button>()).FirstOrDefault(b => b.Visible && b.Enabled && Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is Button now)
+                {
+                    Console.WriteLine("click \"" + Plain(now.Text) + "\"");
+                    // Mono fires no timer again while its tick runs: the dialogs the click opens get a timer of their own.
+                    using (var inner = new Timer { Interval = 100 })
+                    {
+                        inner.Tick += (s, e) => AnswerOne();
+                        inner.Start();
+                        now.PerformClick();
+                    }
+                }
+                else wanted = step;
+            }
             var button = (IButtonControl)buttons.FirstOrDefault(b => wanted != null && Plain(b.Text).Equals(Plain(wanted), StringComparison.OrdinalIgnoreCase))
                 ?? (repeats >= 2 ? form.CancelButton ?? form.AcceptButton : form.AcceptButton ?? form.CancelButton);
             Console.WriteLine("answer " + (button != null ? "\"" + Plain(((Control)button).Text) + "\"" : "close"));
             if (button != null) button.PerformClick();
             else form.Close();
+        }
+
+        static IEnumerable<TreeNode> Nodes(Control form)
+        {
+            IEnumerable<TreeNode> Of(TreeNodeCollection c) => c.Cast<TreeNode>().SelectMany(t => new[] { t }.Concat(Of(t.Nodes)));
+            return All(form).OfType<TreeView>().Where(t => t.Visible).SelectMany(t => Of(t.Nodes));
         }
 
         static string Plain(string text) => (text ?? "").Replace("&", "").Trim();

@@ -327,6 +327,8 @@ namespace VisualStudio
         public readonly WindowEventsX Window = new WindowEventsX();
         public readonly DocumentEventsX Document = new DocumentEventsX();
         readonly DebuggerEventsX debugger = new DebuggerEventsX();
+        public readonly BuildEventsX Build = new BuildEventsX();
+        public BuildEvents BuildEvents => Host.Wrap<BuildEvents>(Build);
         public SolutionEvents SolutionEvents => Host.Wrap<SolutionEvents>(Solution);
         public WindowEvents WindowEvents(object windowFilter) => Host.Wrap<WindowEvents>(Window);
         public DocumentEvents DocumentEvents(object documentFilter) => Host.Wrap<DocumentEvents>(Document);
@@ -357,6 +359,14 @@ namespace VisualStudio
     {
         public event _dispDocumentEvents_DocumentSavedEventHandler DocumentSaved;
         public void RaiseSaved(DocumentX doc) => DocumentSaved?.Invoke(Host.Wrap<Document>(doc));
+    }
+
+    /// <summary>Raised by Build.BuildSolution before dotnet build starts.</summary>
+    [As(typeof(BuildEvents), typeof(_dispBuildEvents_Event))]
+    public sealed class BuildEventsX
+    {
+        public event _dispBuildEvents_OnBuildBeginEventHandler OnBuildBegin;
+        public void RaiseBegin() => OnBuildBegin?.Invoke(vsBuildScope.vsBuildScopeSolution, vsBuildAction.vsBuildActionBuild);
     }
 
     /// <summary>The stand-in never debugs, so these never fire.</summary>

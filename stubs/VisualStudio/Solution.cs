@@ -349,7 +349,7 @@ namespace VisualStudio
         public ReferenceX(ProjectX project, string kind, string include, string hintPath)
         {
             this.project = project; this.kind = kind; this.include = include;
-            var a = new AssemblyName(include);
+            var a = new AssemblyName(kind == "ProjectReference" ? System.IO.Path.GetFileNameWithoutExtension(include.Replace('\\', '/')) : include);
             var candidates = new[] { hintPath == null ? null : System.IO.Path.Combine(project.Dir, hintPath.Replace('\\', '/')), System.IO.Path.Combine(RuntimeEnvironment.GetRuntimeDirectory(), a.Name + ".dll") };
             Path = candidates.FirstOrDefault(File.Exists) ?? "";
             if (kind == "ProjectReference") Path = SourceX?.FullName ?? "";
@@ -422,6 +422,7 @@ namespace VisualStudio
         public void Build(bool waitForBuildToFinish = false)
         {
             state = (int)vsBuildState.vsBuildStateInProgress;
+            solution.Dte.EventsX.Build.RaiseBegin();
             var failed = new HashSet<string>();
             var p = new System.Diagnostics.Process { StartInfo = new ProcessStartInfo("dotnet", $"build \"{solution.FullName}\" -nologo -c \"{Active.Name}\"") { UseShellExecute = false, RedirectStandardOutput = true }, EnableRaisingEvents = true };
             p.OutputDataReceived += (s, e) =>

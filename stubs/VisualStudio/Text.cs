@@ -225,7 +225,7 @@ namespace VisualStudio
             B.Replace(a, b, text, end);
             if ((flags & (int)vsEPReplaceTextOptions.vsEPReplaceTextAutoformat) != 0) Doc.Format(a, end.Offset);
         }
-        public void SmartFormat(object point) => Doc.Format(Math.Min(Offset, Off(point)), Math.Max(Offset, Off(point)));
+        public void SmartFormat(object point) => Doc.Format(Math.Min(Offset, Off(point)), Math.Max(Offset, Off(point)) + 1);
 
         public bool FindPattern(string pattern, int options, ref EditPoint endPoint, ref TextRanges tags)
         {

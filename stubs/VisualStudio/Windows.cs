@@ -133,9 +133,10 @@ namespace VisualStudio
         public TextSelection Selection => Doc?.Selection;
         public DTE DTE => dte.Face;
         public string Caption { get => Form.Text; set => Form.Text = value; }
+        // Without the main window (job mode) no form is shown: a document's window counts as shown, as its tab would be.
         public bool Visible
         {
-            get => Form.Visible;
+            get => Form.Visible || Doc != null && !dte.MainForm.Visible;
             set { if (value && !Form.Visible) Form.Show(); else if (!value) Form.Hide(); }
         }
         public int Width { get => Form.Width; set => Form.Width = value; }
@@ -343,7 +344,26 @@ namespace VisualStudio
             var init = tree.GetRoot().DescendantNodes().OfType<MethodBlockSyntax>().FirstOrDefault(m => m.SubOrFunctionStatement.Identifier.Text == "InitializeComponent");
             foreach (var st in init?.Statements ?? default)
                 try { Run(st, root); } catch (Exception) { }
+            foreach (IComponent c in DesignerHost.Container.Components) loaded[c] = Values(c);
+            var opened = new Stack<string>();
+            DesignerHost.TransactionOpened += (s, e) => opened.Push(((IDesignerHost)s).TransactionDescription);
+            DesignerHost.TransactionClosed += (s, e) => transactions.Add("transaction \"" + (opened.Count > 0 ? opened.Pop() : "") + "\" " + (e.TransactionCommitted ? "committed" : "cancelled"));
         }
+
+        readonly List<string> transactions = new List<string>();
+
+        readonly Dictionary<IComponent, Dictionary<string, string>> loaded = new Dictionary<IComponent, Dictionary<string, string>>();
+        static Dictionary<string, string> Values(IComponent c) => TypeDescriptor.GetProperties(c).Cast<PropertyDescriptor>().Where(p => p.IsBrowsable && !p.IsReadOnly || p.Name == "Modifiers")
+            .ToDictionary(p => p.Name, p => { try { return System.Convert.ToString(p.GetValue(c), System.Globalization.CultureInfo.InvariantCulture); } catch (Exception) { return "?"; } });
+
+        /// <summary>The designer transactions closed since the form was loaded, then per component: "Name | Text | TabIndex" and the
+        /// properties whose value changed since then (P=V).</summary>
+        public IEnumerable<string> Describe() => transactions.Concat(DesignerHost.Container.Components.Cast<IComponent>().Select(c =>
+        {
+            var now = Values(c);
+            var changed = loaded.TryGetValue(c, out var was) ? now.Where(p => p.Key != "Name" && p.Key != "Text" && p.Key != "TabIndex" && was.TryGetValue(p.Key, out var v) && v != p.Value).Select(p => p.Key + "=" + p.Value) : new[] { "(added)" };
+            return string.Join(" | ", new[] { c.Site?.Name, now.TryGetValue("Text", out var t) ? t : "", now.TryGetValue("TabIndex", out var i) ? i : "" }) + (changed.Any() ? "  " + string.Join(", ", changed) : "");
+        }));
 
         /// <summary>Runs the plain statements of InitializeComponent: Me.x = New T(), Me.x.P = v, Me.x.Controls.Add(Me.y).</summary>
         void Run(StatementSyntax st, Form root)
@@ -353,7 +373,13 @@ namespace VisualStudio
                 if (a.Right is ObjectCreationExpressionSyntax create && left.Expression is MeExpressionSyntax)
                 {
                     var type = FindType(create.Type.ToString());
-                    if (typeof(IComponent).IsAssignableFrom(type)) { names[left.Name.ToString()] = DesignerHost.CreateComponent(type, left.Name.ToString()); return; }
+                    if (typeof(IComponent).IsAssignableFrom(type))
+                    {
+                        // Mono's designer gives a new control its name as text; a loaded control has only the text InitializeComponent sets.
+                        var component = names[left.Name.ToString()] = DesignerHost.CreateComponent(type, left.Name.ToString());
+                        if (component is Control control && control.Text == left.Name.ToString()) control.Text = "";
+                        return;
+                    }
                 }
                 var owner = Eval(left.Expression, root);
                 var prop = TypeDescriptor.GetProperties(owner)[left.Name.ToString()];

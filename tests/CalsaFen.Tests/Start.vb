@@ -1,3 +1,6 @@
+' Each test runs the start, which puts the add-in's build beside itself: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Runs the README's start (stubs/DevEnv under mono) in job mode on a fresh copy of the sample
 ''' solution, as a person would from the command line, and keeps what it printed.
@@ -6,10 +9,16 @@ Friend NotInheritable Class Start
 
     Friend ReadOnly Folder As String
     Friend Output As String = ""
+    ''' <summary>Environment variables set for the start (XDG_CONFIG_HOME: see New).</summary>
+    Friend ReadOnly Variables As New Dictionary(Of String, String)
+    ''' <summary>The solution the start opens (in Folder).</summary>
+    Friend Solution As String = "Sample.sln"
 
     Friend Sub New()
         Folder = Path.Combine(Path.GetTempPath(), "CalsaFenTest" & Guid.NewGuid().ToString("N"))
         CopyFolder(Path.Combine(RepositoryRoot(), "stubs", "Sample"), Folder)
+        ' The options file of the start's own (never the developer's): FOLDER.config/CalsaFen Software/CalsaFen7.
+        Variables("XDG_CONFIG_HOME") = Folder & ".config"
     End Sub
 
     Friend Shared Function RepositoryRoot() As String
@@ -22,11 +31,14 @@ Friend NotInheritable Class Start
 
     ''' <summary>Runs the start with these arguments (after the solution) and /exit; returns its output.</summary>
     Friend Function Run(ByVal ParamArray args() As String) As String
-        Dim info As New ProcessStartInfo("mono", "--debug """ & Path.Combine(RepositoryRoot(), "stubs", "DevEnv", "bin", "Debug", "DevEnv.exe") & """ """ & Path.Combine(Folder, "Sample.sln") & """ " & String.Join(" ", args.Select(Function(a) """" & a & """")) & " /exit")
+        Dim info As New ProcessStartInfo("mono", "--debug """ & Path.Combine(RepositoryRoot(), "stubs", "DevEnv", "bin", "Debug", "DevEnv.exe") & """ """ & Path.Combine(Folder, Solution) & """ " & String.Join(" ", args.Select(Function(a) """" & a & """")) & " /exit")
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
         info.RedirectStandardError = True
         info.WorkingDirectory = Folder
+        For Each variable In Variables
+            info.EnvironmentVariables(variable.Key) = variable.Value
+        Next
         Using process As Process = Process.Start(info)
             Dim errors = process.StandardError.ReadToEndAsync()
             Output = process.StandardOutput.ReadToEnd()

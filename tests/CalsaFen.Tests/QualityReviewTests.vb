@@ -1,0 +1,84 @@
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' Issue 15: ReviewQuality builds the solution first, runs the reviews checked in its dialog and
+''' lists the violations in its results window; going to a violation shows it. The sample's
+''' VbSample/OrderBook.vb (a local named x, a method before a field) and OrderForm (two access keys
+''' O, a text box and a button swapped in the tab order) are its input.
+''' </summary>
+Public Class QualityReviewTests
+
+    ''' <summary>A fresh sample whose start reads an options file of its own (none, or the given one).</summary>
+    Private Shared Function NewStart(Optional ByVal options As String = Nothing) As Start
+        Dim start As New Start()
+        start.Variables("XDG_CONFIG_HOME") = start.Folder
+        If options IsNot Nothing Then
+            Dim folder As String = Path.Combine(start.Folder, "CalsaFen Software", "CalsaFen7")
+            Directory.CreateDirectory(folder)
+            File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), options)
+        End If
+        Return start
+    End Function
+
+    ''' <summary>A nomenclature rule as the rule editor saves it: local variables have two characters or more.</summary>
+    Private Const LocalNameLengthRule As String =
+        "<?xml version=""1.0"" encoding=""utf-8""?><PersonalOptions><QualityReviewAdminOptions><NomenclatureRulesReviewAdminOptions>" &
+        "<AllowedAcronyms /><NomenclatureRules><NomenclatureRule><Active>True</Active><ID>LocalNameLength</ID>" &
+        "<Description>Local variable names have two characters or more</Description><Kind>MethodVariableProperties</Kind>" &
+        "<WhenConditions /><Type>2</Type><NameCondition><PropertyName>NameLength</PropertyName><PropertyKind>0</PropertyKind>" &
+        "<Operator>8</Operator><PropertyValue><SingleValue><Text>2</Text><Type>System.Int32</Type><Value>2</Value></SingleValue>" &
+        "<MultipleValues /></PropertyValue></NameCondition></NomenclatureRule></NomenclatureRules></NomenclatureRulesReviewAdminOptions>" &
+        "</QualityReviewAdminOptions></PersonalOptions>"
+
+    <Fact>
+    Public Sub TheCheckedReviewsListTheSamplesViolationsAndNextResultGoesToOne()
+        Dim start As Start = NewStart(LocalNameLengthRule)
+        Dim output As String = start.Run("/command", "ReviewQuality", "/answer", "Nomenclature|Tab index|Access keys|Code elements order", "/command", "NextResult")
+
+        Assert.Contains("Build succeeded.", output)
+        Dim pane As String = output.Substring(output.IndexOf("toolwindow ""Show Review quality"""))
+        Assert.Contains(String.Join(vbLf, {
+            "      OrderBook.vb",
+            "        OrderBook",
+            "          AddOrder(String)",
+            "            [CodeElementsOrderReview] Unexpected code element. Code element expected here: VbSample.OrderBook._orders.",
+            "            x",
+            "              [NomenclatureRulesReview] [Method variable properties][LocalNameLength] Local variable names have two characters or more",
+            "      OrderForm.vb",
+            "        OrderForm",
+            "          OrderTextBox",
+            "            [TabIndexReview] Wrong tab index: position 2, expected 1.",
+            "          OpenButton",
+            "            [AccessKeysReview] Access key 'O' is also used by control 'OrderLabel'.",
+            "            [TabIndexReview] Wrong tab index: position 1, expected 2."}), pane)
+        ' Only the local named x breaks the rule; the label (tab index 0, first on the form) is in place.
+        Assert.Equal(1, Regex.Matches(pane, "\[NomenclatureRulesReview\]").Count)
+        Assert.DoesNotContain("OrderLabel" & vbLf & "            [TabIndexReview]", pane)
+        ' NextResult went to the first violation: Account.Opened, in the code window at its start.
+        Assert.Contains("document " & Path.Combine(start.Folder, "CsSample", "Account.cs") & vbLf & "caret 14,9", output)
+    End Sub
+
+    <Fact>
+    Public Sub ASolutionThatDoesNotBuildGivesTheCodesMessageAndReviewsNothing()
+        Dim start As Start = NewStart()
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Broken.vb"), "Public Class Broken" & vbLf & "    Dim value As UnknownType" & vbLf & "End Class" & vbLf)
+        Dim output As String = start.Run("/command", "ReviewQuality", "/answer", "Tab index")
+
+        Assert.Contains("Build FAILED.", output)
+        Assert.Contains("CalsaFen 7.0: Solution with build errors." & vbLf, output)
+        Assert.Contains("CalsaFen 7.0: Review quality: operation cancelled.", output)
+        Assert.DoesNotContain("[TabIndexReview]", output)
+    End Sub
+
+    <Fact>
+    Public Sub NoReviewRunsOnABuildUntilOneIsChosenForIt()
+        ' The reviews a build runs by itself (AddInHost's build handler): none by default, so a
+        ' build started by the review does not start the review again.
+        Dim start As Start = NewStart()
+        Dim output As String = start.Run("/command", "Build.BuildSolution")
+
+        Assert.Contains("Build succeeded.", output)
+        Assert.DoesNotContain("dialog ""Review quality""", output)
+    End Sub
+
+End Class
