@@ -31,6 +31,8 @@ Partial Class AddInHost
     ''' A window became active: follow its designer, if any, and tell the assistants.
     ''' </summary>
     Friend Sub OnWindowActivated(ByVal window As EnvDTE.Window)
+        ' A tool window (an assistant itself) taking the focus leaves the followed document as it is.
+        If window IsNot Nothing AndAlso window.Type = EnvDTE.vsWindowType.vsWindowTypeToolWindow Then Return
         Dim wrapper As WindowWrapper = Nothing
         If window IsNot Nothing Then
             wrapper = New WindowWrapper(Me, window)

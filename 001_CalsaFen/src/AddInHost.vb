@@ -232,8 +232,8 @@ Friend NotInheritable Partial Class AddInHost
                 OptionsManager.Register(context)
             End If
             AddCommand(New SimpleElementCommand(operation))
-            If TypeOf operation Is GuardedTextCommand Then
-                Dim window As GuardedTextCommand = DirectCast(operation, GuardedTextCommand)
+            If TypeOf operation Is TextCommandBase Then
+                Dim window As TextCommandBase = DirectCast(operation, TextCommandBase)
                 If window.GetCommandName <> "" Then
                     AddCommand(New ShowWindowCommand(window, AddInSupport.CommandFlags2.None))
                 End If

@@ -145,9 +145,10 @@ Namespace Global.Definitions
     End Enum
 
     Friend Enum ChildScope As Integer
-        a = 0
+        ' a: one flat list (ControlNameAssistant's rows), b: nested (ControlExplorerPanel's tree).
+        a = 4
         All = 4
-        b = 2
+        b = 5
         Children = 5
         Flat = 4
         Nested = 5
@@ -954,7 +955,8 @@ Namespace Global.Definitions
 
     Friend Enum RecurseMode As Integer
         All = 2
-        b = 1
+        ' b: ControlExplorerPanel.SelectRow finds the nodes of nested components (FindNodeByText tests Recursive).
+        b = 2
         Recursive = 2
     End Enum
 

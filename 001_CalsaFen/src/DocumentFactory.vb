@@ -55,6 +55,8 @@ Friend NotInheritable Class DocumentFactory
         Dim window As Window = Nothing
         Try
             window = host.Ide.ActiveWindow
+            ' Active: while a tool window (an assistant itself) has the focus, the window of the document worked on.
+            If source = Definitions.ElementSource.Active AndAlso window IsNot Nothing AndAlso window.Type = vsWindowType.vsWindowTypeToolWindow AndAlso host.Ide.ActiveDocument IsNot Nothing Then window = host.Ide.ActiveDocument.ActiveWindow
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
         End Try

@@ -4,10 +4,10 @@
 Friend Class ShowWindowCommand
     Inherits CommandBase
 
-    Private mWindow As GuardedTextCommand
+    Private mWindow As TextCommandBase
 
 
-    Friend Sub New(ByVal window As GuardedTextCommand, ByVal shortcut As AddInSupport.CommandFlags2)
+    Friend Sub New(ByVal window As TextCommandBase, ByVal shortcut As AddInSupport.CommandFlags2)
         ' The command takes its name from the window. The constructor reads window.Host, so a
         ' Nothing window fails here.
         MyBase.New(window.Host, window.GetCommandName, -1, AddInSupport.CommandFlags2.WindowList, shortcut, SearchOptions.Option1 Or SearchOptions.Option2, AddInSupport.CommandCategory.General)

@@ -69,7 +69,9 @@ static class Program
         }
         if (Arg("/item") is string itemPath) SelectInExplorer(dte, itemPath);
         for (int i = 0; i < args.Length - 1; i++)
-            if (args[i].Equals("/click", StringComparison.OrdinalIgnoreCase)) Click(dte, args[i + 1]);
+            if (args[i].Equals("/click", StringComparison.OrdinalIgnoreCase)) { Click(dte, args[i + 1]); Idle(); }
+            else if (args[i].Equals("/type", StringComparison.OrdinalIgnoreCase)) { Type(dte, args[i + 1]); Idle(); }
+            else if (args[i].Equals("/pick", StringComparison.OrdinalIgnoreCase)) { Pick(dte, args[i + 1]); Idle(); }
             else if (args[i].Equals("/activate", StringComparison.OrdinalIgnoreCase)) Activate(dte, int.Parse(args[i + 1]));
             else if (args[i].Equals("/report", StringComparison.OrdinalIgnoreCase)) Report(dte);
             else if (args[i].Equals("/command", StringComparison.OrdinalIgnoreCase))
@@ -185,6 +187,7 @@ static class Program
             Console.WriteLine("toolwindow \"" + w.Caption + "\"");
             foreach (var c in All(w.Form))
                 if (c is Label label && label.Text != "" && Shown(label, w.Form)) Console.WriteLine("  label \"" + label.Text.Replace("\r", "").Replace("\n", " / ") + "\"");
+                else if (c is TextBox box && !box.Multiline && Shown(box, w.Form)) Console.WriteLine("  textbox \"" + box.Text + "\"" + (box.ReadOnly ? " (read-only)" : ""));
                 else if (c is TreeView tree) Nodes(tree.Nodes, "  ");
                 else if (c is ListView list)
                 {
@@ -236,6 +239,7 @@ static class Program
         var tree = node.TreeView;
         tree.FindForm().Show();
         node.EnsureVisible();
+        tree.SelectedNode = node; // the first click of the two selects the node
         Application.DoEvents();
         Cursor.Position = tree.PointToScreen(new System.Drawing.Point(node.Bounds.X + 2, node.Bounds.Y + node.Bounds.Height / 2));
         Console.WriteLine("activate \"" + node.Text + "\"");
@@ -243,10 +247,39 @@ static class Program
         Application.DoEvents();
     }
 
+    /// <summary>The application goes idle after a person's step (Mono's DoEvents never raises Application.Idle).</summary>
+    static void Idle() => typeof(Form).Assembly.GetType("System.Windows.Forms.XplatUI")?.GetMethod("RaiseIdle", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)?.Invoke(null, new object[] { EventArgs.Empty });
+
+    /// <summary>/pick "NAME,NAME": selects these components of the open designer, as clicks on the form would.</summary>
+    static void Pick(DteX dte, string names)
+    {
+        var host = dte.WindowList.LastOrDefault(w => w.Designer != null)?.Designer.DesignerHost;
+        var picked = names.Split(',').Select(n => host?.Container.Components[n.Trim()]).Where(c => c != null).ToList();
+        ((System.ComponentModel.Design.ISelectionService)host?.GetService(typeof(System.ComponentModel.Design.ISelectionService)))?.SetSelectedComponents(picked, System.ComponentModel.Design.SelectionTypes.Replace);
+        Console.WriteLine("pick " + string.Join(",", picked.Select(c => c.Site.Name)));
+    }
+
+    /// <summary>/type "WINDOW|OLD|NEW": in the add-in's tool window WINDOW, enters the (first shown) text box holding OLD, types NEW over it
+    /// and leaves the box, as a person would.</summary>
+    static void Type(DteX dte, string step)
+    {
+        IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
+        var p = step.Split('|');
+        var window = dte.WindowList.FirstOrDefault(w => w.Caption == p[0] && w.Form != null);
+        var box = window == null ? null : All(window.Form).OfType<TextBox>().FirstOrDefault(b => b.Text == p[1] && Shown(b, window.Form));
+        if (box == null) { Console.Error.WriteLine("type: no text box \"" + p[1] + "\""); return; }
+        void Raise(string name) => typeof(Control).GetMethod(name, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(box, new object[] { EventArgs.Empty });
+        Raise("OnEnter");
+        box.Text = p[2];
+        Raise("OnLeave");
+        Application.DoEvents();
+        Console.WriteLine("type \"" + p[1] + "\" -> \"" + p[2] + "\"");
+    }
+
     static void Click(DteX dte, string step)
     {
         IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
-        bool Starts(string text, string start) => (text ?? "").Replace("&", "").StartsWith(start, StringComparison.OrdinalIgnoreCase);
+        bool Starts(string text, string start) => (text ?? "").Replace("&", "").TrimStart().StartsWith(start.TrimStart(), StringComparison.OrdinalIgnoreCase);
         var p = step.Split('|');
         var window = dte.WindowList.FirstOrDefault(w => w.Caption == p[0] && w.Form != null);
         if (window == null) { Console.Error.WriteLine("click: no tool window \"" + p[0] + "\""); return; }
@@ -269,9 +302,9 @@ static class Program
         var name = p[p.Length - 1];
         var button = controls.OfType<ToolStrip>().SelectMany(t => t.Items.Cast<ToolStripItem>()).FirstOrDefault(b => Starts(b.Text, name) || Starts(b.ToolTipText, name));
         // A button of the window itself (not on its tool bar) is clicked the same way.
-        if (button == null && controls.OfType<Button>().FirstOrDefault(b => b.Visible && Starts(b.Text, name)) is Button plain)
+        if (button == null && controls.OfType<Button>().FirstOrDefault(b => b.Visible && (Starts(b.Text, name) || b.Text == "" && Starts(b.Name, name))) is Button plain)
         {
-            Console.WriteLine("click \"" + plain.Text.Replace("&", "") + "\"" + (plain.Enabled ? "" : " (disabled)"));
+            Console.WriteLine("click \"" + (plain.Text == "" ? plain.Name : plain.Text.Replace("&", "")) + "\"" + (plain.Enabled ? "" : " (disabled)"));
             plain.PerformClick();
             Application.DoEvents();
             return;

@@ -94,12 +94,7 @@ namespace VisualStudio
                     item.Checked = !item.Checked;
                     Console.WriteLine("choice \"" + Plain(item.Text) + "\"");
                 }
-                else if (Nodes(form).FirstOrDefault(t => Plain(t.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is TreeNode node)
-                {
-                    if (node.TreeView.CheckBoxes) node.Checked = !node.Checked; else node.TreeView.SelectedNode = node;
-                    Console.WriteLine((node.TreeView.CheckBoxes ? "choice \"" : "page \"") + node.Text + "\"");
-                }
-                else if (n < steps.Length - 1 && buttons.Concat(All(form).OfType<Button>()).FirstOrDefault(b => b.Visible && b.Enabled && Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is Button now)
+                else if (n < steps.Length - 1 && All(form).OfType<Button>().FirstOrDefault(b => b.Visible && b.Enabled && Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is Button now)
                 {
                     Console.WriteLine("click \"" + Plain(now.Text) + "\"");
                     // Mono fires no timer again while its tick runs: the dialogs the click opens get a timer of their own.
@@ -109,6 +104,12 @@ namespace VisualStudio
                         inner.Start();
                         now.PerformClick();
                     }
+                    if (Nodes(form).FirstOrDefault(t => t.IsSelected && !t.TreeView.CheckBoxes) is TreeNode shown) Console.WriteLine("page \"" + shown.Text + "\""); // a button may open another page
+                }
+                else if (Nodes(form).FirstOrDefault(t => Plain(t.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is TreeNode node)
+                {
+                    if (node.TreeView.CheckBoxes) node.Checked = !node.Checked; else node.TreeView.SelectedNode = node;
+                    Console.WriteLine((node.TreeView.CheckBoxes ? "choice \"" : "page \"") + node.Text + "\"");
                 }
                 else wanted = step;
             }

@@ -336,6 +336,7 @@ namespace VisualStudio
             services.AddService(typeof(IEventBindingService), new EventBindingX(Surface, doc));
             Surface.BeginLoad(typeof(Form));
             DesignerHost = (IDesignerHost)Surface.GetService(typeof(IDesignerHost));
+            ((IExtenderProviderService)Surface.GetService(typeof(IExtenderProviderService)))?.AddExtenderProvider(new DesignPropertiesX());
             var root = (Form)DesignerHost.RootComponent;
             root.Site.Name = System.IO.Path.GetFileNameWithoutExtension(doc.FullName);
             var designerFile = System.IO.Path.ChangeExtension(doc.FullName, ".Designer.vb");
@@ -348,6 +349,17 @@ namespace VisualStudio
             var opened = new Stack<string>();
             DesignerHost.TransactionOpened += (s, e) => opened.Push(((IDesignerHost)s).TransactionDescription);
             DesignerHost.TransactionClosed += (s, e) => transactions.Add("transaction \"" + (opened.Count > 0 ? opened.Pop() : "") + "\" " + (e.TransactionCommitted ? "committed" : "cancelled"));
+            // As Visual Studio's undo engine: a cancelled transaction takes back the changes and renames made in it.
+            var undo = new Stack<Action>();
+            var changes = (IComponentChangeService)DesignerHost.GetService(typeof(IComponentChangeService));
+            changes.ComponentChanged += (s, e) => { if (DesignerHost.InTransaction && e.Member is PropertyDescriptor p) undo.Push(() => p.SetValue(e.Component, e.OldValue)); };
+            changes.ComponentRename += (s, e) => { if (DesignerHost.InTransaction) undo.Push(() => ((IComponent)e.Component).Site.Name = e.OldName); };
+            DesignerHost.TransactionClosed += (s, e) =>
+            {
+                if (opened.Count > 0) return;
+                if (!e.TransactionCommitted) while (undo.Count > 0) try { undo.Pop()(); } catch (Exception) { }
+                undo.Clear();
+            };
         }
 
         readonly List<string> transactions = new List<string>();
@@ -423,6 +435,19 @@ namespace VisualStudio
             return new[] { typeof(Form), typeof(Point), typeof(object) }.Select(t => t.Assembly.GetType(name)).FirstOrDefault(t => t != null)
                 ?? new[] { "System.Windows.Forms.", "System.Drawing." }.Select(ns => typeof(Form).Assembly.GetType(ns + name) ?? typeof(Point).Assembly.GetType(ns + name)).FirstOrDefault(t => t != null);
         }
+    }
+
+    /// <summary>As Visual Studio's designer, gives every component the design-time properties Name (its site's name) and Modifiers (Friend by default).</summary>
+    [ProvideProperty("Name", typeof(IComponent)), ProvideProperty("Modifiers", typeof(IComponent))]
+    public sealed class DesignPropertiesX : System.ComponentModel.IExtenderProvider
+    {
+        readonly Dictionary<IComponent, System.CodeDom.MemberAttributes> modifiers = new Dictionary<IComponent, System.CodeDom.MemberAttributes>();
+        public bool CanExtend(object o) => o is IComponent;
+        [DesignOnly(true), ParenthesizePropertyName(true), Category("Design")] public string GetName(IComponent c) => c.Site?.Name;
+        public void SetName(IComponent c, string name) { c.Site.Name = name; if (c is Control control) control.Name = name; }
+        [DesignOnly(true), Category("Design"), DefaultValue(System.CodeDom.MemberAttributes.Assembly)]
+        public System.CodeDom.MemberAttributes GetModifiers(IComponent c) => modifiers.TryGetValue(c, out var m) ? m : System.CodeDom.MemberAttributes.Assembly;
+        public void SetModifiers(IComponent c, System.CodeDom.MemberAttributes value) => modifiers[c] = value;
     }
 
     /// <summary>Event handlers of the designed form: names made from the component and event, code shown in the form's code window.</summary>

@@ -30,7 +30,7 @@ Public Class CallersAndFindTextTests
         End Using
         ' Node 7 of the callers tree is CustomerForm's call (Sample > CsSample > Branch.cs > call > VbSample > CustomerForm.vb > call).
         Dim output As String = start.Run("/edit", "VbSample/Customer.vb", "/goto", "30,13", "/command", "MethodCallers",
-            "/activate", "7", "/report", "/command", "NextResult", "/command", "PreviousResult", "/command", "PreviousResult", "/report",
+            "/activate", "7", "/report", "/command", "NextResult", "/report", "/command", "PreviousResult", "/command", "PreviousResult", "/report",
             "/answer", "Searched text=Deposit(", "/answer", "Solution", "/answer", "New line=$P[TextBeforeFound]Credit($P[TextAfterFound]",
             "/command", "FindText", "/click", "Show Find text|Show replace", "/click", "Show Find text|Compose", "/click", "Show Find text|Change all", "/saveall")
 
@@ -43,7 +43,8 @@ Public Class CallersAndFindTextTests
         ' The double-click selects the call; Next goes to Teller's, Previous twice back to Branch's.
         Dim reports = Text.RegularExpressions.Regex.Matches(output, "(?m)^document .*?([^/\\]+)\r?\ncaret .*\r?\nselection (.*)$")
         Assert.Equal("CustomerForm.vb 5,18-5,25", reports(0).Groups(1).Value & " " & reports(0).Groups(2).Value.Trim())
-        Assert.Equal("Branch.cs 13,22-13,29", reports(1).Groups(1).Value & " " & reports(1).Groups(2).Value.Trim())
+        Assert.Equal("Teller.vb 7,18-7,25", reports(1).Groups(1).Value & " " & reports(1).Groups(2).Value.Trim())
+        Assert.Equal("Branch.cs 13,22-13,29", reports(2).Groups(1).Value & " " & reports(2).Groups(2).Value.Trim())
 
         ' Every found "Deposit(" became "Credit(", the rest of each line kept.
         Assert.Contains("    Public Sub Credit(ByVal amount As Decimal)", start.ReadFile("VbSample/Customer.vb"))
@@ -54,7 +55,7 @@ Public Class CallersAndFindTextTests
     End Sub
 
     <Fact>
-    Public Sub ACallerMustBeCodeThatResolvesToTheMemberAndAConstructorIsRefused()
+    Public Sub ACallerMustBeCodeThatResolvesToTheMemberAConstructorIsRefusedAndEachWindowHasItsCommand()
         Dim start As New Start()
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Ledger.vb"),
             "Public Class Audit" & vbCrLf &
@@ -71,9 +72,13 @@ Public Class CallersAndFindTextTests
         Assert.Contains("[Sample] Unable to resolve Unknown.Total in VbSample.Program.Total.", callers)
         Assert.Equal(2, Text.RegularExpressions.Regex.Matches(callers, "\[Sample\]").Count)
 
-        Dim output As String = start.Run("/edit", "VbSample/Customer.vb", "/goto", "10,9", "/command", "MethodCallers")
+        Dim output As String = start.Run("/edit", "VbSample/Customer.vb", "/goto", "10,9", "/command", "MethodCallers",
+            "/command", "ViewTextFindResults", "/command", "ViewStatisticsResults")
         Assert.Contains("CalsaFen 7.0: Method callers are not available for Constructor kind.", output)
-        Assert.DoesNotContain("toolwindow", output)
+        Assert.DoesNotContain("toolwindow ""Show Method callers""", output)
+        ' Each results window has its command that shows it, the statistics window's too.
+        Assert.Contains("toolwindow ""Show Find text""", output)
+        Assert.Contains("toolwindow ""Show Statistics""", output)
     End Sub
 
     <Fact>

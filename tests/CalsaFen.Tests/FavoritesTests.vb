@@ -35,7 +35,7 @@ Public Class FavoritesTests
 
     ''' <summary>
     ''' A favorite whose line moved is found again by its line text within the element; one whose
-    ''' element is gone gives the code's message and leaves the caret.
+    ''' element is gone gives the code's message (its file is opened, the caret stays at its start).
     ''' </summary>
     <Fact>
     Public Sub GoToFindsAMovedLineByItsTextAndReportsAMissingElement()
@@ -51,7 +51,7 @@ Public Class FavoritesTests
         Assert.Contains("caret 32,1", output)
         output = start.Run("/edit", "VbSample/Program.vb", "/goto", "3,1", "/command", "FavoriteCodeElements", "/click", "Favorite code elements|Withdraw|Go to code element")
         Assert.Contains("Code element 'VbSample.Customer.Withdraw' not found.", output)
-        Assert.Contains("caret 3,1", output)
+        Assert.Contains("caret 1,1", output)
     End Sub
 
     ''' <summary>

@@ -20,20 +20,26 @@ Public Class QualityReviewTests
         Return start
     End Function
 
-    ''' <summary>A nomenclature rule as the rule editor saves it: local variables have two characters or more.</summary>
-    Private Const LocalNameLengthRule As String =
+    ''' <summary>Rules as the rule editors save them: local variables have two characters or more
+    ''' (nomenclature); methods have five code lines or fewer (programming rules).</summary>
+    Private Const ReviewRules As String =
         "<?xml version=""1.0"" encoding=""utf-8""?><PersonalOptions><QualityReviewAdminOptions><NomenclatureRulesReviewAdminOptions>" &
         "<AllowedAcronyms /><NomenclatureRules><NomenclatureRule><Active>True</Active><ID>LocalNameLength</ID>" &
         "<Description>Local variable names have two characters or more</Description><Kind>MethodVariableProperties</Kind>" &
         "<WhenConditions /><Type>2</Type><NameCondition><PropertyName>NameLength</PropertyName><PropertyKind>0</PropertyKind>" &
         "<Operator>8</Operator><PropertyValue><SingleValue><Text>2</Text><Type>System.Int32</Type><Value>2</Value></SingleValue>" &
         "<MultipleValues /></PropertyValue></NameCondition></NomenclatureRule></NomenclatureRules></NomenclatureRulesReviewAdminOptions>" &
+        "<ProgrammingRulesReviewAdminOptions><ProgrammingRules><ProgrammingRule><Active>True</Active><ID>ShortMethods</ID>" &
+        "<Description>Methods have five code lines or fewer</Description><Kind>MethodProperties</Kind><WhenConditions /><Type>1</Type>" &
+        "<ObjectPropertiesCondition><PropertyName>CodeLineCount</PropertyName><PropertyPath>CodeLineCount</PropertyPath><PropertyKind>0</PropertyKind>" &
+        "<Operator>10</Operator><PropertyValue><SingleValue><Text>5</Text><Type>System.Int32</Type><Value>5</Value></SingleValue>" &
+        "<MultipleValues /></PropertyValue></ObjectPropertiesCondition></ProgrammingRule></ProgrammingRules></ProgrammingRulesReviewAdminOptions>" &
         "</QualityReviewAdminOptions></PersonalOptions>"
 
     <Fact>
     Public Sub TheCheckedReviewsListTheSamplesViolationsAndNextResultGoesToOne()
-        Dim start As Start = NewStart(LocalNameLengthRule)
-        Dim output As String = start.Run("/command", "ReviewQuality", "/answer", "Nomenclature|Tab index|Access keys|Code elements order", "/command", "NextResult")
+        Dim start As Start = NewStart(ReviewRules)
+        Dim output As String = start.Run("/command", "ReviewQuality", "/answer", "Nomenclature|Programming|Tab index|Access keys|Code elements order", "/command", "NextResult")
 
         Assert.Contains("Build succeeded.", output)
         Dim pane As String = output.Substring(output.IndexOf("toolwindow ""Show Review quality"""))
@@ -51,6 +57,10 @@ Public Class QualityReviewTests
             "          OpenButton",
             "            [AccessKeysReview] Access key 'O' is also used by control 'OrderLabel'.",
             "            [TabIndexReview] Wrong tab index: position 1, expected 2."}), pane)
+        Assert.Contains(String.Join(vbLf, {
+            "          Total(List(Of Integer))",
+            "            [ProgrammingRulesReview] [Method properties][ShortMethods] Methods have five code lines or fewer"}), pane)
+        Assert.DoesNotContain("AddOrder(String)" & vbLf & "            [ProgrammingRulesReview]", pane)
         ' Only the local named x breaks the rule; the label (tab index 0, first on the form) is in place.
         Assert.Equal(1, Regex.Matches(pane, "\[NomenclatureRulesReview\]").Count)
         Assert.DoesNotContain("OrderLabel" & vbLf & "            [TabIndexReview]", pane)
