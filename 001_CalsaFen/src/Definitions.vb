@@ -1041,13 +1041,13 @@ Namespace Global.Definitions
 
     Friend Enum RuleKind As Integer
         None = 0
-        aa = 1
-        ab = 2
+        aa = ControlProperties
+        ab = SpecificControlProperties
         AnyItemProperties = 3
         AttributeProperties = 4
-        aw = 5
-        ax = 6
-        c = 7
+        aw = ParameterCollection
+        ax = ParameterProperties
+        c = VisualStudioProperties
         [Class] = 8
         ClassConstantProperties = 9
         ClassFieldProperties = 10
@@ -1088,7 +1088,7 @@ Namespace Global.Definitions
         Control = 45
         ControlCollection = 46
         ControlProperties = 47
-        d = 48
+        d = SolutionProperties
         [Declare] = 49
         [Delegate] = 50
         DelegateParameter = 51
@@ -1098,7 +1098,7 @@ Namespace Global.Definitions
         DesignerComponent = 55
         DesignerComponentOfType = 56
         DesignerComponents = 57
-        e = 58
+        e = SolutionBuildConfigurationNameCollection
         [Enum] = 59
         EnumItemProperties = 60
         EnumMember = 61
@@ -1106,7 +1106,7 @@ Namespace Global.Definitions
         [Event] = 63
         EventParameter = 64
         EventProperties = 65
-        f = 66
+        f = SolutionBuildConfigurationName
         Field = 67
         File = 68
         FileCollection = 69
@@ -1117,18 +1117,18 @@ Namespace Global.Definitions
         Folders = 74
         Form = 75
         FormProperties = 76
-        g = 77
-        h = 78
-        i = 79
+        g = SolutionBuildPlatformNameCollection
+        h = SolutionBuildPlatformName
+        i = SolutionFolderCollection
         [Interface] = 80
         InterfaceMethod = 81
         InterfaceProperties = 82
         InterfaceProperty = 83
-        j = 84
-        k = 85
-        l = 86
+        j = SolutionFolderProperties
+        k = ProjectCollection
+        l = ProjectProperties
         LocalVariable = 87
-        m = 88
+        m = ProjectBuildConfigurationNameCollection
         Member = 89
         Method = 90
         MethodConstantProperties = 91
@@ -1138,12 +1138,12 @@ Namespace Global.Definitions
         ModuleConstantProperties = 95
         ModuleFieldProperties = 96
         ModuleProperties = 97
-        n = 98
+        n = ProjectBuildConfigurationName
         [Namespace] = 99
         NamespaceProperties = 100
-        o = 101
+        o = ProjectBuildPlatformNameCollection
         [Operator] = 102
-        p = 103
+        p = ProjectBuildPlatformName
         Parameter = 104
         ParameterCollection = 105
         ParameterCollectionParentCodeElementProperties = 106
@@ -1173,13 +1173,13 @@ Namespace Global.Definitions
         Projects = 130
         [Property] = 131
         PropertyProperties = 132
-        q = 133
-        r = 134
+        q = ProjectBuildConfigurationCollection
+        r = ProjectBuildConfigurationProperties
         ReferenceCollection = 135
         ReferenceProperties = 136
         Resource = 137
         Resources = 138
-        s = 139
+        s = ReferenceCollection
         Setting = 140
         Settings = 141
         Solution = 142
@@ -1196,18 +1196,18 @@ Namespace Global.Definitions
         StructFieldProperties = 153
         StructProperties = 154
         [Structure] = 155
-        t = 156
+        t = ReferenceProperties
         TypeParameter = 157
-        u = 158
+        u = FileCollection
         UserControl = 159
-        v = 160
+        v = FileProperties
         VisualStudioProperties = 161
-        w = 162
+        w = ProjectFolderCollection
         WebReference = 163
         WebReferences = 164
-        x = 165
-        y = 166
-        z = 167
+        x = ProjectFolderProperties
+        y = FormProperties
+        z = ControlCollection
     End Enum
 
     Friend Enum ScrollDirection As Integer

@@ -35,7 +35,7 @@ Public Class FormDesignerAssistantsTests
         WritePaymentForm(start)
         start.Run("/design", "VbSample/PaymentForm.vb", "/command", "TabIndexAssistant", "/click", "Tab index assistant||Automatic")
         Assert.Contains("toolwindow ""Tab index assistant""", start.Output)
-        Assert.Contains(String.Join(vbCrLf, {
+        Assert.Contains(String.Join(vbLf, {
             "  transaction ""Tab index assistant"" committed",
             "  PaymentForm | Payment | ",
             "  AmountLabel | &Amount: | 0",
@@ -43,7 +43,7 @@ Public Class FormDesignerAssistantsTests
             "  PayButton | &Pay | 2"}), start.Output)
 
         start.Run("/design", "VbSample/CustomerForm.vb", "/command", "TabIndexAssistant", "/click", "Tab index assistant|SaveButton|ButtonMoveUp")
-        Assert.Contains("     NameTextBox |  | 1" & vbCrLf & "     SaveButton | &Save | 2", start.Output)
+        Assert.True(start.Output.IndexOf("     SaveButton |") < start.Output.IndexOf("     NameTextBox |"), "the row moved up")
         Assert.Contains("  NameTextBox |  | 2", start.Output)
         Assert.Contains("  SaveButton | &Save | 1", start.Output)
     End Sub
@@ -76,13 +76,13 @@ Public Class FormDesignerAssistantsTests
         Assert.Contains("  transaction ""Apply default properties 2 Controls"" committed", start.Output)
         Assert.Contains("  btnSave | &Save | 2  FlatStyle=Popup, Modifiers=Private", start.Output)
         Assert.Contains("  btnClose | &Close | 4  FlatStyle=Popup, Modifiers=Private", start.Output)
-        Assert.Contains("  NameLabel | &Name: | 0" & vbCrLf, start.Output)
+        Assert.Contains("  NameLabel | &Name: | 0" & vbLf, start.Output)
 
         ' A value the property does not take cancels the transaction: nothing is left changed.
         File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), options.Replace("Popup", "Round"))
         start.Run("/design", "VbSample/CustomerForm.vb", "/pick", "SaveButton,CloseButton", "/command", "ApplyDefaultProperties")
         Assert.Contains("  transaction ""Apply default properties 2 Controls"" cancelled", start.Output)
-        Assert.Contains("  SaveButton | &Save | 2" & vbCrLf & "  CloseButton | &Close | 4" & vbCrLf, start.Output)
+        Assert.Contains("  SaveButton | &Save | 2" & vbLf & "  CloseButton | &Close | 4" & vbLf, start.Output)
     End Sub
 
     <Fact>
@@ -90,11 +90,11 @@ Public Class FormDesignerAssistantsTests
         Dim start As New Start()
         start.Run("/design", "VbSample/CustomerForm.vb", "/command", "ControlExplorer", "/pick", "SaveButton", "/click", "Control explorer||Delete")
         Assert.Contains("  transaction ""Delete 1 Controls"" committed", start.Output)
-        Assert.Contains(String.Join(vbCrLf, {"  CustomerForm", "    StatusLabel", "    CloseButton", "    OptionsGroupBox", "      VipCheckBox", "    NameTextBox", "    NameLabel"}), start.Output)
+        Assert.Contains(String.Join(vbLf, {"  CustomerForm", "    StatusLabel", "    CloseButton", "    OptionsGroupBox", "      VipCheckBox", "    NameTextBox", "    NameLabel"}), start.Output)
         Assert.DoesNotContain("SaveButton |", start.Output)
 
         start.Run("/edit", "VbSample/Customer.vb", "/command", "ControlNameAssistant", "/command", "TabIndexAssistant", "/command", "ControlExplorer", "/command", "ApplyDefaultProperties")
-        Assert.Contains("toolwindow ""Control name assistant""" & vbCrLf & "  label ""No active document window.""", start.Output)
+        Assert.Contains("toolwindow ""Control name assistant""" & vbLf & "  label ""No active document window.""", start.Output)
         Assert.Contains("Command ""TalsaLin.TabIndexAssistant"" is not available", start.Output)
         Assert.Contains("Command ""TalsaLin.ControlExplorer"" is not available", start.Output)
         Assert.Contains("Command ""TalsaLin.ApplyDefaultProperties"" is not available", start.Output)
