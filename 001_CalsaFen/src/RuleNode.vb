@@ -2306,7 +2306,7 @@ Partial Friend MustInherit Class RuleNode
                     If Not excluded Then
                         resource = GetRuleKindResource(kind)
                         text = GetTextRuleName(host, kind)
-                        If text <> "" Then
+                        If text <> "" AndAlso Not values.Exists(Function(pair) resource.Equals(pair.Value)) Then
                             AddValue(values, text, resource)
                         End If
                     End If

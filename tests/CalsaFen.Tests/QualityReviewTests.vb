@@ -81,6 +81,29 @@ Public Class QualityReviewTests
     End Sub
 
     <Fact>
+    Public Sub ProgrammingRulesSavedForProjectsAndControlsReportThere()
+        ' The review's project and control hooks name their kinds by letter (k/l, z/aa): they must
+        ' be the kinds a saved rule names (ProjectProperties, ControlProperties).
+        Dim rule As String = "<ProgrammingRule><Active>True</Active><ID>{0}</ID><Description>{1}</Description><Kind>{2}</Kind><WhenConditions /><Type>1</Type>" &
+            "<ObjectPropertiesCondition><PropertyName>{3}</PropertyName><PropertyPath>{3}</PropertyPath><PropertyKind>0</PropertyKind><Operator>{4}</Operator>" &
+            "<PropertyValue><SingleValue><Text>{5}</Text><Type>{6}</Type><Value>{5}</Value></SingleValue><MultipleValues /></PropertyValue></ObjectPropertiesCondition></ProgrammingRule>"
+        Dim start As Start = NewStart("<?xml version=""1.0"" encoding=""utf-8""?><PersonalOptions><QualityReviewAdminOptions><ProgrammingRulesReviewAdminOptions><ProgrammingRules>" &
+            String.Format(rule, "LibNames", "Project names end with Lib", "ProjectProperties", "Name", 6, "Lib", "System.String") &
+            String.Format(rule, "FirstTabs", "Controls have tab index 1 or less", "ControlProperties", "TabIndex", 10, 1, "System.Int32") &
+            "</ProgrammingRules></ProgrammingRulesReviewAdminOptions></QualityReviewAdminOptions></PersonalOptions>")
+        Dim output As String = start.Run("/command", "ReviewQuality", "/answer", "Programming")
+
+        Dim pane As String = output.Substring(output.IndexOf("toolwindow ""Show Review quality"""))
+        Assert.Contains("    CsSample" & vbLf & "      [ProgrammingRulesReview] [Project properties][LibNames] Project names end with Lib", pane)
+        Assert.Contains(String.Join(vbLf, {
+            "      OrderForm.vb",
+            "        OrderForm",
+            "          OrderTextBox",
+            "            [ProgrammingRulesReview] [Control properties][FirstTabs] Controls have tab index 1 or less"}), pane)
+        Assert.DoesNotContain("OpenButton" & vbLf & "            [ProgrammingRulesReview]", pane)
+    End Sub
+
+    <Fact>
     Public Sub NoReviewRunsOnABuildUntilOneIsChosenForIt()
         ' The reviews a build runs by itself (AddInHost's build handler): none by default, so a
         ' build started by the review does not start the review again.
