@@ -314,13 +314,13 @@ Namespace AddInSupport
         a = 1
         Accessor = 2
         All = 3
-        ArrayVariable = 4
+        ArrayVariable = Field
         Attribute = 5
         AttributeArgument = 6
         AttributeBlock = 7
         [Class] = 8
-        ClassConstant = 9
-        ClassField = 10
+        ClassConstant = Constant
+        ClassField = Field
         Complete = 11
         Constant = 12
         Constructor = 13
@@ -354,16 +354,16 @@ Namespace AddInSupport
         PropertyGetter = 41
         PropertySetter = 42
         Region = 43
-        SharedConstant = 44
-        SharedField = 45
-        SharedVariable = 46
+        SharedConstant = ModuleConstant
+        SharedField = ModuleField
+        SharedVariable = ModuleField
         Signature = 47
-        StructConstant = 48
-        StructField = 49
+        StructConstant = Constant
+        StructField = Field
         [Structure] = 50
         UnionBlock = 51
-        Variable = 52
-        WithEventsVariable = 53
+        Variable = Field
+        WithEventsVariable = Field
     End Enum
 
     Friend Enum DisplayScope As Integer

@@ -36,9 +36,9 @@ Partial Friend Class LanguageSyntax
                 baseName = "Delegate"
             Case AddInSupport.DeclarationKind.Event
                 baseName = "Event"
-            Case AddInSupport.DeclarationKind.Field
+            Case AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.ModuleField
                 baseName = "Field"
-            Case AddInSupport.DeclarationKind.Constant
+            Case AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.ModuleConstant
                 baseName = "Constant"
             Case AddInSupport.DeclarationKind.EnumMember
                 baseName = "EnumMember"

@@ -2339,7 +2339,7 @@ Partial Friend MustInherit Class RuleNode
                 If kind <> AddInSupport.DeclarationKind.Other Then
                     resource = CodeModelItem.GetElementKindName(kind)
                     text = CodeModelItem.GetKindText(host, kind, ExecutionFlags.Option1, AddInSupport.MemberRole.None)
-                    If text <> "" Then
+                    If text <> "" AndAlso Not values.Exists(Function(pair) resource.Equals(pair.Value)) Then
                         AddValue(values, text, resource)
                     End If
                 End If

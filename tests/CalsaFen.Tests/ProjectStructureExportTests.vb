@@ -48,6 +48,7 @@ Public Class ProjectStructureExportTests
         Assert.Contains("<FullName>CsSample.Account.Deposit</FullName>", xml)
         Assert.Contains("<Name>CanWithdraw</Name>", xml)
         Assert.Contains("<FullName>VbSample.Customer.Balance</FullName>", xml)
+        Assert.Contains("<Declaration>Private _startCount As Integer</Declaration>", xml)
         Assert.Contains("A bank account with its movements.", xml)
         Dim html As String = start.ReadFile("doc/Sample.htm")
         Assert.Contains("<h3>Customer.vb</h3>", html)
