@@ -1,3 +1,4 @@
+// Part of the stand-in for Visual Studio's automation model (see Host.cs): not Visual Studio itself.
 using System;
 using System.Collections;
 using System.Collections.Generic;
