@@ -209,7 +209,7 @@ Friend Class OptionsStore
                 writer.WriteEndElement()
                 writer.WriteEndDocument()
             End Using
-            File.Copy(tempPath, _filePath, True)
+            File.WriteAllBytes(_filePath, File.ReadAllBytes(tempPath))
             File.Delete(tempPath)
             _saving = False
             ReadFile()

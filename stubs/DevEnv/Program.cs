@@ -136,7 +136,11 @@ static class Program
         foreach (var file in Directory.GetFiles(Path.GetDirectoryName(Path.GetFullPath(path)), "*.dll"))
         {
             var copy = Path.Combine(home, Path.GetFileName(file));
-            if (!File.Exists(copy) || file == Path.GetFullPath(path) && File.GetLastWriteTimeUtc(file) != File.GetLastWriteTimeUtc(copy)) File.Copy(file, copy, true);
+            if (!File.Exists(copy) || file == Path.GetFullPath(path) && File.GetLastWriteTimeUtc(file) != File.GetLastWriteTimeUtc(copy))
+            {
+                File.WriteAllBytes(copy, File.ReadAllBytes(file)); // Mono's File.Copy can spin for ever in its native copy
+                File.SetLastWriteTimeUtc(copy, File.GetLastWriteTimeUtc(file));
+            }
         }
         var instance = Microsoft.VisualBasic.Interaction.CreateObject(ProgId);
         var addIn = new AddInX(dte, ProgId, instance);

@@ -41,7 +41,7 @@ Public Class QualityReviewToolsTests
         ' texts are spelt right.
         Dim folder As String = Path.Combine(start.Folder, "Clean")
         Directory.CreateDirectory(folder)
-        File.Copy(Path.Combine(start.Folder, "VbSample", "VbSample.vbproj"), Path.Combine(folder, "Clean.vbproj"))
+        File.WriteAllBytes(Path.Combine(folder, "Clean.vbproj"), File.ReadAllBytes(Path.Combine(start.Folder, "VbSample", "VbSample.vbproj")))
         File.WriteAllText(Path.Combine(folder, "Clean.vbproj"), File.ReadAllText(Path.Combine(folder, "Clean.vbproj")).Replace("VbSample", "Clean"))
         File.WriteAllText(Path.Combine(folder, "Program.vb"), String.Join(vbLf, {
             "Module Program", "    Sub Main()", "        Greet(""world"")", "    End Sub", "",

@@ -55,7 +55,8 @@ Friend NotInheritable Class Start
     Private Shared Sub CopyFolder(ByVal source As String, ByVal target As String)
         Directory.CreateDirectory(target)
         For Each file As String In Directory.GetFiles(source)
-            IO.File.Copy(file, Path.Combine(target, Path.GetFileName(file)))
+            ' Read and written whole: Mono's File.Copy can spin for ever in its native copy.
+            IO.File.WriteAllBytes(Path.Combine(target, Path.GetFileName(file)), IO.File.ReadAllBytes(file))
         Next
         For Each child As String In Directory.GetDirectories(source)
             Dim name As String = Path.GetFileName(child)
