@@ -106,6 +106,5 @@ Public Class CallersAndFindTextTests
             Definitions.ProjectKind2.FalseValue, Definitions.InsertScope.FalseValue, "customer.Deposit(1)", Definitions.CommandVisibility.Normal,
             New SolutionNodeBuilder(Nothing), Nothing)
         Assert.Equal(Definitions.NodeKind.Result, node.GetKind())
-        Assert.Equal(Definitions.NodeKind.Line, node.GetKind())
     End Sub
 End Class

@@ -39,9 +39,13 @@ Public Class CollapseReloadHelpTests
 
     <Fact>
     Public Sub ReloadOfAFormsCodeWithItsDesignerOpenReopensIt()
+        ' The code is changed in the editor only: after the reload the document holds the disk's text again.
         Dim start As Start = NewStart()
-        start.Run("/design", "VbSample/CustomerForm.vb", "/edit", "VbSample/CustomerForm.vb", "/command", "ReloadActiveDocumentFromDisk", "/tree")
+        Dim original As String = start.ReadFile("VbSample/CustomerForm.vb")
+        start.Run("/design", "VbSample/CustomerForm.vb", "/edit", "VbSample/CustomerForm.vb", "/select", "4-6", "/command", "SortSelectedLines",
+                  "/command", "ReloadActiveDocumentFromDisk", "/saveall")
         Assert.Contains("CalsaFen 7.0: Confirm reload.", start.Output)
         Assert.Contains("document " & Path.Combine(start.Folder, "VbSample", "CustomerForm.vb"), start.Output)
+        Assert.Equal(original, start.ReadFile("VbSample/CustomerForm.vb"))
     End Sub
 End Class

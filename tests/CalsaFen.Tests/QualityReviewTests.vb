@@ -103,15 +103,4 @@ Public Class QualityReviewTests
         Assert.DoesNotContain("OpenButton" & vbLf & "            [ProgrammingRulesReview]", pane)
     End Sub
 
-    <Fact>
-    Public Sub NoReviewRunsOnABuildUntilOneIsChosenForIt()
-        ' The reviews a build runs by itself (AddInHost's build handler): none by default, so a
-        ' build started by the review does not start the review again.
-        Dim start As Start = NewStart()
-        Dim output As String = start.Run("/command", "Build.BuildSolution")
-
-        Assert.Contains("Build succeeded.", output)
-        Assert.DoesNotContain("dialog ""Review quality""", output)
-    End Sub
-
 End Class

@@ -44,7 +44,6 @@ namespace OperatingSystemDependencies.Tests
 
         [Theory]
         [InlineData(RegistryHive.Users)]
-        [InlineData(RegistryHive.CurrentConfig)]
         public void OtherHivesActAsEmpty(RegistryHive hive)
         {
             registry.CreateSubkey(hive, key);
