@@ -67,14 +67,14 @@ Friend Class GoToCodeElementOperation
         Cursor.Current = Cursors.WaitCursor
 
         If TryGetSymbol(item, window) Then
-            ' Attributes, property accessors and parameters, and method or delegate parameters
-            ' are looked up through their parent. Every other kind is matched by full name and
-            ' declaration.
+            ' Attributes, locals, property accessors and parameters, and method or delegate
+            ' parameters are looked up through their parent. Every other kind is matched by full
+            ' name and declaration.
             Dim searchInParent As Boolean
             Dim message As String
             If mFullName <> "" Then
                 searchInParent = False
-                If mElementKind = AddInSupport.DeclarationKind.Attribute Then
+                If mElementKind = AddInSupport.DeclarationKind.Attribute OrElse mElementKind = AddInSupport.DeclarationKind.LocalVariable OrElse mElementKind = AddInSupport.DeclarationKind.LocalConstant Then
                     searchInParent = True
                 Else
                     Select Case mParentKind
@@ -155,6 +155,16 @@ Friend Class GoToCodeElementOperation
                             If parent IsNot Nothing Then
                                 name = StringHelpers.RemoveQualifierBefore(mFullName, item.Language())
                                 element = parent.ResolveChild(AddInSupport.ReviewState.Default, name, Nothing, Definitions.DeclarationRole.Member, Nothing)
+                            End If
+                        End If
+
+                    ' Locals are not in the code model: they are found among the declarations
+                    ' of the method that holds them.
+                    Case AddInSupport.DeclarationKind.LocalVariable, AddInSupport.DeclarationKind.LocalConstant
+                        If mParentFullName <> "" And mParentDeclaration <> "" Then
+                            parent = CodeModelItem.FindByNameAndType(elements, mParentFullName, mParentDeclaration)
+                            If parent IsNot Nothing Then
+                                element = CodeModelItem.FindByNameAndType(parent.GetNestedMembers(AddInSupport.ReviewState.Default, New Dictionary(Of String, SymbolResolver), Definitions.DeclarationRole.Any), mFullName, mDeclaration)
                             End If
                         End If
 

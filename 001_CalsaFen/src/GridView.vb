@@ -69,7 +69,7 @@ Friend MustInherit Class GridView
     End Function
 
     ''' <summary>
-    ''' The texts an item shows: its IItemProvider values, else its ToString.
+    ''' The texts an item shows: its IItemProvider values, else its IDataItem key, else its ToString.
     ''' </summary>
     Protected Shared Function GetItemTexts(ByVal item As IExportable) As String()
         If TypeOf item Is IItemProvider Then
@@ -82,6 +82,7 @@ Friend MustInherit Class GridView
                 Return texts
             End If
         End If
+        If TypeOf item Is IDataItem Then Return New String() {DirectCast(item, IDataItem).Key}
         Return New String() {Convert.ToString(item)}
     End Function
 

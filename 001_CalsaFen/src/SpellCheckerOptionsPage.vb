@@ -87,14 +87,14 @@ Friend Class SpellCheckerOptionsPage
     End Sub
 
     ''' <summary>
-    ''' Rebuilds the list on every call. If no installed culture has languageID, the first entry
+    ''' Rebuilds the list on every call. If no culture of the runtime has languageID, the first entry
     ''' stays selected.
     ''' </summary>
     Private Sub SelectLanguageInComboBox(ByVal languageID As Integer)
         LanguageComboBox.Items.Clear()
 
         ' Fill the combobox with languages
-        Dim cultures() As Globalization.CultureInfo = Globalization.CultureInfo.GetCultures(Globalization.CultureTypes.InstalledWin32Cultures)
+        Dim cultures() As Globalization.CultureInfo = Globalization.CultureInfo.GetCultures(Globalization.CultureTypes.AllCultures)
         For Each culture As Globalization.CultureInfo In cultures
             Dim item As CultureItem = New CultureItem(culture.LCID, culture.DisplayName)
             Me.LanguageComboBox.Items.Add(item)

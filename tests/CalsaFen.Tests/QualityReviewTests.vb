@@ -69,6 +69,19 @@ Public Class QualityReviewTests
     End Sub
 
     <Fact>
+    Public Sub NextResultGoesToTheDeclarationOfALocalInCSharpAndInVisualBasic()
+        ' Locals are not in the code model: NextResult finds them among their method's declarations.
+        Dim start As Start = NewStart(ReviewRules)
+        File.WriteAllText(Path.Combine(start.Folder, "CsSample", "Ledger.cs"), "namespace CsSample" & vbLf & "{" & vbLf & "    public class Ledger" & vbLf & "    {" & vbLf &
+            "        public int Sum()" & vbLf & "        {" & vbLf & "            int s = 0;" & vbLf & "            return s;" & vbLf & "        }" & vbLf & "    }" & vbLf & "}" & vbLf)
+        Dim output As String = start.Run("/command", "ReviewQuality", "/answer", "Nomenclature", "/command", "NextResult", "/command", "NextResult")
+
+        Assert.Contains("Sum()" & vbLf & "              s" & vbLf & "                [NomenclatureRulesReview]", output)
+        Assert.DoesNotContain("not found", output)
+        Assert.Contains("document " & Path.Combine(start.Folder, "VbSample", "OrderBook.vb") & vbLf & "caret 7,1", output)
+    End Sub
+
+    <Fact>
     Public Sub ASolutionThatDoesNotBuildGivesTheCodesMessageAndReviewsNothing()
         Dim start As Start = NewStart()
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Broken.vb"), "Public Class Broken" & vbLf & "    Dim value As UnknownType" & vbLf & "End Class" & vbLf)

@@ -61,6 +61,16 @@ Public Class QualityReviewToolsTests
     End Sub
 
     <Fact>
+    Public Sub TheLanguageChosenOnTheSpellCheckerPageIsSavedAndChecksTheTexts()
+        ' Without a locale Word has no dictionary for the default language (below): the page's choice is the one used.
+        Dim start As Start = NewStart("C")
+        Dim output As String = start.Run("/command", "Options", "/answer", "Spell checker|English (United States)|OK", "/command", "ReviewQuality", "/answer", "Spell")
+
+        Assert.Contains("<LanguageId>1033</LanguageId>", File.ReadAllText(Path.Combine(start.Folder, "CalsaFen Software", "CalsaFen7", "CalsaFen7PersonalOptions.xml")))
+        Assert.Contains("[SpellChecker] Spelling errors in 'Order recieved' (English (United States)).", output)
+    End Sub
+
+    <Fact>
     Public Sub ALanguageWordHasNoDictionaryForGivesTheCodesMessage()
         ' Without a locale the language to check is the invariant one, which Word has no
         ' dictionary for: the code says so and the review stops.
