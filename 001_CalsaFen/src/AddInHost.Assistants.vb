@@ -83,9 +83,9 @@ Partial Class AddInHost
     ''' (a window's column order, a workspace's panels), e.g. per IDE version or workspace name.
     ''' </summary>
     Friend Function GetRegistryPath(ByVal area As Definitions.RegistryArea, ByVal name As String) As String
-        Dim result As String = AppConstants.SettingsRegistryPath & "" & area.ToString()
+        Dim result As String = AppConstants.SettingsRegistryPath & "\" & area.ToString()
         If name <> "" Then
-            result &= "" & name
+            result &= "\" & name
         End If
         Return result
     End Function

@@ -464,6 +464,7 @@ Friend MustInherit Class CodeOperationBase
         If IsSolutionReady() AndAlso Not _host.IsUndoing Then
             Try
                 _executing = True
+                _host.SetRefreshSuspended(True)
                 _host.SetOperationName(StringHelpers.RemoveAccelerators(_toolName))
                 Cursor.Current = Cursors.WaitCursor
                 StartCommand(context, command, reason, abort)
@@ -554,6 +555,7 @@ Friend MustInherit Class CodeOperationBase
                 Cursor.Current = Cursors.Default
                 If _host IsNot Nothing Then
                     _host.SetOperationName("")
+                    _host.SetRefreshSuspended(False)
                 End If
             End Try
         End If

@@ -1363,11 +1363,11 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
         ' Property declaration: read, write, readwrite
         If kind = AddInSupport.DeclarationKind.Property Then
-            If element.IsReadWriteProperty Then
+            If element.IsReadOnlyProperty Then
                 Me.WriteValue(ReadWriteProperty, "ReadOnly")
             ElseIf element.IsWriteOnlyProperty Then
                 Me.WriteValue(ReadWriteProperty, "WriteOnly")
-            ElseIf element.IsReadOnlyProperty Then
+            ElseIf element.IsReadWriteProperty Then
                 Me.WriteValue(ReadWriteProperty, ReadWriteProperty)
             End If
         End If

@@ -604,9 +604,9 @@ Friend Class WindowWrapper
 					End If
 				Case DisplayMode.Full
 					Dim doClose As Boolean = True
-					' In Full mode a project item that is open keeps the window, and nothing is
-					' saved or discarded.
-					If projItem IsNot Nothing AndAlso projItem.IsOpen Then
+					' In Full mode a project item whose document the run changed keeps the window,
+					' and nothing is saved or discarded.
+					If projItem IsNot Nothing AndAlso IsUnsaved() Then
 						doClose = False
 					End If
 					If doClose Then

@@ -41,7 +41,7 @@ namespace VisualStudio
         public WindowX Active
         {
             get => active;
-            set { if (value == active) return; var lost = active; active = value; if (value != null) EventsX.Window.RaiseActivated(value, lost); }
+            set { if (value == active) return; var lost = active; active = value; if (value != null) { value.Before = lost; EventsX.Window.RaiseActivated(value, lost); } }
         }
         string clipboard = "";
 

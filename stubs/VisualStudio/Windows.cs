@@ -85,6 +85,8 @@ namespace VisualStudio
         public readonly DocumentX Doc;
         public TextBox Editor;
         public object Obj;
+        /// <summary>The window that was active when this one became active: it is active again when this one closes, as in Visual Studio.</summary>
+        public WindowX Before;
 
         public WindowX(DteX dte, vsWindowType type, string objectKind, string caption, DocumentX doc, Form form = null)
         {
@@ -168,7 +170,7 @@ namespace VisualStudio
         {
             Doc?.WindowList.Remove(this);
             dte.WindowList.Remove(this);
-            if (dte.Active == this) dte.Active = null;
+            if (dte.Active == this) dte.Active = dte.WindowList.Contains(Before) ? Before : null;
             Designer?.Surface.Dispose();
             Form.Dispose();
         }

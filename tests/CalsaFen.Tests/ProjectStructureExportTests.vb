@@ -58,6 +58,18 @@ Public Class ProjectStructureExportTests
     End Sub
 
     <Fact>
+    Public Sub APropertyWithGetAndSetIsReadWriteAndAGetOnlyOneReadOnlyInVbAndCSharp()
+        Dim start As New Start()
+        start.Run("/command", "XMLGenerationDocumentation")
+
+        Dim xml As String = start.ReadFile("Sample.xml")
+        For Each expected As String In {"VbSample.Customer.Name ReadWrite", "VbSample.Customer.Balance ReadOnly", "CsSample.Account.Owner ReadWrite", "CsSample.Account.Balance ReadOnly"}
+            Dim parts() As String = expected.Split(" "c)
+            Assert.Matches("<FullName>" & parts(0) & "</FullName>((?!<FullName>)[\s\S])*<ReadWrite>" & parts(1) & "</ReadWrite>", xml)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ABuildWritesAgainOnlyTheFileSetToGenerateOnBuild()
         Dim start As Start = StartWith("doc.xsl", False, True)
         start.Run("/command", "Build.BuildSolution")

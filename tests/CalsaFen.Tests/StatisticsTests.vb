@@ -21,6 +21,8 @@ Public Class StatisticsTests
             "        public double Side { get; set; }", "",
             "        public double Area() { return Side * Side; } /* inline */", "    }", "}", ""}))
         Dim output As String = start.Run("/command", "Statistics")
+        ' Every file it opened is closed again: no document is left.
+        Assert.DoesNotContain(vbLf & "document ", output)
 
         ' Counted by hand: lines (the editor's last, empty one too), code, comments, blank; then
         ' classes, modules, methods, properties, interfaces, structures, enums, delegates.
@@ -41,6 +43,14 @@ Public Class StatisticsTests
                 Assert.Equal(children.Sum(Function(r) CInt(r.Counts(c))), CInt(row.Counts(c)))
             Next
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ClosesTheFilesItOpenedAndTheOpenOneStaysActive()
+        Dim start As New Start()
+        Dim output As String = start.Run("/edit", "VbSample/Program.vb", "/command", "Statistics")
+
+        Assert.Contains(vbLf & "document " & Path.Combine(start.Folder, "VbSample", "Program.vb") & vbLf, output)
     End Sub
 
     <Fact>
