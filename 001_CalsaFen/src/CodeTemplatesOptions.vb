@@ -9,7 +9,7 @@ Friend Class CodeTemplatesOptions
     Private _templates As New List(Of SnippetItem)
 
     Friend Sub New(ByVal host As AddInHost, ByVal resources As Definitions.ResourceProvider)
-        MyBase.New(host, "CodeTemplatesAdminOptions", resources, "", "TextNone", -1, AddInSupport.OptionsCategory.Administration)
+        MyBase.New(host, "CodeTemplatesAdminOptions", resources, "", "TextCodeLibrary", 19, AddInSupport.OptionsCategory.Administration)
     End Sub
 
     Friend ReadOnly Property Templates() As List(Of SnippetItem)
@@ -19,12 +19,12 @@ Friend Class CodeTemplatesOptions
         End Get
     End Property
 
-    Private Shared Function CreateTemplate(ByVal host As AddInHost, ByVal flags As ExecutionFlags, ByVal node As XmlNode) As IExportable
+    Friend Shared Function CreateTemplate(ByVal host As AddInHost, ByVal flags As ExecutionFlags, ByVal node As XmlNode) As IExportable
         Return New SnippetItem(host)
     End Function
 
     Protected Overrides Function CreateOptionsControl() As UserControl
-        Return Nothing
+        Return New TemplatesOptionsPage(False)
     End Function
 
     Protected Overrides Sub LoadSettings(ByVal node As XmlNode)

@@ -57,7 +57,7 @@ Friend Class ConfigReader
     End Function
 
     Protected Overrides Function CreateOptionsControl() As UserControl
-        Return Nothing
+        Return New TemplatesOptionsPage(True)
     End Function
 
     Protected Overrides Sub LoadSettings(ByVal node As XmlNode)
