@@ -19,6 +19,8 @@ namespace VisualStudio
     {
         static readonly Queue<string> answers = new Queue<string>();
         static readonly HashSet<Form> answered = new HashSet<Form>();
+        static readonly HashSet<Form> busy = new HashSet<Form>(); // dialogs whose steps are being done
+        static Queue<string> handed; // the steps left, while a tool strip button clicked by a step opens its dialog
         static Timer timer;
         static string lastPrompt;
         static int repeats;
@@ -37,7 +39,7 @@ namespace VisualStudio
         {
             var form = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Modal && f.Visible);
             answered.RemoveWhere(f => f.IsDisposed || !f.Visible);
-            if (form == null) return;
+            if (form == null || busy.Contains(form)) return;
             if (!answered.Add(form))
             {
                 Console.WriteLine("dialog \"" + form.Text + "\" stayed open: closed");
@@ -51,19 +53,34 @@ namespace VisualStudio
             if (pages.Count > 0) Console.WriteLine("tree " + string.Join(" | ", Nodes(form).Where(n => pages.Contains(n.TreeView)).Select(n => n.FullPath)));
             repeats = prompt == lastPrompt ? repeats + 1 : 0;
             lastPrompt = prompt;
-            var wanted = answers.Count > 0 ? answers.Dequeue() : null;
+            var steps = handed ?? new Queue<string>(answers.Count > 0 ? answers.Dequeue().Split('|') : new string[0]);
+            handed = null;
+            string wanted = null;
+            // Mono fires no timer again while its tick runs: whatever a step or the answer opens (a button's dialog, a folder browser
+            // opened by selecting a page) is answered by a timer of its own.
+            busy.Add(form);
+            using (var inner = new Timer { Interval = 100 })
+            try
+            {
+            inner.Tick += (s, e) => AnswerOne();
+            inner.Start();
             // An answer naming a choice (radio button or check box; its text may go on, e.g. "Current file (A.vb)")
             // clicks it, then the default button. An answer may hold several steps split by "|", done in order:
             // "LABEL=TEXT" types TEXT in the text box right of that label, an item of a combo box selects it,
             // an item of a check-box list view toggles its check, a tree node (e.g. an options page) selects it (toggles its check in a check-box tree),
-            // a button named before the last step is clicked at once (its own dialogs take the next answers).
-            var steps = wanted == null ? new string[0] : wanted.Split('|');
-            wanted = null;
-            for (int n = 0; n < steps.Length; n++)
+            // a button named before the last step is clicked at once (its own dialogs take the next answers), an enabled tool strip
+            // button too, whose dialog takes the next steps; a label on another tab page selects that page.
+            while (steps.Count > 0 && form.Visible && form.DialogResult == DialogResult.None)
             {
-                var step = steps[n];
+                var step = steps.Dequeue();
                 int eq = step.IndexOf('=');
-                var label = eq <= 0 ? null : All(form).OfType<Label>().FirstOrDefault(l => l.Visible && Plain(l.Text).Equals(Plain(step.Substring(0, eq)), StringComparison.OrdinalIgnoreCase));
+                var label = eq <= 0 ? null : All(form).OfType<Label>().Where(l => Plain(l.Text).Equals(Plain(step.Substring(0, eq)), StringComparison.OrdinalIgnoreCase))
+                    .FirstOrDefault(l => l.Visible || Tab(l) is TabPage tab && tab.Parent.Visible);
+                if (label != null && !label.Visible && Tab(label) is TabPage page)
+                {
+                    ((TabControl)page.Parent).SelectedTab = page;
+                    Console.WriteLine("tab \"" + page.Text + "\"");
+                }
                 // The text box (or up-down box) right of the label, or else the one under it; beside the label first (pages of a dialog overlap).
                 Control Box(Control within) => All(within).Where(c => (c is TextBoxBase || c is UpDownBase) && c.Visible).Where(t => Math.Abs(t.Top - label.Top) < 10 && t.Left > label.Left).OrderBy(t => t.Left).FirstOrDefault()
                     ?? All(within).OfType<TextBoxBase>().Where(t => t.Top > label.Top && Math.Abs(t.Left - label.Left) < 10).OrderBy(t => t.Top).FirstOrDefault();
@@ -95,16 +112,13 @@ namespace VisualStudio
                     item.Checked = !item.Checked;
                     Console.WriteLine("choice \"" + Plain(item.Text) + "\"");
                 }
-                else if (n < steps.Length - 1 && All(form).OfType<Button>().FirstOrDefault(b => b.Visible && b.Enabled && Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is Button now)
+                else if (((steps.Count > 0 ? All(form).OfType<Button>().FirstOrDefault(b => b.Visible && b.Enabled && Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) : null)
+                    ?? (object)All(form).OfType<ToolStrip>().Where(t => t.Visible).SelectMany(t => t.Items.Cast<ToolStripItem>())
+                        .FirstOrDefault(b => b.Enabled && (Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase) || Plain(b.ToolTipText).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)))) is object now)
                 {
-                    Console.WriteLine("click \"" + Plain(now.Text) + "\"");
-                    // Mono fires no timer again while its tick runs: the dialogs the click opens get a timer of their own.
-                    using (var inner = new Timer { Interval = 100 })
-                    {
-                        inner.Tick += (s, e) => AnswerOne();
-                        inner.Start();
-                        now.PerformClick();
-                    }
+                    Console.WriteLine("click \"" + Plain((now as Button)?.Text ?? ((ToolStripItem)now).Text) + "\"");
+                    if (now is Button b) b.PerformClick();
+                    else { handed = steps; ((ToolStripItem)now).PerformClick(); handed = null; }
                     if (Nodes(form).FirstOrDefault(t => t.IsSelected && !t.TreeView.CheckBoxes) is TreeNode shown) Console.WriteLine("page \"" + shown.Text + "\""); // a button may open another page
                 }
                 else if (Nodes(form).FirstOrDefault(t => Plain(t.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is TreeNode node)
@@ -116,10 +130,15 @@ namespace VisualStudio
             }
             var button = (IButtonControl)buttons.FirstOrDefault(b => wanted != null && Plain(b.Text).Equals(Plain(wanted), StringComparison.OrdinalIgnoreCase))
                 ?? (repeats >= 2 ? form.CancelButton ?? form.AcceptButton : form.AcceptButton ?? form.CancelButton);
+            if (!form.Visible || form.DialogResult != DialogResult.None) return; // a step closed it
             Console.WriteLine("answer " + (button != null ? "\"" + Plain(((Control)button).Text) + "\"" : "close"));
             if (button != null) button.PerformClick();
             else form.Close();
+            }
+            finally { busy.Remove(form); }
         }
+
+        static TabPage Tab(Control c) => c == null || c is TabPage ? (TabPage)c : Tab(c.Parent);
 
         static IEnumerable<TreeNode> Nodes(Control form)
         {
