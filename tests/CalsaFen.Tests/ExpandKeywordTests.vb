@@ -61,4 +61,13 @@ Public Class ExpandKeywordTests
         Assert.Contains("        nokeyword" & vbCrLf, start.ReadFile("VbSample/Program.vb"))
         Assert.Contains("            done" & vbCrLf, start.ReadFile("CsSample/Account.cs"))
     End Sub
+
+    ''' <summary>Issue 28: a code template added on the options' code library page expands in the next run.</summary>
+    <Fact>
+    Public Sub ACodeTemplateAddedOnTheOptionsPageExpandsInTheNextRun()
+        Dim start As Start = StartWith("done", {"deposit"})
+        start.Run("/command", "Options", "/answer", "Code library|Add|Description=Deposit|C#|Code template expansion keyword=deposit|Text=Deposit(1);|OK|OK")
+        start.Run("/edit", "CsSample/Account.cs", "/goto", "47,20", "/command", "ExpandKeyword", "/saveall")
+        Assert.Contains("            Deposit(1);" & vbCrLf & "            _movements.Add(amount);", start.ReadFile("CsSample/Account.cs"))
+    End Sub
 End Class

@@ -86,4 +86,18 @@ Public Class InsertCodeElementHeaderTests
         Assert.Contains("The cursor position (3, 1) does not belong to a code element declaration.", start.Output)
         Assert.Equal(original, start.ReadFile("CsSample/Account.cs"))
     End Sub
+
+    ''' <summary>
+    ''' Issue 28: with no template the options open on the header templates page; a template added
+    ''' there is used by the same run and kept for the next.
+    ''' </summary>
+    <Fact>
+    Public Sub ATemplateAddedOnThePageTheMessageOpensIsUsedAndKeptAfterARestart()
+        Dim start As Start = StartWith(Nothing)
+        start.Run("/edit", "CsSample/Account.cs", "/goto", "41,20", "/command", "InsertCodeElementHeader", "/answer", "Add|Description=Method|C#|Sub kind|Text=// A method." & vbLf & "|OK|OK", "/saveall")
+        start.Run("/edit", "CsSample/Account.cs", "/goto", "16,20", "/command", "InsertCodeElementHeader", "/saveall")
+        Dim text As String = start.ReadFile("CsSample/Account.cs")
+        Assert.Contains("        // A method." & vbCrLf & "        public void Deposit(", text)
+        Assert.Contains("        // A method." & vbCrLf & "        public Account(", text)
+    End Sub
 End Class
