@@ -285,13 +285,15 @@ static class Program
         IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
         bool Starts(string text, string start) => (text ?? "").Replace("&", "").TrimStart().StartsWith(start.TrimStart(), StringComparison.OrdinalIgnoreCase);
         var p = step.Split('|');
-        var window = dte.WindowList.FirstOrDefault(w => w.Caption == p[0] && w.Form != null);
+        var window = p[0] == dte.MainForm.Text ? dte.MainForm : dte.WindowList.FirstOrDefault(w => w.Caption == p[0] && w.Form != null)?.Form; // the main window's tool bars too
         if (window == null) { Console.Error.WriteLine("click: no tool window \"" + p[0] + "\""); return; }
-        var controls = All(window.Form).ToList();
+        var controls = All(window).ToList();
+        Idle(); // a person clicks in a window gone idle: its buttons follow their commands' status
         if (p.Length > 2 && p[1] != "")
         {
             var list = controls.OfType<ListView>().FirstOrDefault(l => l.Items.Cast<ListViewItem>().Any(i => Starts(i.Text, p[1])));
-            var tree = controls.OfType<TreeView>().FirstOrDefault();
+            IEnumerable<TreeNode> Nodes(TreeNodeCollection c) => c.Cast<TreeNode>().SelectMany(x => new[] { x }.Concat(Nodes(x.Nodes)));
+            var node = controls.OfType<TreeView>().SelectMany(t => Nodes(t.Nodes)).FirstOrDefault(n => Starts(n.Text, p[1]));
             if (list != null)
             {
                 list.Focus();
@@ -299,23 +301,32 @@ static class Program
                 var row = list.Items.Cast<ListViewItem>().First(i => Starts(i.Text, p[1]));
                 row.Selected = true; row.Focused = true;
             }
-            else if (tree != null) tree.SelectedNode = tree.Nodes.Cast<TreeNode>().FirstOrDefault(n => Starts(n.Text, p[1]));
+            else if (node != null)
+            {
+                // As a click on the node: a tree selecting on its own mouse down (the add-in's multiple selection) gets one.
+                window.Show();
+                node.EnsureVisible();
+                node.TreeView.SelectedNode = node;
+                var at = node.Bounds.Location + new System.Drawing.Size(2, node.Bounds.Height / 2);
+                typeof(Control).GetMethod("OnMouseDown", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(node.TreeView, new object[] { new MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0) });
+            }
             else { Console.Error.WriteLine("click: no row " + p[1]); return; }
             Application.DoEvents();
+            Idle(); // the window's buttons follow the row selected
         }
         var name = p[p.Length - 1];
         var button = controls.OfType<ToolStrip>().SelectMany(t => t.Items.Cast<ToolStripItem>()).FirstOrDefault(b => Starts(b.Text, name) || Starts(b.ToolTipText, name));
         // A button of the window itself (not on its tool bar) is clicked the same way.
         if (button == null && controls.OfType<Button>().FirstOrDefault(b => b.Visible && (Starts(b.Text, name) || b.Text == "" && Starts(b.Name, name))) is Button plain)
         {
-            Console.WriteLine("click \"" + (plain.Text == "" ? plain.Name : plain.Text.Replace("&", "")) + "\"" + (plain.Enabled ? "" : " (disabled)"));
-            plain.PerformClick();
+            Console.WriteLine("click \"" + (plain.Text == "" ? plain.Name : plain.Text.Replace("&", "")) + "\"" + (plain.Enabled ? "" : " (disabled): not clicked"));
+            if (plain.Enabled) plain.PerformClick();
             Application.DoEvents();
             return;
         }
         if (button == null) { Console.Error.WriteLine("click: no button " + name); return; }
-        Console.WriteLine("click \"" + (button.ToolTipText ?? button.Text) + "\"" + (button.Enabled ? "" : " (disabled)"));
-        button.PerformClick();
+        Console.WriteLine("click \"" + (button.ToolTipText ?? button.Text) + "\"" + (button.Enabled ? "" : " (disabled): not clicked"));
+        if (button.Enabled) button.PerformClick(); // Mono's PerformClick clicks a disabled item too
         Application.DoEvents();
         Console.WriteLine("solution " + dte.SolutionX.FullName);
     }

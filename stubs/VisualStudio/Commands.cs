@@ -133,6 +133,13 @@ namespace VisualStudio
         public CommandBarX(DteX dte, string name, MsoBarType type, MsoBarPosition position, bool builtIn, ToolStrip strip)
         {
             this.dte = dte; Name = name; Type = type; Position = position; BuiltIn = builtIn; Strip = strip;
+            if (strip is ContextMenuStrip menu) menu.Opening += (s, e) => Follow();
+        }
+
+        /// <summary>As Visual Studio does, greys each button whose command the add-in's QueryStatus says is not available.</summary>
+        public void Follow()
+        {
+            foreach (var b in Items.OfType<ButtonX>().Where(b => b.Command != null)) b.Enabled = b.Command.IsAvailable;
         }
 
         public bool IsMenu => Type != MsoBarType.msoBarTypeNormal;
@@ -237,7 +244,8 @@ namespace VisualStudio
 
         public ButtonX(CommandBarX bar) : base(bar, bar.IsMenu ? new ToolStripMenuItem() : (ToolStripItem)new ToolStripButton())
         {
-            Item.Click += (s, e) => Execute();
+            // A command failing from a click is told, and the start goes on.
+            Item.Click += (s, e) => { try { Execute(); } catch (Exception ex) { Console.Error.WriteLine("command " + Command?.Name + ": " + ex.Message); } };
         }
 
         public override MsoControlType Type => MsoControlType.msoControlButton;
@@ -271,6 +279,7 @@ namespace VisualStudio
         {
             Own = dte.Bars.Make("", MsoBarType.msoBarTypePopup, MsoBarPosition.msoBarPopup, false, null);
             Own.Popup = this;
+            ((ToolStripDropDownItem)Item).DropDownOpening += (s, e) => Own.Follow();
         }
 
         public override MsoControlType Type => MsoControlType.msoControlPopup;

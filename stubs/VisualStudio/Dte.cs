@@ -67,6 +67,8 @@ namespace VisualStudio
             ToolWindow("Solution Explorer", EnvDTE.Constants.vsWindowKindSolutionExplorer, Explorer.Tree, Explorer);
             Explorer.Tree.ContextMenuStrip = (ContextMenuStrip)Bars.All.First(b => b.Name == "Solution").Strip;
             ToolWindow("Toolbox", EnvDTE.Constants.vsWindowKindToolbox, toolbox.List, toolbox);
+            // Tool bars follow the commands' status when the application goes idle (after the active window or a selection changed).
+            Application.Idle += (s, e) => { foreach (var bar in Bars.All.Where(b => !b.IsMenu && b.Visible).ToList()) bar.Follow(); };
         }
 
         public string RegistryRoot => @"Software\Microsoft\VisualStudio\9.0";
@@ -276,7 +278,8 @@ namespace VisualStudio
         {
             var tag = dte.Explorer.Tree.SelectedNode?.Tag;
             var doc = dte.Active?.Doc;
-            items = tag is ProjectX || tag is ProjectItemX ? new List<SelectedItemX> { new SelectedItemX(tag) } : doc?.Item != null ? new List<SelectedItemX> { new SelectedItemX(doc.Item) } : new List<SelectedItemX>();
+            // The solution node gives the solution as the selected item (no project, no project item), as in Visual Studio.
+            items = tag is ProjectX || tag is ProjectItemX || tag is SolutionX ? new List<SelectedItemX> { new SelectedItemX(tag) } : doc?.Item != null ? new List<SelectedItemX> { new SelectedItemX(doc.Item) } : new List<SelectedItemX>();
         }
         public int Count => items.Count;
         public SelectedItem Item(object index) => Host.Wrap<SelectedItem>(items[(int)index - 1]);
@@ -288,7 +291,7 @@ namespace VisualStudio
     {
         readonly object item;
         public SelectedItemX(object item) { this.item = item; }
-        public string Name => (item as ProjectX)?.Name ?? ((ProjectItemX)item).Name;
+        public string Name => (item as ProjectX)?.Name ?? (item as ProjectItemX)?.Name ?? System.IO.Path.GetFileNameWithoutExtension(((SolutionX)item).FullName);
         public Project Project => Host.Wrap<Project>(item as ProjectX);
         public ProjectItem ProjectItem => Host.Wrap<ProjectItem>(item as ProjectItemX);
     }

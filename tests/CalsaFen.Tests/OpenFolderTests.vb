@@ -40,4 +40,13 @@ Public Class OpenFolderTests
         Assert.Contains("explorer: folder " & Path.Combine(start.Folder, "CsSample") & vbLf, start.Output)
         Assert.Contains("explorer: > CsSample.csproj", start.Output)
     End Sub
+
+    ''' <summary>Issue 27: the solution node gives the solution as the selected item: its folder, with the .sln selected.</summary>
+    <Fact>
+    Public Sub TheSelectedSolutionShowsItsFolderWithTheSolutionFileSelected()
+        Dim start As Start = NewStart()
+        start.Run("/item", "", "/command", "OpenFolderOnDisk")
+        Assert.Contains("explorer: folder " & start.Folder & vbLf, start.Output)
+        Assert.Contains("explorer: > Sample.sln", start.Output)
+    End Sub
 End Class

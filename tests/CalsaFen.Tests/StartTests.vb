@@ -19,4 +19,16 @@ Public Class StartTests
         Assert.Equal("0", counts(1).Groups(1).Value)
         Assert.Equal("0", counts(1).Groups(2).Value)
     End Sub
+
+    ''' <summary>
+    ''' Issue 27: a tool bar button follows the add-in's QueryStatus: with no document, Sort selected
+    ''' lines is greyed and not clicked, and the start goes on and disconnects.
+    ''' </summary>
+    <Fact>
+    Public Sub AnUnavailableCommandsButtonIsGreyedAndTheStartGoesOn()
+        Dim output As String = New Start().Run("/click", "Microsoft Visual Studio||Sort selected lines")
+        Assert.Contains("click ""Sort selected lines"" (disabled): not clicked", output)
+        Assert.DoesNotContain("is not available", output)
+        Assert.Contains("commands 0, their buttons 0", output)
+    End Sub
 End Class
