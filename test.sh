@@ -8,7 +8,8 @@ packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //'
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 assemblies=$(ls tests/*/bin/Debug/*.Tests.dll)
 set +e
-xvfb-run -a mono "$runner" $assemblies -noshadow -nologo -xml TestResults.xml | tee TestResults.log
+# -noreset: the display stays up between the starts, so a test that opens it in between is not refused.
+xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" mono "$runner" $assemblies -noshadow -nologo -xml TestResults.xml | tee TestResults.log
 status=${PIPESTATUS[0]}
 set -e
 python3 - <<'PY'

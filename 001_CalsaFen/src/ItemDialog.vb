@@ -81,10 +81,8 @@ Friend Class ItemDialog
         Dim errorMessage As String = ""
         If TypeOf _editor Is IItemEditor Then
             _result = DirectCast(_editor, IItemEditor).SaveItem(errorMessage)
-        ElseIf TypeOf _editor Is RuleEditor AndAlso TypeOf _model Is RuleNode Then
-            If DirectCast(_editor, RuleEditor).SaveRule(DirectCast(_model, RuleNode)) Then
-                _result = _model
-            End If
+        ElseIf TypeOf _editor Is RuleEditor Then
+            _result = DirectCast(_editor, RuleEditor).SaveRule()
         End If
         If _result Is Nothing Then
             If errorMessage <> "" Then

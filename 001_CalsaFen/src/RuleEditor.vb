@@ -1,8 +1,10 @@
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Editor of one review rule. A derived editor puts its page (an IDocumentManager) in it with
-''' SetControl; the rule is then shown in the page and read back from it.
+''' Editor of one review rule: its ID, description, the kind of item it applies to and whether it
+''' is active, above the page (an IDocumentManager) that a derived editor puts in it with
+''' SetControl; the rule is then shown in the page and read back from it. A new rule is created by
+''' the page for the kind chosen.
 ''' </summary>
 Friend Class RuleEditor
     Inherits UserControl
@@ -11,10 +13,28 @@ Friend Class RuleEditor
     Private _host As AddInHost
     Private _rule As RuleNode
     Private _isReadOnly As Boolean
+    Private _header As New TableLayoutPanel()
+    Private _idBox As New TextBox()
+    Private _descriptionBox As New TextBox()
+    Private WithEvents _kindBox As New ComboBox()
+    Private _activeBox As New CheckBox()
 
     Public Sub New()
         MyBase.New()
-        Me.Size = New Drawing.Size(560, 400)
+        Me.Size = New Drawing.Size(560, 480)
+        _header.Dock = DockStyle.Top
+        _header.Height = 112
+        _header.ColumnCount = 2
+        _header.ColumnStyles.Add(New ColumnStyle(SizeType.Absolute, 120))
+        _header.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
+        _kindBox.DropDownStyle = ComboBoxStyle.DropDownList
+        For Each box As Control In New Control() {_idBox, _descriptionBox, _kindBox, _activeBox}
+            box.Dock = DockStyle.Fill
+            _header.Controls.Add(New Label() With {.Dock = DockStyle.Fill, .TextAlign = Drawing.ContentAlignment.MiddleLeft})
+            _header.Controls.Add(box)
+        Next
+        _activeBox.Checked = True
+        Me.Controls.Add(_header)
     End Sub
 
     ''' <summary>
@@ -28,6 +48,7 @@ Friend Class RuleEditor
         _page = page
         page.Dock = DockStyle.Fill
         Me.Controls.Add(page)
+        page.BringToFront()
         If _host IsNot Nothing Then
             BindRule()
         End If
@@ -57,6 +78,7 @@ Friend Class RuleEditor
         If Manager IsNot Nothing Then
             result = Manager.IsRegistered(_host)
             Manager.Reset()
+            BindHeader()
             If result AndAlso _rule IsNot Nothing Then
                 result = Manager.Register(_rule, _isReadOnly)
             End If
@@ -65,10 +87,61 @@ Friend Class RuleEditor
     End Function
 
     ''' <summary>
-    ''' Writes the values of the page into the rule. Returns False when they are not valid.
+    ''' Shows the rule's ID, description, kind and state. The kind is chosen for a new rule only,
+    ''' from the kinds the page lists; a new rule starts active.
     ''' </summary>
-    Friend Function SaveRule(ByVal rule As RuleNode) As Boolean
-        Return Manager IsNot Nothing AndAlso Manager.IsLoaded(rule)
+    Private Sub BindHeader()
+        Dim keys() As String = {"TextId", "TextDescription", "TextAppliesTo"}
+        For index As Integer = 0 To keys.Length - 1
+            FormLayout.SetLocalizedCaption(_host, _header.Controls(index * 2), keys(index))
+        Next
+        FormLayout.SetLocalizedCaption(_host, _activeBox, "TextActive")
+        _kindBox.Items.Clear()
+        Manager.FillList(_kindBox)
+        If _rule IsNot Nothing Then
+            _idBox.Text = _rule.GetId()
+            _descriptionBox.Text = _rule.GetDescription()
+            _activeBox.Checked = _rule.GetActive()
+            _kindBox.SelectedItem = _kindBox.Items.Cast(Of NameValuePair)().FirstOrDefault(Function(item) CType(item.Value, Definitions.RuleKind) = _rule.GetRuleKind())
+        ElseIf _kindBox.Items.Count > 0 Then
+            _kindBox.SelectedIndex = 0
+        End If
+        _idBox.ReadOnly = _isReadOnly
+        _descriptionBox.ReadOnly = _isReadOnly
+        _kindBox.Enabled = Not _isReadOnly AndAlso _rule Is Nothing
+        _activeBox.Enabled = Not _isReadOnly
+    End Sub
+
+    Private Sub KindBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _kindBox.SelectedIndexChanged
+        If Manager IsNot Nothing AndAlso _kindBox.SelectedItem IsNot Nothing Then
+            Manager.Select(SelectedKind(), Not _isReadOnly)
+            Manager.Activate(_kindBox.Text.Trim())
+        End If
+    End Sub
+
+    Private Function SelectedKind() As Definitions.RuleKind
+        Return CType(CType(_kindBox.SelectedItem, NameValuePair).Value, Definitions.RuleKind)
+    End Function
+
+    ''' <summary>
+    ''' Writes the values shown into the rule, or into a new one that the page creates for the kind
+    ''' chosen when the editor was given none. Returns the rule, or Nothing when the values are not
+    ''' valid.
+    ''' </summary>
+    Friend Function SaveRule() As RuleNode
+        Dim rule As RuleNode = _rule
+        If Manager Is Nothing Then Return Nothing
+        If rule Is Nothing Then
+            If _kindBox.SelectedItem Is Nothing Then Return Nothing
+            rule = Manager.Find(SelectedKind())
+            If rule Is Nothing Then Return Nothing
+            rule.SetRuleKind(SelectedKind())
+        End If
+        If Not Manager.IsLoaded(rule) Then Return Nothing
+        rule.SetId(_idBox.Text)
+        rule.SetDescription(_descriptionBox.Text)
+        rule.IsEnabled(_activeBox.Checked)
+        Return rule
     End Function
 
     ''' <summary>

@@ -116,4 +116,13 @@ Public Class QualityReviewTests
         Assert.DoesNotContain("OpenButton" & vbLf & "            [ProgrammingRulesReview]", pane)
     End Sub
 
+    <Fact>
+    Public Sub ARuleAddedOnTheNomenclaturePageIsReportedByTheReview()
+        Dim start As Start = NewStart()
+        start.Run("/command", "Options", "/answer", "Nomenclature rules review|Add|ID=LocalPrefix|Description=Local names start with l|Method variable properties|Prefix 1=l|OK|OK",
+                  "/command", "ReviewQuality", "/answer", "Nomenclature")
+
+        Assert.Contains("            x" & vbLf & "              [NomenclatureRulesReview] [Method variable properties][LocalPrefix] Local names start with l (Name 'x' should have prefix 'l'.)", start.Output)
+    End Sub
+
 End Class
