@@ -48,7 +48,7 @@ Friend Class CodeElementContextMenu
         Me.Controls.Add(layout)
     End Sub
 
-    Private Shared Function AddRow(ByVal layout As TableLayoutPanel, ByVal editor As Control) As Label
+    Friend Shared Function AddRow(ByVal layout As TableLayoutPanel, ByVal editor As Control) As Label
         Dim label As New Label()
         label.AutoSize = True
         label.Anchor = AnchorStyles.Left Or AnchorStyles.Top

@@ -8,7 +8,6 @@ Friend Class ItemDialog
     Private _host As AddInHost
     Private _helpKeyword As String = ""
     Private _editor As UserControl
-    Private _model As IExportable
     Private _result As IExportable
 
     ''' <summary>
@@ -19,7 +18,6 @@ Friend Class ItemDialog
     Friend Function ShowItemDialog(ByVal host As AddInHost, ByVal owner As IWin32Window, ByVal optionsPage As IOptionsPage, ByVal contextName As String, ByVal title As String, ByVal explanation As String, ByVal category As Definitions.ConditionTypes, ByVal editorType As Type, ByVal argument As Object, ByVal model As IExportable, Optional ByVal mode As Definitions.EditMode = Definitions.EditMode.Editable) As IExportable
         Dim isReadOnly As Boolean = (mode = Definitions.EditMode.ViewOnly)
         _host = host
-        _model = model
         If optionsPage IsNot Nothing Then
             _helpKeyword = optionsPage.HelpKeyword
         End If

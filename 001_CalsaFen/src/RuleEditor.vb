@@ -29,9 +29,7 @@ Friend Class RuleEditor
         _header.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
         _kindBox.DropDownStyle = ComboBoxStyle.DropDownList
         For Each box As Control In New Control() {_idBox, _descriptionBox, _kindBox, _activeBox}
-            box.Dock = DockStyle.Fill
-            _header.Controls.Add(New Label() With {.Dock = DockStyle.Fill, .TextAlign = Drawing.ContentAlignment.MiddleLeft})
-            _header.Controls.Add(box)
+            CodeElementContextMenu.AddRow(_header, box)
         Next
         _activeBox.Checked = True
         Me.Controls.Add(_header)

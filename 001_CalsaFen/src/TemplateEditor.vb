@@ -26,41 +26,27 @@ Friend Class TemplateEditor
         _layout.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
         _layout.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
         _languageComboBox.DropDownStyle = ComboBoxStyle.DropDownList
-        _descriptionLabel = AddRow(_descriptionTextBox)
-        _languageLabel = AddRow(_languageComboBox)
+        _descriptionLabel = CodeElementContextMenu.AddRow(_layout, _descriptionTextBox)
+        _languageLabel = CodeElementContextMenu.AddRow(_layout, _languageComboBox)
         If isHeader Then
             _kindsListView.CheckBoxes = True
             _kindsListView.View = View.List
             _kindsListView.Height = 110
-            _kindsLabel = AddRow(_kindsListView)
+            _kindsLabel = CodeElementContextMenu.AddRow(_layout, _kindsListView)
             _layout.Controls.Add(_activeCheckBox, 1, _layout.RowCount)
             _layout.RowCount += 1
         Else
-            _keywordLabel = AddRow(_keywordTextBox)
+            _keywordLabel = CodeElementContextMenu.AddRow(_layout, _keywordTextBox)
         End If
         _textTextBox.Multiline = True
         _textTextBox.AcceptsReturn = True
         _textTextBox.ScrollBars = ScrollBars.Both
         _textTextBox.WordWrap = False
         _textTextBox.Height = 120
-        _textLabel = AddRow(_textTextBox)
+        _textLabel = CodeElementContextMenu.AddRow(_layout, _textTextBox)
         Me.Size = New Size(460, 330)
         Me.Controls.Add(_layout)
     End Sub
-
-    ''' <summary>
-    ''' Adds a label and control as the next row; returns the label, at the top of its row.
-    ''' </summary>
-    Private Function AddRow(ByVal control As Control) As Label
-        Dim label As New Label()
-        label.AutoSize = True
-        label.Anchor = AnchorStyles.Left Or AnchorStyles.Top
-        control.Dock = DockStyle.Fill
-        _layout.Controls.Add(label, 0, _layout.RowCount)
-        _layout.Controls.Add(control, 1, _layout.RowCount)
-        _layout.RowCount += 1
-        Return label
-    End Function
 
     Private Sub LoadItem(ByVal host As AddInHost, ByVal item As IExportable, ByVal argument As Object, ByVal isReadOnly As Boolean) Implements IItemEditor.LoadItem
         _host = host
