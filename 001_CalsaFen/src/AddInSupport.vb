@@ -738,46 +738,46 @@ Namespace AddInSupport
 
     Friend Enum PropertyKind As Integer
         None = 0
-        BlankLineCount = 1
+        BlankLineCount = [UInt16]
         [Boolean] = 2
         [Byte] = 3
         Choice = 4
-        CodeLineCount = 5
+        CodeLineCount = [SByte]
         Color = 6
-        CommentLineCount = 7
-        Complexity = 8
+        CommentLineCount = [Int16]
+        Complexity = DateTime
         DateTime = 9
         [Decimal] = 10
         [Double] = 11
         [Enum] = 12
-        EventCount = 13
-        FieldCount = 14
-        Flag = 15
+        EventCount = [Double]
+        FieldCount = [Single]
+        Flag = [Boolean]
         FlagsEnum = 16
         Int16 = 17
         Int32 = 18
         Int64 = 19
         kPTColumnList = 20
         kPTColumnWindowSizingColumnList = 21
-        LineCount = 22
-        MemberCount = 23
-        MethodCount = 24
-        Name = 25
-        NestingLevel = 26
-        Number = 27
-        ParameterCount = 28
-        PropertyCount = 29
+        LineCount = [Byte]
+        MemberCount = [UInt32]
+        MethodCount = [Int64]
+        Name = [String]
+        NestingLevel = [Decimal]
+        Number = Int32
+        ParameterCount = Int32
+        PropertyCount = [UInt64]
         [SByte] = 30
-        Scope = 31
+        Scope = FlagsEnum
         [Single] = 32
         [String] = 33
-        Text = 34
-        TypeName = 35
+        Text = [String]
+        TypeName = Color
         UInt16 = 36
         UInt32 = 37
         UInt64 = 38
-        Unknown = 39
-        Visibility = 40
+        Unknown = None
+        Visibility = [Enum]
     End Enum
 
     Friend Enum RefreshMode As Integer

@@ -77,7 +77,7 @@ Friend Class RuleEditor
             result = Manager.IsRegistered(_host)
             Manager.Reset()
             BindHeader()
-            If result AndAlso _rule IsNot Nothing Then
+            If result Then
                 result = Manager.Register(_rule, _isReadOnly)
             End If
         End If

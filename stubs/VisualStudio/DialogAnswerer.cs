@@ -83,7 +83,7 @@ namespace VisualStudio
                 }
                 // The text box (or up-down box) right of the label, or else the one under it; beside the label first (pages of a dialog overlap).
                 Control Box(Control within) => All(within).Where(c => (c is TextBoxBase || c is UpDownBase) && c.Visible).Where(t => Math.Abs(t.Top - label.Top) < 10 && t.Left > label.Left).OrderBy(t => t.Left).FirstOrDefault()
-                    ?? All(within).OfType<TextBoxBase>().Where(t => t.Top > label.Top && Math.Abs(t.Left - label.Left) < 10).OrderBy(t => t.Top).FirstOrDefault();
+                    ?? All(within).Where(c => (c is TextBoxBase || c is UpDownBase) && c.Visible).Where(t => t.Top > label.Top && Math.Abs(t.Left - label.Left) < 10).OrderBy(t => t.Top).FirstOrDefault();
                 var box = label == null ? null : Box(label.Parent) ?? Box(form);
                 var combo = All(form).OfType<ComboBox>().FirstOrDefault(c => c.Visible && c.Enabled && c.Items.Cast<object>().Any(i => Plain(i.ToString()).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)));
                 var choice = All(form).OfType<ButtonBase>().Where(b => !(b is Button) && b.Visible && b.Enabled)
