@@ -358,7 +358,7 @@ Namespace Global.Definitions
     End Enum
 
     Friend Enum DeclarationRole As Integer
-        Any = 0
+        Any = 8
         BaseType = 1
         Compiled = 2
         Declaration = 3

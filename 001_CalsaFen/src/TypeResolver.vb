@@ -293,7 +293,7 @@ Friend MustInherit Class TypeResolver
     ByVal element As CodeModelItem, ByVal assemblyLookup As AssemblyTypeLookup, ByVal scopedLookup As ScopedTypeLookup) As ResolvedSymbol
 
         Dim candidates As List(Of String)
-        Dim mode As Definitions.LookupMode2 = Definitions.LookupMode2.Normal
+        Dim mode As Definitions.LookupMode2 = Definitions.LookupMode2.FullName
         Dim position As Integer
         Dim result As ResolvedSymbol
 
@@ -303,9 +303,9 @@ Friend MustInherit Class TypeResolver
         If genericOpen <> "" Then
             position = identifier.IndexOf(genericOpen)
             ' A match at position 0 is not treated as generic. For example, if the opening text
-            ' were "<", then "List<int>" would become "List" with the Generic mode.
+            ' were "<", then "List<int>" would become "List" with the SimpleName mode.
             If position > 0 Then
-                mode = Definitions.LookupMode2.Generic
+                mode = Definitions.LookupMode2.SimpleName
                 identifier = identifier.Substring(0, position)
             End If
         End If

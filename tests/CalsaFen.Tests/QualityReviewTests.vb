@@ -125,4 +125,26 @@ Public Class QualityReviewTests
         Assert.Contains("            x" & vbLf & "              [NomenclatureRulesReview] [Method variable properties][LocalPrefix] Local names start with l (Name 'x' should have prefix 'l'.)", start.Output)
     End Sub
 
+    <Fact>
+    Public Sub LocalsOfAClassOfTheProjectOrOfAnImportedOneAreReviewedAndNextResultGoesToThem()
+        ' A local is kept when its type resolves, in the project's source or through the file's
+        ' imports in a referenced assembly; Nowhere exists nowhere (the reader reads #If False too).
+        Dim start As Start = NewStart(ReviewRules.Replace("<Value>2<", "<Value>10<"))
+        File.WriteAllText(Path.Combine(start.Folder, "CsSample", "Pantry.cs"), String.Join(vbLf, {"using System.Text;", "namespace CsSample", "{", "    public class Pantry", "    {",
+            "        public void Stock()", "        {", "            Account plums;", "            StringBuilder figs = new StringBuilder();", "        }", "    }", "}"}))
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Grocer.vb"), String.Join(vbLf, {"Imports System.Text", "Public Class Grocer", "    Public Sub Sell()",
+            "        Dim melons As Customer", "        Dim grapes As New StringBuilder", "#If False Then", "        Dim kiwis As Nowhere", "#End If", "    End Sub", "End Class"}))
+        ' The sixth result: Branch's customer, plums, figs, CustomerForm's customer, melons, grapes.
+        Dim output As String = start.Run("/command", "ReviewQuality", "/answer", "Nomenclature", "/command", "NextResult", "/command", "NextResult", "/command", "NextResult",
+                                         "/command", "NextResult", "/command", "NextResult", "/command", "NextResult")
+
+        Assert.Contains("Stock()" & vbLf & "              plums" & vbLf & "                [NomenclatureRulesReview]", output)
+        Assert.Contains(vbLf & "              figs" & vbLf & "                [NomenclatureRulesReview]", output)
+        Assert.Contains("Sell()" & vbLf & "            melons" & vbLf & "              [NomenclatureRulesReview]", output)
+        Assert.Contains(vbLf & "            grapes" & vbLf & "              [NomenclatureRulesReview]", output)
+        Assert.DoesNotContain("kiwis", output)
+        Assert.DoesNotContain("not found", output)
+        Assert.Contains("document " & Path.Combine(start.Folder, "VbSample", "Grocer.vb") & vbLf & "caret 5,1", output)
+    End Sub
+
 End Class
