@@ -9,11 +9,11 @@ Friend Class ItemTypeTagEditorForm
     Private _item As ItemTypeTag
     Private _layout As TableLayoutPanel
     Private _typeNameLabel As Label
-    Private _typeNameTextBox As TextBox
+    Private _typeNameTextBox As New TextBox()
     Private _assemblyLabel As Label
-    Private _assemblyTextBox As TextBox
+    Private _assemblyTextBox As New TextBox()
     Private _tagLabel As Label
-    Private _tagTextBox As TextBox
+    Private _tagTextBox As New TextBox()
 
     Public Sub New()
         _layout = New TableLayoutPanel()
@@ -21,27 +21,12 @@ Friend Class ItemTypeTagEditorForm
         _layout.ColumnCount = 2
         _layout.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
         _layout.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
-        _typeNameLabel = AddRow(_layout, _typeNameTextBox)
-        _assemblyLabel = AddRow(_layout, _assemblyTextBox)
-        _tagLabel = AddRow(_layout, _tagTextBox)
+        _typeNameLabel = CodeElementContextMenu.AddRow(_layout, _typeNameTextBox)
+        _assemblyLabel = CodeElementContextMenu.AddRow(_layout, _assemblyTextBox)
+        _tagLabel = CodeElementContextMenu.AddRow(_layout, _tagTextBox)
         Me.Size = New Size(380, 100)
         Me.Controls.Add(_layout)
     End Sub
-
-    ''' <summary>
-    ''' Adds a label and a text box as the next row; returns the label.
-    ''' </summary>
-    Friend Shared Function AddRow(ByVal layout As TableLayoutPanel, ByRef textBox As TextBox) As Label
-        Dim label As New Label()
-        label.AutoSize = True
-        label.Anchor = AnchorStyles.Left
-        textBox = New TextBox()
-        textBox.Dock = DockStyle.Fill
-        layout.Controls.Add(label, 0, layout.RowCount)
-        layout.Controls.Add(textBox, 1, layout.RowCount)
-        layout.RowCount += 1
-        Return label
-    End Function
 
     Private Sub LoadItem(ByVal host As AddInHost, ByVal item As IExportable, ByVal argument As Object, ByVal isReadOnly As Boolean) Implements IItemEditor.LoadItem
         _host = host

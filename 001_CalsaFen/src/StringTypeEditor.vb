@@ -9,13 +9,13 @@ Friend Class StringTypeEditor
     Private _host As AddInHost
     Private _item As DefaultPropertyItem
     Private _componentLabel As Label
-    Private _componentTextBox As TextBox
+    Private _componentTextBox As New TextBox()
     Private _assemblyLabel As Label
-    Private _assemblyTextBox As TextBox
+    Private _assemblyTextBox As New TextBox()
     Private _nameLabel As Label
-    Private _nameTextBox As TextBox
+    Private _nameTextBox As New TextBox()
     Private _valueLabel As Label
-    Private _valueTextBox As TextBox
+    Private _valueTextBox As New TextBox()
 
     Public Sub New()
         Dim layout As New TableLayoutPanel()
@@ -23,10 +23,10 @@ Friend Class StringTypeEditor
         layout.ColumnCount = 2
         layout.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
         layout.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
-        _componentLabel = ItemTypeTagEditorForm.AddRow(layout, _componentTextBox)
-        _assemblyLabel = ItemTypeTagEditorForm.AddRow(layout, _assemblyTextBox)
-        _nameLabel = ItemTypeTagEditorForm.AddRow(layout, _nameTextBox)
-        _valueLabel = ItemTypeTagEditorForm.AddRow(layout, _valueTextBox)
+        _componentLabel = CodeElementContextMenu.AddRow(layout, _componentTextBox)
+        _assemblyLabel = CodeElementContextMenu.AddRow(layout, _assemblyTextBox)
+        _nameLabel = CodeElementContextMenu.AddRow(layout, _nameTextBox)
+        _valueLabel = CodeElementContextMenu.AddRow(layout, _valueTextBox)
         Me.Size = New Size(380, 130)
         Me.Controls.Add(layout)
     End Sub

@@ -9,7 +9,7 @@ Friend Class ValueEditor
     Private _host As AddInHost
     Private _item As PropertyValue
     Private _valueLabel As Label
-    Private _valueTextBox As TextBox
+    Private _valueTextBox As New TextBox()
 
     Public Sub New()
         Dim layout As New TableLayoutPanel()
@@ -17,7 +17,7 @@ Friend Class ValueEditor
         layout.ColumnCount = 2
         layout.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
         layout.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
-        _valueLabel = ItemTypeTagEditorForm.AddRow(layout, _valueTextBox)
+        _valueLabel = CodeElementContextMenu.AddRow(layout, _valueTextBox)
         Me.Size = New Size(360, 40)
         Me.Controls.Add(layout)
     End Sub

@@ -66,23 +66,28 @@ namespace VisualStudio
             inner.Start();
             // An answer naming a choice (radio button or check box; its text may go on, e.g. "Current file (A.vb)")
             // clicks it, then the default button. An answer may hold several steps split by "|", done in order:
-            // "LABEL=TEXT" types TEXT in the text box right of that label, an item of a combo box selects it,
+            // "LABEL=TEXT" types TEXT in the text (or combo) box beside that label, an item of a combo box selects it,
             // an item of a check-box list view toggles its check, a tree node (e.g. an options page) selects it (toggles its check in a check-box tree),
             // a button named before the last step is clicked at once (its own dialogs take the next answers), an enabled tool strip
-            // button too, whose dialog takes the next steps; a label on another tab page selects that page.
+            // button too, whose dialog takes the next steps; a label on another tab page selects that page; a step that matches nothing prints "not found".
             while (steps.Count > 0 && form.Visible && form.DialogResult == DialogResult.None)
             {
                 var step = steps.Dequeue();
                 int eq = step.IndexOf('=');
-                var label = eq <= 0 ? null : All(form).OfType<Label>().Where(l => Plain(l.Text).Equals(Plain(step.Substring(0, eq)), StringComparison.OrdinalIgnoreCase))
+                var label = eq <= 0 ? null : All(form).OfType<Label>().Where(l => Plain(l.Text).TrimEnd(':').Equals(Plain(step.Substring(0, eq)), StringComparison.OrdinalIgnoreCase))
                     .FirstOrDefault(l => l.Visible || Tab(l) is TabPage tab && tab.Parent.Visible);
                 if (label != null && !label.Visible && Tab(label) is TabPage page)
                 {
                     ((TabControl)page.Parent).SelectedTab = page;
                     Console.WriteLine("tab \"" + page.Text + "\"");
                 }
-                // The text box (or up-down box) right of the label, or else the one under it; beside the label first (pages of a dialog overlap).
-                Control Box(Control within) => All(within).Where(c => (c is TextBoxBase || c is UpDownBase) && c.Visible).Where(t => Math.Abs(t.Top - label.Top) < 10 && t.Left > label.Left).OrderBy(t => t.Left).FirstOrDefault()
+                // The text box (or up-down or combo box) beside the label in its TableLayoutPanel's row, or else right of the label, or else
+                // the text box under it; beside the label first (pages of a dialog overlap).
+                bool IsBox(Control c) => (c is TextBoxBase || c is UpDownBase || c is ComboBox) && c.Visible;
+                TableLayoutPanelCellPosition Cell(Control c) => ((TableLayoutPanel)c.Parent).GetPositionFromControl(c);
+                Control Box(Control within) => (within is TableLayoutPanel ? within.Controls.Cast<Control>()
+                    .Where(c => IsBox(c) && Cell(c).Row == Cell(label).Row && Cell(c).Column > Cell(label).Column).OrderBy(c => Cell(c).Column).FirstOrDefault() : null)
+                    ?? All(within).Where(IsBox).Where(t => Math.Abs(t.Top - label.Top) < 10 && t.Left > label.Left).OrderBy(t => t.Left).FirstOrDefault()
                     ?? All(within).OfType<TextBoxBase>().Where(t => t.Top > label.Top && Math.Abs(t.Left - label.Left) < 10).OrderBy(t => t.Top).FirstOrDefault();
                 var box = label == null ? null : Box(label.Parent) ?? Box(form);
                 var combo = All(form).OfType<ComboBox>().FirstOrDefault(c => c.Visible && c.Enabled && c.Items.Cast<object>().Any(i => Plain(i.ToString()).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)));
@@ -126,7 +131,8 @@ namespace VisualStudio
                     if (node.TreeView.CheckBoxes) node.Checked = !node.Checked; else node.TreeView.SelectedNode = node;
                     Console.WriteLine((node.TreeView.CheckBoxes ? "choice \"" : "page \"") + node.Text + "\"");
                 }
-                else wanted = step;
+                else if (buttons.Any(b => Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase))) wanted = step;
+                else Console.WriteLine("not found \"" + step + "\"");
             }
             var button = (IButtonControl)buttons.FirstOrDefault(b => wanted != null && Plain(b.Text).Equals(Plain(wanted), StringComparison.OrdinalIgnoreCase))
                 ?? (repeats >= 2 ? form.CancelButton ?? form.AcceptButton : form.AcceptButton ?? form.CancelButton);

@@ -70,4 +70,16 @@ Public Class ExpandKeywordTests
         start.Run("/edit", "CsSample/Account.cs", "/goto", "47,20", "/command", "ExpandKeyword", "/saveall")
         Assert.Contains("            Deposit(1);" & vbCrLf & "            _movements.Add(amount);", start.ReadFile("CsSample/Account.cs"))
     End Sub
+
+    ''' <summary>Issue 38: templates exported from the code library page come back through Import's "..." (the Open dialog) and expand.</summary>
+    <Fact>
+    Public Sub TemplatesExportedFromTheCodeLibraryPageAreImportedThroughTheOpenDialogAndExpand()
+        Dim start As Start = StartWith("done", {"done"})
+        Dim templates As String = Path.Combine(start.Folder, "Templates.xml")
+        start.Run("/command", "Options", "/answer", "Code library|Export|File=" & templates & "|OK|OK")
+        File.Delete(Path.Combine(start.Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7", "CalsaFen7PersonalOptions.xml"))
+        start.Run("/command", "Options", "/answer", "Code library|Import|...|OK|OK", "/answer", "File name=" & templates & "|Open",
+            "/edit", "VbSample/Program.vb", "/goto", "10,13", "/command", "ExpandKeyword", "/saveall")
+        Assert.Contains("        MessageBox.Show(""Done"")" & vbCrLf, start.ReadFile("VbSample/Program.vb"))
+    End Sub
 End Class

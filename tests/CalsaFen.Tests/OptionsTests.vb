@@ -71,4 +71,18 @@ Public Class OptionsTests
         Assert.Contains("<Solution>" & Path.Combine(start.Folder, "Sample.sln") & "</Solution>", File.ReadAllText(OptionsFile(start)))
         Assert.DoesNotContain("Import old options.", start.Run("/command", "FavoriteSolutions"))
     End Sub
+
+    ''' <summary>
+    ''' Issue 38: the last box of the type tag and control default property dialogs is typed in and
+    ''' stored whole; a step that matches nothing is printed as not found.
+    ''' </summary>
+    <Fact>
+    Public Sub ATypeTagAndADefaultPropertyAreStoredWholeAndAMisspeltStepIsNotFound()
+        Dim start As New Start()
+        Dim output As String = start.Run("/command", "Options", "/answer", "Type tags|Add|Type name=System.IO.Stream|Assembly=mscorlib|Tag=stm|OK|Control default properties|Add|Control=System.Windows.Forms.Button|Assembly=System.Windows.Forms|Property name=Text|Value=Go|OK|Aply|OK")
+        Assert.Contains("not found ""Aply""", output)
+        Dim options As String = Regex.Replace(File.ReadAllText(OptionsFile(start)), "\s", "")
+        Assert.Contains("<AssemblyName>mscorlib</AssemblyName><TypeName>System.IO.Stream</TypeName><Tag>stm</Tag>", options)
+        Assert.Contains("<ComponentTypeFullName>System.Windows.Forms.Button</ComponentTypeFullName><Name>Text</Name><Value>Go</Value>", options)
+    End Sub
 End Class
