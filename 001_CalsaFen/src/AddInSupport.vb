@@ -282,8 +282,8 @@ Namespace AddInSupport
     End Enum
 
     Friend Enum CountOperatorKind As Integer
-        IsFalse = 0
-        IsTrue = 1
+        IsFalse = OperatorNoneOfSelectedValues
+        IsTrue = OperatorOneOfSelectedValues
         MatchesOutsideStrings = 2
         NotMatchesOutsideStrings = 3
         OperatorAllSelectedValues = 4
@@ -757,8 +757,8 @@ Namespace AddInSupport
         Int16 = 17
         Int32 = 18
         Int64 = 19
-        kPTColumnList = 20
-        kPTColumnWindowSizingColumnList = 21
+        kPTColumnList = FlagsEnum
+        kPTColumnWindowSizingColumnList = [Boolean]
         LineCount = [Byte]
         MemberCount = [UInt32]
         MethodCount = [Int64]

@@ -82,13 +82,13 @@ namespace VisualStudio
                     Console.WriteLine("tab \"" + page.Text + "\"");
                 }
                 // The text box (or up-down or combo box) beside the label (or radio button) in its TableLayoutPanel's row, or else right of the label, or else
-                // the visible text box under it; beside the label first (pages of a dialog overlap).
+                // the visible text box under it (anywhere under a radio button); beside the label first (pages of a dialog overlap).
                 bool IsBox(Control c) => (c is TextBoxBase || c is UpDownBase || c is ComboBox) && c.Visible;
                 TableLayoutPanelCellPosition Cell(Control c) => ((TableLayoutPanel)c.Parent).GetPositionFromControl(c);
                 Control Box(Control within) => (within is TableLayoutPanel ? within.Controls.Cast<Control>()
                     .Where(c => IsBox(c) && Cell(c).Row == Cell(label).Row && Cell(c).Column > Cell(label).Column).OrderBy(c => Cell(c).Column).FirstOrDefault() : null)
                     ?? All(within).Where(IsBox).Where(t => Math.Abs(t.Top - label.Top) < 10 && t.Left > label.Left).OrderBy(t => t is ComboBox).ThenBy(t => t.Left).FirstOrDefault()
-                    ?? All(within).Where(c => IsBox(c) && !(c is ComboBox)).Where(t => At(t).Y > label.Top && Math.Abs(At(t).X - label.Left) < 20).OrderBy(t => At(t).Y).FirstOrDefault();
+                    ?? All(within).Where(c => IsBox(c) && !(c is ComboBox)).Where(t => At(t).Y > label.Top && (Math.Abs(At(t).X - label.Left) < 20 || label is RadioButton)).OrderBy(t => At(t).Y).FirstOrDefault();
                 System.Drawing.Point At(Control c) => label.Parent.PointToClient(c.Parent.PointToScreen(c.Location)); // where a box in a nested control stands beside the label
                 var box = label == null ? null : Box(label.Parent) ?? Box(form);
                 var combo = All(form).OfType<ComboBox>().FirstOrDefault(c => c.Visible && c.Enabled && c.Items.Cast<object>().Any(i => Plain(i.ToString()).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)));
