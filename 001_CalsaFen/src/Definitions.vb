@@ -1297,7 +1297,7 @@ Namespace Global.Definitions
 
     Friend Enum TemplateSource As Integer
         [Default] = 0
-        b = 1
+        b = CodeTemplate
         CodeTemplate = 2
     End Enum
 

@@ -44,7 +44,7 @@ Friend Class GridEditorView
         If index >= 0 AndAlso index <= _list.Items.Count Then
             _list.Items.Insert(index, row)
         ElseIf location = AddInSupport.ItemHandle.il_OnTop Then
-            _list.Items.Insert(0, row)
+            _list.Items.Insert(_list.CheckedItems.Count, row)
         Else
             _list.Items.Add(row)
         End If

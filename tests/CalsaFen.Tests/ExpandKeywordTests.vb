@@ -10,6 +10,7 @@ Public Class ExpandKeywordTests
         "<CodeTemplate><Description>Done VB</Description><Language>2</Language><Text>MessageBox.Show(""Done"")</Text><ExpansionKeyword>done</ExpansionKeyword></CodeTemplate>" &
         "<CodeTemplate><Description>Done C#</Description><Language>4</Language><Text>MessageBox.Show(""Done"");</Text><ExpansionKeyword>done</ExpansionKeyword></CodeTemplate>" &
         "<CodeTemplate><Description>VB only</Description><Language>2</Language><Text>Stop</Text><ExpansionKeyword>halt</ExpansionKeyword></CodeTemplate>" &
+        "<CodeTemplate><Description>Say</Description><Language>4</Language><Text>Console.WriteLine(""$U[what]"");</Text><ExpansionKeyword>say</ExpansionKeyword></CodeTemplate>" &
         "</CodeTemplates></CodeTemplatesAdminOptions>" &
         "<ExceptionHandlersAdminOptions><ExceptionHandlers>" &
         "<ExceptionHandler><Description>Log</Description><Language>4</Language><Text>try" & vbLf & "{" & vbLf & "}" & vbLf & "catch (Exception ex)" & vbLf & "{" & vbLf & "Console.WriteLine(ex);" & vbLf & "}</Text><ExpansionKeyword>trylog</ExpansionKeyword></ExceptionHandler>" &
@@ -69,5 +70,14 @@ Public Class ExpandKeywordTests
         start.Run("/command", "Options", "/answer", "Code library|Add|Description=Deposit|C#|Code template expansion keyword=deposit|Text=Deposit(1);|OK|OK")
         start.Run("/edit", "CsSample/Account.cs", "/goto", "47,20", "/command", "ExpandKeyword", "/saveall")
         Assert.Contains("            Deposit(1);" & vbCrLf & "            _movements.Add(amount);", start.ReadFile("CsSample/Account.cs"))
+    End Sub
+
+    ''' <summary>Issue 37: the template's user variable is asked for; Cancel leaves the keyword.</summary>
+    <Fact>
+    Public Sub AUserVariableIsAskedForAndCancelLeavesTheKeyword()
+        Dim start As Start = StartWith("done", {"say", "say"})
+        start.Run("/edit", "CsSample/Account.cs", "/goto", "47,16", "/command", "ExpandKeyword", "/answer", "what=hello|OK", "/saveall")
+        start.Run("/edit", "CsSample/Account.cs", "/goto", "48,16", "/command", "ExpandKeyword", "/answer", "Cancel", "/saveall")
+        Assert.Contains("            Console.WriteLine(""hello"");" & vbCrLf & "            say" & vbCrLf, start.ReadFile("CsSample/Account.cs"))
     End Sub
 End Class

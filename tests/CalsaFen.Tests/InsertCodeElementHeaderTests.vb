@@ -100,4 +100,20 @@ Public Class InsertCodeElementHeaderTests
         Assert.Contains("        // A method." & vbCrLf & "        public void Deposit(", text)
         Assert.Contains("        // A method." & vbCrLf & "        public Account(", text)
     End Sub
+
+    ''' <summary>
+    ''' Issue 37: the templates keep their order through each OK of the options and a Move up, so the
+    ''' first C# method template is the selection's default.
+    ''' </summary>
+    <Fact>
+    Public Sub TheTemplatesKeepTheirOrderThroughOKsOfTheOptionsAndAMoveUp()
+        Dim start As Start = StartWith(Options)
+        start.Run("/command", "Options", "/answer", "Code element headers|OK", "/command", "Options", "/answer", "Code element headers|OK", "/command", "Options", "/answer", "Code element headers|OK",
+            "/edit", "CsSample/Account.cs", "/goto", "41,20", "/command", "InsertCodeElementHeader", "/saveall")
+        start.Run("/command", "Options", "/answer", "Code element headers|C# method, short|C# method, short|Move up|OK", "/command", "Options", "/answer", "Code element headers|OK",
+            "/edit", "CsSample/Account.cs", "/goto", "16,20", "/command", "InsertCodeElementHeader", "/saveall")
+        Dim text As String = start.ReadFile("CsSample/Account.cs")
+        Assert.Contains("        /// Method Deposit." & vbCrLf & "        public void Deposit(", text)
+        Assert.Contains("        // Account" & vbCrLf & "        public Account(", text)
+    End Sub
 End Class
