@@ -49,7 +49,7 @@ Friend Class TreeNodeFactory
         If index >= 0 AndAlso index <= nodes.Count Then
             nodes.Insert(index, node)
         ElseIf location = AddInSupport.ItemHandle.il_OnTop Then
-            nodes.Insert(0, node)
+            nodes.Insert(nodes.Cast(Of TreeNode)().Count(Function(n) n.Checked), node)
         Else
             nodes.Add(node)
         End If

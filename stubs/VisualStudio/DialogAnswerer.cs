@@ -130,7 +130,7 @@ namespace VisualStudio
                 }
                 else if (Nodes(form).FirstOrDefault(t => Plain(t.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is TreeNode node)
                 {
-                    if (node.TreeView.CheckBoxes) node.Checked = !node.Checked; else node.TreeView.SelectedNode = node;
+                    if (node.TreeView.CheckBoxes) node.Checked = !node.Checked; node.TreeView.SelectedNode = node;
                     Console.WriteLine((node.TreeView.CheckBoxes ? "choice \"" : "page \"") + node.Text + "\"");
                 }
                 else if (buttons.Any(b => Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase))) wanted = step;

@@ -147,4 +147,29 @@ Public Class QualityReviewTests
         Assert.Contains("document " & Path.Combine(start.Folder, "VbSample", "Grocer.vb") & vbLf & "caret 5,1", output)
     End Sub
 
+    <Fact>
+    Public Sub AProgrammingRuleWithAConditionAddedOnThePageIsReported()
+        ' The page offers the operators of the chosen property's kind (text: starting with, ...).
+        Dim start As Start = NewStart()
+        start.Run("/command", "Options", "/answer", "Programming rules review|Add|ID=FilePrefix|Description=File names start with C|File properties|(Name)|Starting with|Value=C|OK|OK",
+                  "/command", "ReviewQuality", "/answer", "Programming")
+
+        Assert.Contains("      Account.cs" & vbLf & "        [ProgrammingRulesReview] [File properties][FilePrefix] File names start with C", start.Output)
+        Assert.DoesNotContain("Customer.vb" & vbLf & "        [ProgrammingRulesReview]", start.Output)
+    End Sub
+
+    <Fact>
+    Public Sub RulesOfEveryKindTheRulePagesListAreFollowed()
+        ' Method properties was a blank entry of the programming page; a new name condition rule had no properties.
+        Dim start As Start = NewStart()
+        start.Run("/command", "Options", "/answer", "Programming rules review|Add|ID=ShortMethods|Description=Methods have five code lines or fewer|Method properties|CodeLineCount|<=|Value=5|OK|" &
+                  "Nomenclature rules review|Add|ID=LocalLength|Description=Locals have three characters or more|Method variable properties|Name condition rule|NameLength|>=|Value=3|OK|OK",
+                  "/command", "ReviewQuality", "/answer", "Nomenclature|Programming")
+
+        Assert.Contains("          Total(List(Of Integer))" & vbLf & "            [ProgrammingRulesReview] [Method properties][ShortMethods]", start.Output)
+        Assert.DoesNotContain("AddOrder(String)" & vbLf & "            [ProgrammingRulesReview]", start.Output)
+        Assert.Contains("            x" & vbLf & "              [NomenclatureRulesReview] [Method variable properties][LocalLength]", start.Output)
+        Assert.Equal(1, Regex.Matches(start.Output, "\[LocalLength\]").Count)
+    End Sub
+
 End Class
