@@ -67,7 +67,7 @@ namespace VisualStudio
             // An answer naming a choice (radio button or check box; its text may go on, e.g. "Current file (A.vb)")
             // clicks it, then the default button. An answer may hold several steps split by "|", done in order:
             // "LABEL=TEXT" types TEXT in the text (or combo) box beside that label, an item of a combo box selects it,
-            // an item of a check-box list view toggles its check and selects it (e.g. for Move up), a tree node (e.g. an options page) selects it (toggles its check in a check-box tree),
+            // an item of a check-box list view toggles its check and selects it (e.g. for Move up), a tree node (e.g. an options page) selects it (and toggles its check in a check-box tree),
             // a button named before the last step is clicked at once (its own dialogs take the next answers), an enabled tool strip
             // button too, whose dialog takes the next steps; a label on another tab page selects that page; a step that matches nothing prints "not found".
             while (steps.Count > 0 && form.Visible && form.DialogResult == DialogResult.None)
