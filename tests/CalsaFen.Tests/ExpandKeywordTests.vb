@@ -76,6 +76,9 @@ Public Class ExpandKeywordTests
     <Fact>
     Public Sub TemplatesExportedFromTheCodeLibraryPageAreImportedThroughTheOpenDialogAndExpand()
         Dim start As Start = StartWith("done", {"done"})
+        ' Mono's file dialog keeps its last folder (Desktop at first) in HOME/.mono and refuses a missing one: a home of the test's own.
+        start.Variables("HOME") = start.Folder
+        Directory.CreateDirectory(Path.Combine(start.Folder, "Desktop"))
         Dim templates As String = Path.Combine(start.Folder, "Templates.xml")
         start.Run("/command", "Options", "/answer", "Code library|Export|File=" & templates & "|OK|OK")
         File.Delete(Path.Combine(start.Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7", "CalsaFen7PersonalOptions.xml"))
