@@ -55,7 +55,7 @@ namespace VisualStudio
             lastPrompt = prompt;
             var steps = handed ?? new Queue<string>(answers.Count > 0 ? answers.Dequeue().Split('|') : new string[0]);
             handed = null;
-            string wanted = null;
+            Button wanted = null;
             // Mono fires no timer again while its tick runs: whatever a step or the answer opens (a button's dialog, a folder browser
             // opened by selecting a page) is answered by a timer of its own.
             busy.Add(form);
@@ -130,13 +130,14 @@ namespace VisualStudio
                 }
                 else if (Nodes(form).FirstOrDefault(t => Plain(t.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is TreeNode node)
                 {
-                    if (node.TreeView.CheckBoxes) node.Checked = !node.Checked; node.TreeView.SelectedNode = node;
+                    if (node.TreeView.CheckBoxes) node.Checked = !node.Checked;
+                    node.TreeView.SelectedNode = node;
                     Console.WriteLine((node.TreeView.CheckBoxes ? "choice \"" : "page \"") + node.Text + "\"");
                 }
-                else if (buttons.Any(b => Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase))) wanted = step;
+                else if (buttons.FirstOrDefault(b => Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is Button named) wanted = named;
                 else Console.WriteLine("not found \"" + step + "\"");
             }
-            var button = (IButtonControl)buttons.FirstOrDefault(b => wanted != null && Plain(b.Text).Equals(Plain(wanted), StringComparison.OrdinalIgnoreCase))
+            var button = (IButtonControl)wanted
                 ?? (repeats >= 2 ? form.CancelButton ?? form.AcceptButton : form.AcceptButton ?? form.CancelButton);
             if (!form.Visible || form.DialogResult != DialogResult.None) return; // a step closed it
             Console.WriteLine("answer " + (button != null ? "\"" + Plain(((Control)button).Text) + "\"" : "close"));
