@@ -464,8 +464,12 @@ Friend Class CodeModelItem
         Return result
     End Function
 
+    ''' <summary>
+    ''' The parameters of a function, a property or a delegate; Nothing for an element that has
+    ''' no parameter list.
+    ''' </summary>
     Friend Function Parameters() As List(Of CodeModelItem)
-        Dim result As New List(Of CodeModelItem)
+        Dim result As List(Of CodeModelItem) = Nothing
         Try
             If TypeOf _element Is CodeFunction Then
                 result = Me.WrapAll(DirectCast(_element, CodeFunction).Parameters)
@@ -482,7 +486,7 @@ Friend Class CodeModelItem
 
     Friend Function GetParameterNames() As List(Of String)
         Dim result As New List(Of String)
-        For Each parameter As CodeModelItem In Me.Parameters()
+        For Each parameter As CodeModelItem In If(Me.Parameters(), New List(Of CodeModelItem))
             result.Add(parameter.Name())
         Next
         Return result
@@ -811,7 +815,7 @@ Friend Class CodeModelItem
     Friend Function GetDeclarationText(ByVal kind As AddInSupport.DeclarationKind) As String
         If kind = AddInSupport.DeclarationKind.Signature OrElse kind = AddInSupport.DeclarationKind.FullAnchorName Then
             Dim parameterTypes As New List(Of String)
-            For Each parameter As CodeModelItem In Me.Parameters()
+            For Each parameter As CodeModelItem In If(Me.Parameters(), New List(Of CodeModelItem))
                 parameterTypes.Add(parameter.GetTypeSignature())
             Next
             Dim baseName As String = If(kind = AddInSupport.DeclarationKind.Signature, Me.Name(), Me.FullName())
@@ -1250,7 +1254,7 @@ Friend Class CodeModelItem
     ''' </summary>
     Friend Function IsNamedLikeParentType() As Boolean
         If TypeOf _element Is CodeProperty Then
-            Return Me.Name() = "this" OrElse Me.HasPrimaryModifier() OrElse Me.Parameters().Count > 0
+            Return Me.Name() = "this" OrElse Me.HasPrimaryModifier() OrElse If(Me.Parameters(), New List(Of CodeModelItem)).Count > 0
         End If
         Return False
     End Function
@@ -1259,7 +1263,7 @@ Friend Class CodeModelItem
     ''' Methods with the (sender, e) signature of an event handler, or wired with Handles.
     ''' </summary>
     Friend Function HasSenderEventArgs() As Boolean
-        Dim parameters As List(Of CodeModelItem) = Me.Parameters()
+        Dim parameters As List(Of CodeModelItem) = If(Me.Parameters(), New List(Of CodeModelItem))
         If parameters.Count = 2 Then
             Dim firstType As String = parameters(0).GetTypeSignature()
             Dim secondType As String = parameters(1).GetTypeSignature()

@@ -172,4 +172,15 @@ Public Class QualityReviewTests
         Assert.Equal(1, Regex.Matches(start.Output, "\[LocalLength\]").Count)
     End Sub
 
+    <Fact>
+    Public Sub AParameterCollectionRuleIsReportedOnlyOnElementsWithParameters()
+        ' A count of one parameter: Greet has two; the class Program has no parameter list at all.
+        Dim start As Start = NewStart()
+        start.Run("/command", "Options", "/answer", "Programming rules review|Add|ID=OneParameter|Description=Methods take one parameter|Parameter collection|Count of Parameter collection=1|=|OK|OK",
+                  "/command", "ReviewQuality", "/answer", "Programming")
+
+        Assert.Contains("          Greet(String, Boolean)" & vbLf & "            [ProgrammingRulesReview] [Parameter collection][OneParameter]", start.Output)
+        Assert.DoesNotContain("        Program" & vbLf & "          [ProgrammingRulesReview]", start.Output)
+    End Sub
+
 End Class
