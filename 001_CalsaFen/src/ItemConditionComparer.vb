@@ -37,7 +37,6 @@ Friend Class ItemConditionComparer
         If _editor.CommitCondition(condition) Then
             Return condition
         End If
-        errorMessage = _host.GetString("TextCondition")
         Return Nothing
     End Function
 

@@ -277,7 +277,7 @@ Partial Friend Class RuleEditorPropertyPage
                 SetCollectionItemConditionsMode(CollectionCountRadio.Checked)
                 SetCollectionItemConditionMode(CollectionItemRadio.Checked)
 
-                CollectionEditor.ClearCollection()
+                CollectionEditor.ClearTree()
                 ObjectPanel.Visible = False
                 CollectionPanel.Visible = True
         End Select
@@ -329,7 +329,7 @@ Partial Friend Class RuleEditorPropertyPage
 
         ' Leaving item mode drops the edited conditions, so they are not kept for a count rule.
         If Not value Then
-            CollectionEditor.ClearCollection()
+            CollectionEditor.ClearTree()
         End If
 
         CollectionEditor.ShowNewSimpleItemDialog(value)

@@ -183,4 +183,15 @@ Public Class QualityReviewTests
         Assert.DoesNotContain("        Program" & vbLf & "          [ProgrammingRulesReview]", start.Output)
     End Sub
 
+    <Fact>
+    Public Sub ACollectionItemRuleWithAConditionAddedOnThePageIsReported()
+        ' One .vb file is enough: CsSample has none.
+        Dim start As Start = NewStart()
+        start.Run("/command", "Options", "/answer", "Programming rules review|Add|ID=VbFiles|Description=Projects have a VB file|File collection|At least one item of File collection|all|Add|(Name)|Ending with|Value=.vb|OK|OK|OK",
+                  "/command", "ReviewQuality", "/answer", "Programming")
+
+        Assert.Contains("    CsSample" & vbLf & "      [ProgrammingRulesReview] [File collection][VbFiles] Projects have a VB file", start.Output)
+        Assert.DoesNotContain("    VbSample" & vbLf & "      [ProgrammingRulesReview]", start.Output)
+    End Sub
+
 End Class
