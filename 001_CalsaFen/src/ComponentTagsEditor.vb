@@ -45,7 +45,7 @@ Friend Class ComponentTagsEditor
     End Function
 
     Protected Overrides Function CreateOptionsControl() As UserControl
-        Return Nothing
+        Return New ComponentTagsOptionsPage()
     End Function
 
     Protected Overrides Sub LoadSettings(ByVal node As XmlNode)

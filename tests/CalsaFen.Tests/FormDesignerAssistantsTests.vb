@@ -85,6 +85,15 @@ Public Class FormDesignerAssistantsTests
         Assert.Contains("  SaveButton | &Save | 2" & vbLf & "  CloseButton | &Close | 4" & vbLf, start.Output)
     End Sub
 
+    ''' <summary>Issue 44: a tag added on the Control tags page, after the name as its check box says, names the next proposal.</summary>
+    <Fact>
+    Public Sub AControlTagAddedOnItsPageIsUsedByTheNextNameProposal()
+        Dim start As New Start()
+        start.Run("/command", "Options", "/answer", "Nomenclature rules review|Control tags|Add|Type name=System.Windows.Forms.Button|Assembly=System.Windows.Forms|Tag=btn|OK|Put the tag after|OK",
+                  "/design", "VbSample/CustomerForm.vb", "/command", "ControlNameAssistant", "/type", "Control name assistant|&Close|&Quit")
+        Assert.Contains("  QuitBtn | &Quit | 4", start.Output)
+    End Sub
+
     <Fact>
     Public Sub TheControlExplorerShowsAndDeletesComponentsAndNoDesignerGivesTheMessage()
         Dim start As New Start()

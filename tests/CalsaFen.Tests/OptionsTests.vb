@@ -20,7 +20,7 @@ Public Class OptionsTests
             "    End Sub" & vbCrLf & "End Module" & vbCrLf)
         Dim output As String = start.Run("/command", "Options", "/answer", "Split lines|Max number of characters per line=40|Add line numbers|Line increment=5|Toolbars and menus|Favorite solutions|OK")
         Dim pages As String = Regex.Match(output, "(?m)^tree (.*)$").Groups(1).Value
-        Assert.Equal(25, pages.Split("|"c).Length) ' the 23 pages, two of them twice (C# and VB.NET)
+        Assert.Equal(26, pages.Split("|"c).Length) ' the 24 pages, two of them twice (C# and VB.NET)
         Assert.Contains("Check for updates | Toolbars and menus", pages)
 
         output = start.Run("/edit", "VbSample/LongLines.vb", "/select", "3-3", "/command", "SplitLines", "/saveall")
