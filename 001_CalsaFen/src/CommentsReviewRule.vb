@@ -12,7 +12,7 @@ Friend Class CommentsReviewRule
 
     Protected Overrides Sub ConfigureRule(ByVal builder As RuleBuilder)
         builder.SetName(RuleName)
-        builder.SetTitleKey("TextCodeElementHeaders")
+        builder.SetTitleKey("TextCodeElementHeadersReview")
         builder.SetScope(ScopeFlags.Scope4)
         builder.SetImageIndex(46)
     End Sub
