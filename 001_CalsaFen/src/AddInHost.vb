@@ -591,11 +591,11 @@ Friend NotInheritable Partial Class AddInHost
     End Function
 
     ''' <summary>
-    ''' The language of the add-in's texts: English, the one the add-in ships.
+    ''' The run's mode (Normal when a person runs the add-in), not a language of its texts.
     ''' </summary>
     Friend ReadOnly Property UILanguage() As Definitions.CommandDefinition
         Get
-            Return Definitions.CommandDefinition.English
+            Return _runMode
         End Get
     End Property
 
