@@ -67,7 +67,7 @@ namespace VisualStudio
             // An answer naming a choice (radio button or check box; its text may go on, e.g. "Current file (A.vb)")
             // clicks it, then the default button. An answer may hold several steps split by "|", done in order:
             // "LABEL=TEXT" types TEXT in the text (or combo) box beside that label, an item of a combo box selects it,
-            // an item of a check-box list view toggles its check and selects it (e.g. for Move up), a tree node (e.g. an options page) selects it (and toggles its check in a check-box tree),
+            // an item of a check-box list view toggles its check and selects it (e.g. for Move up), an item of a checked list box toggles its check, a tree node (e.g. an options page, by its text or path) selects it (and toggles its check in a check-box tree),
             // a button named before the last step is clicked at once (its own dialogs take the next answers), an enabled tool strip
             // button too, whose dialog takes the next steps; a label on another tab page selects that page; a step that matches nothing prints "not found".
             while (steps.Count > 0 && form.Visible && form.DialogResult == DialogResult.None)
@@ -96,6 +96,7 @@ namespace VisualStudio
                     .FirstOrDefault(b => Plain(b.Text).StartsWith(Plain(step), StringComparison.OrdinalIgnoreCase));
                 var item = All(form).OfType<ListView>().Where(l => l.CheckBoxes).SelectMany(l => l.Items.Cast<ListViewItem>())
                     .FirstOrDefault(i => Plain(i.Text).StartsWith(Plain(step), StringComparison.OrdinalIgnoreCase));
+                var listed = All(form).OfType<CheckedListBox>().FirstOrDefault(l => l.Visible && l.Enabled && l.Items.Cast<object>().Any(i => Plain(l.GetItemText(i)).StartsWith(Plain(step), StringComparison.OrdinalIgnoreCase)));
                 if (box != null)
                 {
                     box.Text = step.Substring(eq + 1);
@@ -119,6 +120,12 @@ namespace VisualStudio
                     item.Selected = true;
                     Console.WriteLine("choice \"" + Plain(item.Text) + "\"");
                 }
+                else if (listed != null)
+                {
+                    int at = listed.Items.Cast<object>().ToList().FindIndex(i => Plain(listed.GetItemText(i)).StartsWith(Plain(step), StringComparison.OrdinalIgnoreCase));
+                    listed.SetItemChecked(at, !listed.GetItemChecked(at));
+                    Console.WriteLine("choice \"" + Plain(listed.GetItemText(listed.Items[at])) + "\"");
+                }
                 else if (((steps.Count > 0 ? All(form).OfType<Button>().FirstOrDefault(b => b.Visible && b.Enabled && Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) : null)
                     ?? (object)All(form).OfType<ToolStrip>().Where(t => t.Visible).SelectMany(t => t.Items.Cast<ToolStripItem>())
                         .FirstOrDefault(b => b.Enabled && (Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase) || Plain(b.ToolTipText).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)))) is object now)
@@ -128,7 +135,7 @@ namespace VisualStudio
                     else { handed = steps; ((ToolStripItem)now).PerformClick(); handed = null; }
                     if (Nodes(form).FirstOrDefault(t => t.IsSelected && !t.TreeView.CheckBoxes) is TreeNode shown) Console.WriteLine("page \"" + shown.Text + "\""); // a button may open another page
                 }
-                else if (Nodes(form).FirstOrDefault(t => Plain(t.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is TreeNode node)
+                else if (Nodes(form).FirstOrDefault(t => Plain(t.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase) || t.FullPath.Equals(step, StringComparison.OrdinalIgnoreCase)) is TreeNode node)
                 {
                     if (node.TreeView.CheckBoxes) node.Checked = !node.Checked;
                     node.TreeView.SelectedNode = node;
