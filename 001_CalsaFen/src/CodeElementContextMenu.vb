@@ -68,6 +68,11 @@ Friend Class CodeElementContextMenu
         If TypeOf argument Is AddInSupport.DeclarationKind Then
             _container = DirectCast(argument, AddInSupport.DeclarationKind)
         End If
+        ' The language (VB.NET or C#) of the page that opens the dialog.
+        Dim page As ChildrenOrderControl = TryCast(DirectCast(Me.FindForm(), ItemDialog).OptionsPage, ChildrenOrderControl)
+        If page IsNot Nothing Then
+            _language = page.ElementKind
+        End If
         _kindLabel.Text = host.GetString("TextChildCodeElementKind")
         _accessLabel.Text = host.GetString("TextChildCodeElementAccess")
         _contextLabel.Text = host.GetString("TextChildCodeElementContext")

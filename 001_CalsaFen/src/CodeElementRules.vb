@@ -27,7 +27,7 @@ Friend NotInheritable Class CodeElementRules
                     result.Add(CodeElementKind.Module)
                 End If
             Case DeclarationKind.Class, DeclarationKind.Structure, DeclarationKind.Module
-                result.AddRange(New CodeElementKind() {CodeElementKind.Variable, CodeElementKind.Constant, CodeElementKind.Property, CodeElementKind.Method, CodeElementKind.Event, CodeElementKind.StaticConstructor})
+                result.AddRange(New CodeElementKind() {CodeElementKind.Field, CodeElementKind.Constant, CodeElementKind.Property, CodeElementKind.Method, CodeElementKind.Event, CodeElementKind.StaticConstructor})
                 If containerKind <> DeclarationKind.Module Then
                     result.AddRange(New CodeElementKind() {CodeElementKind.Constructor, CodeElementKind.Operator, CodeElementKind.ConversionOperator})
                     If IsVisualBasic(language) Then

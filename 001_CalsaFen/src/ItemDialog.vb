@@ -9,6 +9,8 @@ Friend Class ItemDialog
     Private _helpKeyword As String = ""
     Private _editor As UserControl
     Private _result As IExportable
+    ''' <summary>The options page whose collection editor opened the dialog (Nothing outside options).</summary>
+    Friend OptionsPage As IOptionsPage
 
     ''' <summary>
     ''' Shows model (Nothing for a new item) in an editor of editorType. Returns the item when the
@@ -18,6 +20,7 @@ Friend Class ItemDialog
     Friend Function ShowItemDialog(ByVal host As AddInHost, ByVal owner As IWin32Window, ByVal optionsPage As IOptionsPage, ByVal contextName As String, ByVal title As String, ByVal explanation As String, ByVal category As Definitions.ConditionTypes, ByVal editorType As Type, ByVal argument As Object, ByVal model As IExportable, Optional ByVal mode As Definitions.EditMode = Definitions.EditMode.Editable) As IExportable
         Dim isReadOnly As Boolean = (mode = Definitions.EditMode.ViewOnly)
         _host = host
+        Me.OptionsPage = optionsPage
         If optionsPage IsNot Nothing Then
             _helpKeyword = optionsPage.HelpKeyword
         End If

@@ -35,6 +35,9 @@ Friend Class TextChildCodeElement
     Private Const Enum_EventAdd As String = "EventAdd"
     Private Const Enum_EventRemove As String = "EventRemove"
     Private Const Enum_EventRaiseEvent As String = "EventRaiseEvent"
+    Private Const Enum_StaticConstructor As String = "StaticConstructor"
+    Private Const Enum_ConversionOperator As String = "ConversionOperator"
+    Private Const Enum_DefaultProperty As String = "DefaultProperty"
 
     ''' <summary>
     ''' Element and attribute names of the saved XML. Changing them makes earlier saved rules
@@ -336,6 +339,12 @@ Friend Class TextChildCodeElement
                 c = AddInSupport.CodeElementKind.TextEventRemove
             Case Enum_EventRaiseEvent
                 c = AddInSupport.CodeElementKind.TextEventRaiseEvent
+            Case Enum_StaticConstructor
+                c = AddInSupport.CodeElementKind.StaticConstructor
+            Case Enum_ConversionOperator
+                c = AddInSupport.CodeElementKind.ConversionOperator
+            Case Enum_DefaultProperty
+                c = AddInSupport.CodeElementKind.DefaultProperty
         End Select
         Return c
     End Function
@@ -397,6 +406,12 @@ Friend Class TextChildCodeElement
                 s = Enum_EventRemove
             Case AddInSupport.CodeElementKind.TextEventRaiseEvent
                 s = Enum_EventRaiseEvent
+            Case AddInSupport.CodeElementKind.StaticConstructor
+                s = Enum_StaticConstructor
+            Case AddInSupport.CodeElementKind.ConversionOperator
+                s = Enum_ConversionOperator
+            Case AddInSupport.CodeElementKind.DefaultProperty
+                s = Enum_DefaultProperty
         End Select
         Return s
     End Function
@@ -437,6 +452,12 @@ Friend Class TextChildCodeElement
                 s = addIn.GetString("TextCodeElementKindConstant")
             Case AddInSupport.CodeElementKind.Field
                 s = addIn.GetString("TextCodeElementKindField")
+            Case AddInSupport.CodeElementKind.StaticConstructor
+                s = addIn.GetString("TextCodeElementKindStaticConstructor")
+            Case AddInSupport.CodeElementKind.ConversionOperator
+                s = addIn.GetString("TextCodeElementKindConversionOperator")
+            Case AddInSupport.CodeElementKind.DefaultProperty
+                s = addIn.GetString("TextCodeElementKindDefaultProperty")
             Case AddInSupport.CodeElementKind.PropertyGetter
                 s = LanguageSyntax.DeclarationKeyword(language, AddInSupport.DeclarationKind.Method, AddInSupport.MemberRole.PropertyGet)
             Case AddInSupport.CodeElementKind.PropertySetter

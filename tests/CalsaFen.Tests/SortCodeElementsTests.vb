@@ -60,6 +60,15 @@ Public Class SortCodeElementsTests
         Assert.Equal(sorted, start.ReadFile("CsSample/Shapes.cs"))
     End Sub
 
+    ''' <summary>Issue 46: the kind box of the rule dialog offers fields, as the sorter knows them.</summary>
+    <Fact>
+    Public Sub AFieldRuleAddedOnThePagePutsTheFieldsFirstInTheNextSort()
+        Dim start As Start = StartWith(Nothing)
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Order.vb"), Lines("Public Class Order", "", "    Public Sub Add()", "    End Sub", "", "    Private count As Integer", "", "End Class"))
+        start.Run("/command", "Options", "/answer", "Code elements order\VB.NET|Class|Add|Field|OK|OK", "/edit", "VbSample/Order.vb", "/goto", "3,5", "/command", "SortCodeElements", "/saveall")
+        Assert.Equal(Lines("Public Class Order", "", "    Private count As Integer", "", "    Public Sub Add()", "    End Sub", "", "End Class"), start.ReadFile("VbSample/Order.vb"))
+    End Sub
+
     <Fact>
     Public Sub DuplicatedImportsAndAnIfOutsideAMethodAreRefusedWithTheirMessageAndTheTextStays()
         Dim start As Start = StartWith(Nothing)
