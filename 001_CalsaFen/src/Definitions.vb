@@ -88,7 +88,7 @@ Namespace Global.Definitions
         AutoImplemented = 1
         MultiLine = 2
         SingleLine = 3
-        Standard = 4
+        Standard = MultiLine
     End Enum
 
     Friend Enum BoundaryKind As Integer

@@ -75,8 +75,16 @@ Friend MustInherit Class FieldRefactorCommand
         Return res
     End Function
 
+    ''' <summary>
+    ''' The name of the field behind property arg1 from the field nomenclature key: its PropertyName
+    ''' (or PropertyNameLower) placeholder takes the property name; without one, key is a prefix. A
+    ''' TypePrefix or VariablePrefix placeholder takes the type tag arg2.
+    ''' </summary>
     Friend Shared Function Localize(ByVal addIn As AddInHost, ByVal key As String, ByVal arg1 As String, ByVal arg2 As String) As String
-        Dim res As String = addIn.GetString(key, arg1, arg2)
+        If Not key.Contains(addIn.Placeholders()(Definitions.ExpressionItemId.PropertyName).Name) AndAlso Not key.Contains(addIn.Placeholders()(Definitions.ExpressionItemId.PropertyNameLower).Name) Then
+            key &= addIn.Placeholders()(Definitions.ExpressionItemId.PropertyName).Name
+        End If
+        Dim res As String = addIn.ApplyParameterNomenclature(key, arg1, arg2)
         Return res
     End Function
 

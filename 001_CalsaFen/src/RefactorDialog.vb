@@ -228,31 +228,12 @@ Friend Class RefactorDialog
     End Function
 
     ''' <summary>
-    ''' The name of the field behind a property, from the field naming option: its PropertyName
-    ''' (or PropertyNameLower) placeholder takes the property name; without one, the option is a
-    ''' prefix. A TypePrefix placeholder takes the type tag of the type.
+    ''' The name of the field behind a property, from the field naming option (see
+    ''' FieldRefactorCommand.Localize) and the type tag of the type.
     ''' </summary>
     Private Function ComposeFieldName(ByVal propertyName As String) As String
-        Dim pattern As String = _options.PropertyFieldPrefix
-        Dim nameMarker As String = _host.Placeholders()(Definitions.ExpressionItemId.PropertyName).Name
-        Dim lowerMarker As String = _host.Placeholders()(Definitions.ExpressionItemId.PropertyNameLower).Name
-        Dim typeMarker As String = _host.Placeholders()(Definitions.ExpressionItemId.TypePrefix).Name
-        Dim result As String
-        If pattern.Contains(nameMarker) Then
-            result = _host.ReplacePlaceholder(pattern, Definitions.ExpressionItemId.PropertyName, propertyName, Definitions.ExpansionMode.None)
-        ElseIf pattern.Contains(lowerMarker) Then
-            Dim lower As String = propertyName
-            If lower <> "" Then lower = Char.ToLowerInvariant(lower(0)) & lower.Substring(1)
-            result = _host.ReplacePlaceholder(pattern, Definitions.ExpressionItemId.PropertyNameLower, lower, Definitions.ExpansionMode.None)
-        Else
-            result = pattern & propertyName
-        End If
-        If result.Contains(typeMarker) Then
-            Dim tags As TypeTagsEditor = _host.OptionsManager.GetPage(Of TypeTagsEditor)()
-            Dim tag As String = tags.GetTypeTag(_typeBox.Text.Trim(), _settings._placement, Nothing)
-            result = _host.ReplacePlaceholder(result, Definitions.ExpressionItemId.TypePrefix, tag, Definitions.ExpansionMode.None)
-        End If
-        Return result
+        Dim tags As TypeTagsEditor = _host.OptionsManager.GetPage(Of TypeTagsEditor)()
+        Return FieldRefactorCommand.Localize(_host, _options.PropertyFieldPrefix, propertyName, tags.GetTypeTag(_typeBox.Text.Trim(), _settings._placement, Nothing))
     End Function
 
     Private Sub Choice_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles _nameBox.TextChanged, _fieldNameBox.TextChanged, _kindCombo.SelectedIndexChanged, _
@@ -334,7 +315,7 @@ Friend Class RefactorDialog
                     code.Append(indent & u & "}" & vbCrLf)
                     code.Append(indent & "}" & vbCrLf)
                 Else
-                    Dim valueName As String = _options.PropertyValueParameterName
+                    Dim valueName As String = _host.ApplyParameterNomenclature(_options.PropertyValueParameterName, name, _host.OptionsManager.GetPage(Of TypeTagsEditor)().GetTypeTag(typeName, _settings._placement, Nothing))
                     code.Append(indent & access & If(isShared, " Shared ", " ") & "Property " & name & "() As " & typeName & vbCrLf)
                     code.Append(indent & u & "Get" & vbCrLf)
                     code.Append(indent & u & u & "Return " & fieldName & vbCrLf)

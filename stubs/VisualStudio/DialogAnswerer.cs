@@ -47,7 +47,7 @@ namespace VisualStudio
                 return;
             }
             var buttons = All(form).OfType<Button>().Where(b => b.Visible && b.Enabled).ToList();
-            var prompt = "dialog \"" + form.Text + "\": " + string.Join(" | ", Texts(form));
+            var prompt = DialogText(form);
             Console.WriteLine(prompt);
             var pages = All(form).OfType<TreeView>().Where(t => t.Visible && !t.CheckBoxes).ToList(); // e.g. the pages of an options dialog
             if (pages.Count > 0) Console.WriteLine("tree " + string.Join(" | ", Nodes(form).Where(n => pages.Contains(n.TreeView)).Select(n => n.FullPath)));
@@ -69,7 +69,7 @@ namespace VisualStudio
             // "LABEL=TEXT" types TEXT in the text (or combo) box beside that label, an item of a combo box selects it,
             // an item of a check-box list view toggles its check and selects it (e.g. for Move up), a tree node (e.g. an options page) selects it (and toggles its check in a check-box tree),
             // a button named before the last step is clicked at once (its own dialogs take the next answers), an enabled tool strip
-            // button too, whose dialog takes the next steps; a label on another tab page selects that page; a step that matches nothing prints "not found".
+            // button too, whose dialog takes the next steps; a label on another tab page selects that page; "?" prints the dialog's texts again; a step that matches nothing prints "not found".
             while (steps.Count > 0 && form.Visible && form.DialogResult == DialogResult.None)
             {
                 var step = steps.Dequeue();
@@ -96,7 +96,8 @@ namespace VisualStudio
                     .FirstOrDefault(b => Plain(b.Text).StartsWith(Plain(step), StringComparison.OrdinalIgnoreCase));
                 var item = All(form).OfType<ListView>().Where(l => l.CheckBoxes).SelectMany(l => l.Items.Cast<ListViewItem>())
                     .FirstOrDefault(i => Plain(i.Text).StartsWith(Plain(step), StringComparison.OrdinalIgnoreCase));
-                if (box != null)
+                if (step == "?") Console.WriteLine(DialogText(form));
+                else if (box != null)
                 {
                     box.Text = step.Substring(eq + 1);
                     // As on leaving the box: an up-down box checks the text typed against its bounds.
@@ -146,6 +147,8 @@ namespace VisualStudio
             }
             finally { busy.Remove(form); }
         }
+
+        static string DialogText(Form form) => "dialog \"" + form.Text + "\": " + string.Join(" | ", Texts(form));
 
         static TabPage Tab(Control c) => c == null || c is TabPage ? (TabPage)c : Tab(c.Parent);
 
