@@ -104,11 +104,12 @@ Friend Class DocumentationBinder
 
     Private Sub Button_Click(ByVal sender As Object, ByVal e As EventArgs) Handles _button.Click
         Dim builder As DocumentationBuilder = Me.Populate()
-        _predefinedItem.Visible = builder.Conditions <> Definitions.ConditionFlags.None
-        _userDefinedItem.Visible = (builder.Edits And Definitions.EditFlags.Text) <> 0
-        If _predefinedItem.Visible AndAlso _userDefinedItem.Visible Then
+        ' Available, not Visible: the items of a menu not shown are never Visible.
+        _predefinedItem.Available = builder.Conditions <> Definitions.ConditionFlags.None
+        _userDefinedItem.Available = (builder.Edits And Definitions.EditFlags.Text) <> 0
+        If _predefinedItem.Available AndAlso _userDefinedItem.Available Then
             _menu.Show(_button, New Point(0, _button.Height))
-        ElseIf _userDefinedItem.Visible Then
+        ElseIf _userDefinedItem.Available Then
             Me.Insert(Definitions.ExpressionKind.UserDefinedVariable, builder)
         Else
             Me.Insert(Definitions.ExpressionKind.Predefined_Variables, builder)

@@ -446,6 +446,35 @@ Friend Class InsertExpressionForm
             AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.MemberDataTypeArgument))
         End If
 
+        ' Nomenclature rules: the variables the review expands from the named item and its type.
+        If (variableExpressionType And Definitions.ConditionFlags.Nomenclature) <> 0 Then
+            AddVariablesSeparatorLineOnce(first)
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ControlPrefix))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ControlTypeName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.TypePrefix))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.VariablePrefix))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.TypeName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.TypeNameCamelCase))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.BaseTypeName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.InterfaceName))
+        End If
+
+        ' Member and local names of the new method assistant, then the type tag both take.
+        If (variableExpressionType And Definitions.ConditionFlags.MemberNames) <> 0 Then
+            AddVariablesSeparatorLineOnce(first)
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.PropertyName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.PropertyNameLower))
+        End If
+        If (variableExpressionType And Definitions.ConditionFlags.LocalNames) <> 0 Then
+            AddVariablesSeparatorLineOnce(first)
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.FunctionName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.MemberName))
+        End If
+        If (variableExpressionType And (Definitions.ConditionFlags.MemberNames Or Definitions.ConditionFlags.LocalNames)) <> 0 Then
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.TypePrefix))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.VariablePrefix))
+        End If
+
         If (variableExpressionType And Definitions.ConditionFlags.[Event]) <> 0 Then
             AddVariablesSeparatorLineOnce(first)
             AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.EventName))

@@ -257,7 +257,7 @@ Friend Class NomenclatureRuleEditorPage
                 Case Definitions.ExpressionItemId.ControlTypeName
                     result = result.Replace(hashtableValue.Name, "Button")
 
-                Case Definitions.ExpressionItemId.VariablePrefix
+                Case Definitions.ExpressionItemId.VariablePrefix, Definitions.ExpressionItemId.TypePrefix
                     Dim value As String
                     value = context.ClassTypeTag
                     If value = "" Then value = "obj"

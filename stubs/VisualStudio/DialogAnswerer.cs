@@ -69,7 +69,8 @@ namespace VisualStudio
             // "LABEL=TEXT" types TEXT in the text (or combo) box beside that label, an item of a combo box selects it,
             // an item of a check-box list view toggles its check and selects it (e.g. for Move up), a tree node (e.g. an options page) selects it (and toggles its check in a check-box tree),
             // a button named before the last step is clicked at once (its own dialogs take the next answers), an enabled tool strip
-            // button too, whose dialog takes the next steps; a label on another tab page selects that page; "?" prints the dialog's texts again; a step that matches nothing prints "not found".
+            // button too, whose dialog takes the next steps; a label on another tab page selects that page; a button is also named by its name, a shown menu's item like a tool strip button;
+            // a row of another list is selected when nothing else matches; "?" prints the dialog's texts again; a step that matches nothing prints "not found".
             while (steps.Count > 0 && form.Visible && form.DialogResult == DialogResult.None)
             {
                 var step = steps.Dequeue();
@@ -120,11 +121,11 @@ namespace VisualStudio
                     item.Selected = true;
                     Console.WriteLine("choice \"" + Plain(item.Text) + "\"");
                 }
-                else if (((steps.Count > 0 ? All(form).OfType<Button>().FirstOrDefault(b => b.Visible && b.Enabled && Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) : null)
-                    ?? (object)All(form).OfType<ToolStrip>().Where(t => t.Visible).SelectMany(t => t.Items.Cast<ToolStripItem>())
+                else if (((steps.Count > 0 ? All(form).OfType<Button>().FirstOrDefault(b => b.Visible && b.Enabled && (Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase) || b.Name == step)) : null)
+                    ?? (object)All(form).OfType<ToolStrip>().Where(t => t.Visible).Concat(Menus()).SelectMany(t => t.Items.Cast<ToolStripItem>())
                         .FirstOrDefault(b => b.Enabled && (Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase) || Plain(b.ToolTipText).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)))) is object now)
                 {
-                    Console.WriteLine("click \"" + Plain((now as Button)?.Text ?? ((ToolStripItem)now).Text) + "\"");
+                    Console.WriteLine("click \"" + (now is Button shownButton ? (Plain(shownButton.Text) != "" ? Plain(shownButton.Text) : shownButton.Name) : Plain(((ToolStripItem)now).Text)) + "\"");
                     if (now is Button b) b.PerformClick();
                     else { handed = steps; ((ToolStripItem)now).PerformClick(); handed = null; }
                     if (Nodes(form).FirstOrDefault(t => t.IsSelected && !t.TreeView.CheckBoxes) is TreeNode shown) Console.WriteLine("page \"" + shown.Text + "\""); // a button may open another page
@@ -136,6 +137,13 @@ namespace VisualStudio
                     Console.WriteLine((node.TreeView.CheckBoxes ? "choice \"" : "page \"") + node.Text + "\"");
                 }
                 else if (buttons.FirstOrDefault(b => Plain(b.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase)) is Button named) wanted = named;
+                else if (All(form).OfType<ListView>().Where(l => l.Visible).SelectMany(l => l.Items.Cast<ListViewItem>())
+                    .FirstOrDefault(i => Plain(i.Text).StartsWith(Plain(step), StringComparison.OrdinalIgnoreCase)) is ListViewItem row)
+                {
+                    row.ListView.SelectedItems.Clear();
+                    row.Selected = true;
+                    Console.WriteLine("choice \"" + Plain(row.Text) + "\"");
+                }
                 else Console.WriteLine("not found \"" + step + "\"");
             }
             var button = (IButtonControl)wanted
@@ -149,6 +157,10 @@ namespace VisualStudio
         }
 
         static string DialogText(Form form) => "dialog \"" + form.Text + "\": " + string.Join(" | ", Texts(form));
+
+        /// <summary>The menus shown, e.g. a context menu a button opened (no child of the dialog): Mono's ToolStripManager keeps every tool strip.</summary>
+        static IEnumerable<ToolStrip> Menus() => ((List<WeakReference>)typeof(ToolStripManager).GetField("toolstrips", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null))
+            .Select(w => w.Target).OfType<ToolStripDropDown>().Where(d => d.Visible).ToList();
 
         static TabPage Tab(Control c) => c == null || c is TabPage ? (TabPage)c : Tab(c.Parent);
 
