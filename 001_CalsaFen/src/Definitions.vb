@@ -1250,11 +1250,11 @@ Namespace Global.Definitions
 
     Friend Enum SortApplyMode As Integer
         Apply = 0
-        Toggle = 1
+        Toggle = Apply
     End Enum
 
     Friend Enum SortDirectionMode As Integer
-        [Default] = 0
+        [Default] = Toggle
         Keep = 1
         Toggle = 2
     End Enum

@@ -38,14 +38,14 @@ Partial Friend NotInheritable Class FileHelper
     End Sub
 
     ''' <summary>
-    ''' Opens the file manager on path: on the folder itself (Folder, OpenFolder), or on the folder
-    ''' that holds it with it selected (File, SelectFile). A path that does not exist gives the
+    ''' Opens the file manager on path: on the folder itself (OpenFolder), or on the folder that
+    ''' holds it with it selected (File, SelectFile, Folder). A path that does not exist gives the
     ''' folder-not-found message and False.
     ''' </summary>
     Friend Shared Function OpenInExplorer(ByVal host As AddInHost, ByVal path As String, ByVal target As AddInSupport.LinkTarget) As Boolean
         Dim arguments As String
         Select Case target
-            Case AddInSupport.LinkTarget.File, AddInSupport.LinkTarget.SelectFile
+            Case AddInSupport.LinkTarget.File, AddInSupport.LinkTarget.SelectFile, AddInSupport.LinkTarget.Folder
                 If Not File.Exists(path) AndAlso Not Directory.Exists(path) Then
                     host.ShowMessage(host.GetString("MsgFolderNotFound", path), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                     Return False

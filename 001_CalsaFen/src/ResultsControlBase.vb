@@ -308,8 +308,9 @@ Friend MustInherit Class ResultsControlBase
         ElseIf TypeOf host Is ListView Then
             For Each item As ListViewItem In DirectCast(host, ListView).SelectedItems
                 Dim cells As New List(Of String)
-                For Each subItem As ListViewItem.ListViewSubItem In item.SubItems
-                    cells.Add(subItem.Text)
+                ' Only the shown columns: a pane may keep more sub-items (the statistics' sort key).
+                For i As Integer = 0 To Math.Min(item.SubItems.Count, DirectCast(host, ListView).Columns.Count) - 1
+                    cells.Add(item.SubItems(i).Text)
                 Next
                 text.AppendLine(String.Join(ControlChars.Tab, cells.ToArray()))
             Next
@@ -661,7 +662,7 @@ Friend MustInherit Class ResultsControlBase
 
         Private ReadOnly Property IsToggle() As Boolean
             Get
-                Return (Flags And Definitions.CommandFlags.Toggle) <> 0
+                Return (Flags And (Definitions.CommandFlags.Toggle Or Definitions.CommandFlags.Behavior)) <> 0
             End Get
         End Property
 

@@ -324,10 +324,40 @@ static class Program
             Application.DoEvents();
             return;
         }
+        var flags = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
+        var host = controls.OfType<ListView>().FirstOrDefault(l => l.SelectedItems.Count > 0) ?? (Control)controls.OfType<TreeView>().FirstOrDefault(t => t.SelectedNode != null) ?? controls.OfType<ListView>().FirstOrDefault();
+        if (button == null && name == "Ctrl+C" && host != null) // the key pressed in the list or tree, and what the clipboard then holds
+        {
+            typeof(Control).GetMethod("OnKeyDown", flags).Invoke(host, new object[] { new KeyEventArgs(Keys.Control | Keys.C) });
+            Console.WriteLine("clipboard \"" + Clipboard.GetText().Replace("\r", "").Replace("\n", " / ").Replace("\t", " | ") + "\"");
+            return;
+        }
+        // A column header of a list, clicked as a person would.
+        if (button == null && controls.OfType<ListView>().SelectMany(l => l.Columns.Cast<ColumnHeader>()).FirstOrDefault(h => h.Text != "" && Starts(h.Text, name)) is ColumnHeader header)
+        {
+            Console.WriteLine("click column \"" + header.Text + "\"");
+            typeof(ListView).GetMethod("OnColumnClick", flags).Invoke(header.ListView, new object[] { new ColumnClickEventArgs(header.Index) });
+            Application.DoEvents();
+            return;
+        }
+        // Else an item of the context menu that a right click on the row (or the list) opens.
+        if (button == null && host != null)
+        {
+            var at = host is ListView l2 && l2.SelectedItems.Count > 0 ? l2.SelectedItems[0].Bounds.Location : host is TreeView t2 && t2.SelectedNode != null ? t2.SelectedNode.Bounds.Location : System.Drawing.Point.Empty;
+            typeof(Control).GetMethod("OnMouseUp", flags).Invoke(host, new object[] { new MouseEventArgs(MouseButtons.Right, 1, at.X + 2, at.Y + 2, 0) });
+            Application.DoEvents();
+            var strips = (System.Collections.Generic.List<WeakReference>)typeof(ToolStripManager).GetField("toolstrips", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).GetValue(null);
+            var menu = strips.Select(w => w.Target).OfType<ContextMenuStrip>().FirstOrDefault(m => m.Visible);
+            button = menu?.Items.Cast<ToolStripItem>().FirstOrDefault(b => Starts(b.Text, name));
+            menu?.Close();
+        }
         if (button == null) { Console.Error.WriteLine("click: no button " + name); return; }
         Console.WriteLine("click \"" + (button.ToolTipText ?? button.Text) + "\"" + (button.Enabled ? "" : " (disabled): not clicked"));
+        bool Checked() => button is ToolStripButton b1 ? b1.Checked : button is ToolStripMenuItem m1 && m1.Checked;
+        var was = Checked();
         if (button.Enabled) button.PerformClick(); // Mono's PerformClick clicks a disabled item too
         Application.DoEvents();
+        if (Checked() != was) Console.WriteLine(was ? "unchecked" : "checked");
         Console.WriteLine("solution " + dte.SolutionX.FullName);
     }
 

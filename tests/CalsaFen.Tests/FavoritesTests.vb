@@ -54,6 +54,15 @@ Public Class FavoritesTests
         Assert.Contains("caret 1,1", output)
     End Sub
 
+    ''' <summary>Issue 50: "Open solution folder" opens the favorite's folder with its solution selected.</summary>
+    <Fact>
+    Public Sub OpenSolutionFolderSelectsTheSolutionInItsFolder()
+        Dim start As New Start()
+        Dim output As String = start.Run("/command", "AddCurrentSolutionToFavorites", "/command", "FavoriteSolutions", "/click", "Favorite solutions|Sample.sln|Open solution folder")
+        Assert.Contains("explorer: folder " & start.Folder & vbLf, output)
+        Assert.Contains("explorer: > Sample.sln", output)
+    End Sub
+
     ''' <summary>
     ''' A solution already a favorite is not stored twice; a favorite whose file is gone gets no
     ''' row.
