@@ -311,7 +311,7 @@ Namespace AddInSupport
 
     Friend Enum DeclarationKind As Integer
         Unknown = 0
-        a = 1
+        a = All
         Accessor = 2
         All = 3
         ArrayVariable = Field
@@ -631,7 +631,7 @@ Namespace AddInSupport
 
     Friend Enum InsertMode As Integer
         Normal = 0
-        b = 1
+        b = CodeElements
         CodeElements = 2
         Keep = 3
         Standard = 4

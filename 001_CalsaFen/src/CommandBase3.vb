@@ -51,12 +51,13 @@ Friend MustInherit Class CommandBase3
     ''' <summary>
     ''' Searches the text from startPoint to endPoint for pattern with the given find options
     ''' (EditHelper.ForEachMatch). Each match goes to TryResolveExpression, with the line it is on
-    ''' as replacement text and the code element around it; the matches it accepts are listed in
-    ''' the results window. Returns False when the search failed or the user cancelled.
+    ''' as replacement text and, in the command's code elements mode, the code element around it;
+    ''' the matches it accepts are listed in the results window. Returns False when the search
+    ''' failed or the user cancelled.
     ''' </summary>
     Protected Function RunSearch(ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal item As ProjectItemWrapper, ByVal context As ContextualOperation, ByVal result As CodeCommand, ByVal pattern As String, ByVal flags As AddInSupport.FindOption, ByVal scanStep As AddInSupport.CommentHandling, ByVal scanMode As AddInSupport.ContentFilter) As Boolean
         _solutionName = Me.Host.SolutionManager.GetSolutionName()
-        Return EditHelper.ForEachMatch(Me.Host, startPoint, endPoint, item, context, result, pattern, flags, scanStep, scanMode, AddInSupport.InsertMode.b, AddressOf ListMatch)
+        Return EditHelper.ForEachMatch(Me.Host, startPoint, endPoint, item, context, result, pattern, flags, scanStep, scanMode, DirectCast(result, ConfigurableCommandBase).InsertMode, AddressOf ListMatch)
     End Function
 
     ''' <summary>

@@ -54,6 +54,16 @@ Public Class CallersAndFindTextTests
         Assert.DoesNotContain("Deposit(", start.ReadFile("VbSample/CustomerForm.vb"))
     End Sub
 
+    ''' <summary>Issue 51: with "Show code elements" checked, each caller is listed under its class and member.</summary>
+    <Fact>
+    Public Sub CallersAreListedUnderTheirCodeElementsWhenTheOptionIsChecked()
+        Dim start As New Start()
+        Dim callers As String = Section(start.Run("/edit", "VbSample/Customer.vb", "/goto", "30,13", "/command", "MethodCallers",
+            "/click", "Show Method callers||Show code elements"), "Show Method callers").Replace(vbCr, "")
+        Assert.Contains("Branch.cs" & vbLf & "        CsSample" & vbLf & "          Branch" & vbLf & "            Open(string, decimal)" & vbLf & "              [Sample] customer.Deposit(firstDeposit);", callers)
+        Assert.Contains("Teller.vb" & vbLf & "        Teller" & vbLf & "          PayIn(Customer, Decimal)" & vbLf & "            [Sample] customer.Deposit(amount)", callers)
+    End Sub
+
     <Fact>
     Public Sub ACallerMustBeCodeThatResolvesToTheMemberAConstructorIsRefusedAndEachWindowHasItsCommand()
         Dim start As New Start()
