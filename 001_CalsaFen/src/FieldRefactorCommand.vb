@@ -81,8 +81,9 @@ Friend MustInherit Class FieldRefactorCommand
     ''' TypePrefix or VariablePrefix placeholder takes the type tag arg2.
     ''' </summary>
     Friend Shared Function Localize(ByVal addIn As AddInHost, ByVal key As String, ByVal arg1 As String, ByVal arg2 As String) As String
-        If Not key.Contains(addIn.Placeholders()(Definitions.ExpressionItemId.PropertyName).Name) AndAlso Not key.Contains(addIn.Placeholders()(Definitions.ExpressionItemId.PropertyNameLower).Name) Then
-            key &= addIn.Placeholders()(Definitions.ExpressionItemId.PropertyName).Name
+        Dim nameMarker As String = addIn.Placeholders()(Definitions.ExpressionItemId.PropertyName).Name
+        If Not key.Contains(nameMarker) AndAlso Not key.Contains(addIn.Placeholders()(Definitions.ExpressionItemId.PropertyNameLower).Name) Then
+            key &= nameMarker
         End If
         Dim res As String = addIn.ApplyParameterNomenclature(key, arg1, arg2)
         Return res
