@@ -1270,9 +1270,14 @@ Namespace Global.Definitions
         c = 7
     End Enum
 
+    ''' <summary>
+    ''' The pane's mode and the command's level: Files, where the folders' own rows are added, is
+    ''' the mode with folders.
+    ''' </summary>
     Friend Enum StatisticsLevel As Integer
         Flat = 0
         WithFolders = 1
+        Files = WithFolders
     End Enum
 
     Friend Enum SupportLevel As Integer

@@ -797,7 +797,7 @@ Friend Class NomenclatureRulesReview
             project = projectItem.Project
             If project IsNot Nothing AndAlso _activeRules IsNot Nothing Then
                 For Each rule As NomenclatureRule In _activeRules
-                    cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.ProjectItem, _solution, "", "", project, "", "", Nothing, Nothing, projectItem, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                    cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.Folder, _solution, "", "", project, "", "", Nothing, Nothing, projectItem, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                     If cancel Then
                         Return
                     End If

@@ -384,7 +384,7 @@ Friend Class ProgrammingRulesReviewCheck
 #Region "Private methods"
 
     ''' <summary>
-    ''' Items are split by aj(): True goes to the third list, otherwise to the second. Items whose
+    ''' Items are split by kind: files go to the third list, folders to the second. Items whose
     ''' x() is Nothing are dropped, and a Nothing input list adds nothing. Both target lists must
     ''' already exist.
     ''' </summary>
@@ -398,7 +398,7 @@ Friend Class ProgrammingRulesReviewCheck
                 projectFileToBeReviewed = item.ProjectItem()
 
                 If Not projectFileToBeReviewed Is Nothing Then
-                    If item.HasCode() Then
+                    If Not item.IsFolder Then
                         selectedProjItemsClassInFile.Add(projectFileToBeReviewed)
 
                     Else
@@ -681,8 +681,8 @@ Friend Class ProgrammingRulesReviewCheck
     End Function
 
     ''' <summary>
-    ''' targetProject must not be Nothing, and the only caller checks that first. Plain files are
-    ''' checked under RuleKind.w before the items that CheckProjectItemIn routes to ClassesInFile,
+    ''' targetProject must not be Nothing, and the only caller checks that first. Folders are
+    ''' checked under RuleKind.w before the files that CheckProjectItemIn routes to ClassesInFile,
     ''' which use RuleKind.u.
     ''' </summary>
     Private Function CheckProjFileReview(ByVal targetProject As ProjectInfo) As Boolean

@@ -385,11 +385,12 @@ Friend Class ProjectItemWrapper
     End Property
 
     ''' <summary>
-    ''' True for an item that hosts a project (a project in a solution folder).
+    ''' True for an item that holds others: a folder, or an item that hosts a project (a project
+    ''' in a solution folder).
     ''' </summary>
     Friend ReadOnly Property IsProject() As Boolean
         Get
-            Return Me.SubProject IsNot Nothing
+            Return Me.IsFolder OrElse Me.SubProject IsNot Nothing
         End Get
     End Property
 
@@ -403,9 +404,12 @@ Friend Class ProjectItemWrapper
         Return Me.HasCode
     End Function
 
+    ''' <summary>
+    ''' True for an item that no window shows: a folder, or a file with no code, markup or designer.
+    ''' </summary>
     Friend ReadOnly Property IsNonCodeFile() As Boolean
         Get
-            Return Not Me.IsFolder AndAlso Not Me.IsProject AndAlso Not Me.HasCode AndAlso Not Me.HasMarkup AndAlso Not Me.HasDesigner
+            Return Me.SubProject Is Nothing AndAlso Not Me.HasCode AndAlso Not Me.HasMarkup AndAlso Not Me.HasDesigner
         End Get
     End Property
 
@@ -593,7 +597,7 @@ Friend Class ProjectItemWrapper
         Dim result As AddInSupport.GlyphKind = AddInSupport.GlyphKind.File
         If Me.ItemKind = Definitions.ItemKind.SolutionFolder Then
             result = AddInSupport.GlyphKind.SolutionFolder
-        ElseIf Me.IsProject Then
+        ElseIf Me.SubProject IsNot Nothing Then
             result = AddInSupport.GlyphKind.Project
         ElseIf Me.IsFolder Then
             result = AddInSupport.GlyphKind.ProjectFolder

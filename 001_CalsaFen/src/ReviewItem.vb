@@ -172,10 +172,15 @@ Friend MustInherit Class ReviewItem
     End Sub
 
     ''' <summary>
-    ''' An item that is not a code file (not opened): the project item hook.
+    ''' An item that is not opened: a folder goes to the project item hook (folder rules), a file
+    ''' that is not a code file to the file hook.
     ''' </summary>
     Friend Sub ReviewFile(ByVal page As OptionsPageBase, ByVal item As ProjectItemWrapper, ByRef cancel As Boolean)
-        CheckProjectItems(page, item, cancel)
+        If item.IsFolder Then
+            CheckProjectItems(page, item, cancel)
+        Else
+            CheckItemPath(page, item, cancel)
+        End If
     End Sub
 
     Friend Sub ReviewDesigner(ByVal page As OptionsPageBase, ByVal item As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal controls As NamedItemList, ByRef cancel As Boolean)

@@ -12,7 +12,7 @@ Friend NotInheritable Class StatisticsCommand
     ''' <summary>
     ''' Default level. Element and child project rows are added only at Files.
     ''' </summary>
-    Private m_reviewIn As Definitions.StatisticsLevel = Definitions.StatisticsLevel.Flat
+    Private m_reviewIn As Definitions.StatisticsLevel = Definitions.StatisticsLevel.Files
     Private m_disposedValue As Boolean = False        ' To detect redundant calls
 
     Protected Overrides Sub ConfigureOperation(ByVal settings As OperationSettings)
@@ -56,7 +56,7 @@ Friend NotInheritable Class StatisticsCommand
         If item IsNot Nothing Then
             Dim node As ProjectNode = DirectCast(result, ProjectNode)
             ' Adds an empty-count row for the element, and only at Files level.
-            If m_reviewIn = Definitions.StatisticsLevel.Flat AndAlso AddFileItem(item, m_reviewIn, New StatisticsCounts()) Is Nothing Then
+            If m_reviewIn = Definitions.StatisticsLevel.Files AndAlso AddFileItem(item, m_reviewIn, New StatisticsCounts()) Is Nothing Then
                 cancel = True
             End If
         End If
@@ -65,7 +65,7 @@ Friend NotInheritable Class StatisticsCommand
     Protected Overrides Sub ExecuteChildItem(ByVal operation As ContextualOperation, ByVal result As CodeCommand, ByVal project As ProjectInfo, ByRef cancel As Boolean)
         If project IsNot Nothing Then
             Dim node As ProjectNode = DirectCast(result, ProjectNode)
-            If m_reviewIn = Definitions.StatisticsLevel.Flat AndAlso AddProjectItem(project, m_reviewIn) Is Nothing Then
+            If m_reviewIn = Definitions.StatisticsLevel.Files AndAlso AddProjectItem(project, m_reviewIn) Is Nothing Then
                 cancel = True
             End If
         End If
