@@ -412,7 +412,7 @@ Namespace AddInSupport
     Friend Enum EscapeMode As Integer
         None = 0
         Escape = 1
-        Regex = 2
+        Regex = 1
         Unescape = 3
     End Enum
 

@@ -359,7 +359,7 @@ Namespace Global.Definitions
 
     Friend Enum DeclarationRole As Integer
         Any = 8
-        BaseType = 1
+        BaseType = 8
         Compiled = 2
         Declaration = 3
         Declared = 8

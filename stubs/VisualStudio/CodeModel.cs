@@ -249,8 +249,10 @@ namespace VisualStudio
                 return (GetValue(Head, "OperatorToken") as SyntaxToken?)?.ValueText ?? Head.ToString();
             }
         }
-        // As in Visual Studio, a VB project's root namespace heads the full names of its top-level elements.
-        public string FullName => ParentElement == null ? (Model.IsVB && Kind != vsCMElement.vsCMElementImportStmt && Model.Item.Project.Props.TryGetValue("RootNamespace", out var ns) && ns as string != "" ? ns + "." : "") + Name : ParentElement.FullName + "." + Name;
+        // As in Visual Studio, a VB project's root namespace heads the full names of its top-level elements,
+        // and a generic type's parameters (<T>, (Of T)) those of its members.
+        public string FullName => ParentElement == null ? (Model.IsVB && Kind != vsCMElement.vsCMElementImportStmt && Model.Item.Project.Props.TryGetValue("RootNamespace", out var ns) && ns as string != "" ? ns + "." : "") + Name
+            : ParentElement.FullName + (ParentElement.IsCodeType ? Get<SyntaxNode>(ParentElement.Head, "TypeParameterList")?.ToString() : "") + "." + Name;
         public bool IsCodeType => Kind == vsCMElement.vsCMElementClass || Kind == vsCMElement.vsCMElementModule || Kind == vsCMElement.vsCMElementStruct
             || Kind == vsCMElement.vsCMElementInterface || Kind == vsCMElement.vsCMElementEnum || Kind == vsCMElement.vsCMElementDelegate;
         public vsCMInfoLocation InfoLocation => vsCMInfoLocation.vsCMInfoLocationProject;

@@ -332,6 +332,9 @@ namespace VisualStudio
         public readonly IDesignerHost DesignerHost;
         readonly Dictionary<string, object> names = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
 
+        // As Visual Studio's, a group box and a tab control get a parent control designer (Mono's System.Design has none of theirs; a tab page has the panel's).
+        static DesignerX() { foreach (var t in new[] { typeof(GroupBox), typeof(TabControl) }) TypeDescriptor.AddAttributes(t, new DesignerAttribute(typeof(System.Windows.Forms.Design.ParentControlDesigner), typeof(IDesigner))); }
+
         public DesignerX(DocumentX doc)
         {
             var services = new ServiceContainer();
