@@ -232,8 +232,16 @@ Friend Class RefactorDialog
     ''' FieldRefactorCommand.Localize) and the type tag of the type.
     ''' </summary>
     Private Function ComposeFieldName(ByVal propertyName As String) As String
-        Dim tags As TypeTagsEditor = _host.OptionsManager.GetPage(Of TypeTagsEditor)()
-        Return FieldRefactorCommand.Localize(_host, _options.PropertyFieldPrefix, propertyName, tags.GetTypeTag(_typeBox.Text.Trim(), _settings._placement, Nothing))
+        Return FieldRefactorCommand.Localize(_host, _options.PropertyFieldPrefix, propertyName, TypeTag())
+    End Function
+
+    ''' <summary>
+    ''' The type tag of the type in the type box, looked up by its full name as the options page does.
+    ''' </summary>
+    Private Function TypeTag() As String
+        Dim typeName As String = _typeBox.Text.Trim()
+        Dim fullName As String = ReflectionHelper.FindPrimitiveTypeFullName(typeName, _language)
+        Return _host.OptionsManager.GetPage(Of TypeTagsEditor)().GetTypeTag(If(fullName <> "", fullName, typeName), _settings._placement, Nothing)
     End Function
 
     Private Sub Choice_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles _nameBox.TextChanged, _fieldNameBox.TextChanged, _kindCombo.SelectedIndexChanged, _
@@ -243,8 +251,8 @@ Friend Class RefactorDialog
         End If
     End Sub
 
-    Private Sub NameBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _nameBox.TextChanged
-        ' The field name follows the property name until the user edits the field name.
+    Private Sub NameBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _nameBox.TextChanged, _typeBox.TextChanged
+        ' The field name follows the property name and type until the user edits the field name.
         If _fieldNameBox IsNot Nothing AndAlso Not _fieldNameBox.Focused AndAlso _kindCombo.SelectedIndex = KindProperty Then
             _fieldNameBox.Text = ComposeFieldName(_nameBox.Text.Trim())
         End If
@@ -315,7 +323,7 @@ Friend Class RefactorDialog
                     code.Append(indent & u & "}" & vbCrLf)
                     code.Append(indent & "}" & vbCrLf)
                 Else
-                    Dim valueName As String = _host.ApplyParameterNomenclature(_options.PropertyValueParameterName, name, _host.OptionsManager.GetPage(Of TypeTagsEditor)().GetTypeTag(typeName, _settings._placement, Nothing))
+                    Dim valueName As String = _host.ApplyParameterNomenclature(_options.PropertyValueParameterName, name, TypeTag())
                     code.Append(indent & access & If(isShared, " Shared ", " ") & "Property " & name & "() As " & typeName & vbCrLf)
                     code.Append(indent & u & "Get" & vbCrLf)
                     code.Append(indent & u & u & "Return " & fieldName & vbCrLf)
