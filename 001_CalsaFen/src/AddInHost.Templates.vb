@@ -218,8 +218,13 @@ Partial Class AddInHost
                 End If
             Case Definitions.ExpressionItemId.FunctionReturnType, Definitions.ExpressionItemId.PropertyType, Definitions.ExpressionItemId.MemberType
                 If member IsNot Nothing Then Return member.GetTypeSignature()
+            Case Definitions.ExpressionItemId.FunctionParameterName, Definitions.ExpressionItemId.PropertyArgument, Definitions.ExpressionItemId.EventArgumentName, Definitions.ExpressionItemId.CalledArgumentName
+                If member IsNot Nothing Then Return String.Join(", ", If(member.Parameters(), New List(Of CodeModelItem)).Select(Function(parameter) parameter.Name()))
+            Case Definitions.ExpressionItemId.FunctionParameterType, Definitions.ExpressionItemId.PropertyArgumentDataType, Definitions.ExpressionItemId.EventArgumentDataType, Definitions.ExpressionItemId.CalledArgumentDataType
+                If member IsNot Nothing Then Return String.Join(", ", If(member.Parameters(), New List(Of CodeModelItem)).Select(Function(parameter) parameter.GetTypeSignature()))
             Case Definitions.ExpressionItemId.DefaultReturnValue
                 If member IsNot Nothing Then
+                    If String.Equals(member.GetTypeSignature(), "void", StringComparison.OrdinalIgnoreCase) Then Return ""
                     If language = ExecutionFlags.Option4 Then Return "default(" & member.GetTypeSignature() & ")"
                     Return "Nothing"
                 End If

@@ -581,7 +581,7 @@ Friend NotInheritable Partial Class AddInHost
         Next
         For Each template As ItemBase In candidates
             If String.Equals(template.ExpansionKeyword, keyword, StringComparison.OrdinalIgnoreCase) AndAlso (language = ExecutionFlags.None OrElse (template.Language And language) <> 0) Then
-                Dim text As String = EditHelper.ExpandTemplate(Me, Definitions.TemplateSource.CodeTemplate, template.Name, template.Text, item, Nothing)
+                Dim text As String = EditHelper.ExpandTemplate(Me, Definitions.TemplateSource.CodeTemplate, template.Name, template.Text, item, CodeModelItem.FindElementAtPoint(Me, startPoint, Definitions.ElementKind.Default, AddInSupport.SearchScope.SearchOnlyAtCurrentCursorPosition))
                 If text = "" Then Return False
                 startPoint.Delete(endPoint)
                 Return EditHelper.InsertCodeAtSelection(Me, New DocumentWrapper(Me, startPoint.Parent.Parent), startPoint, text, AddInSupport.InsertPlacement.Inline, StringHelpers.RemoveAccelerators(GetString("TextCommandExpandKeyword")))

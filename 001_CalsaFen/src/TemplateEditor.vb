@@ -17,6 +17,8 @@ Friend Class TemplateEditor
     Private _kindsListView As New ListView()
     Private _activeCheckBox As New CheckBox()
     Private _textTextBox As New TextBox()
+    Private _insertButton As New Button()
+    Private WithEvents _binder As DocumentationBinder
     Private _descriptionLabel, _languageLabel, _keywordLabel, _kindsLabel, _textLabel As Label
 
     Protected Sub New(ByVal isHeader As Boolean)
@@ -44,6 +46,10 @@ Friend Class TemplateEditor
         _textTextBox.WordWrap = False
         _textTextBox.Height = 120
         _textLabel = CodeElementContextMenu.AddRow(_layout, _textTextBox)
+        _insertButton.Name = "ButtonInsert"
+        _insertButton.AutoSize = True
+        _layout.Controls.Add(_insertButton, 1, _layout.RowCount)
+        _layout.RowCount += 1
         Me.Size = New Size(460, 330)
         Me.Controls.Add(_layout)
     End Sub
@@ -54,6 +60,7 @@ Friend Class TemplateEditor
         _descriptionLabel.Text = host.GetString("TextDescription")
         _languageLabel.Text = host.GetString("TextLanguage")
         _textLabel.Text = host.GetString("TextText")
+        _binder = New DocumentationBinder(Me, host, "TemplateEditor", _textTextBox, _insertButton)
         ComboBoxHelper2.FillFlagOptions(host, _languageComboBox, ExecutionFlags.Option2 Or ExecutionFlags.Option4)
         If _isHeader Then
             _kindsLabel.Text = host.GetString("TextAppliesTo")
@@ -83,6 +90,16 @@ Friend Class TemplateEditor
             End If
         End If
         _layout.Enabled = Not isReadOnly
+    End Sub
+
+    ''' <summary>
+    ''' The insert button offers the variables a template's expansion fills, and user-defined
+    ''' variables in a code template.
+    ''' </summary>
+    Private Sub Binder_Populating(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles _binder.Populating
+        builder.Add(Definitions.ConditionFlags.ModuleVariable Or Definitions.ConditionFlags.ProjectItemVariable Or Definitions.ConditionFlags.ClassVariable Or Definitions.ConditionFlags.InterfaceVariable Or _
+                    Definitions.ConditionFlags.FunctionParamter Or Definitions.ConditionFlags.ProcedureVariable Or Definitions.ConditionFlags.PropertyVariable Or Definitions.ConditionFlags.Member Or Definitions.ConditionFlags.Control)
+        If Not _isHeader Then builder.Add(Definitions.EditFlags.Text)
     End Sub
 
     Private Function SaveItem(ByRef errorMessage As String) As IExportable Implements IItemEditor.SaveItem
