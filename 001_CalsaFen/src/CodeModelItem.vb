@@ -223,7 +223,7 @@ Friend Class CodeModelItem
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
         End Try
-        Select Case access
+        Select Case access And Not vsCMAccess.vsCMAccessWithEvents
             Case vsCMAccess.vsCMAccessPublic
                 Return AddInSupport.AccessLevel.PublicAccess
             Case vsCMAccess.vsCMAccessPrivate
@@ -760,11 +760,15 @@ Friend Class CodeModelItem
             If kind = Definitions.ElementKind.WithDocumentation OrElse kind = Definitions.ElementKind.WithoutAttributes Then
                 Dim language As ExecutionFlags = Me.GetLanguage()
                 Dim above As EditPoint = start.CreateEditPoint()
+                Dim inBlock As Boolean = False
                 Do While above.Line > 1
                     above.LineUp(1)
                     Dim lineText As String = above.GetLines(above.Line, above.Line + 1).Trim()
-                    If lineText.StartsWith(LanguageSyntax.GetDocCommentPrefix(language)) OrElse (kind = Definitions.ElementKind.WithoutAttributes AndAlso (lineText = "" OrElse LanguageSyntax.IsCommentLine(language, lineText))) Then
+                    ' The last line of a block comment over several lines: up to its first line, it is the element's too.
+                    If kind = Definitions.ElementKind.WithoutAttributes AndAlso lineText.EndsWith("*/") AndAlso Not lineText.Contains("/*") AndAlso Not LanguageSyntax.IsCommentLine(language, lineText) Then inBlock = True
+                    If inBlock OrElse lineText.StartsWith(LanguageSyntax.GetDocCommentPrefix(language)) OrElse (kind = Definitions.ElementKind.WithoutAttributes AndAlso (lineText = "" OrElse LanguageSyntax.IsCommentLine(language, lineText))) Then
                         start.MoveToLineAndOffset(above.Line, 1)
+                        inBlock = inBlock AndAlso Not lineText.StartsWith("/*")
                     Else
                         Exit Do
                     End If
@@ -987,6 +991,12 @@ Friend Class CodeModelItem
         Get
             Dim text As String = Me.GetDeclarationText(AddInSupport.DeclarationKind.Complete)
             Dim keyword As String = Me.GetSignatureText()
+            If TypeOf _element Is CodeParameter Then
+                ' A parameter's modifiers stand before its name, and in C# before its type.
+                text = System.Text.RegularExpressions.Regex.Match(text, "^(.*?)\b" & Me.Name() & "\b").Groups(1).Value.Trim()
+                If text.EndsWith(Me.GetTypeSignature()) Then text = text.Substring(0, text.Length - Me.GetTypeSignature().Length)
+                Return text.Trim()
+            End If
             Dim index As Integer = -1
             If keyword <> "" Then index = text.IndexOf(keyword & " ", StringComparison.OrdinalIgnoreCase)
             If index > 0 Then Return text.Substring(0, index).Trim()

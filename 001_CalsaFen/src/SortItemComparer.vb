@@ -31,8 +31,8 @@ Friend Class SortItemComparer
 
     ''' <summary>
     ''' A matched item gets its rule's Level. An unmatched item gets Integer.MaxValue and sorts
-    ''' after all matched ones, except an imports statement, which gets Integer.MinValue and sorts
-    ''' before everything.
+    ''' after all matched ones, except the head of a file, which sorts before everything: its
+    ''' Option statements (kind Other), then its imports statements, then its attributes.
     ''' </summary>
     Private Function GetRulePriority(ByVal D As SortItem, ByVal Obj As TextChildCodeElement) As Integer
         Dim Res As Integer
@@ -41,7 +41,11 @@ Friend Class SortItemComparer
             Res = Integer.MaxValue
 
             If TypeOf D.Source Is CodeModelItem AndAlso CType(D.Source, CodeModelItem).GetKind = AddInSupport.DeclarationKind.ImportStatement Then
+                Res = Integer.MinValue + 1
+            ElseIf TypeOf D.Source Is CodeModelItem AndAlso CType(D.Source, CodeModelItem).GetKind = AddInSupport.DeclarationKind.Other Then
                 Res = Integer.MinValue
+            ElseIf TypeOf D.Source Is CodeModelItem AndAlso CType(D.Source, CodeModelItem).GetKind = AddInSupport.DeclarationKind.Attribute Then
+                Res = Integer.MinValue + 2
             End If
         Else
             Res = Obj.Index

@@ -276,7 +276,7 @@ namespace VisualStudio
                     : ParentElement == null || ParentElement.Kind == vsCMElement.vsCMElementNamespace ? vsCMAccess.vsCMAccessProject
                     : ParentElement.Kind == vsCMElement.vsCMElementInterface || ParentElement.Kind == vsCMElement.vsCMElementEnum ? vsCMAccess.vsCMAccessPublic
                     : ParentElement.Kind == vsCMElement.vsCMElementProperty ? ParentElement.Access // an accessor without a modifier
-                    : Model.IsVB && Kind != vsCMElement.vsCMElementVariable ? vsCMAccess.vsCMAccessPublic : vsCMAccess.vsCMAccessPrivate;
+                    : Model.IsVB && (Kind != vsCMElement.vsCMElementVariable || ParentElement.Kind == vsCMElement.vsCMElementStruct) ? vsCMAccess.vsCMAccessPublic : vsCMAccess.vsCMAccessPrivate;
                 return m.Contains("withevents") ? access | vsCMAccess.vsCMAccessWithEvents : access;
             }
         }
@@ -368,6 +368,9 @@ namespace VisualStudio
 
         protected static string AsText(VB.Syntax.AsClauseSyntax a) =>
             a is VB.Syntax.SimpleAsClauseSyntax s ? s.Type.ToString() : a is VB.Syntax.AsNewClauseSyntax n && n.NewExpression is VB.Syntax.ObjectCreationExpressionSyntax o ? o.Type.ToString() : null;
+        // VB writes an array's ranks on the name too: a() As Integer, b(5) As Integer.
+        protected static string Ranks(VB.Syntax.ModifiedIdentifierSyntax i) =>
+            i == null ? "" : (i.ArrayBounds == null ? "" : "(" + new string(',', i.ArrayBounds.Arguments.Count - 1) + ")") + string.Concat(i.ArrayRankSpecifiers);
 
         /// <summary>The declared type as a CodeTypeRef.</summary>
         public CodeTypeRef Type => Host.Wrap<CodeTypeRef>(new TypeRefX(TypeText()));
@@ -482,7 +485,7 @@ namespace VisualStudio
         public object InitExpression => (NameToken?.Parent?.Parent as VB.Syntax.VariableDeclaratorSyntax)?.Initializer?.Value.ToString() ?? (NameToken?.Parent as CS.Syntax.VariableDeclaratorSyntax)?.Initializer?.Value.ToString()
             ?? (Node as CS.Syntax.EnumMemberDeclarationSyntax)?.EqualsValue?.Value.ToString() ?? (Node as VB.Syntax.EnumMemberDeclarationSyntax)?.Initializer?.Value.ToString() ?? "";
         protected override string TypeText() =>
-            NameToken is SyntaxToken t && t.Parent?.Parent is VB.Syntax.VariableDeclaratorSyntax d ? AsText(d.AsClause) ?? "Object" : ParentElement?.Kind == vsCMElement.vsCMElementEnum ? ParentElement.Name : base.TypeText();
+            NameToken is SyntaxToken t && t.Parent?.Parent is VB.Syntax.VariableDeclaratorSyntax d ? (AsText(d.AsClause) ?? "Object") + Ranks(t.Parent as VB.Syntax.ModifiedIdentifierSyntax) : ParentElement?.Kind == vsCMElement.vsCMElementEnum ? ParentElement.Name : base.TypeText();
     }
 
     [As(typeof(CodeEvent), typeof(CodeElement), typeof(CodeElement2))]
@@ -501,6 +504,7 @@ namespace VisualStudio
             | (Has("optional") || Node is CS.Syntax.ParameterSyntax c && c.Default != null ? vsCMParameterKind.vsCMParameterKindOptional : 0)
             | (Has("paramarray", "params") ? vsCMParameterKind.vsCMParameterKindParamArray : 0);
         public string DefaultValue => (Node as VB.Syntax.ParameterSyntax)?.Default?.Value.ToString() ?? (Node as CS.Syntax.ParameterSyntax)?.Default?.Value.ToString() ?? "";
+        protected override string TypeText() => base.TypeText() + Ranks((Node as VB.Syntax.ParameterSyntax)?.Identifier);
     }
 
     /// <summary>An attribute: its name, its argument text and the arguments one by one.</summary>
