@@ -67,7 +67,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
         _wizardPanel = New ItemMover(HostProperty)
         ' The move buttons and the tooltip are handed to the mover, which raises BeforeMove,
         ' AfterMove, ItemFilter and ItemRenumbered back to this view.
-        _wizardPanel.Initialize(TabIndexList, Me.ToolTip, MoveUpButton, MoveDownButton, HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.MoveableItemsListView).ImageList, AddInSupport.ItemLevelMode.Standard)
+        _wizardPanel.Initialize(TabIndexList, Me.ToolTip, MoveUpButton, MoveDownButton, HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.MoveableItemsListView).ImageList, AddInSupport.ItemLevelMode.Indentation)
         TabIndexList.SmallImageList = HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
     End Sub
 

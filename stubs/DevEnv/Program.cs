@@ -275,6 +275,8 @@ static class Program
         void Raise(string name) => typeof(Control).GetMethod(name, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(box, new object[] { EventArgs.Empty });
         Raise("OnEnter");
         box.Text = p[2];
+        // Mono's property grid sets the value when Enter is pressed in its box (or on a click elsewhere), not on leaving it.
+        for (var c = box.Parent; c != null; c = c.Parent) if (c is PropertyGrid) typeof(Control).GetMethod("ProcessDialogKey", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(box, new object[] { Keys.Enter });
         Raise("OnLeave");
         Application.DoEvents();
         Console.WriteLine("type \"" + p[1] + "\" -> \"" + p[2] + "\"");

@@ -12,6 +12,8 @@ using System.Windows.Forms;
 using EnvDTE;
 using Microsoft.CodeAnalysis.VisualBasic;
 using Microsoft.CodeAnalysis.VisualBasic.Syntax;
+using SyntaxNode = Microsoft.CodeAnalysis.SyntaxNode;
+using CS = Microsoft.CodeAnalysis.CSharp.Syntax;
 using Window = EnvDTE.Window;
 using Document = EnvDTE.Document;
 
@@ -332,6 +334,12 @@ namespace VisualStudio
         public readonly IDesignerHost DesignerHost;
         readonly Dictionary<string, object> names = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
 
+        static DesignerX()
+        {
+            TypeDescriptor.AddAttributes(typeof(ToolStrip), new DesignerAttribute(typeof(ToolStripDesignerX)));
+            TypeDescriptor.AddAttributes(typeof(ToolStripDropDownItem), new DesignerAttribute(typeof(ToolStripItemDesignerX)));
+        }
+
         public DesignerX(DocumentX doc)
         {
             var services = new ServiceContainer();
@@ -342,12 +350,15 @@ namespace VisualStudio
             ((IExtenderProviderService)Surface.GetService(typeof(IExtenderProviderService)))?.AddExtenderProvider(new DesignPropertiesX());
             var root = (Form)DesignerHost.RootComponent;
             root.Site.Name = System.IO.Path.GetFileNameWithoutExtension(doc.FullName);
-            var designerFile = System.IO.Path.ChangeExtension(doc.FullName, ".Designer.vb");
+            var designerFile = System.IO.Path.ChangeExtension(doc.FullName, ".Designer" + System.IO.Path.GetExtension(doc.FullName));
             if (!File.Exists(designerFile)) return;
             var tree = VisualBasicSyntaxTree.ParseText(File.ReadAllText(designerFile));
             var init = tree.GetRoot().DescendantNodes().OfType<MethodBlockSyntax>().FirstOrDefault(m => m.SubOrFunctionStatement.Identifier.Text == "InitializeComponent");
             foreach (var st in init?.Statements ?? default)
                 try { Run(st, root); } catch (Exception) { }
+            if (designerFile.EndsWith(".cs")) // a C# form (FORM.Designer.cs): the same statements in C#
+                foreach (var st in Microsoft.CodeAnalysis.CSharp.CSharpSyntaxTree.ParseText(File.ReadAllText(designerFile)).GetRoot().DescendantNodes().OfType<CS.MethodDeclarationSyntax>().FirstOrDefault(m => m.Identifier.Text == "InitializeComponent")?.Body?.Statements ?? default)
+                    try { RunCs(st, root); } catch (Exception) { }
             foreach (IComponent c in DesignerHost.Container.Components) loaded[c] = Values(c);
             var opened = new Stack<string>();
             DesignerHost.TransactionOpened += (s, e) => opened.Push(((IDesignerHost)s).TransactionDescription);
@@ -380,54 +391,96 @@ namespace VisualStudio
             return string.Join(" | ", new[] { c.Site?.Name, now.TryGetValue("Text", out var t) ? t : "", now.TryGetValue("TabIndex", out var i) ? i : "" }) + (changed.Any() ? "  " + string.Join(", ", changed) : "");
         }));
 
-        /// <summary>Runs the plain statements of InitializeComponent: Me.x = New T(), Me.x.P = v, Me.x.Controls.Add(Me.y).</summary>
+        /// <summary>Runs the plain statements of InitializeComponent: Me.x = New T(), Me.x.P = v, Me.x.Controls.Add(Me.y), Me.x.Items.AddRange(New T() {Me.y}).</summary>
         void Run(StatementSyntax st, Form root)
         {
             if (st is AssignmentStatementSyntax a && a.Left is MemberAccessExpressionSyntax left)
-            {
-                if (a.Right is ObjectCreationExpressionSyntax create && left.Expression is MeExpressionSyntax)
-                {
-                    var type = FindType(create.Type.ToString());
-                    if (typeof(IComponent).IsAssignableFrom(type))
-                    {
-                        // Mono's designer gives a new control its name as text; a loaded control has only the text InitializeComponent sets.
-                        var component = names[left.Name.ToString()] = DesignerHost.CreateComponent(type, left.Name.ToString());
-                        if (component is Control control && control.Text == left.Name.ToString()) control.Text = "";
-                        return;
-                    }
-                }
-                var owner = Eval(left.Expression, root);
-                var prop = TypeDescriptor.GetProperties(owner)[left.Name.ToString()];
-                prop?.SetValue(owner, Convert(Eval(a.Right, root), prop.PropertyType));
-            }
-            else if (st is ExpressionStatementSyntax e && e.Expression is InvocationExpressionSyntax call && call.Expression is MemberAccessExpressionSyntax m && m.Name.ToString() == "Add"
-                && m.Expression is MemberAccessExpressionSyntax coll && coll.Name.ToString() == "Controls")
-                ((Control)Eval(coll.Expression, root)).Controls.Add((Control)Eval(call.ArgumentList.Arguments[0].GetExpression(), root));
+                Assign(left.Expression, left.Name.ToString(), a.Right is ObjectCreationExpressionSyntax create && left.Expression is MeExpressionSyntax ? create.Type.ToString() : null, a.Right, root);
+            else if (st is ExpressionStatementSyntax e && e.Expression is InvocationExpressionSyntax call && call.Expression is MemberAccessExpressionSyntax m)
+                Call(m.Expression, m.Name.ToString(), call.ArgumentList.Arguments.Select(x => x.GetExpression()), root);
         }
 
-        object Eval(ExpressionSyntax e, Form root)
+        /// <summary>The same statements in C#: this.x = new T(); this.x.P = v; this.x.Controls.Add(this.y); this.x.Items.AddRange(new T[] { this.y });</summary>
+        void RunCs(CS.StatementSyntax st, Form root)
+        {
+            var e = (st as CS.ExpressionStatementSyntax)?.Expression;
+            if (e is CS.AssignmentExpressionSyntax a && a.OperatorToken.Text == "=" && a.Left is CS.MemberAccessExpressionSyntax left)
+                Assign(left.Expression, left.Name.ToString(), a.Right is CS.ObjectCreationExpressionSyntax create && left.Expression is CS.ThisExpressionSyntax ? create.Type.ToString() : null, a.Right, root);
+            else if (e is CS.InvocationExpressionSyntax call && call.Expression is CS.MemberAccessExpressionSyntax m)
+                Call(m.Expression, m.Name.ToString(), call.ArgumentList.Arguments.Select(x => x.Expression), root);
+        }
+
+        /// <summary>owner.name = value; a component of the form when the value creates one (created: its type's name).</summary>
+        void Assign(SyntaxNode owner, string name, string created, SyntaxNode value, Form root)
+        {
+            var type = created == null ? null : FindType(created);
+            if (typeof(IComponent).IsAssignableFrom(type))
+            {
+                // Mono's designer gives a new control its name as text; a loaded control has only the text InitializeComponent sets.
+                var component = names[name] = DesignerHost.CreateComponent(type, name);
+                if (component is Control control && control.Text == name) control.Text = "";
+                return;
+            }
+            var o = Eval(owner, root);
+            var prop = TypeDescriptor.GetProperties(o)[name];
+            prop?.SetValue(o, Convert(Eval(value, root), prop.PropertyType));
+        }
+
+        /// <summary>x.Controls.Add(y) puts a control in its parent, x.AddRange(array) puts the items in a collection (e.g. a menu's).</summary>
+        void Call(SyntaxNode x, string method, IEnumerable<SyntaxNode> args, Form root)
+        {
+            if (method == "Add" && Eval(x, root) is Control.ControlCollection controls)
+                controls.Add((Control)Eval(args.First(), root));
+            else if (method == "AddRange" && Eval(x, root) is object items && Eval(args.First(), root) is Array array)
+                items.GetType().GetMethod("AddRange", new[] { array.GetType() }).Invoke(items, new object[] { array });
+        }
+
+        object Eval(SyntaxNode e, Form root)
         {
             switch (e)
             {
-                case MeExpressionSyntax _: return root;
+                case MeExpressionSyntax or CS.ThisExpressionSyntax: return root;
                 case LiteralExpressionSyntax l: return l.Token.Value;
+                case CS.LiteralExpressionSyntax l: return l.Token.Value;
                 case UnaryExpressionSyntax u: return -System.Convert.ToDouble(Eval(u.Operand, root));
-                case ObjectCreationExpressionSyntax n:
-                    var args = n.ArgumentList?.Arguments.Select(x => Eval(x.GetExpression(), root)).ToArray() ?? new object[0];
-                    var t = FindType(n.Type.ToString());
-                    var ctor = t.GetConstructors().First(c => c.GetParameters().Length == args.Length);
-                    return ctor.Invoke(ctor.GetParameters().Select((p, i) => Convert(args[i], p.ParameterType)).ToArray());
-                case MemberAccessExpressionSyntax m when m.Expression is MeExpressionSyntax && names.TryGetValue(m.Name.ToString(), out var c): return c;
-                case MemberAccessExpressionSyntax m:
-                    var enumType = FindType(m.Expression.ToString());
-                    if (enumType != null) return Enum.Parse(enumType, m.Name.ToString());
-                    var owner = Eval(m.Expression, root);
-                    return TypeDescriptor.GetProperties(owner)[m.Name.ToString()].GetValue(owner);
-                case BinaryExpressionSyntax b when b.OperatorToken.Text.Equals("Or", StringComparison.OrdinalIgnoreCase):
-                    var x = Eval(b.Left, root);
-                    return Enum.ToObject(x.GetType(), System.Convert.ToInt64(x) | System.Convert.ToInt64(Eval(b.Right, root)));
+                case CS.PrefixUnaryExpressionSyntax u: return -System.Convert.ToDouble(Eval(u.Operand, root));
+                case CS.ParenthesizedExpressionSyntax p: return Eval(p.Expression, root);
+                case CS.CastExpressionSyntax c: return Convert(Eval(c.Expression, root), FindType(c.Type.ToString()));
+                case ObjectCreationExpressionSyntax n: return Create(FindType(n.Type.ToString()), n.ArgumentList?.Arguments.Select(x => Eval(x.GetExpression(), root)).ToArray() ?? new object[0]);
+                case CS.ObjectCreationExpressionSyntax n: return Create(FindType(n.Type.ToString()), n.ArgumentList?.Arguments.Select(x => Eval(x.Expression, root)).ToArray() ?? new object[0]);
+                case ArrayCreationExpressionSyntax n: return NewArray(FindType(n.Type.ToString()), n.Initializer.Initializers.Select(x => Eval(x, root)).ToArray());
+                case CS.ArrayCreationExpressionSyntax n: return NewArray(FindType(n.Type.ElementType.ToString()), n.Initializer.Expressions.Select(x => Eval(x, root)).ToArray());
+                case MemberAccessExpressionSyntax m: return Member(m.Expression, m.Name.ToString(), root);
+                case CS.MemberAccessExpressionSyntax m: return Member(m.Expression, m.Name.ToString(), root);
+                case BinaryExpressionSyntax b when b.OperatorToken.Text.Equals("Or", StringComparison.OrdinalIgnoreCase): return Or(Eval(b.Left, root), Eval(b.Right, root));
+                case CS.BinaryExpressionSyntax b when b.OperatorToken.Text == "|": return Or(Eval(b.Left, root), Eval(b.Right, root));
             }
             throw new NotSupportedException(e.ToString());
+        }
+
+        static object Create(Type t, object[] args)
+        {
+            var ctor = t.GetConstructors().First(c => c.GetParameters().Length == args.Length);
+            return ctor.Invoke(ctor.GetParameters().Select((p, i) => Convert(args[i], p.ParameterType)).ToArray());
+        }
+
+        static object Or(object x, object y) => Enum.ToObject(x.GetType(), System.Convert.ToInt64(x) | System.Convert.ToInt64(y));
+
+        static Array NewArray(Type t, object[] items)
+        {
+            var array = Array.CreateInstance(t, items.Length);
+            items.CopyTo(array, 0);
+            return array;
+        }
+
+        /// <summary>x.name: a component of the form (Me.name), an enumeration's value or a property's.</summary>
+        object Member(SyntaxNode x, string name, Form root)
+        {
+            if (x is MeExpressionSyntax or CS.ThisExpressionSyntax && names.TryGetValue(name, out var c)) return c;
+            var enumType = FindType(x.ToString());
+            if (enumType != null) return Enum.Parse(enumType, name);
+            var owner = Eval(x, root);
+            return TypeDescriptor.GetProperties(owner)[name].GetValue(owner);
         }
 
         static object Convert(object v, Type t) => v == null || t.IsInstanceOfType(v) ? v : t.IsEnum ? Enum.ToObject(t, v) : System.Convert.ChangeType(v, t);
@@ -438,6 +491,17 @@ namespace VisualStudio
             return new[] { typeof(Form), typeof(Point), typeof(object) }.Select(t => t.Assembly.GetType(name)).FirstOrDefault(t => t != null)
                 ?? new[] { "System.Windows.Forms.", "System.Drawing." }.Select(ns => typeof(Form).Assembly.GetType(ns + name) ?? typeof(Point).Assembly.GetType(ns + name)).FirstOrDefault(t => t != null);
         }
+    }
+
+    /// <summary>As Visual Studio's tool strip designers (Mono has none): a menu's or tool strip's items, and a menu item's drop-down items, are the components it holds.</summary>
+    public sealed class ToolStripDesignerX : System.Windows.Forms.Design.ControlDesigner
+    {
+        public override ICollection AssociatedComponents => ((ToolStrip)Control).Items;
+    }
+
+    public sealed class ToolStripItemDesignerX : ComponentDesigner
+    {
+        public override ICollection AssociatedComponents => ((ToolStripDropDownItem)Component).DropDownItems;
     }
 
     /// <summary>As Visual Studio's designer, gives every component the design-time properties Name (its site's name) and Modifiers (Friend by default).</summary>
