@@ -436,7 +436,7 @@ Namespace AddInSupport
         MatchCase = 1024
         MatchInHiddenText = 2048
         MatchWholeWord = 4096
-        MultipleNames = 8192
+        MultipleNames = RegularExpression
         RegularExpression = 16384
         SkipComments = 32768
         SkipStrings = 65536

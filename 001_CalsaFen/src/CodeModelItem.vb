@@ -484,11 +484,17 @@ Friend Class CodeModelItem
         Return result
     End Function
 
+    ''' <summary>
+    ''' The names of the member's Implements clause ("IRunner.Run"), none without one.
+    ''' </summary>
     Friend Function GetParameterNames() As List(Of String)
         Dim result As New List(Of String)
-        For Each parameter As CodeModelItem In If(Me.Parameters(), New List(Of CodeModelItem))
-            result.Add(parameter.Name())
-        Next
+        Dim clause As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(Me.GetDeclarationText(AddInSupport.DeclarationKind.Complete), "\sImplements\s+(.+)$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        If clause.Success Then
+            For Each implementedName As String In System.Text.RegularExpressions.Regex.Split(clause.Groups(1).Value, ",(?![^(]*\))")
+                result.Add(implementedName.Trim())
+            Next
+        End If
         Return result
     End Function
 
@@ -1343,8 +1349,8 @@ Friend Class CodeModelItem
 
     ''' <summary>
     ''' The type of the element (or of the accessor the role names, for a local declaration)
-    ''' as a symbol, resolved with the resolver of its project taken from resolvers (made and
-    ''' kept there when missing).
+    ''' as a symbol, resolved in its enclosing type with the resolver of its project taken from
+    ''' resolvers (made and kept there when missing).
     ''' </summary>
     Friend Function GetOrCreateMember(ByVal resolvers As Dictionary(Of String, SymbolResolver), ByVal role As Definitions.DeclarationRole) As ResolvedSymbol
         If _isLocal Then
@@ -1363,7 +1369,7 @@ Friend Class CodeModelItem
         If resolver Is Nothing Then
             Return Nothing
         End If
-        Return resolver.ResolveType(typeName, role, context, Me.GetParent(), Me.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole), Definitions.ErrorPolicy.Silent)
+        Return resolver.ResolveType(typeName, role, context, Me.FindEnclosingType(), Me.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole), Definitions.ErrorPolicy.Silent)
     End Function
 
     ''' <summary>

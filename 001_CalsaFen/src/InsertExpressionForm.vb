@@ -489,6 +489,28 @@ Friend Class InsertExpressionForm
             AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.RemoveHandlerEventCode))
         End If
 
+        ' Find text's compose line: the found text and its line, the file and the code element.
+        If (variableExpressionType And Definitions.ConditionFlags.FoundText) <> 0 Then
+            AddVariablesSeparatorLineOnce(first)
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.FoundText))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.FoundLines))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.TextBeforeFound))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.TextAfterFound))
+        End If
+        If (variableExpressionType And Definitions.ConditionFlags.FileName) <> 0 Then
+            AddVariablesSeparatorLineOnce(first)
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ModuleName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ModuleNameNoExtension))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ModuleFolder))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ModuleFullPath))
+        End If
+        If (variableExpressionType And Definitions.ConditionFlags.CodeElement) <> 0 Then
+            AddVariablesSeparatorLineOnce(first)
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ClassName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.ClassCanonicalName))
+            AddLine(_Connect.Placeholders(Definitions.ExpressionItemId.MemberName))
+        End If
+
     End Sub
 
     ''' <summary>

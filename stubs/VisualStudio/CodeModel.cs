@@ -394,7 +394,11 @@ namespace VisualStudio
             : ((Node as CS.Syntax.BaseTypeDeclarationSyntax)?.BaseList?.Types.Select(t => t.Type.ToString()) ?? Enumerable.Empty<string>())
                 .Select(n => (n, Kind == vsCMElement.vsCMElementInterface || System.Text.RegularExpressions.Regex.IsMatch(n.Split('.').Last(), "^I[A-Z]")));
         CodeElements Types(bool interfaces) => Host.Wrap<CodeElements>(new CodeElementsX(BaseNames.Where(b => b.isInterface == interfaces && (Kind != vsCMElement.vsCMElementInterface || interfaces == false))
-            .Select(b => (object)Model.All(Model.Top).FirstOrDefault(e => e.IsCodeType && e.Name == b.name) ?? new RefTypeX(Model, b.name, b.isInterface)), this));
+            .Select(b => (object)Model.All(Model.Top).FirstOrDefault(e => e.IsCodeType && e.Name == b.name) ?? Elsewhere(b.name) ?? new RefTypeX(Model, b.name, b.isInterface)), this));
+        // As in Visual Studio, a base declared in another file of the solution is its element there (read from the files as saved).
+        object Elsewhere(string name) => Model.Item.Project.Solution.AllProjects.SelectMany(p => p.Items.All()).Where(i => System.IO.File.Exists(i.Path ?? "") && (i.Path.EndsWith(".vb") || i.Path.EndsWith(".cs"))).Select(CodeModelX.For)
+            .SelectMany(m => m.All(m.Elements(m.IsVB ? VB.VisualBasicSyntaxTree.ParseText(System.IO.File.ReadAllText(m.Item.Path)).GetRoot() : CS.CSharpSyntaxTree.ParseText(System.IO.File.ReadAllText(m.Item.Path)).GetRoot(), null)))
+            .FirstOrDefault(e => e.IsCodeType && e.Name == name);
         public CodeElements Bases => Types(false);
         public CodeElements ImplementedInterfaces => Types(true);
         IEnumerable<ElementX> Ancestors() { for (var e = ParentElement; e != null; e = e.ParentElement) yield return e; }
