@@ -174,7 +174,13 @@ Friend Class CodeModelItem
                 Case vsCMFunction.vsCMFunctionPropertySet, vsCMFunction.vsCMFunctionPropertyLet
                     result = AddInSupport.MemberRole.PropertySet
                 Case Else
-                    If Me.IsDeclareMethod() Then
+                    If TypeOf method.Parent Is CodeEvent Then
+                        ' A custom event's accessor: the role whose keyword starts its header.
+                        Dim header As String = Me.GetDeclarationText(AddInSupport.DeclarationKind.Complete)
+                        For Each role As AddInSupport.MemberRole In New AddInSupport.MemberRole() {AddInSupport.MemberRole.EventAdd, AddInSupport.MemberRole.EventRemove, AddInSupport.MemberRole.EventRaise}
+                            If result = AddInSupport.MemberRole.None AndAlso header.StartsWith(LanguageSyntax.DeclarationKeyword(Me.GetLanguage(), AddInSupport.DeclarationKind.Method, role)) Then result = role
+                        Next
+                    ElseIf Me.IsDeclareMethod() Then
                         result = If(Me.HasReturnValue(), AddInSupport.MemberRole.DeclareFunction, AddInSupport.MemberRole.DeclareSub)
                     Else
                         result = If(Me.HasReturnValue(), AddInSupport.MemberRole.Function, AddInSupport.MemberRole.Sub)

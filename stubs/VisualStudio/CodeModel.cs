@@ -232,7 +232,11 @@ namespace VisualStudio
         protected IEnumerable<string> Modifiers => (GetValue(Head, "Modifiers") is SyntaxTokenList l ? l : default).Select(t => t.ValueText.ToLowerInvariant());
         protected bool Has(params string[] words) => Modifiers.Any(words.Contains);
         public List<ElementX> Kids => kids ?? (kids = Model.Elements(Model.IsVB || !(Node is CS.Syntax.BaseNamespaceDeclarationSyntax || Node is CS.Syntax.BaseTypeDeclarationSyntax) ? Node : Node, this)
-            .Where(e => !(e is AttrX) && IsContainer).ToList());
+            .Where(e => !(e is AttrX) && IsContainer).Concat(Accessors).ToList());
+        // A property's or custom event's children are its accessors, named as it.
+        IEnumerable<ElementX> Accessors => Kind != vsCMElement.vsCMElementProperty && Kind != vsCMElement.vsCMElementEvent ? Enumerable.Empty<ElementX>()
+            : Node.ChildNodes().SelectMany(n => n is CS.Syntax.AccessorListSyntax ? n.ChildNodes() : new[] { n }).Where(n => n is VB.Syntax.AccessorBlockSyntax || n is CS.Syntax.AccessorDeclarationSyntax)
+                .Select(n => new FunctionX(Model, vsCMElement.vsCMElementFunction, n, this, NameToken ?? GetValue(Head, "Identifier") as SyntaxToken? ?? GetValue(Head, "ThisKeyword") as SyntaxToken?));
         bool IsContainer => Kind == vsCMElement.vsCMElementNamespace || IsCodeType;
 
         public vsCMElement Kind { get; }
@@ -448,7 +452,7 @@ namespace VisualStudio
         public FunctionX(CodeModelX m, vsCMElement k, SyntaxNode n, ElementX p, SyntaxToken? name = null) : base(m, k, n, p, name) { }
         string Accessor => (Head as VB.Syntax.AccessorStatementSyntax)?.AccessorKeyword.ValueText ?? (Node as CS.Syntax.AccessorDeclarationSyntax)?.Keyword.ValueText;
         public vsCMFunction FunctionKind =>
-            Accessor != null ? (Accessor.Equals("get", StringComparison.OrdinalIgnoreCase) ? vsCMFunction.vsCMFunctionPropertyGet : vsCMFunction.vsCMFunctionPropertySet)
+            Accessor != null && ParentElement?.Kind == vsCMElement.vsCMElementProperty ? (Accessor.Equals("get", StringComparison.OrdinalIgnoreCase) ? vsCMFunction.vsCMFunctionPropertyGet : vsCMFunction.vsCMFunctionPropertySet)
             : Head is VB.Syntax.SubNewStatementSyntax || Node is CS.Syntax.ConstructorDeclarationSyntax ? vsCMFunction.vsCMFunctionConstructor
             : Node is CS.Syntax.DestructorDeclarationSyntax ? vsCMFunction.vsCMFunctionDestructor
             : Head is VB.Syntax.OperatorStatementSyntax || Node is CS.Syntax.OperatorDeclarationSyntax || Node is CS.Syntax.ConversionOperatorDeclarationSyntax ? vsCMFunction.vsCMFunctionOperator

@@ -134,9 +134,9 @@ Public Class QualityReviewTests
             "        public void Stock()", "        {", "            Account plums;", "            StringBuilder figs = new StringBuilder();", "        }", "    }", "}"}))
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Grocer.vb"), String.Join(vbLf, {"Imports System.Text", "Public Class Grocer", "    Public Sub Sell()",
             "        Dim melons As Customer", "        Dim grapes As New StringBuilder", "#If False Then", "        Dim kiwis As Nowhere", "#End If", "    End Sub", "End Class"}))
-        ' The sixth result: Branch's customer, plums, figs, CustomerForm's customer, melons, grapes.
+        ' The seventh result: Account's total (in a getter), Branch's customer, plums, figs, CustomerForm's customer, melons, grapes.
         Dim output As String = start.Run("/command", "ReviewQuality", "/answer", "Nomenclature", "/command", "NextResult", "/command", "NextResult", "/command", "NextResult",
-                                         "/command", "NextResult", "/command", "NextResult", "/command", "NextResult")
+                                         "/command", "NextResult", "/command", "NextResult", "/command", "NextResult", "/command", "NextResult")
 
         Assert.Contains("Stock()" & vbLf & "              plums" & vbLf & "                [NomenclatureRulesReview]", output)
         Assert.Contains(vbLf & "              figs" & vbLf & "                [NomenclatureRulesReview]", output)
