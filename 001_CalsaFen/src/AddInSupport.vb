@@ -130,7 +130,8 @@ Namespace AddInSupport
         [Event] = 9
         EventAccessor = 10
         Field = 11
-        Indexer = 12
+        ' C#'s indexer is VB's default property: one kind under the name each language uses.
+        Indexer = DefaultProperty
         [Interface] = 13
         Method = 14
         [Module] = 15

@@ -164,7 +164,7 @@ Friend Class CodeModelItem
                 Case vsCMFunction.vsCMFunctionDestructor
                     result = AddInSupport.MemberRole.Destructor
                 Case vsCMFunction.vsCMFunctionOperator
-                    If method.Name.Contains("Implicit") OrElse method.Name.Contains("Explicit") OrElse method.Name.Contains("CType") Then
+                    If System.Text.RegularExpressions.Regex.IsMatch(method.Name, "Implicit|Explicit|CType", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
                         result = AddInSupport.MemberRole.ConversionOperator
                     Else
                         result = AddInSupport.MemberRole.Operator

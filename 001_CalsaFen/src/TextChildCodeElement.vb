@@ -410,8 +410,6 @@ Friend Class TextChildCodeElement
                 s = Enum_StaticConstructor
             Case AddInSupport.CodeElementKind.ConversionOperator
                 s = Enum_ConversionOperator
-            Case AddInSupport.CodeElementKind.DefaultProperty
-                s = Enum_DefaultProperty
         End Select
         Return s
     End Function
@@ -439,7 +437,7 @@ Friend Class TextChildCodeElement
             Case AddInSupport.CodeElementKind.Property
                 s = addIn.GetString("TextCodeElementKindProperty")
             Case AddInSupport.CodeElementKind.Indexer
-                s = addIn.GetString("TextCodeElementKindIndexer")
+                s = addIn.GetString(If(LanguageSyntax.IsCSharpLanguage(language), "TextCodeElementKindIndexer", "TextCodeElementKindDefaultProperty"))
             Case AddInSupport.CodeElementKind.Method
                 s = addIn.GetString("TextCodeElementKindMethod")
             Case AddInSupport.CodeElementKind.Constructor
@@ -456,8 +454,6 @@ Friend Class TextChildCodeElement
                 s = addIn.GetString("TextCodeElementKindStaticConstructor")
             Case AddInSupport.CodeElementKind.ConversionOperator
                 s = addIn.GetString("TextCodeElementKindConversionOperator")
-            Case AddInSupport.CodeElementKind.DefaultProperty
-                s = addIn.GetString("TextCodeElementKindDefaultProperty")
             Case AddInSupport.CodeElementKind.PropertyGetter
                 s = LanguageSyntax.DeclarationKeyword(language, AddInSupport.DeclarationKind.Method, AddInSupport.MemberRole.PropertyGet)
             Case AddInSupport.CodeElementKind.PropertySetter

@@ -243,6 +243,9 @@ namespace VisualStudio
                 if (NameToken is SyntaxToken t) return t.ValueText;
                 var id = GetValue(Head, "Identifier");
                 if (id is SyntaxToken token) return token.ValueText;
+                // As in Visual Studio, a C# indexer is named "this" and a conversion operator "implicit operator int".
+                if (Head is CS.Syntax.IndexerDeclarationSyntax) return "this";
+                if (Head is CS.Syntax.ConversionOperatorDeclarationSyntax c) return c.ImplicitOrExplicitKeyword.ValueText + " operator " + c.Type;
                 var name = Get<SyntaxNode>(Head, "Name") ?? Get<SyntaxNode>(Head, "Type");
                 if (name != null) return name.ToString();
                 if (Head is VB.Syntax.SubNewStatementSyntax) return "New";
