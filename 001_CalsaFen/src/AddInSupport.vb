@@ -359,8 +359,8 @@ Namespace AddInSupport
         SharedField = ModuleField
         SharedVariable = ModuleField
         Signature = 47
-        StructConstant = Constant
-        StructField = Field
+        StructConstant = 48
+        StructField = 49
         [Structure] = 50
         UnionBlock = 51
         Variable = Field

@@ -168,7 +168,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                     ' Consecutive fields, constants, events, delegates, external declarations
                     ' and enum members stay together. A blank line appears only where the kind
                     ' changes or where the item's leading text starts with a line comment.
-                    Case AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.Event, AddInSupport.DeclarationKind.Delegate, AddInSupport.DeclarationKind.ExternalDeclaration, AddInSupport.DeclarationKind.EnumMember
+                    Case AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.StructField, AddInSupport.DeclarationKind.StructConstant, AddInSupport.DeclarationKind.Event, AddInSupport.DeclarationKind.Delegate, AddInSupport.DeclarationKind.ExternalDeclaration, AddInSupport.DeclarationKind.EnumMember
                         If (TypeOf (previous.Source()) Is CodeModelItem) AndAlso _
                             (CType(previous.Source(), CodeModelItem).GetKind() <> t) Then
                             x = True

@@ -123,6 +123,8 @@ Friend Class CodeModelItem
                 Return AddInSupport.DeclarationKind.Delegate
             Case vsCMElement.vsCMElementFunction
                 Return AddInSupport.DeclarationKind.Method
+            Case vsCMElement.vsCMElementDeclareDecl
+                Return AddInSupport.DeclarationKind.ExternalDeclaration
             Case vsCMElement.vsCMElementProperty
                 Return AddInSupport.DeclarationKind.Property
             Case vsCMElement.vsCMElementEvent
@@ -134,10 +136,14 @@ Friend Class CodeModelItem
                 ElseIf Me.IsConstantVariable() Then
                     If parent IsNot Nothing AndAlso parent.GetKind() = AddInSupport.DeclarationKind.Module Then
                         Return AddInSupport.DeclarationKind.ModuleConstant
+                    ElseIf parent IsNot Nothing AndAlso parent.GetKind() = AddInSupport.DeclarationKind.Structure Then
+                        Return AddInSupport.DeclarationKind.StructConstant
                     End If
                     Return AddInSupport.DeclarationKind.Constant
                 ElseIf parent IsNot Nothing AndAlso parent.GetKind() = AddInSupport.DeclarationKind.Module Then
                     Return AddInSupport.DeclarationKind.ModuleField
+                ElseIf parent IsNot Nothing AndAlso parent.GetKind() = AddInSupport.DeclarationKind.Structure Then
+                    Return AddInSupport.DeclarationKind.StructField
                 End If
                 Return AddInSupport.DeclarationKind.Field
             Case vsCMElement.vsCMElementAttribute
@@ -181,7 +187,7 @@ Friend Class CodeModelItem
                     End If
             End Select
         ElseIf TypeOf _element Is CodeDelegate Then
-            result = If(Me.HasReturnValue(), AddInSupport.MemberRole.DelegateFunction, AddInSupport.MemberRole.DelegateSub)
+            result = If(Me.HasReturnValue(), AddInSupport.MemberRole.Function, AddInSupport.MemberRole.Sub)
         ElseIf TypeOf _element Is CodeProperty Then
             result = AddInSupport.MemberRole.Property
         ElseIf TypeOf _element Is CodeEvent Then
@@ -383,7 +389,8 @@ Friend Class CodeModelItem
             ElseIf TypeOf _element Is CodeFunction Then
                 parent = DirectCast(_element, CodeFunction).Parent
             ElseIf TypeOf _element Is CodeProperty Then
-                parent = DirectCast(_element, CodeProperty).Parent
+                ' CodeProperty.Parent is a class; Parent2 is also an interface or a structure.
+                parent = DirectCast(_element, CodeProperty2).Parent2
             ElseIf TypeOf _element Is CodeVariable Then
                 parent = DirectCast(_element, CodeVariable).Parent
             ElseIf TypeOf _element Is CodeEvent Then
@@ -837,10 +844,13 @@ Friend Class CodeModelItem
     End Function
 
     ''' <summary>
-    ''' The kind of method as written in the declaration ("Sub", "Function", "Property"...).
+    ''' The kind of method as written in the declaration ("Sub", "Function", "Property"...); an
+    ''' external declaration is a method declared with "Declare Function" or "Declare Sub".
     ''' </summary>
     Friend Function GetSignatureText() As String
-        Return LanguageSyntax.DeclarationKeyword(Me.GetLanguage(), Me.GetKind(), Me.GetMemberKind())
+        Dim kind As AddInSupport.DeclarationKind = Me.GetKind()
+        If kind = AddInSupport.DeclarationKind.ExternalDeclaration Then kind = AddInSupport.DeclarationKind.Method
+        Return LanguageSyntax.DeclarationKeyword(Me.GetLanguage(), kind, Me.GetMemberKind())
     End Function
 
     Private Function GetTypeRef() As CodeTypeRef

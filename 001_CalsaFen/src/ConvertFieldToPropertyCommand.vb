@@ -109,7 +109,7 @@ Friend Class ConvertFieldToPropertyCommand
                     EditHelper.MoveCursor(Host, point, AddInSupport.EditAction.FirstNonBlank)
                     field = CodeModelItem.FindElementInDocument(Host, point, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Any, AddInSupport.SearchScope.Containing, _
                         New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.Event, _
-                                                        AddInSupport.DeclarationKind.ModuleConstant, AddInSupport.DeclarationKind.ModuleField})
+                                                        AddInSupport.DeclarationKind.ModuleConstant, AddInSupport.DeclarationKind.ModuleField, AddInSupport.DeclarationKind.StructConstant, AddInSupport.DeclarationKind.StructField})
                     ' The scan stops at the first line without a field, so only the unbroken run
                     ' of field lines from the selection start is collected.
                     If field Is Nothing Then

@@ -330,7 +330,7 @@ Friend Class InsertCodeElementHeaderCommand
                             result = HeaderKinds.None
                         ' Constructors, destructors and Declare Sub statements share the
                         ' Subroutine header.
-                        Case MemberRole.Sub, MemberRole.Constructor, MemberRole.Destructor, MemberRole.DeclareSub
+                        Case MemberRole.Sub, MemberRole.Constructor, MemberRole.SharedConstructor, MemberRole.Destructor, MemberRole.DeclareSub
                             result = HeaderKinds.Subroutine
                         ' Any other member kind, including operators if reported here, gets
                         ' the Function header.

@@ -36,15 +36,15 @@ Partial Friend Class LanguageSyntax
                 baseName = "Delegate"
             Case AddInSupport.DeclarationKind.Event
                 baseName = "Event"
-            Case AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.ModuleField
+            Case AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.ModuleField, AddInSupport.DeclarationKind.StructField
                 baseName = "Field"
-            Case AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.ModuleConstant
+            Case AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.ModuleConstant, AddInSupport.DeclarationKind.StructConstant
                 baseName = "Constant"
             Case AddInSupport.DeclarationKind.EnumMember
                 baseName = "EnumMember"
             Case AddInSupport.DeclarationKind.Property
                 baseName = "Property"
-            Case AddInSupport.DeclarationKind.Method
+            Case AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.ExternalDeclaration
                 If memberKind = AddInSupport.MemberRole.Operator OrElse memberKind = AddInSupport.MemberRole.ConversionOperator Then
                     baseName = "Operator"
                 Else

@@ -969,7 +969,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                             ' Namespace
                             Me.WriteNamespace(element)
 
-                        Case AddInSupport.DeclarationKind.Method
+                        Case AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.ExternalDeclaration
 
                             ' Method
                             Me.WriteMethod(element, OverloadScope.Overloadable)
@@ -1480,7 +1480,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
             Case AddInSupport.DeclarationKind.Property
                 kindName = "Property"
 
-            Case AddInSupport.DeclarationKind.Method
+            Case AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.ExternalDeclaration
                 kindName = "Method"
 
             ' Three pairs of kinds share the labels "Constant" and "Field", so the label alone
@@ -2021,7 +2021,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
                     Select Case element.GetKind
 
-                        Case AddInSupport.DeclarationKind.Property, AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.ClassConstant, _
+                        Case AddInSupport.DeclarationKind.Property, AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.ExternalDeclaration, AddInSupport.DeclarationKind.ClassConstant, _
                              AddInSupport.DeclarationKind.ClassField, AddInSupport.DeclarationKind.ModuleConstant, AddInSupport.DeclarationKind.ModuleField, _
                              AddInSupport.DeclarationKind.StructConstant, AddInSupport.DeclarationKind.StructField
 

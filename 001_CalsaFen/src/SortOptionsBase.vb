@@ -215,7 +215,7 @@ Friend MustInherit Class SortOptionsBase
                 Else
                     Res = AddInSupport.CodeElementKind.Property
                 End If
-            Case AddInSupport.DeclarationKind.Method
+            Case AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.ExternalDeclaration
                 Select Case Var.GetMemberKind
                     Case AddInSupport.MemberRole.Constructor : Res = AddInSupport.CodeElementKind.Constructor
                     Case AddInSupport.MemberRole.Destructor : Res = AddInSupport.CodeElementKind.Destructor
@@ -230,9 +230,9 @@ Friend MustInherit Class SortOptionsBase
                 End Select
             ' Local variables and constants fall into the Field and Constant kinds, so the same
             ' rules cover them.
-            Case AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.SharedField, AddInSupport.DeclarationKind.LocalVariable
+            Case AddInSupport.DeclarationKind.Field, AddInSupport.DeclarationKind.SharedField, AddInSupport.DeclarationKind.StructField, AddInSupport.DeclarationKind.LocalVariable
                 Res = AddInSupport.CodeElementKind.Field
-            Case AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.SharedConstant, AddInSupport.DeclarationKind.LocalConstant
+            Case AddInSupport.DeclarationKind.Constant, AddInSupport.DeclarationKind.SharedConstant, AddInSupport.DeclarationKind.StructConstant, AddInSupport.DeclarationKind.LocalConstant
                 Res = AddInSupport.CodeElementKind.Constant
         End Select
 

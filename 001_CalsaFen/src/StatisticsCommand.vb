@@ -258,7 +258,7 @@ Friend NotInheritable Class StatisticsCommand
                     Case AddInSupport.DeclarationKind.[Interface]
                         counts.TaskCount += 1
                         hasChildren = True
-                    Case AddInSupport.DeclarationKind.Method
+                    Case AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.ExternalDeclaration
                         counts.HintCount += 1
                     Case AddInSupport.DeclarationKind.[Property]
                         counts.NoteCount += 1

@@ -27,7 +27,7 @@ namespace VisualStudio
             ["EnumBlock"] = vsCMElement.vsCMElementEnum, ["EnumDeclaration"] = vsCMElement.vsCMElementEnum,
             ["EnumMemberDeclaration"] = vsCMElement.vsCMElementVariable, ["FieldDeclaration"] = vsCMElement.vsCMElementVariable,
             ["MethodBlock"] = vsCMElement.vsCMElementFunction, ["ConstructorBlock"] = vsCMElement.vsCMElementFunction, ["OperatorBlock"] = vsCMElement.vsCMElementFunction,
-            ["MethodStatement"] = vsCMElement.vsCMElementFunction, ["DeclareStatement"] = vsCMElement.vsCMElementFunction, ["MethodDeclaration"] = vsCMElement.vsCMElementFunction,
+            ["MethodStatement"] = vsCMElement.vsCMElementFunction, ["DeclareStatement"] = vsCMElement.vsCMElementDeclareDecl, ["MethodDeclaration"] = vsCMElement.vsCMElementFunction,
             ["ConstructorDeclaration"] = vsCMElement.vsCMElementFunction, ["DestructorDeclaration"] = vsCMElement.vsCMElementFunction,
             ["OperatorDeclaration"] = vsCMElement.vsCMElementFunction, ["ConversionOperatorDeclaration"] = vsCMElement.vsCMElementFunction,
             ["PropertyBlock"] = vsCMElement.vsCMElementProperty, ["PropertyStatement"] = vsCMElement.vsCMElementProperty,
@@ -90,7 +90,7 @@ namespace VisualStudio
                 case vsCMElement.vsCMElementInterface: return new InterfaceX(this, kind, n, parent);
                 case vsCMElement.vsCMElementEnum: return new EnumX(this, kind, n, parent);
                 case vsCMElement.vsCMElementNamespace: return new NamespaceX(this, kind, n, parent);
-                case vsCMElement.vsCMElementFunction: return new FunctionX(this, kind, n, parent);
+                case vsCMElement.vsCMElementFunction: case vsCMElement.vsCMElementDeclareDecl: return new FunctionX(this, kind, n, parent);
                 case vsCMElement.vsCMElementProperty: return new PropertyX2(this, kind, n, parent);
                 case vsCMElement.vsCMElementVariable: return new VariableX(this, kind, n, parent, name);
                 case vsCMElement.vsCMElementEvent: return new EventX(this, kind, n, parent, name);
@@ -378,7 +378,7 @@ namespace VisualStudio
         {
             var t = Get<SyntaxNode>(Head, "AsClause") ?? Get<SyntaxNode>(Head, "ReturnType") ?? Get<SyntaxNode>(Head, "Type") ?? Get<SyntaxNode>(Get<SyntaxNode>(Head, "Declaration") ?? Head, "Type");
             if (t is VB.Syntax.AsClauseSyntax a) return AsText(a);
-            return t?.ToString() ?? (Head is VB.Syntax.MethodStatementSyntax m && m.SubOrFunctionKeyword.ValueText == "Sub" || Head is VB.Syntax.SubNewStatementSyntax ? "Void" : "Object");
+            return t?.ToString() ?? (GetValue(Head, "SubOrFunctionKeyword") is SyntaxToken k && k.ValueText == "Sub" || Head is VB.Syntax.SubNewStatementSyntax ? "Void" : "Object");
         }
     }
 
@@ -470,6 +470,8 @@ namespace VisualStudio
         public CodeFunction Getter => Accessor("Get");
         public CodeFunction Setter => Accessor("Set");
         public bool IsDefault => Has("default");
+        // As in Visual Studio, the parent of a property in an interface or a structure too (Parent is a class).
+        public CodeElement Parent2 => Host.Wrap<CodeElement>(ParentElement);
         public vsCMPropertyKind ReadWrite =>
             Has("readonly") || Node is CS.Syntax.BasePropertyDeclarationSyntax c && c.AccessorList != null && !c.AccessorList.Accessors.Any(a => !a.Keyword.IsKind(CS.SyntaxKind.GetKeyword)) || Node is CS.Syntax.PropertyDeclarationSyntax e && e.ExpressionBody != null ? vsCMPropertyKind.vsCMPropertyKindReadOnly
             : Has("writeonly") || Node is CS.Syntax.BasePropertyDeclarationSyntax w && w.AccessorList != null && !w.AccessorList.Accessors.Any(a => a.Keyword.IsKind(CS.SyntaxKind.GetKeyword)) ? vsCMPropertyKind.vsCMPropertyKindWriteOnly
