@@ -130,7 +130,8 @@ Namespace AddInSupport
         [Event] = 9
         EventAccessor = 10
         Field = 11
-        Indexer = 12
+        ' C#'s indexer is VB's default property: one kind under the name each language uses.
+        Indexer = DefaultProperty
         [Interface] = 13
         Method = 14
         [Module] = 15
@@ -358,8 +359,8 @@ Namespace AddInSupport
         SharedField = ModuleField
         SharedVariable = ModuleField
         Signature = 47
-        StructConstant = Constant
-        StructField = Field
+        StructConstant = 48
+        StructField = 49
         [Structure] = 50
         UnionBlock = 51
         Variable = Field
