@@ -107,7 +107,7 @@ Friend Class SortItemComparer
                 Else
                     '3- Both items match a rule, finding what sort by
                     EmSortBy = AddInSupport.SortingCriteria.SortByNameWithoutPrefixSuffixAndAttributes
-                    ' Two imports statements both get MinValue and have no rule, so Obj1 is
+                    ' Two head items of a kind (imports, Option statements, attributes) share a priority and have no rule, so Obj1 is
                     ' Nothing and the ByName default stays.
                     If Obj1 IsNot Nothing Then EmSortBy = Obj1.SortingCriteria
 
