@@ -40,12 +40,15 @@ Friend Class SortItemComparer
         If Obj Is Nothing Then
             Res = Integer.MaxValue
 
-            If TypeOf D.Source Is CodeModelItem AndAlso CType(D.Source, CodeModelItem).GetKind = AddInSupport.DeclarationKind.ImportStatement Then
-                Res = Integer.MinValue + 1
-            ElseIf TypeOf D.Source Is CodeModelItem AndAlso CType(D.Source, CodeModelItem).GetKind = AddInSupport.DeclarationKind.Other Then
-                Res = Integer.MinValue
-            ElseIf TypeOf D.Source Is CodeModelItem AndAlso CType(D.Source, CodeModelItem).GetKind = AddInSupport.DeclarationKind.Attribute Then
-                Res = Integer.MinValue + 2
+            If TypeOf D.Source Is CodeModelItem Then
+                Select Case CType(D.Source, CodeModelItem).GetKind
+                    Case AddInSupport.DeclarationKind.Other
+                        Res = Integer.MinValue
+                    Case AddInSupport.DeclarationKind.ImportStatement
+                        Res = Integer.MinValue + 1
+                    Case AddInSupport.DeclarationKind.Attribute
+                        Res = Integer.MinValue + 2
+                End Select
             End If
         Else
             Res = Obj.Index
