@@ -289,7 +289,8 @@ Friend Class MessageBoxDialog
     End Function
 
     ''' <summary>
-    ''' A string literal of the document's language; line breaks become vbCrLf or \r\n.
+    ''' A string literal of the document's language; line breaks become vbCrLf or \r\n, and in VB
+    ''' typographic quotes, which VB reads as quote marks, ChrW calls.
     ''' </summary>
     Private Function Quote(ByVal text As String) As String
         Dim lines() As String = text.Replace(vbCrLf, vbLf).Split(ControlChars.Lf)
@@ -300,7 +301,7 @@ Friend Class MessageBoxDialog
             Return """" & String.Join("\r\n", lines) & """"
         Else
             For i As Integer = 0 To lines.Length - 1
-                lines(i) = """" & lines(i).Replace("""", """""") & """"
+                lines(i) = """" & lines(i).Replace("""", """""").Replace(ChrW(&H201C), """ & ChrW(&H201C) & """).Replace(ChrW(&H201D), """ & ChrW(&H201D) & """) & """"
             Next
             Return String.Join(" & vbCrLf & ", lines)
         End If
@@ -330,8 +331,9 @@ Friend Class MessageBoxDialog
     End Sub
 
     ''' <summary>
-    ''' Replaces the selection with the composed code, indented like the line of the caret, as a
-    ''' statement of its own: code before or after the caret on that line goes to other lines.
+    ''' Replaces the selection with the composed code, indented like the line of the caret (on an
+    ''' empty line, by the code around it), as a statement of its own: code before or after the caret
+    ''' on that line goes to other lines.
     ''' </summary>
     Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles _okButton.Click
         Try
@@ -359,6 +361,7 @@ Friend Class MessageBoxDialog
                 Dim code As String = If(before.Trim() = "", "", vbCrLf) & indent & ComposeCode(indent, indentUnit) & If(after.Trim() = "", "", vbCrLf & indent)
                 If Not selection.IsEmpty Then selection.Delete()
                 selection.Insert(code)
+                If lineText.Trim() = "" Then first.SmartFormat(selection.ActivePoint)
             End If
             Me.DialogResult = DialogResult.OK
         Catch ex As Exception

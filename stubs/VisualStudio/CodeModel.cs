@@ -134,11 +134,12 @@ namespace VisualStudio
             return depths;
         }
 
-        // A C# node indents what lies strictly between its braces.
+        // A C# node indents what lies strictly between its braces, a switch section its statements.
         static bool CsIndents(SyntaxNode n, SyntaxToken t)
         {
             var braces = n.ChildTokens().Where(x => x.IsKind(CS.SyntaxKind.OpenBraceToken) || x.IsKind(CS.SyntaxKind.CloseBraceToken)).ToList();
             return braces.Count == 2 && t.SpanStart > braces[0].SpanStart && t.SpanStart < braces[1].SpanStart
+                || n is CS.Syntax.SwitchSectionSyntax s && s.Statements.Any(x => x.Span.Contains(t.SpanStart))
                 || n is CS.Syntax.StatementSyntax && !(n is CS.Syntax.BlockSyntax) && n.Parent is CS.Syntax.StatementSyntax && !(n.Parent is CS.Syntax.BlockSyntax) && !(n is CS.Syntax.IfStatementSyntax && n.Parent is CS.Syntax.ElseClauseSyntax);
         }
 
