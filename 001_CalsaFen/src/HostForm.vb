@@ -248,6 +248,12 @@ Friend Class HostForm
     End Sub
 
     Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+        ' Without OK, what a refused OK wrote into the pages is read again from the options file.
+        If Me.DialogResult <> DialogResult.OK Then
+            For Each pageHost As PageHost In _loadedHosts.Values
+                pageHost.OptionsPage.MarkLoaded(-1)
+            Next
+        End If
         For Each pageHost As PageHost In _pageHosts.Values
             pageHost.Close()
         Next

@@ -1,5 +1,6 @@
 ''' <summary>
-''' Issue 75: the MessageBox assistant writes typographic quotes in a VB text as ChrW calls.
+''' Issue 75: the MessageBox assistant writes typographic quotes in a VB text as ChrW calls. Issue 87:
+''' after the options dialog refused OK, Cancel leaves the values of the other pages as they were.
 ''' </summary>
 Public Class MessageBoxAndOptionsCancelTests
 
@@ -8,5 +9,19 @@ Public Class MessageBoxAndOptionsCancelTests
         Dim start As New Start()
         start.Run("/edit", "VbSample/Program.vb", "/goto", "10,9", "/answer", "Text=Press " & ChrW(&H201C) & "OK" & ChrW(&H201D) & " now", "/command", "MessageBoxAssistant", "/saveall")
         Assert.Contains("        MessageBox.Show(""Press "" & ChrW(&H201C) & ""OK"" & ChrW(&H201D) & "" now"")", start.ReadFile("VbSample/Program.vb"))
+    End Sub
+
+    <Fact>
+    Public Sub CancelAfterARefusedOkLeavesAnotherPagesValueUnsavedAndUnapplied()
+        Dim start As New Start()
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "LongLines.vb"),
+            "Module LongLines" & vbCrLf & "    Sub Show()" & vbCrLf &
+            "        Console.WriteLine(""alpha"", ""bravo"", ""charlie"", ""delta"", ""echo"", ""foxtrot"", ""golf"", ""hotel"", ""india"")" & vbCrLf &
+            "    End Sub" & vbCrLf & "End Module" & vbCrLf)
+        Dim output As String = start.Run("/command", "Options", "/answer", "Split lines|Max number of characters per line=40|Check for updates|Custom proxy|OK",
+            "/edit", "VbSample/LongLines.vb", "/select", "3-3", "/command", "SplitLines", "/answer", "OK", "/saveall", "/command", "Options", "/answer", "OK")
+        Assert.Contains("Field 'Proxy server' is mandatory.", output)
+        Assert.Contains("""echo"", _" & vbCrLf, start.ReadFile("VbSample/LongLines.vb"))
+        Assert.Contains("<MaxCharactersPerLine>80</MaxCharactersPerLine>", File.ReadAllText(CheckForUpdatesTests.OptionsFile(start)))
     End Sub
 End Class
