@@ -845,6 +845,8 @@ Namespace AddInSupport
 
     Friend Enum TreeBuildMode As Integer
         Full = 0
+        ' The items alone, for comparing orders: lines between items (e.g. regions) are allowed and no text is read.
+        Outline = 1
     End Enum
 
     Friend Enum YesNoValue As Integer

@@ -33,10 +33,10 @@ Friend Class CodeElementsOrderRule
                 sortOptions = adminPage.GetPage(document.GetProjectKind())
 
                 ' Build the current order and the expected order
-                currentTree = SortCodeElementsCommand.BuildTree(Me.Host, item.Document, AddInSupport.TreeBuildMode.Full, AddInSupport.RegionMode.Include)
+                currentTree = SortCodeElementsCommand.BuildTree(Me.Host, item.Document, AddInSupport.TreeBuildMode.Outline, AddInSupport.RegionMode.Include)
                 ' Only this tree is sorted, so currentTree keeps the file's order and the two can
                 ' be compared node by node.
-                expectedTree = SortCodeElementsCommand.BuildTree(Me.Host, item.Document, AddInSupport.TreeBuildMode.Full, AddInSupport.RegionMode.Include)
+                expectedTree = SortCodeElementsCommand.BuildTree(Me.Host, item.Document, AddInSupport.TreeBuildMode.Outline, AddInSupport.RegionMode.Include)
                 comparer = New SortItemComparer(sortOptions)
                 SortCodeElementsCommand.SortNodes(expectedTree, comparer)
 
