@@ -29,11 +29,14 @@ Friend Class CodeMethod
     End Function
 
     ''' <summary>
-    ''' The innermost code element at the original point, Nothing outside any element.
+    ''' The innermost code element at the original point, Nothing outside any element and on an
+    ''' Imports / using statement (the file's head, where the file header goes).
     ''' </summary>
     Friend Function FindActiveCodeElement() As CodeModelItem
         If _point Is Nothing Then Return Nothing
-        Return CodeModelItem.FindElementInDocument(_document.GetAddIn(), _point, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Default, _scope, Nothing)
+        Dim result As CodeModelItem = CodeModelItem.FindElementInDocument(_document.GetAddIn(), _point, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.Default, _scope, Nothing)
+        If result IsNot Nothing AndAlso result.GetKind() = AddInSupport.DeclarationKind.ImportStatement Then Return Nothing
+        Return result
     End Function
 
 End Class

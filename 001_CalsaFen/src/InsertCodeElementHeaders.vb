@@ -140,8 +140,9 @@ Friend Class InsertHeadersCommand
             Dim elementKind As AddInSupport.HeaderKinds = InsertCodeElementHeaderCommand.GetHeaderKind(codeElement)
 
             ' The element is processed only when its kind shares a bit with the selected
-            ' kinds.
-            If elementKind <> AddInSupport.HeaderKinds.None AndAlso (kinds And elementKind) <> 0 Then
+            ' kinds. A namespace (kind File) is treated like the file, whose header
+            ' ExecuteOnRange has already put at the file's top.
+            If elementKind <> AddInSupport.HeaderKinds.None AndAlso elementKind <> AddInSupport.HeaderKinds.File AndAlso (kinds And elementKind) <> 0 Then
                 Dim currentHeaderLines As List(Of String)
                 ' The extended clear mode is used only when the document is kept open and the
                 ' element spans several lines.

@@ -111,7 +111,7 @@ namespace VisualStudio
                     combo.SelectedIndex = combo.Items.Cast<object>().ToList().FindIndex(i => Plain(i.ToString()).Equals(Plain(step), StringComparison.OrdinalIgnoreCase));
                     Console.WriteLine("choice \"" + combo.Text + "\"");
                 }
-                else if (choice != null)
+                else if (choice != null && !(item != null && Plain(item.Text).Equals(Plain(step), StringComparison.OrdinalIgnoreCase))) // a row of that very text first (e.g. "File")
                 {
                     Console.WriteLine("choice \"" + Plain(choice.Text) + "\"");
                     if (choice is RadioButton radio) radio.Checked = true; else ((CheckBox)choice).Checked = !((CheckBox)choice).Checked;

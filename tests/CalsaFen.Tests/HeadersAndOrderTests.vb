@@ -5,6 +5,26 @@
 ''' </summary>
 Public Class HeadersAndOrderTests
 
+    ' AppliesTo: File = 1, the types = 254, Sub/Function/Declare = 786944.
+    Private Const Options As String =
+        "<PersonalOptions><CodeElementHeadersAdminOptions><CodeElementHeaders>" &
+        "<CodeElementHeader><Description>VB file</Description><Language>2</Language><Text>' File header." & vbLf & "</Text><AppliesTo>1</AppliesTo></CodeElementHeader>" &
+        "<CodeElementHeader><Description>VB type</Description><Language>2</Language><Text>''' Type $P[ClassName]." & vbLf & "</Text><AppliesTo>254</AppliesTo></CodeElementHeader>" &
+        "<CodeElementHeader><Description>VB method</Description><Language>2</Language><Text>''' Method $P[MemberName]." & vbLf & "</Text><AppliesTo>786944</AppliesTo></CodeElementHeader>" &
+        "</CodeElementHeaders></CodeElementHeadersAdminOptions></PersonalOptions>"
+
+    ''' <summary>A fresh sample with VbSample/Scale.vb, whose start reads the options above.</summary>
+    Private Shared Function StartWithScale() As Start
+        Dim start As New Start()
+        Dim folder As String = Path.Combine(start.Folder, "config", "CalsaFen Software", "CalsaFen7")
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), Options)
+        start.Variables("XDG_CONFIG_HOME") = Path.Combine(start.Folder, "config")
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Scale.vb"), String.Join(vbCrLf, {"Imports System.Text", "", "Public Class Scale",
+            "    Public Sub Weigh()", "        ' weigh it first", "        Dim b As New StringBuilder()", "    End Sub", "End Class", ""}))
+        Return start
+    End Function
+
     <Fact>
     Public Sub TheOrderReviewOfAClassWithTwoRegionsOfOneMethodEachGivesNoRow()
         Dim start As New Start()
@@ -16,5 +36,12 @@ Public Class HeadersAndOrderTests
         Assert.DoesNotContain("Exception", output)
         Assert.Contains("Account.cs", output.Substring(output.IndexOf("toolwindow ""Show Review quality""")))
         Assert.DoesNotContain("Two.cs", output.Substring(output.IndexOf("toolwindow ""Show Review quality""")))
+    End Sub
+
+    <Fact>
+    Public Sub TheHeaderOnTheFirstLineOfAFileStartingWithImportsIsTheFileHeader()
+        Dim start As Start = StartWithScale()
+        start.Run("/edit", "VbSample/Scale.vb", "/goto", "1,1", "/command", "InsertCodeElementHeader", "/saveall")
+        Assert.StartsWith("' File header." & vbCrLf & "Imports System.Text", start.ReadFile("VbSample/Scale.vb"))
     End Sub
 End Class
