@@ -965,15 +965,15 @@ Friend Class CodeModelItem
 
     ''' <summary>
     ''' The comment lines written directly above the element (attributes included); with
-    ''' ClearMode.Extended, when there are none, those at the start of its body (a header below
-    ''' the declaration).
+    ''' ClearMode.Extended, when there are none and the options put headers below the
+    ''' declaration, those at the start of its body.
     ''' </summary>
     Friend Function GetTextLines(ByVal query As Definitions.ElementQuery, Optional ByVal mode As Definitions.ClearMode = Definitions.ClearMode.Standard, Optional ByVal lastCount As Integer = -1) As List(Of String)
         Dim start As EditPoint = Me.FindDeclarationStart(Definitions.ElementKind.Declaration)
         If start Is Nothing Then Return New List(Of String)
         Dim result As List(Of String) = EditHelper.CollectLinesAbove(_host, start.CreateEditPoint(), Me.GetLanguage(), query, lastCount)
         Dim body As EditPoint = Me.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Body)
-        If result.Count = 0 AndAlso mode = Definitions.ClearMode.Extended AndAlso body IsNot Nothing AndAlso body.Line > start.Line Then
+        If result.Count = 0 AndAlso mode = Definitions.ClearMode.Extended AndAlso body IsNot Nothing AndAlso body.Line > start.Line AndAlso _host.OptionsManager.GetPage(Of ConfigReader)().HeaderBelowDeclaration Then
             result = EditHelper.CollectBlockLines(_host, body, Me.GetLanguage(), query, mode, lastCount)
         End If
         Return result

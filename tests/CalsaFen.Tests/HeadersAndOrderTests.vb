@@ -44,4 +44,11 @@ Public Class HeadersAndOrderTests
         start.Run("/edit", "VbSample/Scale.vb", "/goto", "1,1", "/command", "InsertCodeElementHeader", "/saveall")
         Assert.StartsWith("' File header." & vbCrLf & "Imports System.Text", start.ReadFile("VbSample/Scale.vb"))
     End Sub
+
+    <Fact>
+    Public Sub TheHeadersGiveAMethodWhoseBodyStartsWithACommentItsHeader()
+        Dim start As Start = StartWithScale()
+        start.Run("/edit", "VbSample/Scale.vb", "/goto", "4,10", "/command", "InsertCodeElementHeaders", "/answer", "Current file", "/saveall")
+        Assert.Contains("    ''' Method Weigh." & vbCrLf & "    Public Sub Weigh()" & vbCrLf & "        ' weigh it first", start.ReadFile("VbSample/Scale.vb"))
+    End Sub
 End Class
