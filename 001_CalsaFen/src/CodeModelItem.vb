@@ -1561,6 +1561,8 @@ Friend Class CodeModelItem
                     Return GetMemberKindText(host, memberKind, language)
                 End If
                 key = ResourceKeys.TextCodeElementKindMethod
+            Case AddInSupport.DeclarationKind.ExternalDeclaration
+                key = "TextCodeElementKindExternalDeclaration"
             Case AddInSupport.DeclarationKind.Constant
                 key = ResourceKeys.TextCodeElementKindConstant
             Case AddInSupport.DeclarationKind.Field

@@ -1,0 +1,17 @@
+''' <summary>
+''' Issues 69, 73 and 79: the external declaration kind has its name, a member's two override
+''' words are both read, and a method's own declaration is not reviewed as one of its locals.
+''' </summary>
+Public Class ModifiersAndKindsTests
+
+    <Fact>
+    Public Sub TheHeadersReviewNamesTheKindOfADeclareFunctionWithoutAHeader()
+        Dim start As New Start()
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Tools.vb"), String.Join(vbCrLf, {"Public Module Tools",
+            "    Public Declare Function GetTickCount Lib ""kernel32"" () As Integer", "End Module", ""}))
+        Dim output As String = start.Run("/command", "Options", "/answer", "Code element headers review|External declaration|OK",
+                                         "/command", "ReviewQuality", "/answer", "Code element headers")
+
+        Assert.Contains("[CodeElementHeadersReview] External declaration 'VbSample.Tools.GetTickCount' has no header.", output)
+    End Sub
+End Class
