@@ -1086,25 +1086,25 @@ Friend Class CodeModelItem
     End Function
 
     Friend Function HasOverrideModifier() As Boolean
-        Return Me.GetOverrideKind() = vsCMOverrideKind.vsCMOverrideKindOverride
+        Return (Me.GetOverrideKind() And vsCMOverrideKind.vsCMOverrideKindOverride) <> 0
     End Function
 
     Friend Function HasInheritanceModifier() As Boolean
-        Return Me.GetOverrideKind() = vsCMOverrideKind.vsCMOverrideKindVirtual
+        Return (Me.GetOverrideKind() And vsCMOverrideKind.vsCMOverrideKindVirtual) <> 0
     End Function
 
     ''' <summary>
     ''' Shadows / new.
     ''' </summary>
     Friend Function HasNewModifier() As Boolean
-        Return Me.GetOverrideKind() = vsCMOverrideKind.vsCMOverrideKindNew OrElse Me.GetInheritanceKind() = vsCMInheritanceKind.vsCMInheritanceKindNew
+        Return (Me.GetOverrideKind() And vsCMOverrideKind.vsCMOverrideKindNew) <> 0 OrElse (Me.GetInheritanceKind() And vsCMInheritanceKind.vsCMInheritanceKindNew) <> 0
     End Function
 
     ''' <summary>
     ''' MustOverride members and MustInherit classes.
     ''' </summary>
     Friend Function IsAbstractMember() As Boolean
-        Dim result As Boolean = Me.GetOverrideKind() = vsCMOverrideKind.vsCMOverrideKindAbstract OrElse Me.GetInheritanceKind() = vsCMInheritanceKind.vsCMInheritanceKindAbstract
+        Dim result As Boolean = (Me.GetOverrideKind() And vsCMOverrideKind.vsCMOverrideKindAbstract) <> 0 OrElse (Me.GetInheritanceKind() And vsCMInheritanceKind.vsCMInheritanceKindAbstract) <> 0
         If Not result AndAlso TypeOf _element Is CodeFunction Then
             Try
                 result = DirectCast(_element, CodeFunction).MustImplement AndAlso Me.GetParent() IsNot Nothing AndAlso Me.GetParent().GetKind() <> AddInSupport.DeclarationKind.Interface
@@ -1119,21 +1119,21 @@ Friend Class CodeModelItem
     ''' NotOverridable / sealed members and NotInheritable classes.
     ''' </summary>
     Friend Function HasImplementationModifier() As Boolean
-        Return Me.GetOverrideKind() = vsCMOverrideKind.vsCMOverrideKindSealed OrElse Me.GetInheritanceKind() = vsCMInheritanceKind.vsCMInheritanceKindSealed
+        Return (Me.GetOverrideKind() And vsCMOverrideKind.vsCMOverrideKindSealed) <> 0 OrElse (Me.GetInheritanceKind() And vsCMInheritanceKind.vsCMInheritanceKindSealed) <> 0
     End Function
 
     ''' <summary>
     ''' Overridable / virtual members (the override kind the options list as 2).
     ''' </summary>
     Friend Function CanBeModified(ByVal mode As Definitions.RefactorMode) As Boolean
-        Return Me.GetOverrideKind() = vsCMOverrideKind.vsCMOverrideKindVirtual
+        Return (Me.GetOverrideKind() And vsCMOverrideKind.vsCMOverrideKindVirtual) <> 0
     End Function
 
     ''' <summary>
     ''' Overrides / override members (the override kind the options list as 4).
     ''' </summary>
     Friend Function HasAttributeModifier() As Boolean
-        Return Me.GetOverrideKind() = vsCMOverrideKind.vsCMOverrideKindOverride
+        Return (Me.GetOverrideKind() And vsCMOverrideKind.vsCMOverrideKindOverride) <> 0
     End Function
 
     ''' <summary>

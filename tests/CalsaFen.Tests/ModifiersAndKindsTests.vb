@@ -14,4 +14,19 @@ Public Class ModifiersAndKindsTests
 
         Assert.Contains("[CodeElementHeadersReview] External declaration 'VbSample.Tools.GetTickCount' has no header.", output)
     End Sub
+
+    <Fact>
+    Public Sub ANotOverridableOverridesFunctionIsExportedWithBothWords()
+        Dim start As New Start()
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Shapes.vb"), String.Join(vbCrLf, {"Public Class Shape",
+            "    Public Overridable Function Area() As Double", "        Return 0", "    End Function", "End Class", "",
+            "Public Class Square", "    Inherits Shape", "    Public NotOverridable Overrides Function Area() As Double", "        Return 1", "    End Function", "End Class", ""}))
+        start.Run("/command", "XMLGenerationDocumentation")
+
+        Dim xml As String = start.ReadFile("Sample.xml")
+        Dim square As String = xml.Substring(xml.IndexOf("<FullName>VbSample.Square.Area</FullName>"))
+        square = square.Substring(0, square.IndexOf("</Properties>"))
+        Assert.Contains("<IsOverrides>True</IsOverrides>", square)
+        Assert.Contains("<IsNotOverridable>True</IsNotOverridable>", square)
+    End Sub
 End Class
