@@ -720,7 +720,7 @@ Friend Class CodeModelItem
             Case AddInSupport.ElementPart.Arguments
                 Return vsCMPart.vsCMPartAttributes
             Case AddInSupport.ElementPart.IncludeLeadingWhiteSpaceAsInner
-                Return vsCMPart.vsCMPartWhole
+                Return vsCMPart.vsCMPartBody
         End Select
         Return vsCMPart.vsCMPartWholeWithAttributes
     End Function
@@ -762,6 +762,11 @@ Friend Class CodeModelItem
         Next
         If point IsNot Nothing Then
             result = point.CreateEditPoint()
+            ' The inner part is whole lines: a body that begins within a line (a one-line method) has none.
+            If atStart AndAlso part = AddInSupport.ElementPart.IncludeLeadingWhiteSpaceAsInner AndAlso result.LineCharOffset > 1 Then
+                result.LineDown(1)
+                result.StartOfLine()
+            End If
         End If
         Return result
     End Function

@@ -29,4 +29,17 @@ Public Class ModifiersAndKindsTests
         Assert.Contains("<IsOverrides>True</IsOverrides>", square)
         Assert.Contains("<IsNotOverridable>True</IsNotOverridable>", square)
     End Sub
+
+    <Fact>
+    Public Sub ACSharpMethodWithoutAnAccessWordIsNotReviewedAsItsOwnLocal()
+        Dim start As New Start()
+        File.WriteAllText(Path.Combine(start.Folder, "CsSample", "Locals.cs"), String.Join(vbLf, {"using System;", "namespace CsSample", "{", "    public class Locals", "    {",
+            "        void CsOnly() { }", "        void CsMulti()", "        {", "            int bad = 0;", "        }", "    }", "}"}))
+        Dim output As String = start.Run("/command", "Options", "/answer", "Nomenclature rules review|Add|ID=LocalPrefix|Description=Local names start with l|Method variable properties|Prefix 1=l|OK|OK",
+                                         "/command", "ReviewQuality", "/answer", "Nomenclature")
+
+        Assert.Contains("(Name 'bad' should have prefix 'l'.)", output)
+        Assert.DoesNotContain("(Name 'CsOnly'", output)
+        Assert.DoesNotContain("(Name 'CsMulti'", output)
+    End Sub
 End Class
