@@ -28,6 +28,9 @@ Friend Class RefactorDialog
     Private _options As NewMethodAssistantOptionsBase
     Private _convertField As Boolean
     Private _fieldType As String = ""
+    ' The converted field's declaration lines as written, before and after its name.
+    Private _declarationHead As String = ""
+    Private _declarationTail As String = ""
 
     Private WithEvents _nameBox As TextBox
     Private WithEvents _fieldNameBox As TextBox
@@ -67,6 +70,18 @@ Friend Class RefactorDialog
             _parametersBox.Enabled = False
             _accessCombo.SelectedIndex = AccessIndex(settings._returnKind, 0)
             _fieldNameBox.Text = ComposeFieldName(suggested)
+            ' A module's members are shared without saying so.
+            If settings._sourceRange.GetKind() = AddInSupport.DeclarationKind.Module Then _sharedCheck.Checked = False
+            ' The declaration keeps what it says but for the name and the access, which becomes private.
+            Dim first As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
+            first.StartOfLine()
+            Dim header As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header)
+            Dim nameEnd As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Name)
+            Dim last As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
+            last.EndOfLine()
+            _declarationHead = first.GetText(header) & AccessKeyword("Private") & " " & _
+                Regex.Replace(header.GetText(settings._targetRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Name)), "\b(Public|Friend|Protected|Private|Internal|Dim)\s+", "", RegexOptions.IgnoreCase)
+            _declarationTail = nameEnd.GetText(last)
         Else
             Select Case settings._scope
                 Case AddInSupport.MemberRole.Property
@@ -276,13 +291,16 @@ Friend Class RefactorDialog
     End Function
 
     ''' <summary>
-    ''' The declaration of the field behind a property, without indentation or line end.
+    ''' The declaration of the field behind a property, without indentation or line end; a
+    ''' converted field's as written, under its new name.
     ''' </summary>
     Private Function ComposeFieldDeclaration(ByVal initializer As String) As String
         Dim fieldName As String = _fieldNameBox.Text.Trim()
         Dim typeName As String = _typeBox.Text.Trim()
         Dim result As String
-        If IsCSharp Then
+        If _convertField Then
+            result = (_declarationHead & fieldName & _declarationTail).TrimStart()
+        ElseIf IsCSharp Then
             result = "private " & If(_sharedCheck.Checked, "static ", "") & typeName & " " & fieldName
             If initializer <> "" Then result &= " = " & initializer
             result &= ";"
@@ -309,7 +327,6 @@ Friend Class RefactorDialog
             Case KindProperty
                 Dim fieldName As String = _fieldNameBox.Text.Trim()
                 Dim initializer As String = ""
-                If _convertField Then initializer = _settings._suffix
                 Dim field As String = indent & ComposeFieldDeclaration(initializer) & vbCrLf
                 If _options.DeclareFieldAboveProperty Then code.Append(field & vbCrLf)
                 If IsCSharp Then

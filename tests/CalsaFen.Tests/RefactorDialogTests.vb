@@ -1,0 +1,30 @@
+''' <summary>
+''' Issue 76: the refactoring dialog keeps a converted field's declaration as written but for its
+''' name and access.
+''' </summary>
+Public Class RefactorDialogTests
+
+    Private Const Options As String =
+        "<PersonalOptions><NewMethodAssistantAdminOptions><VBNETNewMethodAssistantAdminOptions>" &
+        "<PropertyFieldNomenclature>m_$P[PropertyNameLower]</PropertyFieldNomenclature><ResultVariableNomenclature>$P[FunctionName]Result</ResultVariableNomenclature>" &
+        "</VBNETNewMethodAssistantAdminOptions></NewMethodAssistantAdminOptions></PersonalOptions>"
+
+    ''' <summary>A fresh sample with VbSample/Gauge.vb of these lines and the options above.</summary>
+    Private Shared Function StartWithGauge(ByVal ParamArray lines() As String) As Start
+        Dim start As New Start()
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Gauge.vb"), String.Join(vbCrLf, lines))
+        Dim folder As String = Path.Combine(start.Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7")
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), Options)
+        Return start
+    End Function
+
+    <Fact>
+    Public Sub AWithEventsFieldWithAHandlesClauseKeepsWithEventsUnderItsNewName()
+        Dim start As Start = StartWithGauge("Public Class Gauge", "    Private WithEvents _timer As System.Timers.Timer", "",
+            "    Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _timer.Disposed", "    End Sub", "End Class", "")
+        start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall")
+        Assert.Contains("    Private WithEvents m_timer As System.Timers.Timer" & vbCrLf, start.ReadFile("VbSample/Gauge.vb"))
+        Assert.Contains("Handles m_timer.Disposed", start.ReadFile("VbSample/Gauge.vb"))
+    End Sub
+End Class
