@@ -418,7 +418,7 @@ Friend Class RefactorDialog
 
     ''' <summary>
     ''' Replaces the lines of the field declaration with the field, renamed, and its property.
-    ''' References to a renamed private field in the type follow the new field name.
+    ''' The uses of a renamed field follow it (see RenameUses).
     ''' </summary>
     Private Sub ConvertField()
         Dim field As CodeModelItem = _settings._targetRange
@@ -433,22 +433,45 @@ Friend Class RefactorDialog
         Dim last As EnvDTE.EditPoint = endPoint.CreateEditPoint()
         last.EndOfLine()
         Dim firstLine As Integer = first.Line
-        first.ReplaceText(last, ComposeMember(indent).TrimEnd(ControlChars.Cr, ControlChars.Lf), 0)
 
         If oldName <> fieldName AndAlso oldName <> _nameBox.Text.Trim() Then
-            Dim typeStart As EnvDTE.EditPoint = _settings._sourceRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
-            Dim typeEnd As EnvDTE.EditPoint = _settings._sourceRange.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
-            If typeStart IsNot Nothing AndAlso typeEnd IsNot Nothing Then
-                Dim findOptions As Integer = EnvDTE.vsFindOptions.vsFindOptionsMatchWholeWord
-                If IsCSharp Then findOptions = findOptions Or EnvDTE.vsFindOptions.vsFindOptionsMatchCase
-                typeStart.ReplacePattern(typeEnd, oldName, fieldName, findOptions)
+            ' Before the new members are written: the uses in each part of the type take the
+            ' field's new name; for a field that other types see, theirs take the property's.
+            Dim items As List(Of ProjectItemWrapper) = field.GetContext().Project.GetProjectItemsFiltered(ExecutionFlags.Option1, ScopeFlags.Scope4, Definitions.AvailabilityKind.All, "", Definitions.FileOptions.None)
+            For Each item As ProjectItemWrapper In items
+                Dim part As CodeModelItem = item.FindCodeElement(_settings._sourceRange.FullName())
+                If part IsNot Nothing Then RenameUses(part, oldName, fieldName)
+            Next
+            If field.GetAccessLevel() <> AddInSupport.AccessLevel.PrivateAccess Then
+                For Each item As ProjectItemWrapper In items
+                    For Each element As CodeModelItem In item.CodeElements
+                        RenameUses(element, oldName, _nameBox.Text.Trim())
+                    Next
+                Next
             End If
         End If
+        first.ReplaceText(last, ComposeMember(indent).TrimEnd(ControlChars.Cr, ControlChars.Lf), 0)
 
         Dim selection As EnvDTE.TextSelection = _settings._document.GetTextSelection()
         If selection IsNot Nothing Then
             selection.MoveToLineAndOffset(firstLine, 1, False)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Renames the whole-word uses of oldName in the code of element, strings and comments left as they are.
+    ''' </summary>
+    Private Sub RenameUses(ByVal element As CodeModelItem, ByVal oldName As String, ByVal newName As String)
+        Dim findOptions As AddInSupport.FindOption = AddInSupport.FindOption.MatchWholeWord
+        If IsCSharp Then findOptions = findOptions Or AddInSupport.FindOption.MatchCase
+        Dim point As EnvDTE.EditPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
+        Dim limit As EnvDTE.EditPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
+        Dim matchStart As EnvDTE.EditPoint = Nothing
+        Dim ranges As EnvDTE.TextRanges = Nothing
+        Dim found As Boolean
+        Do While EditHelper.FindPatternInRange(_host, point, limit, oldName, findOptions, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, _language, matchStart, point, ranges, found) AndAlso found
+            matchStart.ReplaceText(point, newName, 0)
+        Loop
     End Sub
 
     ''' <summary>

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Issue 76: the refactoring dialog keeps a converted field's declaration as written but for its
-''' name and access.
+''' Issues 76, 77: the refactoring dialog keeps a converted field's declaration as written but for
+''' its name and access, and renames its uses in code only.
 ''' </summary>
 Public Class RefactorDialogTests
 
@@ -26,5 +26,14 @@ Public Class RefactorDialogTests
         start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall")
         Assert.Contains("    Private WithEvents m_timer As System.Timers.Timer" & vbCrLf, start.ReadFile("VbSample/Gauge.vb"))
         Assert.Contains("Handles m_timer.Disposed", start.ReadFile("VbSample/Gauge.vb"))
+    End Sub
+
+    <Fact>
+    Public Sub AFieldNamedLikeItsPropertyButForCaseIsRenamedInCodeOnly()
+        Dim start As Start = StartWithGauge("Public Class Gauge", "    Private count As Integer", "",
+            "    Public Function Describe() As String", "        Return ""count: "" & count", "    End Function", "End Class", "")
+        start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall")
+        Assert.Contains("    Public Property Count() As Integer", start.ReadFile("VbSample/Gauge.vb"))
+        Assert.Contains("        Return ""count: "" & m_count", start.ReadFile("VbSample/Gauge.vb"))
     End Sub
 End Class
