@@ -353,7 +353,7 @@ Friend Class RefactorDialog
                 If Not _options.DeclareFieldAboveProperty Then code.Append(vbCrLf & field)
 
             Case KindFunction
-                Dim resultName As String = _options.ResultVariableName
+                Dim resultName As String = _host.ApplyLocalNomenclature(_options.ResultVariableName, name, TypeTag())
                 If IsCSharp Then
                     code.Append(indent & access & If(isShared, " static ", " ") & typeName & " " & name & "(" & _parametersBox.Text.Trim() & ")" & vbCrLf)
                     code.Append(indent & "{" & vbCrLf)
@@ -483,9 +483,16 @@ Friend Class RefactorDialog
         Dim indent As String = LineIndent(typeStart) & IndentUnit
 
         Dim insertPoint As EnvDTE.EditPoint = typeEnd.CreateEditPoint()
-        insertPoint.StartOfLine()
+        Dim closing As String = ""
+        If insertPoint.Line = _settings._sourceRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header).Line Then
+            ' A type on one line (C#'s "class A { }"): the member goes before its closing brace.
+            insertPoint.CharLeft(1)
+            closing = LineIndent(typeStart)
+        Else
+            insertPoint.StartOfLine()
+        End If
         Dim memberLine As Integer = insertPoint.Line + 1
-        insertPoint.Insert(vbCrLf & ComposeMember(indent))
+        insertPoint.Insert(vbCrLf & ComposeMember(indent) & closing)
 
         Dim selection As EnvDTE.TextSelection = _settings._document.GetTextSelection()
         If selection IsNot Nothing Then

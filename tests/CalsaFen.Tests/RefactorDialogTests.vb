@@ -1,6 +1,6 @@
 ''' <summary>
-''' Issues 76, 77: the refactoring dialog keeps a converted field's declaration as written but for
-''' its name and access, and renames its uses in code only.
+''' Issues 76, 77, 78: the refactoring dialog keeps a converted field's declaration, renames its
+''' uses in code only, and names the new method assistant's result variable by its nomenclature.
 ''' </summary>
 Public Class RefactorDialogTests
 
@@ -35,5 +35,12 @@ Public Class RefactorDialogTests
         start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall")
         Assert.Contains("    Public Property Count() As Integer", start.ReadFile("VbSample/Gauge.vb"))
         Assert.Contains("        Return ""count: "" & m_count", start.ReadFile("VbSample/Gauge.vb"))
+    End Sub
+
+    <Fact>
+    Public Sub ANewFunctionNamesItsResultVariableByTheNomenclature()
+        Dim start As Start = StartWithGauge("Public Class Gauge", "    Private count As Integer", "End Class", "")
+        start.Run("/edit", "VbSample/Gauge.vb", "/select", "2,13-2,18", "/command", "NewMethodAssistant", "/answer", "Name=Compute|Code element=Function|Type name=Integer|OK", "/saveall")
+        Assert.Contains("        Dim ComputeResult As Integer = Nothing", start.ReadFile("VbSample/Gauge.vb"))
     End Sub
 End Class
