@@ -28,6 +28,9 @@ Friend Class RefactorDialog
     Private _options As NewMethodAssistantOptionsBase
     Private _convertField As Boolean
     Private _fieldType As String = ""
+    ' The converted field's declaration lines as written, before and after its name.
+    Private _declarationHead As String = ""
+    Private _declarationTail As String = ""
 
     Private WithEvents _nameBox As TextBox
     Private WithEvents _fieldNameBox As TextBox
@@ -67,6 +70,18 @@ Friend Class RefactorDialog
             _parametersBox.Enabled = False
             _accessCombo.SelectedIndex = AccessIndex(settings._returnKind, 0)
             _fieldNameBox.Text = ComposeFieldName(suggested)
+            ' A module's members are shared without saying so.
+            If settings._sourceRange.GetKind() = AddInSupport.DeclarationKind.Module Then _sharedCheck.Checked = False
+            ' The declaration keeps what it says but for the name and the access, which becomes private.
+            Dim first As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
+            first.StartOfLine()
+            Dim header As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header)
+            Dim nameEnd As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Name)
+            Dim last As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
+            last.EndOfLine()
+            _declarationHead = first.GetText(header) & AccessKeyword("Private") & " " & _
+                Regex.Replace(header.GetText(settings._targetRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Name)), "\b(Public|Friend|Protected|Private|Internal|Dim)\s+", "", RegexOptions.IgnoreCase)
+            _declarationTail = nameEnd.GetText(last)
         Else
             Select Case settings._scope
                 Case AddInSupport.MemberRole.Property
@@ -276,13 +291,16 @@ Friend Class RefactorDialog
     End Function
 
     ''' <summary>
-    ''' The declaration of the field behind a property, without indentation or line end.
+    ''' The declaration of the field behind a property, without indentation or line end; a
+    ''' converted field's as written, under its new name.
     ''' </summary>
     Private Function ComposeFieldDeclaration(ByVal initializer As String) As String
         Dim fieldName As String = _fieldNameBox.Text.Trim()
         Dim typeName As String = _typeBox.Text.Trim()
         Dim result As String
-        If IsCSharp Then
+        If _convertField Then
+            result = (_declarationHead & fieldName & _declarationTail).TrimStart()
+        ElseIf IsCSharp Then
             result = "private " & If(_sharedCheck.Checked, "static ", "") & typeName & " " & fieldName
             If initializer <> "" Then result &= " = " & initializer
             result &= ";"
@@ -309,7 +327,6 @@ Friend Class RefactorDialog
             Case KindProperty
                 Dim fieldName As String = _fieldNameBox.Text.Trim()
                 Dim initializer As String = ""
-                If _convertField Then initializer = _settings._suffix
                 Dim field As String = indent & ComposeFieldDeclaration(initializer) & vbCrLf
                 If _options.DeclareFieldAboveProperty Then code.Append(field & vbCrLf)
                 If IsCSharp Then
@@ -336,7 +353,7 @@ Friend Class RefactorDialog
                 If Not _options.DeclareFieldAboveProperty Then code.Append(vbCrLf & field)
 
             Case KindFunction
-                Dim resultName As String = _options.ResultVariableName
+                Dim resultName As String = _host.ApplyLocalNomenclature(_options.ResultVariableName, name, TypeTag())
                 If IsCSharp Then
                     code.Append(indent & access & If(isShared, " static ", " ") & typeName & " " & name & "(" & _parametersBox.Text.Trim() & ")" & vbCrLf)
                     code.Append(indent & "{" & vbCrLf)
@@ -401,7 +418,7 @@ Friend Class RefactorDialog
 
     ''' <summary>
     ''' Replaces the lines of the field declaration with the field, renamed, and its property.
-    ''' References to a renamed private field in the type follow the new field name.
+    ''' The uses of a renamed field follow it (see RenameUses).
     ''' </summary>
     Private Sub ConvertField()
         Dim field As CodeModelItem = _settings._targetRange
@@ -416,22 +433,45 @@ Friend Class RefactorDialog
         Dim last As EnvDTE.EditPoint = endPoint.CreateEditPoint()
         last.EndOfLine()
         Dim firstLine As Integer = first.Line
-        first.ReplaceText(last, ComposeMember(indent).TrimEnd(ControlChars.Cr, ControlChars.Lf), 0)
 
         If oldName <> fieldName AndAlso oldName <> _nameBox.Text.Trim() Then
-            Dim typeStart As EnvDTE.EditPoint = _settings._sourceRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
-            Dim typeEnd As EnvDTE.EditPoint = _settings._sourceRange.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
-            If typeStart IsNot Nothing AndAlso typeEnd IsNot Nothing Then
-                Dim findOptions As Integer = EnvDTE.vsFindOptions.vsFindOptionsMatchWholeWord
-                If IsCSharp Then findOptions = findOptions Or EnvDTE.vsFindOptions.vsFindOptionsMatchCase
-                typeStart.ReplacePattern(typeEnd, oldName, fieldName, findOptions)
+            ' Before the new members are written: the uses in each part of the type take the
+            ' field's new name; for a field that other types see, theirs take the property's.
+            Dim items As List(Of ProjectItemWrapper) = field.GetContext().Project.GetProjectItemsFiltered(ExecutionFlags.Option1, ScopeFlags.Scope4, Definitions.AvailabilityKind.All, "", Definitions.FileOptions.None)
+            For Each item As ProjectItemWrapper In items
+                Dim part As CodeModelItem = item.FindCodeElement(_settings._sourceRange.FullName())
+                If part IsNot Nothing Then RenameUses(part, oldName, fieldName)
+            Next
+            If field.GetAccessLevel() <> AddInSupport.AccessLevel.PrivateAccess Then
+                For Each item As ProjectItemWrapper In items
+                    For Each element As CodeModelItem In item.CodeElements
+                        RenameUses(element, oldName, _nameBox.Text.Trim())
+                    Next
+                Next
             End If
         End If
+        first.ReplaceText(last, ComposeMember(indent).TrimEnd(ControlChars.Cr, ControlChars.Lf), 0)
 
         Dim selection As EnvDTE.TextSelection = _settings._document.GetTextSelection()
         If selection IsNot Nothing Then
             selection.MoveToLineAndOffset(firstLine, 1, False)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Renames the whole-word uses of oldName in the code of element, strings and comments left as they are.
+    ''' </summary>
+    Private Sub RenameUses(ByVal element As CodeModelItem, ByVal oldName As String, ByVal newName As String)
+        Dim findOptions As AddInSupport.FindOption = AddInSupport.FindOption.MatchWholeWord
+        If IsCSharp Then findOptions = findOptions Or AddInSupport.FindOption.MatchCase
+        Dim point As EnvDTE.EditPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
+        Dim limit As EnvDTE.EditPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
+        Dim matchStart As EnvDTE.EditPoint = Nothing
+        Dim ranges As EnvDTE.TextRanges = Nothing
+        Dim found As Boolean
+        Do While EditHelper.FindPatternInRange(_host, point, limit, oldName, findOptions, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, _language, matchStart, point, ranges, found) AndAlso found
+            matchStart.ReplaceText(point, newName, 0)
+        Loop
     End Sub
 
     ''' <summary>
@@ -443,9 +483,16 @@ Friend Class RefactorDialog
         Dim indent As String = LineIndent(typeStart) & IndentUnit
 
         Dim insertPoint As EnvDTE.EditPoint = typeEnd.CreateEditPoint()
-        insertPoint.StartOfLine()
+        Dim closing As String = ""
+        If insertPoint.Line = _settings._sourceRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header).Line Then
+            ' A type on one line (C#'s "class A { }"): the member goes before its closing brace.
+            insertPoint.CharLeft(1)
+            closing = LineIndent(typeStart)
+        Else
+            insertPoint.StartOfLine()
+        End If
         Dim memberLine As Integer = insertPoint.Line + 1
-        insertPoint.Insert(vbCrLf & ComposeMember(indent))
+        insertPoint.Insert(vbCrLf & ComposeMember(indent) & closing)
 
         Dim selection As EnvDTE.TextSelection = _settings._document.GetTextSelection()
         If selection IsNot Nothing Then

@@ -1,0 +1,46 @@
+''' <summary>
+''' Issues 76, 77, 78: the refactoring dialog keeps a converted field's declaration, renames its
+''' uses in code only, and names the new method assistant's result variable by its nomenclature.
+''' </summary>
+Public Class RefactorDialogTests
+
+    Private Const Options As String =
+        "<PersonalOptions><NewMethodAssistantAdminOptions><VBNETNewMethodAssistantAdminOptions>" &
+        "<PropertyFieldNomenclature>m_$P[PropertyNameLower]</PropertyFieldNomenclature><ResultVariableNomenclature>$P[FunctionName]Result</ResultVariableNomenclature>" &
+        "</VBNETNewMethodAssistantAdminOptions></NewMethodAssistantAdminOptions></PersonalOptions>"
+
+    ''' <summary>A fresh sample with VbSample/Gauge.vb of these lines and the options above.</summary>
+    Private Shared Function StartWithGauge(ByVal ParamArray lines() As String) As Start
+        Dim start As New Start()
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Gauge.vb"), String.Join(vbCrLf, lines))
+        Dim folder As String = Path.Combine(start.Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7")
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), Options)
+        Return start
+    End Function
+
+    <Fact>
+    Public Sub AWithEventsFieldWithAHandlesClauseKeepsWithEventsUnderItsNewName()
+        Dim start As Start = StartWithGauge("Public Class Gauge", "    Private WithEvents _timer As System.Timers.Timer", "",
+            "    Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _timer.Disposed", "    End Sub", "End Class", "")
+        start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall")
+        Assert.Contains("    Private WithEvents m_timer As System.Timers.Timer" & vbCrLf, start.ReadFile("VbSample/Gauge.vb"))
+        Assert.Contains("Handles m_timer.Disposed", start.ReadFile("VbSample/Gauge.vb"))
+    End Sub
+
+    <Fact>
+    Public Sub AFieldNamedLikeItsPropertyButForCaseIsRenamedInCodeOnly()
+        Dim start As Start = StartWithGauge("Public Class Gauge", "    Private count As Integer", "",
+            "    Public Function Describe() As String", "        Return ""count: "" & count", "    End Function", "End Class", "")
+        start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall")
+        Assert.Contains("    Public Property Count() As Integer", start.ReadFile("VbSample/Gauge.vb"))
+        Assert.Contains("        Return ""count: "" & m_count", start.ReadFile("VbSample/Gauge.vb"))
+    End Sub
+
+    <Fact>
+    Public Sub ANewFunctionNamesItsResultVariableByTheNomenclature()
+        Dim start As Start = StartWithGauge("Public Class Gauge", "    Private count As Integer", "End Class", "")
+        start.Run("/edit", "VbSample/Gauge.vb", "/select", "2,13-2,18", "/command", "NewMethodAssistant", "/answer", "Name=Compute|Code element=Function|Type name=Integer|OK", "/saveall")
+        Assert.Contains("        Dim ComputeResult As Integer = Nothing", start.ReadFile("VbSample/Gauge.vb"))
+    End Sub
+End Class
