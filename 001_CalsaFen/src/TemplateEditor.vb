@@ -97,8 +97,7 @@ Friend Class TemplateEditor
     ''' variables in a code template.
     ''' </summary>
     Private Sub Binder_Populating(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles _binder.Populating
-        builder.Add(Definitions.ConditionFlags.ModuleVariable Or Definitions.ConditionFlags.ProjectItemVariable Or Definitions.ConditionFlags.ClassVariable Or Definitions.ConditionFlags.InterfaceVariable Or _
-                    Definitions.ConditionFlags.FunctionParamter Or Definitions.ConditionFlags.ProcedureVariable Or Definitions.ConditionFlags.PropertyVariable Or Definitions.ConditionFlags.Member Or Definitions.ConditionFlags.Control)
+        builder.Add(Definitions.ConditionFlags.ModuleVariable Or Definitions.ConditionFlags.ProjectItemVariable Or Definitions.ConditionFlags.CodeElement Or Definitions.ConditionFlags.ProcedureVariable)
         If Not _isHeader Then builder.Add(Definitions.EditFlags.Text)
     End Sub
 
