@@ -38,7 +38,8 @@ Partial Class AddInHost
                  Definitions.ExpressionItemId.MemberNameNoPrefix, Definitions.ExpressionItemId.MemberNameNoPrefixWithCapitalLetter, Definitions.ExpressionItemId.MemberType, _
                  Definitions.ExpressionItemId.FunctionReturnType, Definitions.ExpressionItemId.PropertyName, Definitions.ExpressionItemId.PropertyNameLower, _
                  Definitions.ExpressionItemId.PropertyType, Definitions.ExpressionItemId.DefaultReturnValue, Definitions.ExpressionItemId.CollectionMethodName, _
-                 Definitions.ExpressionItemId.EventName, Definitions.ExpressionItemId.EventParentName, Definitions.ExpressionItemId.CalledSub
+                 Definitions.ExpressionItemId.EventName, Definitions.ExpressionItemId.EventParentName, Definitions.ExpressionItemId.CalledSub, _
+                 Definitions.ExpressionItemId.MethodBody
                 Return Definitions.DeclarationKind2.f
             Case Definitions.ExpressionItemId.FunctionParameterName, Definitions.ExpressionItemId.FunctionParameterType, Definitions.ExpressionItemId.FunctionParameterDataTypeArgument, _
                  Definitions.ExpressionItemId.FunctionParameterDataTypeValue, Definitions.ExpressionItemId.PropertyArgument, Definitions.ExpressionItemId.PropertyArgumentDataType, _

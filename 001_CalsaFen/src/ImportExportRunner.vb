@@ -89,8 +89,10 @@ Friend Class ImportExportRunner
                 writer.WriteEndDocument()
             End Using
         Else
+            Dim existing As New List(Of IExportable)
+            owner.FilterCollectionItems(existing, Definitions.ItemRemoval.Default)
             For Each item As IExportable In CheckedItems(itemList)
-                owner.AddItem(item)
+                If Not existing.Exists(Function(other) other.Matches(item)) Then owner.AddItem(item)
             Next
         End If
     End Sub

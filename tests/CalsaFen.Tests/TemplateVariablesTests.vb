@@ -21,4 +21,20 @@ Public Class TemplateVariablesTests
         Assert.Contains("            Account.cs", text)
         Assert.DoesNotContain("$P[", text)
     End Sub
+
+    ''' <summary>Issue 86: the method body variable alone makes the header look up the method, whose body it wraps.</summary>
+    <Fact>
+    Public Sub AHeaderTemplateHoldingOnlyTheMethodBodyWrapsTheBody()
+        Dim start As New Start()
+        Dim folder As String = Path.Combine(start.Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7")
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), "<PersonalOptions><CodeElementHeadersAdminOptions><CodeElementHeaders><CodeElementHeader>" &
+            "<Description>Traced</Description><Language>2</Language><Text>' traced" & vbLf & "Trace.WriteLine(""in"")" & vbLf & "$P[MethodBody]" & vbLf & "Trace.WriteLine(""out"")" & vbLf & "</Text>" &
+            "<AppliesTo>786944</AppliesTo></CodeElementHeader></CodeElementHeaders></CodeElementHeadersAdminOptions></PersonalOptions>")
+        start.Run("/edit", "VbSample/Customer.vb", "/goto", "28,10", "/command", "InsertCodeElementHeader", "/saveall")
+
+        Dim text As String = start.ReadFile("VbSample/Customer.vb")
+        Assert.Contains("    Public Sub Deposit(ByVal amount As Decimal)" & vbCrLf & "        ' traced" & vbCrLf & "        Trace.WriteLine(""in"")" & vbCrLf & "        If amount <= 0 Then", text)
+        Assert.Contains("        _balance += amount" & vbCrLf & vbCrLf & "        Trace.WriteLine(""out"")" & vbCrLf & "    End Sub", text)
+    End Sub
 End Class
