@@ -73,6 +73,13 @@ Partial Class AddInHost
     ''' </summary>
     Friend Function ExpandVariables(ByVal text As String, ByVal item As ProjectItemWrapper, ByVal element As CodeModelItem, ByVal mode As Definitions.ExpansionMode) As String
         Dim result As String = text
+        ' The solution's variables of a documentation folder location, as its options page's example writes them.
+        If result IsNot Nothing AndAlso result.Contains("SOLUTION_") AndAlso SolutionManager IsNot Nothing Then
+            Dim solutionPath As String = SolutionManager.GetSolutionPath(Definitions.NameKind.b, Definitions.FileOptions.a)
+            If solutionPath <> "" Then
+                result = result.Replace(AppConstants.PStartMarker & "SOLUTION_NAME" & AppConstants.PEndMarker, Path.GetFileNameWithoutExtension(solutionPath)).Replace("$P(SOLUTION_FOLDER)", Path.GetDirectoryName(solutionPath))
+            End If
+        End If
         If result IsNot Nothing AndAlso result.IndexOf(AppConstants.PStartMarker, StringComparison.Ordinal) >= 0 Then
             ' One GUID per expansion, so all the GUID variables of a template agree.
             Dim newGuid As Guid = Guid.NewGuid()

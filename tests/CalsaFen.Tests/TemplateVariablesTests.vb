@@ -37,4 +37,14 @@ Public Class TemplateVariablesTests
         Assert.Contains("    Public Sub Deposit(ByVal amount As Decimal)" & vbCrLf & "        ' traced" & vbCrLf & "        Trace.WriteLine(""in"")" & vbCrLf & "        If amount <= 0 Then", text)
         Assert.Contains("        _balance += amount" & vbCrLf & vbCrLf & "        Trace.WriteLine(""out"")" & vbCrLf & "    End Sub", text)
     End Sub
+
+    ''' <summary>Issue 88: the XML documentation's folder location on build takes the solution's name.</summary>
+    <Fact>
+    Public Sub TheXmlExportOnBuildWritesIntoTheFolderNamedAfterTheSolution()
+        Dim start As New Start()
+        start.Run("/command", "Options", "/answer", "XML generation documentation|Generate on build|Folder location=" & Path.Combine(start.Folder, "Doc", "$P[SOLUTION_NAME]") & "|OK",
+                  "/command", "Build.BuildSolution")
+
+        Assert.True(File.Exists(Path.Combine(start.Folder, "Doc", "Sample", "Sample.xml")), start.Output)
+    End Sub
 End Class
