@@ -14,6 +14,7 @@ Friend Class DocumentationBinder
 
         Private _conditions As Definitions.ConditionFlags
         Private _edits As Definitions.EditFlags
+        Friend ReadOnly Skipped As New List(Of Definitions.ExpressionItemId)
 
         Friend Sub Add(ByVal flags As Definitions.ConditionFlags)
             _conditions = _conditions Or flags
@@ -21,6 +22,13 @@ Friend Class DocumentationBinder
 
         Friend Sub Add(ByVal flags As Definitions.EditFlags)
             _edits = _edits Or flags
+        End Sub
+
+        ''' <summary>
+        ''' Leaves out rows of the groups added: variables the owner's text never fills.
+        ''' </summary>
+        Friend Sub Skip(ByVal ParamArray ids() As Definitions.ExpressionItemId)
+            Skipped.AddRange(ids)
         End Sub
 
         Friend ReadOnly Property Conditions() As Definitions.ConditionFlags
@@ -127,6 +135,12 @@ Friend Class DocumentationBinder
     Private Sub Insert(ByVal kind As Definitions.ExpressionKind, ByVal builder As DocumentationBuilder)
         Dim result As String = ""
         Using form As New InsertExpressionForm()
+            ' After the form's own Load has filled its list.
+            AddHandler form.Load, Sub()
+                                      For Each row As ListViewItem In form.ExpressionList.Items.Cast(Of ListViewItem)().ToList()
+                                          If row.SubItems.Count > 1 AndAlso builder.Skipped.Exists(Function(id) _host.Placeholders(id).Name = row.SubItems(1).Text) Then row.Remove()
+                                      Next
+                                  End Sub
             If form.ShowInsertDialog(_owner, _host, kind, builder.Conditions, _previousVariables, _section, result) = DialogResult.OK AndAlso result <> "" Then
                 If kind = Definitions.ExpressionKind.UserDefinedVariable AndAlso Not _previousVariables.Contains(result) Then
                     _previousVariables.Add(result)

@@ -97,7 +97,11 @@ Friend Class TemplateEditor
     ''' variables in a code template.
     ''' </summary>
     Private Sub Binder_Populating(ByVal builder As DocumentationBinder.DocumentationBuilder) Handles _binder.Populating
-        builder.Add(Definitions.ConditionFlags.ModuleVariable Or Definitions.ConditionFlags.ProjectItemVariable Or Definitions.ConditionFlags.CodeElement Or Definitions.ConditionFlags.ProcedureVariable)
+        builder.Add(Definitions.ConditionFlags.ModuleVariable Or Definitions.ConditionFlags.ProjectItemVariable Or Definitions.ConditionFlags.ClassVariable Or Definitions.ConditionFlags.InterfaceVariable Or _
+                    Definitions.ConditionFlags.FunctionParamter Or Definitions.ConditionFlags.ProcedureVariable Or Definitions.ConditionFlags.PropertyVariable Or Definitions.ConditionFlags.Member Or Definitions.ConditionFlags.Control)
+        ' Variables of those groups whose meaning no expansion knows.
+        builder.Skip(Definitions.ExpressionItemId.GuidName, Definitions.ExpressionItemId.TypeName, Definitions.ExpressionItemId.FunctionParameterDataTypeValue, Definitions.ExpressionItemId.FunctionParameterDataTypeArgument, _
+                     Definitions.ExpressionItemId.PropertyDataTypeValue, Definitions.ExpressionItemId.MemberDataTypeValue, Definitions.ExpressionItemId.MemberDataTypeArgument)
         If Not _isHeader Then builder.Add(Definitions.EditFlags.Text)
     End Sub
 
