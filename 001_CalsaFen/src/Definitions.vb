@@ -1135,8 +1135,8 @@ Namespace Global.Definitions
         MethodProperties = 92
         MethodVariableProperties = 93
         [Module] = ModuleProperties
-        ModuleConstantProperties = 95
-        ModuleFieldProperties = 96
+        ModuleConstantProperties = ClassConstantProperties
+        ModuleFieldProperties = ClassFieldProperties
         ModuleProperties = 97
         n = ProjectBuildConfigurationName
         [Namespace] = NamespaceProperties
@@ -1192,8 +1192,8 @@ Namespace Global.Definitions
         SolutionFolderProperties = 149
         SolutionProperties = 150
         SpecificControlProperties = 151
-        StructConstantProperties = 152
-        StructFieldProperties = 153
+        StructConstantProperties = ClassConstantProperties
+        StructFieldProperties = ClassFieldProperties
         StructProperties = 154
         [Structure] = StructProperties
         t = ReferenceProperties

@@ -3069,7 +3069,7 @@ Partial Friend MustInherit Class RuleNode
     End Function
 
     ''' <summary>
-    ''' Reverses ToCodeElementKind. Any unmapped element kind falls back to CodeElementProperties.
+    ''' Reverses ToCodeElementKind, but a local constant meets the rules on locals. Any unmapped element kind falls back to CodeElementProperties.
     ''' </summary>
     Friend Shared Function FromCodeElementKind(ByVal elementKind As AddInSupport.DeclarationKind) As Definitions.RuleKind
         Dim result As Definitions.RuleKind
@@ -3108,9 +3108,7 @@ Partial Friend MustInherit Class RuleNode
                 result = Definitions.RuleKind.StructConstantProperties
             Case AddInSupport.DeclarationKind.StructField
                 result = Definitions.RuleKind.StructFieldProperties
-            Case AddInSupport.DeclarationKind.LocalConstant
-                result = Definitions.RuleKind.MethodConstantProperties
-            Case AddInSupport.DeclarationKind.LocalVariable
+            Case AddInSupport.DeclarationKind.LocalConstant, AddInSupport.DeclarationKind.LocalVariable
                 result = Definitions.RuleKind.MethodVariableProperties
             Case AddInSupport.DeclarationKind.Parameter
                 result = Definitions.RuleKind.ParameterProperties

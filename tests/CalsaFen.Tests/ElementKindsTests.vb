@@ -47,8 +47,9 @@ Public Class ElementKindsTests
             "Public Delegate Sub Notify(ByVal text As String)"))
         Dim output As String = start.Run("/edit", "VbSample/Kinds.vb", "/goto", "2,5", "/command", "InsertCodeElementHeaders", "/answer", "Current file", "/saveall",
                                          "/command", "ReviewQuality", "/answer", "Nomenclature")
-        Assert.Contains(String.Join(vbLf, {"        Tools", "          _calls", "            [NomenclatureRulesReview] [Module field properties][ModuleFieldProperties] Long",
-            "        Spot", "          X", "            [NomenclatureRulesReview] [Struct field properties][StructFieldProperties] Long"}), output)
+        Assert.Contains(String.Join(vbLf, {"        Tools", "          _calls", "            [NomenclatureRulesReview] [Class field properties][ModuleFieldProperties] Long",
+            "            [NomenclatureRulesReview] [Class field properties][StructFieldProperties] Long", "        Spot", "          X",
+            "            [NomenclatureRulesReview] [Class field properties][ModuleFieldProperties] Long"}), output)
         Dim text As String = start.ReadFile("VbSample/Kinds.vb")
         Assert.Contains("    ' External declaration" & vbCrLf & "    Public Declare Function", text)
         Assert.Contains("' Sub delegate" & vbCrLf & "Public Delegate Sub Notify", text)

@@ -1,0 +1,16 @@
+''' <summary>
+''' Issues 74, 81 and 83: rules made through the review dialogs reach structure fields, forms'
+''' controls and control tags.
+''' </summary>
+Public Class RulesOnFormsAndKindsTests
+
+    <Fact>
+    Public Sub ANamingRuleMadeOnTheFieldEntryReportsAStructureField()
+        Dim start As New Start()
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Spot.vb"), String.Join(vbCrLf, {"Public Structure Spot", "    Public X As Integer", "End Structure", ""}))
+        start.Run("/command", "Options", "/answer", "Nomenclature rules review|Add|ID=FieldPrefix|Description=Fields start with f|Class field properties|Prefix 1=f|OK|OK",
+                  "/command", "ReviewQuality", "/answer", "Nomenclature")
+
+        Assert.Contains("        Spot" & vbLf & "          X" & vbLf & "            [NomenclatureRulesReview] [Class field properties][FieldPrefix] Fields start with f (Name 'X' should have prefix 'f'.)", start.Output)
+    End Sub
+End Class
