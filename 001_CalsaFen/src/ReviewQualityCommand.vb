@@ -1155,7 +1155,7 @@ Friend NotInheritable Class ReviewQualityCommand
 
                     If checkControls Then
                         designer = New DesignerContext(Host, designerHost, language)
-                        controls = designer.CollectComponents(Definitions.ChildScope.All, Definitions.SelectionSource.Root Or Definitions.SelectionSource.Selection, Definitions.ArrangeFlags.Recursive, Definitions.SortMode.ByName)
+                        controls = designer.CollectComponents(Definitions.ChildScope.All, Definitions.SelectionSource.Root Or Definitions.SelectionSource.Selection, Definitions.ArrangeFlags.Recursive Or Definitions.ArrangeFlags.Methods, Definitions.SortMode.ByName)
                     End If
 
                     If checkCode Then

@@ -2490,7 +2490,7 @@ Partial Friend MustInherit Class RuleNode
 
         If targetType IsNot Nothing Then
             source = New ComboSource(host, targetType)
-            descriptors = source.GetProperties(Definitions.PropertyScope.All, Definitions.PropertyFilter.All, Definitions.NamesMode.Include, Definitions.TabIndexMode.Include, Definitions.ExpansionMode.Expanded)
+            descriptors = source.GetProperties(Definitions.PropertyScope.All, Definitions.PropertyFilter.All, Definitions.NamesMode.Include, Definitions.TabIndexMode.Include, Definitions.ExpansionMode.None)
             If descriptors IsNot Nothing Then
                 For Each descriptor As PropertyDescriptorItem In descriptors.Values
                     If filter Is Nothing OrElse Not filter.Invoke(descriptor.Name) Then

@@ -348,12 +348,12 @@ namespace VisualStudio
             var services = new ServiceContainer();
             Surface = new DesignSurface(services);
             services.AddService(typeof(IEventBindingService), new EventBindingX(Surface, doc));
-            Surface.BeginLoad(typeof(Form));
+            var designerFile = System.IO.Path.ChangeExtension(doc.FullName, ".Designer" + System.IO.Path.GetExtension(doc.FullName));
+            Surface.BeginLoad(File.Exists(designerFile) ? RootType(designerFile) : typeof(Form));
             DesignerHost = (IDesignerHost)Surface.GetService(typeof(IDesignerHost));
             ((IExtenderProviderService)Surface.GetService(typeof(IExtenderProviderService)))?.AddExtenderProvider(new DesignPropertiesX());
-            var root = (Form)DesignerHost.RootComponent;
+            var root = (Control)DesignerHost.RootComponent;
             root.Site.Name = System.IO.Path.GetFileNameWithoutExtension(doc.FullName);
-            var designerFile = System.IO.Path.ChangeExtension(doc.FullName, ".Designer" + System.IO.Path.GetExtension(doc.FullName));
             if (!File.Exists(designerFile)) return;
             var tree = VisualBasicSyntaxTree.ParseText(File.ReadAllText(designerFile));
             var init = tree.GetRoot().DescendantNodes().OfType<MethodBlockSyntax>().FirstOrDefault(m => m.SubOrFunctionStatement.Identifier.Text == "InitializeComponent");
@@ -394,8 +394,18 @@ namespace VisualStudio
             return string.Join(" | ", new[] { c.Site?.Name, now.TryGetValue("Text", out var t) ? t : "", now.TryGetValue("TabIndex", out var i) ? i : "" }) + (changed.Any() ? "  " + string.Join(", ", changed) : "");
         }));
 
+        /// <summary>The root's type that the designer file declares (VB's Inherits, C#'s base list): a user control's or a form's; a form when it names none.</summary>
+        static Type RootType(string designerFile)
+        {
+            var text = File.ReadAllText(designerFile);
+            var name = designerFile.EndsWith(".cs") ? Microsoft.CodeAnalysis.CSharp.CSharpSyntaxTree.ParseText(text).GetRoot().DescendantNodes().OfType<CS.BaseListSyntax>().FirstOrDefault()?.Types.First().Type.ToString()
+                : VisualBasicSyntaxTree.ParseText(text).GetRoot().DescendantNodes().OfType<InheritsStatementSyntax>().FirstOrDefault()?.Types.First().ToString();
+            var type = name == null ? null : FindType(name);
+            return typeof(Control).IsAssignableFrom(type) ? type : typeof(Form);
+        }
+
         /// <summary>Runs the plain statements of InitializeComponent: Me.x = New T(), Me.x.P = v, Me.x.Controls.Add(Me.y), Me.x.Items.AddRange(New T() {Me.y}).</summary>
-        void Run(StatementSyntax st, Form root)
+        void Run(StatementSyntax st, Control root)
         {
             if (st is AssignmentStatementSyntax a && a.Left is MemberAccessExpressionSyntax left)
                 Assign(left.Expression, left.Name.ToString(), a.Right is ObjectCreationExpressionSyntax create && left.Expression is MeExpressionSyntax ? create.Type.ToString() : null, a.Right, root);
@@ -404,7 +414,7 @@ namespace VisualStudio
         }
 
         /// <summary>The same statements in C#: this.x = new T(); this.x.P = v; this.x.Controls.Add(this.y); this.x.Items.AddRange(new T[] { this.y });</summary>
-        void RunCs(CS.StatementSyntax st, Form root)
+        void RunCs(CS.StatementSyntax st, Control root)
         {
             var e = (st as CS.ExpressionStatementSyntax)?.Expression;
             if (e is CS.AssignmentExpressionSyntax a && a.OperatorToken.Text == "=" && a.Left is CS.MemberAccessExpressionSyntax left)
@@ -414,7 +424,7 @@ namespace VisualStudio
         }
 
         /// <summary>owner.name = value; a component of the form when the value creates one (created: its type's name).</summary>
-        void Assign(SyntaxNode owner, string name, string created, SyntaxNode value, Form root)
+        void Assign(SyntaxNode owner, string name, string created, SyntaxNode value, Control root)
         {
             var type = created == null ? null : FindType(created);
             if (typeof(IComponent).IsAssignableFrom(type))
@@ -430,7 +440,7 @@ namespace VisualStudio
         }
 
         /// <summary>x.Controls.Add(y) puts a control in its parent, x.AddRange(array) puts the items in a collection (e.g. a menu's).</summary>
-        void Call(SyntaxNode x, string method, IEnumerable<SyntaxNode> args, Form root)
+        void Call(SyntaxNode x, string method, IEnumerable<SyntaxNode> args, Control root)
         {
             if (method == "Add" && Eval(x, root) is Control.ControlCollection controls)
                 controls.Add((Control)Eval(args.First(), root));
@@ -438,7 +448,7 @@ namespace VisualStudio
                 items.GetType().GetMethod("AddRange", new[] { array.GetType() }).Invoke(items, new object[] { array });
         }
 
-        object Eval(SyntaxNode e, Form root)
+        object Eval(SyntaxNode e, Control root)
         {
             switch (e)
             {
@@ -477,7 +487,7 @@ namespace VisualStudio
         }
 
         /// <summary>x.name: a component of the form (Me.name), an enumeration's value or a property's.</summary>
-        object Member(SyntaxNode x, string name, Form root)
+        object Member(SyntaxNode x, string name, Control root)
         {
             if (x is MeExpressionSyntax or CS.ThisExpressionSyntax && names.TryGetValue(name, out var c)) return c;
             var enumType = FindType(x.ToString());

@@ -13,4 +13,14 @@ Public Class RulesOnFormsAndKindsTests
 
         Assert.Contains("        Spot" & vbLf & "          X" & vbLf & "            [NomenclatureRulesReview] [Class field properties][FieldPrefix] Fields start with f (Name 'X' should have prefix 'f'.)", start.Output)
     End Sub
+
+    <Fact>
+    Public Sub AControlCollectionCountRuleOnAFormCountsItsControlsWithoutTheForm()
+        Dim start As New Start()
+        start.Run("/command", "Options", "/answer", "Programming rules review|Add|ID=ThreeControls|Description=Forms hold three controls|Control collection|Count of Control collection=3|=|OK|OK",
+                  "/command", "ReviewQuality", "/answer", "Programming")
+
+        Assert.Contains("CustomerForm" & vbLf & "          [ProgrammingRulesReview] [Control collection][ThreeControls]", start.Output)
+        Assert.DoesNotContain("OrderForm" & vbLf & "          [ProgrammingRulesReview] [Control collection]", start.Output)
+    End Sub
 End Class
