@@ -91,7 +91,7 @@ Friend MustInherit Class NomenclatureRule
         End If
 
         If symbol IsNot Nothing Then
-            record.Part3 = typeTags.GetTags(symbol, componentTags, projectItem.Project, review.Operation.ElementCache)
+            record.Part3 = typeTags.GetTags(symbol, componentTags, projectItem.Project, review.Operation.ElementCache, control IsNot Nothing)
             record.Part4 = StringHelpers.RemoveQualifierBefore(symbol.FullName, projectItem.Language)
             If symbol.SymbolType IsNot Nothing Then
                 baseType = symbol.SymbolType.BaseType

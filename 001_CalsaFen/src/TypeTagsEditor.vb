@@ -75,7 +75,8 @@ Friend Class TypeTagsEditor
     End Property
 
     ''' <summary>
-    ''' When True, a control tag found for a type is used before the type tags.
+    ''' When True, a code element's type also takes a control tag found for it before the type
+    ''' tags; a control always does.
     ''' </summary>
     Friend Property UseComponentsTags() As Boolean
         Get
@@ -96,7 +97,7 @@ Friend Class TypeTagsEditor
     End Property
 
     ''' <summary>
-    ''' The tag for a type: its specific tag, else its control tag (when control tags are used),
+    ''' The tag for a type: its specific tag, else its control tag (when control tags are given),
     ''' else the tag of its kind. "" when none applies.
     ''' </summary>
     Friend Function GetTypeTag(ByVal typeName As String, ByVal kind As Definitions.NameSource, ByVal componentTags As ComponentTagsEditor) As String
@@ -105,7 +106,7 @@ Friend Class TypeTagsEditor
                 Return item.Tag
             End If
         Next
-        If componentTags IsNot Nothing AndAlso UseComponentsTags Then
+        If componentTags IsNot Nothing Then
             Dim componentTag As String = componentTags.GetTag(typeName)
             If componentTag <> "" Then
                 Return componentTag
@@ -129,8 +130,10 @@ Friend Class TypeTagsEditor
     ''' <summary>
     ''' The tag for a resolved symbol. For a reflected type without a tag of its own, the base
     ''' types are tried in turn, so a tag given to a base class also names its derived classes.
+    ''' A control takes its control tag whatever UseComponentsTags says.
     ''' </summary>
-    Friend Function GetTags(ByVal symbol As ResolvedSymbol, ByVal componentTags As ComponentTagsEditor, ByVal project As ProjectInfo, ByVal memberCache As Object) As String
+    Friend Function GetTags(ByVal symbol As ResolvedSymbol, ByVal componentTags As ComponentTagsEditor, ByVal project As ProjectInfo, ByVal memberCache As Object, Optional ByVal isControl As Boolean = False) As String
+        If Not isControl AndAlso Not UseComponentsTags Then componentTags = Nothing
         Dim result As String = GetTypeTag(symbol.FullName, symbol.Kind, componentTags)
         Dim baseType As Type = Nothing
         If symbol.SymbolType IsNot Nothing Then

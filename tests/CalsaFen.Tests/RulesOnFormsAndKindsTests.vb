@@ -23,4 +23,14 @@ Public Class RulesOnFormsAndKindsTests
         Assert.Contains("CustomerForm" & vbLf & "          [ProgrammingRulesReview] [Control collection][ThreeControls]", start.Output)
         Assert.DoesNotContain("OrderForm" & vbLf & "          [ProgrammingRulesReview] [Control collection]", start.Output)
     End Sub
+
+    <Fact>
+    Public Sub AControlPrefixRuleReportsAButtonNamedWithoutItsControlTagWithTheTypeTagsBoxUnticked()
+        Dim start As New Start()
+        start.Run("/command", "Options", "/answer", "Control tags|Add|Type name=System.Windows.Forms.Button|Assembly=System.Windows.Forms|Tag=btn|OK|" &
+                  "Nomenclature rules review|Add|ID=ControlTag|Description=Controls start with their tag|Control properties|Prefix 1=$P[ControlPrefix]|OK|OK",
+                  "/command", "ReviewQuality", "/answer", "Nomenclature")
+
+        Assert.Contains("OpenButton" & vbLf & "            [NomenclatureRulesReview] [Control properties][ControlTag] Controls start with their tag (Name 'OpenButton' should have prefix 'btn'.)", start.Output)
+    End Sub
 End Class
