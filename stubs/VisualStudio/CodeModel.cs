@@ -292,7 +292,7 @@ namespace VisualStudio
 
         public bool IsShared => Has("shared", "static") || ParentElement?.Kind == vsCMElement.vsCMElementModule;
         public bool IsGeneric => Get<SyntaxNode>(Head, "TypeParameterList") != null;
-        public bool IsOverloaded => (ParentElement?.Kids ?? Model.Top).Count(e => e.Name == Name) > 1;
+        public bool IsOverloaded => !(ParentElement is MemberX) && (ParentElement?.Kids ?? Model.Top).Count(e => e.Name == Name) > 1;
         public CodeElements Parameters
         {
             get
@@ -507,6 +507,7 @@ namespace VisualStudio
     public sealed class EventX : MemberX
     {
         public EventX(CodeModelX m, vsCMElement k, SyntaxNode n, ElementX p, SyntaxToken? name) : base(m, k, n, p, name) { }
+        public bool IsPropertyStyleEvent => Node is CS.Syntax.EventDeclarationSyntax || Node is VB.Syntax.EventBlockSyntax;
     }
 
     [As(typeof(CodeParameter2), typeof(CodeParameter), typeof(CodeElement), typeof(CodeElement2))]

@@ -4,6 +4,7 @@
 // calling the class's members of the same names. A member not provided throws NotImplementedException.
 using System;
 using System.Collections;
+using System.ComponentModel;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.CompilerServices;
@@ -27,7 +28,8 @@ namespace VisualStudio
         readonly object target;
         readonly Type[] types;
 
-        Host(object target, Type[] types) : base(types[0]) { this.target = target; this.types = types; }
+        // Mono's proxy takes the type of a later cast: TypeDescriptor sees the first interface whatever came before.
+        Host(object target, Type[] types) : base(types[0]) { this.target = target; this.types = types; TypeDescriptor.AddProvider(new Provider(types[0]), GetTransparentProxy()); }
 
         /// <summary>The interop face of a stand-in object (one per object); other objects pass unchanged.</summary>
         public static object Wrap(object o)
@@ -99,6 +101,13 @@ namespace VisualStudio
         // A stand-in object handed back goes in as itself, unless the member takes the interop face.
         static object Fit(object arg, Type type) =>
             arg == null ? (type.IsValueType ? Activator.CreateInstance(type) : null) : type.IsInstanceOfType(Unwrap(arg)) ? Unwrap(arg) : arg;
+
+        sealed class Provider : TypeDescriptionProvider
+        {
+            readonly Type type;
+            public Provider(Type type) : base(TypeDescriptor.GetProvider(type)) { this.type = type; }
+            public override ICustomTypeDescriptor GetTypeDescriptor(Type objectType, object instance) => base.GetTypeDescriptor(type, instance);
+        }
 
         sealed class Enumerator : IEnumerator
         {

@@ -1,0 +1,20 @@
+''' <summary>
+''' Issues 71, 82 and 68: programming rules read the stand-in's elements and solution by reflection,
+''' whatever interface the add-in used them as before, and an accessor has its property's parameters.
+''' </summary>
+Public Class StandInReflectionTests
+
+    <Fact>
+    Public Sub ARuleOnCanOverrideReportsTheOverridableMethodOnly()
+        Dim start As New Start()
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Shape.vb"), String.Join(vbLf, {"Public Class Shape",
+            "    Public Overridable Function Area() As Integer", "        Return 1", "    End Function",
+            "    Public Function Sides() As Integer", "        Return 4", "    End Function", "End Class", ""}))
+        start.Run("/command", "Options", "/answer", "Programming rules review|Add|ID=Sealed|Description=Methods are not overridable|Method properties|CanOverride|None of selected values|True|OK|OK",
+                  "/command", "ReviewQuality", "/answer", "Programming")
+
+        Assert.Contains("          Area()" & vbLf & "            [ProgrammingRulesReview] [Method properties][Sealed]", start.Output)
+        Assert.DoesNotContain("Sides()" & vbLf & "            [ProgrammingRulesReview]", start.Output)
+    End Sub
+
+End Class
