@@ -17,4 +17,14 @@ Public Class StandInReflectionTests
         Assert.DoesNotContain("Sides()" & vbLf & "            [ProgrammingRulesReview]", start.Output)
     End Sub
 
+    <Fact>
+    Public Sub ASolutionNameRuleReportsOnlyASolutionOfAnotherName()
+        Dim start As New Start()
+        start.Run("/command", "Options", "/answer", "Programming rules review|Add|ID=Other|Description=d|Solution properties|(Name)|=|Value=Other|OK|" &
+                  "Add|ID=Same|Description=d|Solution properties|(Name)|=|Value=Sample|OK|OK", "/command", "ReviewQuality", "/answer", "Programming")
+
+        Assert.Contains("  Sample" & vbLf & "    [ProgrammingRulesReview] [Solution properties][Other]", start.Output)
+        Assert.DoesNotContain("[Same]", start.Output)
+    End Sub
+
 End Class
