@@ -297,8 +297,10 @@ namespace VisualStudio
         {
             get
             {
-                var ps = Get<SyntaxNode>(Head, "ParameterList")?.ChildNodes().Where(x => x.GetType().Name == "ParameterSyntax").Select(x => new ParamX(Model, x, this));
-                return Host.Wrap<CodeElements>(new CodeElementsX(ps ?? Enumerable.Empty<ParamX>(), this));
+                // An accessor's parameters are its property's, followed by its own.
+                var heads = ParentElement?.Kind == vsCMElement.vsCMElementProperty ? new[] { ParentElement.Head, Head } : new[] { Head };
+                var ps = heads.SelectMany(h => Get<SyntaxNode>(h, "ParameterList")?.ChildNodes() ?? Enumerable.Empty<SyntaxNode>()).Where(x => x.GetType().Name == "ParameterSyntax").Select(x => new ParamX(Model, x, this));
+                return Host.Wrap<CodeElements>(new CodeElementsX(ps, this));
             }
         }
         public string DocComment

@@ -27,4 +27,17 @@ Public Class StandInReflectionTests
         Assert.DoesNotContain("[Same]", start.Output)
     End Sub
 
+    <Fact>
+    Public Sub TheGetOfADefaultPropertyWithOneParameterHasIt()
+        Dim start As New Start()
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Shelf.vb"), String.Join(vbLf, {"Public Class Shelf",
+            "    Default Public ReadOnly Property Item(ByVal index As Integer) As String", "        Get", "            Return """"", "        End Get", "    End Property", "End Class", ""}))
+        start.Run("/command", "Options", "/answer", "Programming rules review|Add|ID=OneParam|Description=d|Parameter collection|Count of Parameter collection=1|=|OK|OK",
+                  "/command", "ReviewQuality", "/answer", "Programming")
+
+        ' Greet has two parameters; neither Item nor its Get (which has Item's index) has a row.
+        Assert.Contains("Greet(String, Boolean)" & vbLf & "            [ProgrammingRulesReview] [Parameter collection][OneParam]", start.Output)
+        Assert.DoesNotContain("Shelf.vb", start.Output)
+    End Sub
+
 End Class
