@@ -293,13 +293,15 @@ namespace VisualStudio
 
         public bool IsShared => Has("shared", "static") || ParentElement?.Kind == vsCMElement.vsCMElementModule;
         public bool IsGeneric => Get<SyntaxNode>(Head, "TypeParameterList") != null;
-        public bool IsOverloaded => (ParentElement?.Kids ?? Model.Top).Count(e => e.Name == Name) > 1;
+        public bool IsOverloaded => !(ParentElement is MemberX) && (ParentElement?.Kids ?? Model.Top).Count(e => e.Name == Name) > 1;
         public CodeElements Parameters
         {
             get
             {
-                var ps = Get<SyntaxNode>(Head, "ParameterList")?.ChildNodes().Where(x => x.GetType().Name == "ParameterSyntax").Select(x => new ParamX(Model, x, this));
-                return Host.Wrap<CodeElements>(new CodeElementsX(ps ?? Enumerable.Empty<ParamX>(), this));
+                // An accessor's parameters are its property's, followed by its own.
+                var heads = ParentElement?.Kind == vsCMElement.vsCMElementProperty ? new[] { ParentElement.Head, Head } : new[] { Head };
+                var ps = heads.SelectMany(h => Get<SyntaxNode>(h, "ParameterList")?.ChildNodes() ?? Enumerable.Empty<SyntaxNode>()).Where(x => x.GetType().Name == "ParameterSyntax").Select(x => new ParamX(Model, x, this));
+                return Host.Wrap<CodeElements>(new CodeElementsX(ps, this));
             }
         }
         public string DocComment
@@ -508,6 +510,7 @@ namespace VisualStudio
     public sealed class EventX : MemberX
     {
         public EventX(CodeModelX m, vsCMElement k, SyntaxNode n, ElementX p, SyntaxToken? name) : base(m, k, n, p, name) { }
+        public bool IsPropertyStyleEvent => Node is CS.Syntax.EventDeclarationSyntax || Node is VB.Syntax.EventBlockSyntax;
     }
 
     [As(typeof(CodeParameter2), typeof(CodeParameter), typeof(CodeElement), typeof(CodeElement2))]
