@@ -282,9 +282,11 @@ namespace VisualStudio
                 var access = m.Contains("protected") && (m.Contains("friend") || m.Contains("internal")) ? vsCMAccess.vsCMAccessProjectOrProtected
                     : m.Contains("public") ? vsCMAccess.vsCMAccessPublic : m.Contains("private") ? vsCMAccess.vsCMAccessPrivate
                     : m.Contains("friend") || m.Contains("internal") ? vsCMAccess.vsCMAccessProject : m.Contains("protected") ? vsCMAccess.vsCMAccessProtected
+                    // As in Visual Studio, a part of a partial type without an access word has the type's access, from the part that declares one.
+                    : this is TypeElementX type && Has("partial") && type.AllParts.FirstOrDefault(p => p.Modifiers.Any(new[] { "public", "private", "protected", "friend", "internal" }.Contains)) is ElementX part ? part.Access
                     : ParentElement == null || ParentElement.Kind == vsCMElement.vsCMElementNamespace ? vsCMAccess.vsCMAccessProject
                     : ParentElement.Kind == vsCMElement.vsCMElementInterface || ParentElement.Kind == vsCMElement.vsCMElementEnum ? vsCMAccess.vsCMAccessPublic
-                    : ParentElement.Kind == vsCMElement.vsCMElementProperty ? ParentElement.Access // an accessor without a modifier
+                    : ParentElement.Kind == vsCMElement.vsCMElementProperty || ParentElement.Kind == vsCMElement.vsCMElementEvent ? ParentElement.Access // an accessor without a modifier
                     : Model.IsVB && (Kind != vsCMElement.vsCMElementVariable || ParentElement.Kind == vsCMElement.vsCMElementStruct) ? vsCMAccess.vsCMAccessPublic : vsCMAccess.vsCMAccessPrivate;
                 return m.Contains("withevents") ? access | vsCMAccess.vsCMAccessWithEvents : access;
             }
@@ -292,7 +294,7 @@ namespace VisualStudio
 
         public bool IsShared => Has("shared", "static") || ParentElement?.Kind == vsCMElement.vsCMElementModule;
         public bool IsGeneric => Get<SyntaxNode>(Head, "TypeParameterList") != null;
-        public bool IsOverloaded => (ParentElement?.Kids ?? Model.Top).Count(e => e.Name == Name) > 1;
+        public bool IsOverloaded => ((ParentElement as TypeElementX)?.AllParts.SelectMany(p => p.Kids) ?? ParentElement?.Kids ?? Model.Top).Count(e => e.Name == Name) > 1;
         public CodeElements Parameters
         {
             get
@@ -306,7 +308,8 @@ namespace VisualStudio
             get
             {
                 var lines = Node.GetLeadingTrivia().Where(t => t.HasStructure && t.GetStructure().GetType().Name.Contains("DocumentationComment") || t.ToFullString().TrimStart().StartsWith("'''"))
-                    .SelectMany(t => t.ToFullString().Split('\n')).Select(l => l.Trim().TrimStart('\'', '/').Trim()).Where(l => l != "");
+                    .SelectMany(t => t.ToFullString().Split('\n').Select(l => t.IsKind(CS.SyntaxKind.MultiLineDocumentationCommentTrivia) ? System.Text.RegularExpressions.Regex.Replace(l.Trim(), @"^/?\*+|\*/$", "") : l))
+                    .Select(l => l.Trim().TrimStart('\'', '/').Trim()).Where(l => l != "");
                 return lines.Any() ? "<doc>\r\n" + string.Join("\r\n", lines) + "\r\n</doc>" : "";
             }
         }
@@ -399,6 +402,10 @@ namespace VisualStudio
         public vsCMClassKind ClassKind => Kind == vsCMElement.vsCMElementModule ? vsCMClassKind.vsCMClassKindModule : Has("partial") ? vsCMClassKind.vsCMClassKindPartialClass : vsCMClassKind.vsCMClassKindMainClass;
         public CodeNamespace Namespace => Host.Wrap<CodeNamespace>(Ancestors().OfType<NamespaceX>().FirstOrDefault());
         public CodeElements Parts => Host.Wrap<CodeElements>(new CodeElementsX(new[] { this }, this));
+        // As in Visual Studio, the parts of a type are its declarations of that full name in the files of its project (the others read as saved).
+        public IEnumerable<ElementX> AllParts => new[] { this }.Concat(Model.Item.Project.Items.All().Where(i => i != Model.Item && System.IO.File.Exists(i.Path ?? "") && i.Path.EndsWith(Model.IsVB ? ".vb" : ".cs")).Select(CodeModelX.For)
+            .SelectMany(m => m.All(m.Elements(m.IsVB ? VB.VisualBasicSyntaxTree.ParseText(System.IO.File.ReadAllText(m.Item.Path)).GetRoot() : CS.CSharpSyntaxTree.ParseText(System.IO.File.ReadAllText(m.Item.Path)).GetRoot(), null)))
+            .Where(e => e.Kind == Kind && e.FullName == FullName));
 
         // Base names: VB Inherits/Implements statements; in C# the base list, where a name I… is taken for an interface.
         IEnumerable<(string name, bool isInterface)> BaseNames =>
@@ -478,7 +485,7 @@ namespace VisualStudio
         CodeFunction Accessor(string keyword)
         {
             var a = Node.DescendantNodes().FirstOrDefault(x => (x as VB.Syntax.AccessorBlockSyntax)?.AccessorStatement.AccessorKeyword.ValueText == keyword || (x as CS.Syntax.AccessorDeclarationSyntax)?.Keyword.ValueText == keyword.ToLowerInvariant());
-            return a == null ? null : Host.Wrap<CodeFunction>(new FunctionX(Model, vsCMElement.vsCMElementFunction, a, this, (SyntaxToken)GetValue(Head, "Identifier")));
+            return a == null ? null : Host.Wrap<CodeFunction>(new FunctionX(Model, vsCMElement.vsCMElementFunction, a, this, GetValue(Head, "Identifier") as SyntaxToken? ?? GetValue(Head, "ThisKeyword") as SyntaxToken?));
         }
         public CodeFunction Getter => Accessor("Get");
         public CodeFunction Setter => Accessor("Set");
