@@ -615,7 +615,10 @@ Friend Class CodeModelItem
         Dim result As New List(Of CodeModelItem)
         If TypeOf _element Is CodeClass2 Then
             Try
-                result = Me.WrapAll(DirectCast(_element, CodeClass2).Parts)
+                ' Each part in its own file: its context is found from it.
+                For Each part As CodeElement In DirectCast(_element, CodeClass2).Parts
+                    result.Add(New CodeModelItem(_host, part, Nothing))
+                Next
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
             End Try

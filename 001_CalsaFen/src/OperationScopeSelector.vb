@@ -393,7 +393,7 @@ Partial Class OperationScopeSelector
             For Each document In documents
                 projectItem = document.GetProjectItem()
                 If projectItem IsNot Nothing Then
-                    If projectItem.MatchesScope(m_operation.ActionFlags, m_operation.TargetSetting, Definitions.FileOptions.Silent) Then
+                    If projectItem.MatchesScope(m_operation.ActionFlags, m_operation.TargetSetting, Definitions.FileOptions.Silent, m_operation.Scope) Then
                         projectItems.Add(projectItem)
                     End If
                 End If

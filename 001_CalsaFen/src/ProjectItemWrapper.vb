@@ -453,9 +453,10 @@ Friend Class ProjectItemWrapper
 
     ''' <summary>
     ''' True when the item matches one of the views in flags (Scope1 any file, Scope2
-    ''' designer, Scope4 code, Scope8 markup) and the availability and file options.
+    ''' designer, Scope4 code, Scope8 markup), the availability and file options, and the
+    ''' languages (any with Option1).
     ''' </summary>
-    Friend Function MatchesScope(ByVal flags As ScopeFlags, ByVal availability As Definitions.AvailabilityKind, ByVal fileOptions As Definitions.FileOptions) As Boolean
+    Friend Function MatchesScope(ByVal flags As ScopeFlags, ByVal availability As Definitions.AvailabilityKind, ByVal fileOptions As Definitions.FileOptions, Optional ByVal languages As ExecutionFlags = ExecutionFlags.Option1) As Boolean
         Dim result As Boolean = False
         If Not Me.IsFolder Then
             If (flags And ScopeFlags.Scope1) <> 0 Then result = True
@@ -467,6 +468,9 @@ Friend Class ProjectItemWrapper
             result = False
         End If
         If result AndAlso (availability = Definitions.AvailabilityKind.ExcludeGenerated OrElse fileOptions = Definitions.FileOptions.SkipGenerated) AndAlso Me.IsGenerated Then
+            result = False
+        End If
+        If result AndAlso languages <> ExecutionFlags.None AndAlso languages <> ExecutionFlags.Option1 AndAlso (Me.Language And languages) = 0 Then
             result = False
         End If
         Return result

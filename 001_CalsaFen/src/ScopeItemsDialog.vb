@@ -57,12 +57,17 @@ Friend Class ScopeItemsDialog
         _list.Columns.Add(host.GetString("TextProject"), 200)
 
         For Each project As ProjectInfo In host.SolutionManager.GetAllProjects(operation.Scope)
+            Dim projectPath As String = project.GetPath(Definitions.NameKind.FullPath)
+            Dim folder As String = projectPath.Substring(0, projectPath.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
             For Each item As ProjectItemWrapper In project.GetProjectItemsFiltered(operation.Scope, operation.ActionFlags, operation.TargetSetting, "", Definitions.FileOptions.Silent)
-                Dim row As New ListViewItem(item.Name)
+                ' A file is shown and remembered by its path (in its project's folder), so that files
+                ' of one name in two folders are told apart.
+                Dim itemPath As String = item.GetPath(Definitions.NameKind.FullPath)
+                Dim row As New ListViewItem(itemPath.Substring(If(itemPath.StartsWith(folder, StringComparison.OrdinalIgnoreCase), folder.Length, 0)))
                 row.SubItems.Add(project.ProjectName)
                 row.Tag = item
                 For Each selectedItem As ProjectItemWrapper In selected
-                    If String.Equals(selectedItem.FileName, item.FileName, StringComparison.OrdinalIgnoreCase) Then
+                    If String.Equals(selectedItem.GetPath(Definitions.NameKind.FullPath), itemPath, StringComparison.OrdinalIgnoreCase) Then
                         row.Checked = True
                         Exit For
                     End If

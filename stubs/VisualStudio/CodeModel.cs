@@ -401,7 +401,7 @@ namespace VisualStudio
         public vsCMInheritanceKind InheritanceKind => Has("mustinherit", "abstract") ? vsCMInheritanceKind.vsCMInheritanceKindAbstract : Has("notinheritable", "sealed") ? vsCMInheritanceKind.vsCMInheritanceKindSealed : vsCMInheritanceKind.vsCMInheritanceKindNone;
         public vsCMClassKind ClassKind => Kind == vsCMElement.vsCMElementModule ? vsCMClassKind.vsCMClassKindModule : Has("partial") ? vsCMClassKind.vsCMClassKindPartialClass : vsCMClassKind.vsCMClassKindMainClass;
         public CodeNamespace Namespace => Host.Wrap<CodeNamespace>(Ancestors().OfType<NamespaceX>().FirstOrDefault());
-        public CodeElements Parts => Host.Wrap<CodeElements>(new CodeElementsX(new[] { this }, this));
+        public CodeElements Parts => Host.Wrap<CodeElements>(new CodeElementsX(AllParts, this));
         // As in Visual Studio, the parts of a type are its declarations of that full name in the files of its project (the others read as saved).
         public IEnumerable<ElementX> AllParts => new[] { this }.Concat(Model.Item.Project.Items.All().Where(i => i != Model.Item && System.IO.File.Exists(i.Path ?? "") && i.Path.EndsWith(Model.IsVB ? ".vb" : ".cs")).Select(CodeModelX.For)
             .SelectMany(m => m.All(m.Elements(m.IsVB ? VB.VisualBasicSyntaxTree.ParseText(System.IO.File.ReadAllText(m.Item.Path)).GetRoot() : CS.CSharpSyntaxTree.ParseText(System.IO.File.ReadAllText(m.Item.Path)).GetRoot(), null)))

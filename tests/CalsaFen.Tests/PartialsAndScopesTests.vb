@@ -21,4 +21,14 @@ Public Class PartialsAndScopesTests
         Assert.Equal(2, Regex.Matches(xml, "<FullName>VbSample.Board</FullName>((?!<FullName>)[\s\S])*<Access>Public</Access>").Count)
         Assert.Equal(2, Regex.Matches(xml, "<FullName>VbSample.Board.Fill</FullName>((?!<FullName>)[\s\S])*<IsOverloaded>True</IsOverloaded>").Count)
     End Sub
+
+    <Fact>
+    Public Sub AddLineNumbersOnOpenFilesLeavesAnOpenCSharpFileUnchanged()
+        Dim start As New Start()
+        Dim account As String = start.ReadFile("CsSample/Account.cs")
+        start.Run("/design", "VbSample/OrderForm.vb", "/edit", "CsSample/Account.cs", "/command", "AddLineNumbers", "/answer", "Open files", "/saveall")
+
+        Assert.Equal(account, start.ReadFile("CsSample/Account.cs"))
+        Assert.Matches("(?m)^\d+:", start.ReadFile("VbSample/OrderForm.vb"))
+    End Sub
 End Class
