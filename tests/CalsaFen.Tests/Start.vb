@@ -13,6 +13,7 @@ Friend NotInheritable Class Start
     Friend ReadOnly Variables As New Dictionary(Of String, String)
     ''' <summary>The solution the start opens (in Folder).</summary>
     Friend Solution As String = "Sample.sln"
+    Private _hung As Boolean
 
     Friend Sub New()
         Folder = Path.Combine(Path.GetTempPath(), "CalsaFenTest" & Guid.NewGuid().ToString("N"))
@@ -41,9 +42,15 @@ Friend NotInheritable Class Start
         Next
         Using process As Process = Process.Start(info)
             Dim errors = process.StandardError.ReadToEndAsync()
-            Output = process.StandardOutput.ReadToEnd()
-            Assert.True(process.WaitForExit(120000), "the start did not exit")
-            Output &= errors.Result
+            Dim printed = process.StandardOutput.ReadToEndAsync()
+            If Not process.WaitForExit(300000) Then
+                ' Mono here may hang in its native crash reporting (see DEVELOPERS.md): the start is run once more.
+                process.Kill()
+                Assert.False(_hung, "the start did not exit")
+                _hung = True
+                Return Run(args)
+            End If
+            Output = printed.Result & errors.Result
         End Using
         Return Output
     End Function
