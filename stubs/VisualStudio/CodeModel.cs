@@ -67,6 +67,21 @@ namespace VisualStudio
         /// <summary>The syntax of the text as it is now while the document is loaded, else null.</summary>
         public SyntaxNode Root => Item.Project.Solution.Dte.DocumentList.Any(d => d.FullName == System.IO.Path.GetFullPath(Item.Path)) && Top != null ? root : null;
 
+        DateTime savedTime;
+        List<ElementX> saved;
+        /// <summary>Every element of the file as saved, parsed again only when the file has changed on disk.</summary>
+        public List<ElementX> Saved
+        {
+            get
+            {
+                var time = System.IO.File.GetLastWriteTimeUtc(Item.Path);
+                if (saved != null && time == savedTime) return saved;
+                savedTime = time;
+                var text = System.IO.File.ReadAllText(Item.Path);
+                return saved = All(Elements(IsVB ? VB.VisualBasicSyntaxTree.ParseText(text).GetRoot() : CS.CSharpSyntaxTree.ParseText(text).GetRoot(), null)).ToList();
+            }
+        }
+
         public IEnumerable<ElementX> Elements(SyntaxNode owner, ElementX parent)
         {
             foreach (var n in owner.ChildNodes())
@@ -407,7 +422,7 @@ namespace VisualStudio
         public CodeElements Parts => Host.Wrap<CodeElements>(new CodeElementsX(AllParts, this));
         // As in Visual Studio, the parts of a type are its declarations of that full name in the files of its project (the others read as saved).
         public IEnumerable<ElementX> AllParts => new[] { this }.Concat(Model.Item.Project.Items.All().Where(i => i != Model.Item && System.IO.File.Exists(i.Path ?? "") && i.Path.EndsWith(Model.IsVB ? ".vb" : ".cs")).Select(CodeModelX.For)
-            .SelectMany(m => m.All(m.Elements(m.IsVB ? VB.VisualBasicSyntaxTree.ParseText(System.IO.File.ReadAllText(m.Item.Path)).GetRoot() : CS.CSharpSyntaxTree.ParseText(System.IO.File.ReadAllText(m.Item.Path)).GetRoot(), null)))
+            .SelectMany(m => m.Saved)
             .Where(e => e.Kind == Kind && e.FullName == FullName));
 
         // Base names: VB Inherits/Implements statements; in C# the base list, where a name I… is taken for an interface.
@@ -419,7 +434,7 @@ namespace VisualStudio
             .Select(b => (object)Model.All(Model.Top).FirstOrDefault(e => e.IsCodeType && e.Name == b.name) ?? Elsewhere(b.name) ?? new RefTypeX(Model, b.name, b.isInterface)), this));
         // As in Visual Studio, a base declared in another file of the solution is its element there (read from the files as saved).
         object Elsewhere(string name) => Model.Item.Project.Solution.AllProjects.SelectMany(p => p.Items.All()).Where(i => System.IO.File.Exists(i.Path ?? "") && (i.Path.EndsWith(".vb") || i.Path.EndsWith(".cs"))).Select(CodeModelX.For)
-            .SelectMany(m => m.All(m.Elements(m.IsVB ? VB.VisualBasicSyntaxTree.ParseText(System.IO.File.ReadAllText(m.Item.Path)).GetRoot() : CS.CSharpSyntaxTree.ParseText(System.IO.File.ReadAllText(m.Item.Path)).GetRoot(), null)))
+            .SelectMany(m => m.Saved)
             .FirstOrDefault(e => e.IsCodeType && e.Name == name);
         public CodeElements Bases => Types(false);
         public CodeElements ImplementedInterfaces => Types(true);
