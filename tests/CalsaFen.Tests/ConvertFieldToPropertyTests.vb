@@ -28,9 +28,7 @@ Public Class ConvertFieldToPropertyTests
     Private Shared Function StartWithWallet() As Start
         Dim start As New Start()
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Wallet.vb"), Wallet)
-        Dim folder As String = Path.Combine(start.Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7")
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), Options)
+        start.WriteOptions(Options)
         Return start
     End Function
 

@@ -36,9 +36,7 @@ Public Class ElementKindsTests
     <Fact>
     Public Sub ModuleAndStructureFieldsMeetTheirOwnRulesAndSubDelegatesAndDeclaresGetTheirHeaders()
         Dim start As New Start()
-        Dim folder As String = Path.Combine(start.Folder & ".config", "CalsaFen Software", "CalsaFen7")
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), "<PersonalOptions><QualityReviewAdminOptions><NomenclatureRulesReviewAdminOptions><AllowedAcronyms /><NomenclatureRules>" &
+        start.WriteOptions("<PersonalOptions><QualityReviewAdminOptions><NomenclatureRulesReviewAdminOptions><AllowedAcronyms /><NomenclatureRules>" &
             LongNameRule("ModuleFieldProperties") & LongNameRule("StructFieldProperties") & "</NomenclatureRules></NomenclatureRulesReviewAdminOptions></QualityReviewAdminOptions>" &
             "<CodeElementHeadersAdminOptions><CodeElementHeaders>" & Header("Type", 62) & Header("Field", 2048) & Header("Sub delegate", 64) &
             Header("Function delegate", 128) & Header("External declaration", 512) & Header("Function", 524288) & "</CodeElementHeaders></CodeElementHeadersAdminOptions></PersonalOptions>")

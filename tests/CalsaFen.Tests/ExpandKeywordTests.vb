@@ -21,9 +21,7 @@ Public Class ExpandKeywordTests
     ''' <summary>A fresh sample whose start reads the options above; line 10 of Program.vb and line 47 of Account.cs hold the given words.</summary>
     Private Shared Function StartWith(ByVal vbWord As String, ByVal csWords() As String) As Start
         Dim start As New Start()
-        Dim folder As String = Path.Combine(start.Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7")
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), Options)
+        start.WriteOptions(Options)
         Dim program As List(Of String) = File.ReadAllLines(Path.Combine(start.Folder, "VbSample", "Program.vb")).ToList()
         program.Insert(9, "        " & vbWord)
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Program.vb"), String.Join(vbCrLf, program) & vbCrLf)

@@ -16,10 +16,7 @@ Public Class HeadersAndOrderTests
     ''' <summary>A fresh sample with VbSample/Scale.vb, whose start reads the options above.</summary>
     Private Shared Function StartWithScale() As Start
         Dim start As New Start()
-        Dim folder As String = Path.Combine(start.Folder, "config", "CalsaFen Software", "CalsaFen7")
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), Options)
-        start.Variables("XDG_CONFIG_HOME") = Path.Combine(start.Folder, "config")
+        start.WriteOptions(Options)
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Scale.vb"), String.Join(vbCrLf, {"Imports System.Text", "", "Public Class Scale",
             "    Public Sub Weigh()", "        ' weigh it first", "        Dim b As New StringBuilder()", "    End Sub", "End Class", ""}))
         Return start

@@ -12,9 +12,7 @@ Public Class PartialsAndScopesTests
         Dim start As New Start()
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Board.vb"), String.Join(vbCrLf, {"Public Class Board", "    Public Sub Fill(ByVal n As Integer)", "    End Sub", "End Class", ""}))
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Board2.vb"), String.Join(vbCrLf, {"Partial Class Board", "    Public Sub Fill(ByVal n As Integer, ByVal m As Integer)", "    End Sub", "End Class", ""}))
-        Dim folder As String = Path.Combine(start.Folder & ".config", "CalsaFen Software", "CalsaFen7")
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), "<PersonalOptions><XMLGenerationDocumentationAdminOptions><OnlyPublicDeclarations>True</OnlyPublicDeclarations></XMLGenerationDocumentationAdminOptions></PersonalOptions>")
+        start.WriteOptions("<PersonalOptions><XMLGenerationDocumentationAdminOptions><OnlyPublicDeclarations>True</OnlyPublicDeclarations></XMLGenerationDocumentationAdminOptions></PersonalOptions>")
         start.Run("/command", "XMLGenerationDocumentation")
 
         Dim xml As String = start.ReadFile("Sample.xml")

@@ -13,9 +13,7 @@ Public Class RefactorDialogTests
     Private Shared Function StartWithGauge(ByVal ParamArray lines() As String) As Start
         Dim start As New Start()
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Gauge.vb"), String.Join(vbCrLf, lines))
-        Dim folder As String = Path.Combine(start.Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7")
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), Options)
+        start.WriteOptions(Options)
         Return start
     End Function
 

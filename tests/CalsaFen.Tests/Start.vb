@@ -55,6 +55,13 @@ Friend NotInheritable Class Start
         Return Output
     End Function
 
+    ''' <summary>Writes the start's options file (see New) with this text.</summary>
+    Friend Sub WriteOptions(ByVal text As String)
+        Dim folder As String = Path.Combine(Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7")
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), text)
+    End Sub
+
     Friend Function ReadFile(ByVal relativePath As String) As String
         Return File.ReadAllText(Path.Combine(Folder, relativePath))
     End Function

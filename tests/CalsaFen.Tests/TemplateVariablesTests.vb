@@ -26,9 +26,7 @@ Public Class TemplateVariablesTests
     <Fact>
     Public Sub AHeaderTemplateHoldingOnlyTheMethodBodyWrapsTheBody()
         Dim start As New Start()
-        Dim folder As String = Path.Combine(start.Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7")
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), "<PersonalOptions><CodeElementHeadersAdminOptions><CodeElementHeaders><CodeElementHeader>" &
+        start.WriteOptions("<PersonalOptions><CodeElementHeadersAdminOptions><CodeElementHeaders><CodeElementHeader>" &
             "<Description>Traced</Description><Language>2</Language><Text>' traced" & vbLf & "Trace.WriteLine(""in"")" & vbLf & "$P[MethodBody]" & vbLf & "Trace.WriteLine(""out"")" & vbLf & "</Text>" &
             "<AppliesTo>786944</AppliesTo></CodeElementHeader></CodeElementHeaders></CodeElementHeadersAdminOptions></PersonalOptions>")
         start.Run("/edit", "VbSample/Customer.vb", "/goto", "28,10", "/command", "InsertCodeElementHeader", "/saveall")

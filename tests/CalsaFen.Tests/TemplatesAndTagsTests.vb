@@ -8,9 +8,7 @@ Public Class TemplatesAndTagsTests
     Private Shared Function StartWith(ByVal options As String, ByVal ParamArray lines() As String) As Start
         Dim start As New Start()
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Kw.vb"), String.Join(vbCrLf, lines) & vbCrLf)
-        Dim folder As String = Path.Combine(start.Variables("XDG_CONFIG_HOME"), "CalsaFen Software", "CalsaFen7")
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "CalsaFen7PersonalOptions.xml"), "<PersonalOptions>" & options & "</PersonalOptions>")
+        start.WriteOptions("<PersonalOptions>" & options & "</PersonalOptions>")
         Return start
     End Function
 
