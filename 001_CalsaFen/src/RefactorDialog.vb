@@ -72,7 +72,8 @@ Friend Class RefactorDialog
             _fieldNameBox.Text = ComposeFieldName(suggested)
             ' A module's members are shared without saying so.
             If settings._sourceRange.GetKind() = AddInSupport.DeclarationKind.Module Then _sharedCheck.Checked = False
-            ' The declaration keeps what it says but for the name and the access, which becomes private.
+            ' The declaration keeps what it says but for the name, the access, which becomes private,
+            ' and ReadOnly, so that the property's setter can assign the field.
             Dim first As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
             first.StartOfLine()
             Dim header As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header)
@@ -80,7 +81,7 @@ Friend Class RefactorDialog
             Dim last As EnvDTE.EditPoint = settings._targetRange.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
             last.EndOfLine()
             _declarationHead = first.GetText(header) & AccessKeyword("Private") & " " & _
-                Regex.Replace(header.GetText(settings._targetRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Name)), "\b(Public|Friend|Protected|Private|Internal|Dim)\s+", "", RegexOptions.IgnoreCase)
+                Regex.Replace(header.GetText(settings._targetRange.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Name)), "\b(Public|Friend|Protected|Private|Internal|Dim|ReadOnly)\s+", "", RegexOptions.IgnoreCase)
             _declarationTail = nameEnd.GetText(last)
         Else
             Select Case settings._scope

@@ -1,6 +1,7 @@
 ''' <summary>
-''' Issues 76, 77, 78: the refactoring dialog keeps a converted field's declaration, renames its
-''' uses in code only, and names the new method assistant's result variable by its nomenclature.
+''' Issues 76, 77, 78, 92: the refactoring dialog keeps a converted field's declaration (but
+''' ReadOnly), renames its uses in code only, and names the new method assistant's result variable
+''' by its nomenclature.
 ''' </summary>
 Public Class RefactorDialogTests
 
@@ -33,6 +34,14 @@ Public Class RefactorDialogTests
         start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall")
         Assert.Contains("    Public Property Count() As Integer", start.ReadFile("VbSample/Gauge.vb"))
         Assert.Contains("        Return ""count: "" & m_count", start.ReadFile("VbSample/Gauge.vb"))
+    End Sub
+
+    <Fact>
+    Public Sub AReadOnlyFieldIsConvertedWithoutReadOnlyAndTheSampleBuilds()
+        Dim start As Start = StartWithGauge("Public Class Gauge", "    Private ReadOnly _limit As Integer = 10", "End Class", "")
+        Dim output As String = start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall", "/command", "Build.BuildSolution")
+        Assert.Contains("    Private m_limit As Integer = 10" & vbCrLf, start.ReadFile("VbSample/Gauge.vb"))
+        Assert.Contains("Build succeeded.", output)
     End Sub
 
     <Fact>
