@@ -154,7 +154,7 @@ Friend NotInheritable Class MethodCallersCommand
                         status = ResolveStatus.Found
 
                     ElseIf Not LanguageSyntax.EndsInOpenTypeClause(Me.Host, item.Language, startPoint) Then
-                        textBefore = GetTextBefore(startPoint)
+                        textBefore = GetTextBefore(Me.Host, startPoint)
                         textAfter = GetTextAfter(endPoint)
 
                         ' A leading dot means access on an implied target. Its text is put in
@@ -760,9 +760,9 @@ Friend NotInheritable Class MethodCallersCommand
     ''' The dot is not a separator, so "Dim x = obj.Items." gives "obj.Items.". Closing brackets
     ''' are not separators either.
     ''' </summary>
-    Private Function GetTextBefore(ByVal point As EditPoint) As String
+    Friend Shared Function GetTextBefore(ByVal host As AddInHost, ByVal point As EditPoint) As String
         Dim index As Integer
-        Dim text As String = EditHelper.GetTextMoved(Me.Host, point, AddInSupport.EditAction.StartOfLine)
+        Dim text As String = EditHelper.GetTextMoved(host, point, AddInSupport.EditAction.StartOfLine)
 
         If text <> "" Then
             Dim separators As Char() = New Char() {ControlChars.Tab, " "c, "!"c, "#"c, "$"c, "%"c, "&"c, "'"c, "("c, "*"c, ","c, "+"c, _

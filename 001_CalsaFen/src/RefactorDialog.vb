@@ -31,6 +31,8 @@ Friend Class RefactorDialog
     ' The converted field's declaration lines as written, before and after its name.
     Private _declarationHead As String = ""
     Private _declarationTail As String = ""
+    ' The resolvers of the projects, kept while the uses of a converted field are renamed.
+    Private _resolvers As New Dictionary(Of String, SymbolResolver)
 
     Private WithEvents _nameBox As TextBox
     Private WithEvents _fieldNameBox As TextBox
@@ -437,16 +439,19 @@ Friend Class RefactorDialog
 
         If oldName <> fieldName AndAlso oldName <> _nameBox.Text.Trim() Then
             ' Before the new members are written: the uses in each part of the type take the
-            ' field's new name; for a field that other types see, theirs take the property's.
+            ' field's new name; for a field that other types see, theirs in the solution take the
+            ' property's.
             Dim items As List(Of ProjectItemWrapper) = field.GetContext().Project.GetProjectItemsFiltered(ExecutionFlags.Option1, ScopeFlags.Scope4, Definitions.AvailabilityKind.All, "", Definitions.FileOptions.None)
             For Each item As ProjectItemWrapper In items
                 Dim part As CodeModelItem = item.FindCodeElement(_settings._sourceRange.FullName())
                 If part IsNot Nothing Then RenameUses(part, oldName, fieldName)
             Next
             If field.GetAccessLevel() <> AddInSupport.AccessLevel.PrivateAccess Then
-                For Each item As ProjectItemWrapper In items
-                    For Each element As CodeModelItem In item.CodeElements
-                        RenameUses(element, oldName, _nameBox.Text.Trim())
+                For Each project As ProjectInfo In _host.SolutionManager.GetProjects(ExecutionFlags.Option1)
+                    For Each item As ProjectItemWrapper In project.GetProjectItemsFiltered(ExecutionFlags.Option1, ScopeFlags.Scope4, Definitions.AvailabilityKind.All, "", Definitions.FileOptions.None)
+                        For Each element As CodeModelItem In item.CodeElements
+                            RenameUses(element, oldName, _nameBox.Text.Trim())
+                        Next
                     Next
                 Next
             End If
@@ -460,20 +465,58 @@ Friend Class RefactorDialog
     End Sub
 
     ''' <summary>
-    ''' Renames the whole-word uses of oldName in the code of element, strings and comments left as they are.
+    ''' Renames the whole-word uses of oldName in the code of element that name the field (see
+    ''' NamesField), strings and comments left as they are.
     ''' </summary>
     Private Sub RenameUses(ByVal element As CodeModelItem, ByVal oldName As String, ByVal newName As String)
+        Dim item As ProjectItemWrapper = element.GetContext()
         Dim findOptions As AddInSupport.FindOption = AddInSupport.FindOption.MatchWholeWord
-        If IsCSharp Then findOptions = findOptions Or AddInSupport.FindOption.MatchCase
+        If item.Language = ExecutionFlags.Option4 Then findOptions = findOptions Or AddInSupport.FindOption.MatchCase
         Dim point As EnvDTE.EditPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Whole)
         Dim limit As EnvDTE.EditPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Whole)
         Dim matchStart As EnvDTE.EditPoint = Nothing
         Dim ranges As EnvDTE.TextRanges = Nothing
         Dim found As Boolean
-        Do While EditHelper.FindPatternInRange(_host, point, limit, oldName, findOptions, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, _language, matchStart, point, ranges, found) AndAlso found
-            matchStart.ReplaceText(point, newName, 0)
+        Do While EditHelper.FindPatternInRange(_host, point, limit, oldName, findOptions, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, item.Language, matchStart, point, ranges, found) AndAlso found
+            If NamesField(item, matchStart) Then matchStart.ReplaceText(point, newName, 0)
         Loop
     End Sub
+
+    ''' <summary>
+    ''' Whether the match at matchStart names the converted field: unqualified, within the field's
+    ''' type or a type inheriting from it (anywhere, for a module's field); qualified, when the
+    ''' qualifier, resolved as Method callers resolves a caller's qualifier (Me, this and MyClass
+    ''' too), is of such a type.
+    ''' </summary>
+    Private Function NamesField(ByVal item As ProjectItemWrapper, ByVal matchStart As EnvDTE.EditPoint) As Boolean
+        Dim typeElement As CodeModelItem = CodeModelItem.FindElementInDocument(_host, matchStart, Definitions.ErrorPolicy.Normal, Definitions.ElementKind.Whole, AddInSupport.SearchScope.All, _
+            New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Structure, AddInSupport.DeclarationKind.Module})
+        Dim qualifier As String = MethodCallersCommand.GetTextBefore(_host, matchStart)
+        If qualifier.StartsWith(".") Then qualifier = LanguageSyntax.FindWithTarget(_host, item.Language, matchStart) & qualifier
+        If qualifier = "" Then
+            ' A type nested in the field's type sees the field too, and every type a module's.
+            Do While typeElement IsNot Nothing AndAlso Not IsFieldType(typeElement)
+                typeElement = typeElement.GetParent()
+            Loop
+            Return typeElement IsNot Nothing OrElse _settings._sourceRange.GetKind() = AddInSupport.DeclarationKind.Module
+        End If
+        Dim methodElement As CodeModelItem = CodeModelItem.FindElementInDocument(_host, matchStart, Definitions.ErrorPolicy.Normal, Definitions.ElementKind.Whole, AddInSupport.SearchScope.All, _
+            New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Method})
+        Dim symbol As ResolvedSymbol = SymbolResolver.GetOrCreateResolver(_host, _resolvers, item.Project).ResolveSymbol(qualifier.TrimEnd("."c), item, typeElement, methodElement, matchStart)
+        Return symbol IsNot Nothing AndAlso IsFieldType(symbol.CodeItem)
+    End Function
+
+    ''' <summary>
+    ''' Whether typeElement is the type of the converted field or inherits from it.
+    ''' </summary>
+    Private Function IsFieldType(ByVal typeElement As CodeModelItem) As Boolean
+        If typeElement Is Nothing Then Return False
+        If typeElement.FullName() = _settings._sourceRange.FullName() Then Return True
+        For Each baseType As CodeModelItem In typeElement.GetBaseTypes(Definitions.ChildQuery.Immediate)
+            If IsFieldType(baseType) Then Return True
+        Next
+        Return False
+    End Function
 
     ''' <summary>
     ''' Adds the new member at the end of the type that holds the caret and puts the caret on it.

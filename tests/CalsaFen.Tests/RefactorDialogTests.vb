@@ -1,7 +1,7 @@
 ''' <summary>
-''' Issues 76, 77, 78, 92: the refactoring dialog keeps a converted field's declaration (but
-''' ReadOnly), renames its uses in code only, and names the new method assistant's result variable
-''' by its nomenclature.
+''' Issues 76, 77, 78, 92, 93: the refactoring dialog keeps a converted field's declaration (but
+''' ReadOnly), renames its uses in code only and only where they name the field, and names the new
+''' method assistant's result variable by its nomenclature.
 ''' </summary>
 Public Class RefactorDialogTests
 
@@ -42,6 +42,14 @@ Public Class RefactorDialogTests
         Dim output As String = start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall", "/command", "Build.BuildSolution")
         Assert.Contains("    Private m_limit As Integer = 10" & vbCrLf, start.ReadFile("VbSample/Gauge.vb"))
         Assert.Contains("Build succeeded.", output)
+    End Sub
+
+    <Fact>
+    Public Sub AFieldConvertedBesideAListLeavesTheListsCountAsItWas()
+        Dim start As Start = StartWithGauge("Public Class Gauge", "    Private count As Integer", "    Private items As New List(Of String)", "",
+            "    Public Function Total() As Integer", "        Return items.Count + count", "    End Function", "End Class", "")
+        start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall")
+        Assert.Contains("        Return items.Count + m_count" & vbCrLf, start.ReadFile("VbSample/Gauge.vb"))
     End Sub
 
     <Fact>
