@@ -1361,7 +1361,7 @@ Friend Class CodeModelItem
         Return TypeOf _element Is CodeProperty OrElse TypeOf _element Is CodeEvent
     End Function
 
-    Private Function DerivesFrom(ByVal baseName As String) As Boolean
+    Friend Function DerivesFrom(ByVal baseName As String) As Boolean
         For Each baseType As CodeModelItem In Me.GetBaseTypes(Definitions.ChildQuery.All)
             Dim fullName As String = baseType.FullName()
             If fullName = baseName OrElse baseType.DerivesFrom(baseName) Then Return True

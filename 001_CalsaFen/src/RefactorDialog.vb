@@ -510,12 +510,8 @@ Friend Class RefactorDialog
     ''' Whether typeElement is the type of the converted field or inherits from it.
     ''' </summary>
     Private Function IsFieldType(ByVal typeElement As CodeModelItem) As Boolean
-        If typeElement Is Nothing Then Return False
-        If typeElement.FullName() = _settings._sourceRange.FullName() Then Return True
-        For Each baseType As CodeModelItem In typeElement.GetBaseTypes(Definitions.ChildQuery.Immediate)
-            If IsFieldType(baseType) Then Return True
-        Next
-        Return False
+        Dim fieldType As String = _settings._sourceRange.FullName()
+        Return typeElement IsNot Nothing AndAlso (typeElement.FullName() = fieldType OrElse typeElement.DerivesFrom(fieldType))
     End Function
 
     ''' <summary>

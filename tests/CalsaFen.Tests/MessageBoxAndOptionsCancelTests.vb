@@ -14,10 +14,7 @@ Public Class MessageBoxAndOptionsCancelTests
     <Fact>
     Public Sub CancelAfterARefusedOkLeavesAnotherPagesValueUnsavedAndUnapplied()
         Dim start As New Start()
-        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "LongLines.vb"),
-            "Module LongLines" & vbCrLf & "    Sub Show()" & vbCrLf &
-            "        Console.WriteLine(""alpha"", ""bravo"", ""charlie"", ""delta"", ""echo"", ""foxtrot"", ""golf"", ""hotel"", ""india"")" & vbCrLf &
-            "    End Sub" & vbCrLf & "End Module" & vbCrLf)
+        OptionsTests.WriteLongLines(start)
         Dim output As String = start.Run("/command", "Options", "/answer", "Split lines|Max number of characters per line=40|Check for updates|Custom proxy|OK",
             "/edit", "VbSample/LongLines.vb", "/select", "3-3", "/command", "SplitLines", "/answer", "OK", "/saveall", "/command", "Options", "/answer", "OK")
         Assert.Contains("Field 'Proxy server' is mandatory.", output)

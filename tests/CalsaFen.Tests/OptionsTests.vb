@@ -11,13 +11,18 @@ Public Class OptionsTests
         Return CheckForUpdatesTests.OptionsFile(start)
     End Function
 
-    <Fact>
-    Public Sub ThreeValuesChangedOnTheirPagesChangeTheirJobsAfterARestart()
-        Dim start As New Start()
+    ''' <summary>VbSample/LongLines.vb: a module whose line 3 is too long for 40 characters.</summary>
+    Friend Shared Sub WriteLongLines(ByVal start As Start)
         File.WriteAllText(Path.Combine(start.Folder, "VbSample", "LongLines.vb"),
             "Module LongLines" & vbCrLf & "    Sub Show()" & vbCrLf &
             "        Console.WriteLine(""alpha"", ""bravo"", ""charlie"", ""delta"", ""echo"", ""foxtrot"", ""golf"", ""hotel"", ""india"")" & vbCrLf &
             "    End Sub" & vbCrLf & "End Module" & vbCrLf)
+    End Sub
+
+    <Fact>
+    Public Sub ThreeValuesChangedOnTheirPagesChangeTheirJobsAfterARestart()
+        Dim start As New Start()
+        WriteLongLines(start)
         Dim output As String = start.Run("/command", "Options", "/answer", "Split lines|Max number of characters per line=40|Add line numbers|Line increment=5|Toolbars and menus|Favorite solutions|OK")
         Dim pages As String = Regex.Match(output, "(?m)^tree (.*)$").Groups(1).Value
         Assert.Equal(26, pages.Split("|"c).Length) ' the 24 pages, two of them twice (C# and VB.NET)
