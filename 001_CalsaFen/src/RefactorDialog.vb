@@ -448,10 +448,8 @@ Friend Class RefactorDialog
             Next
             If field.GetAccessLevel() <> AddInSupport.AccessLevel.PrivateAccess Then
                 For Each project As ProjectInfo In _host.SolutionManager.GetProjects(ExecutionFlags.Option1)
-                    For Each item As ProjectItemWrapper In project.GetProjectItemsFiltered(ExecutionFlags.Option1, ScopeFlags.Scope4, Definitions.AvailabilityKind.All, "", Definitions.FileOptions.None)
-                        For Each element As CodeModelItem In item.CodeElements
-                            RenameUses(element, oldName, _nameBox.Text.Trim())
-                        Next
+                    For Each element As CodeModelItem In project.ProjectCodeElements
+                        RenameUses(element, oldName, _nameBox.Text.Trim())
                     Next
                 Next
             End If

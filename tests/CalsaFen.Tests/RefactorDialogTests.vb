@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issues 76, 77, 78, 92, 93: the refactoring dialog keeps a converted field's declaration (but
+''' Issues 76, 77, 78, 92, 93, 96: the refactoring dialog keeps a converted field's declaration (but
 ''' ReadOnly), renames its uses in code only and only where they name the field, and names the new
 ''' method assistant's result variable by its nomenclature.
 ''' </summary>
@@ -50,6 +50,18 @@ Public Class RefactorDialogTests
             "    Public Function Total() As Integer", "        Return items.Count + count", "    End Function", "End Class", "")
         start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/saveall")
         Assert.Contains("        Return items.Count + m_count" & vbCrLf, start.ReadFile("VbSample/Gauge.vb"))
+    End Sub
+
+    <Fact>
+    Public Sub AFriendFieldRenamedInASolutionWithAProjectWithoutFilesGetsItsPropertyAndItsUseFollows()
+        Dim start As Start = StartWithGauge("Public Class Gauge", "    Friend Count As Integer", "End Class", "", "Public Class Shop",
+            "    Public Function Sum(ByVal g As Gauge) As Integer", "        Return g.Count", "    End Function", "End Class", "")
+        For Each csFile As String In Directory.GetFiles(Path.Combine(start.Folder, "CsSample"), "*.cs")
+            File.Delete(csFile)
+        Next
+        start.Run("/edit", "VbSample/Gauge.vb", "/select", "2-2", "/command", "ConvertFieldToProperty", "/answer", "Name=Total|OK", "/saveall")
+        Assert.Contains("    Friend Property Total() As Integer", start.ReadFile("VbSample/Gauge.vb"))
+        Assert.Contains("        Return g.Total" & vbCrLf, start.ReadFile("VbSample/Gauge.vb"))
     End Sub
 
     <Fact>
