@@ -60,11 +60,12 @@ namespace OperatingSystemDependencies.Libraries
             {
                 modifiedValue = value.Trim();
                 //Remove remaining matching symbols leading and trailing the text
-                while (modifiedValue.StartsWith(character1.ToString(CultureInfo.InvariantCulture), StringComparison.Ordinal) &&
+                while (modifiedValue.Length >= 2 &&
+                       modifiedValue.StartsWith(character1.ToString(CultureInfo.InvariantCulture), StringComparison.Ordinal) &&
                        modifiedValue.EndsWith(character2.ToString(CultureInfo.InvariantCulture), StringComparison.Ordinal))
                 {
-                    // A single-character value such as "\"" with equal characters satisfies both
-                    // tests; Substring(1, -1) then throws.
+                    // A single-character value such as "\"" with equal characters is left as it is,
+                    // since it cannot hold both a leading and a trailing wrapper.
                     modifiedValue = modifiedValue.Substring(1, modifiedValue.Length - 2);
                     modifiedValue = modifiedValue.Trim();
                     if (string.IsNullOrEmpty(modifiedValue))
