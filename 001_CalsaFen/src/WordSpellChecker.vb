@@ -216,7 +216,7 @@ Friend Class WordSpellChecker
                         text = element.GetAttributeValue
 
                         ' Check if it's a string: text = starts and ends with "
-                        If text.StartsWith("""") And text.EndsWith("""") Then
+                        If text.Length >= 2 And text.StartsWith("""") And text.EndsWith("""") Then
                             ' Calculate real text
                             text = text.Substring(1, text.Length - 2)
 
