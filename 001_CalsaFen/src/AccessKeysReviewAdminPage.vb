@@ -8,7 +8,7 @@ Partial Friend Class AccessKeysReviewAdminPage
 
 #Region "Implementation of IOptionsPage"
 
-    Private Sub Cancel() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
     End Sub
 
     Private ReadOnly Property HelpKeyword() As String Implements IOptionsPage.HelpKeyword
@@ -33,7 +33,7 @@ Partial Friend Class AccessKeysReviewAdminPage
     End Property
 
     ''' <summary>
-    ''' Sets mHost, so it must run before Title is read. SetEditable does nothing until then.
+    ''' Sets mHost, so it must run before Title is read. SetReadOnly does nothing until then.
     ''' </summary>
     Private Sub LoadOptions(ByVal options As OptionsPageBase) Implements IOptionsPage.LoadOptions
         Dim accessKeysOptions As AccessKeysReviewContext = CType(options, AccessKeysReviewContext)
@@ -50,9 +50,9 @@ Partial Friend Class AccessKeysReviewAdminPage
 
     End Sub
 
-    Private Sub SetEditable(ByVal editable As Boolean) Implements IOptionsPage.SetReadOnly
+    Private Sub SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
         If mHost IsNot Nothing Then
-            mHost.ThemeManager.SetControlsEnabled(Me.Controls, Not editable)
+            mHost.ThemeManager.SetControlsEnabled(Me.Controls, Not isReadOnly)
         End If
     End Sub
 

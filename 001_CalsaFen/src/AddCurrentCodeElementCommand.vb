@@ -17,8 +17,7 @@ Friend Class AddCurrentCodeElementCommand
     Protected Overrides Function Execute() As Boolean
         ' True when the element is now stored, whether it was added and saved here or was
         ' already present.
-        Dim flag As Boolean = AddCurrentCodeElement(Me.Host)
-        Return flag
+        Return AddCurrentCodeElement(Me.Host)
     End Function
 
     Protected Overrides ReadOnly Property CommandText() As String
@@ -29,10 +28,10 @@ Friend Class AddCurrentCodeElementCommand
 
     Friend Shared Function AddCurrentCodeElement(ByVal application As AddInHost) As Boolean
         Dim flag As Boolean = False
-        Dim num2 As Integer
-        Dim num3 As Integer
+        Dim elementStartLine As Integer
+        Dim relativeLine As Integer
         Dim point As EnvDTE.EditPoint
-        Dim header As CodeModelItem
+        Dim element As CodeModelItem
         Dim document As DocumentWrapper = DocumentFactory.GetDocument(application, Definitions.ElementSource.ActiveDocument, ExecutionFlags.Option2 Or ExecutionFlags.Option4, Definitions.ErrorPolicy.Silent)
         If (document IsNot Nothing) Then
             point = EditHelper.GetSelectionStart(application, document)
@@ -42,24 +41,24 @@ Friend Class AddCurrentCodeElementCommand
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
                 Dim model As FavoriteItem
                 Dim options As FavoriteCodeElementsOptions
-                Dim item2 As ProjectInfo
+                Dim project As ProjectInfo
                 Dim item As ProjectItemWrapper
-                Dim lineText2 As String
+                Dim lineText As String
                 Dim containerUniqueName As String
                 ' Exact scope: the element that contains the caret position.
-                header = CodeModelItem.FindElementInDocument(application, point, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.All, AddInSupport.SearchScope.Exact, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.All})
-                If (header IsNot Nothing) Then
+                element = CodeModelItem.FindElementInDocument(application, point, Definitions.ErrorPolicy.Silent, Definitions.ElementKind.All, AddInSupport.SearchScope.Exact, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.All})
+                If (element IsNot Nothing) Then
                     item = document.GetProjectItem()
                     If (item IsNot Nothing) Then
-                        item2 = item.Project
-                        If (item2 IsNot Nothing) Then
+                        project = item.Project
+                        If (project IsNot Nothing) Then
                             containerUniqueName = item.GetPath(Definitions.NameKind.FileName)
-                            num2 = header.GetStartLine()
-                            num3 = (point.Line - num2)
+                            elementStartLine = element.GetStartLine()
+                            relativeLine = (point.Line - elementStartLine)
                             ' The caret line's text is kept to verify the line when jumping
                             ' back.
-                            lineText2 = EditHelper.GetLineText(application, document, point.Line)
-                            model = New FavoriteItem(application, item2.UniqueName, containerUniqueName, header.FullName, header.Name(AddInSupport.AttributeNameKind.ShortName), num3, lineText2, header.GetSignatureText(), header.GetTypeInfo(), header.GetDeclarationText(AddInSupport.DeclarationKind.Complete))
+                            lineText = EditHelper.GetLineText(application, document, point.Line)
+                            model = New FavoriteItem(application, project.UniqueName, containerUniqueName, element.FullName, element.Name(AddInSupport.AttributeNameKind.ShortName), relativeLine, lineText, element.GetSignatureText(), element.GetTypeInfo(), element.GetDeclarationText(AddInSupport.DeclarationKind.Complete))
                             options = application.OptionsManager.GetPage(Of FavoriteCodeElementsOptions)()
                             options.EnsureLoaded()
                             ' A duplicate key adds no second entry and saves nothing, but

@@ -25,10 +25,10 @@ Friend Class AddCurrentSolutionToFavoritesCommand
         Cursor.Current = Cursors.WaitCursor
 
         Dim solutionFileName As String
-        Dim dte As SolutionManager
-        dte = addIn.SolutionManager
-        If Not dte Is Nothing Then
-            solutionFileName = dte.GetSolutionPath(Definitions.NameKind.FullName, Definitions.FileOptions.ShowMessage)
+        Dim manager As SolutionManager
+        manager = addIn.SolutionManager
+        If Not manager Is Nothing Then
+            solutionFileName = manager.GetSolutionPath(Definitions.NameKind.FullName, Definitions.FileOptions.ShowMessage)
             ' An empty path means no solution is open, so nothing is stored.
             If solutionFileName <> "" Then
                 ' Add current solution to favorites
@@ -45,15 +45,14 @@ Friend Class AddCurrentSolutionToFavoritesCommand
         ' Store solutions
         Dim ret As Boolean = False
         Dim solutionsOptions As FavoriteSolutionsAdminOptions = addIn.OptionsManager.GetPage(Of FavoriteSolutionsAdminOptions)()
-        ' The function name holds the IsGlobal flag here and only picks the event scope. The value
-        ' returned is ret.
-        AddSolutionToFavorites = solutionsOptions.IsGlobal
+        ' IsGlobal only picks the event scope. The value returned is ret.
+        Dim isGlobal As Boolean = solutionsOptions.IsGlobal
         ' The key and the value are both the full path. A path already in the list counts as
         ' success and is not saved again or announced.
         If Not solutionsOptions.Solutions.ContainsKey(solutionFileName) Then
             solutionsOptions.Solutions.Add(solutionFileName, solutionFileName)
             ret = solutionsOptions.Save()
-            If AddSolutionToFavorites Then
+            If isGlobal Then
                 addIn.RaiseFavoriteSolutionAdded(solutionFileName, AddInSupport.OptionsScope.AllUsers)
             Else
                 addIn.RaiseFavoriteSolutionAdded(solutionFileName, AddInSupport.OptionsScope.CurrentUser)

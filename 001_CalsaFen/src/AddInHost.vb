@@ -233,9 +233,9 @@ Friend NotInheritable Partial Class AddInHost
             End If
             AddCommand(New SimpleElementCommand(operation))
             If TypeOf operation Is TextCommandBase Then
-                Dim window As TextCommandBase = DirectCast(operation, TextCommandBase)
-                If window.GetCommandName <> "" Then
-                    AddCommand(New ShowWindowCommand(window, AddInSupport.CommandFlags2.None))
+                Dim textCommand As TextCommandBase = DirectCast(operation, TextCommandBase)
+                If textCommand.GetCommandName <> "" Then
+                    AddCommand(New ShowWindowCommand(textCommand, AddInSupport.CommandFlags2.None))
                 End If
             End If
         Catch ex As Exception

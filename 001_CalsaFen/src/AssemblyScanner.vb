@@ -113,16 +113,16 @@ Friend Class AssemblyScanner
                             ' Reset for each file so that a True from the previous file never
                             ' carries over.
                             mqLoad = False
-                            ' IsExcludedSystemAssembly returns True for names that are not in its
+                            ' IsNotRuntimeFile returns True for names that are not in its
                             ' runtime list, so only files passing this test go on to be
                             ' considered.
-                            If IsExcludedSystemAssembly(mwFileName) Then
+                            If IsNotRuntimeFile(mwFileName) Then
                                 Select Case vSearchType
                                     ' Filtered also drops the well-known libraries.
-                                    ' IsExcludedKnownAssembly returns True only for names absent
+                                    ' IsNotKnownLibrary returns True only for names absent
                                     ' from that list.
                                     Case Definitions.AssemblySearchType.Filtered
-                                        If IsExcludedKnownAssembly(mwFileName) Then
+                                        If IsNotKnownLibrary(mwFileName) Then
                                             mqLoad = True
                                         End If
                                     ' All keeps every file that passed the runtime-file test. Any
@@ -174,37 +174,37 @@ Friend Class AssemblyScanner
         vFolder = vFolder.ToUpper
 
         ' Skip some folders
-        If vFolder.IndexOf("MICROSOFT.NET\ADOMD.NET") <> -1 Then
+        If vFolder.IndexOf("MICROSOFT.NET\ADOMD.NET") <> AppConstants.NotFoundIndex Then
             mqSuccess = False
-        ElseIf vFolder.IndexOf("SQL SERVER") <> -1 Then
+        ElseIf vFolder.IndexOf("SQL SERVER") <> AppConstants.NotFoundIndex Then
             mqSuccess = False
             ' Skip .NET 3.0 or 3.5 specific assemblies
-        ElseIf vFolder.IndexOf("FRAMEWORK\V3.0") <> -1 Then
+        ElseIf vFolder.IndexOf("FRAMEWORK\V3.0") <> AppConstants.NotFoundIndex Then
             ' Only the listed host versions drop this folder. Every other version falls through
             ' with mqSuccess still True.
             Select Case vApplication.Ide.Version
                 Case PageKindRequest.VS2005
                     mqSuccess = False
             End Select
-        ElseIf vFolder.IndexOf("FRAMEWORK\V3.5") <> -1 Then
+        ElseIf vFolder.IndexOf("FRAMEWORK\V3.5") <> AppConstants.NotFoundIndex Then
             Select Case vApplication.Ide.Version
                 Case PageKindRequest.VS2005
                     mqSuccess = False
             End Select
 
             ' Skip .NET 4.0 or 4.5 specific assemblies
-        ElseIf vFolder.IndexOf("FRAMEWORK\V4.0") <> -1 Then
+        ElseIf vFolder.IndexOf("FRAMEWORK\V4.0") <> AppConstants.NotFoundIndex Then
             ' The 4.0 folder is dropped for VS2005 and VS2008 and kept for later hosts.
             Select Case vApplication.Ide.Version
                 Case PageKindRequest.VS2005, PageKindRequest.VS2008
                     mqSuccess = False
             End Select
 
-        ElseIf vFolder.IndexOf("MICROSOFT VISUAL STUDIO 11.0\BLEND") <> -1 Then
+        ElseIf vFolder.IndexOf("MICROSOFT VISUAL STUDIO 11.0\BLEND") <> AppConstants.NotFoundIndex Then
             mqSuccess = False
-        ElseIf vFolder.IndexOf("MICROSOFT SDKS\MICROSOFT SYNC FRAMEWORK\V1.0\RUNTIME\X86") <> -1 Then
+        ElseIf vFolder.IndexOf("MICROSOFT SDKS\MICROSOFT SYNC FRAMEWORK\V1.0\RUNTIME\X86") <> AppConstants.NotFoundIndex Then
             mqSuccess = False
-        ElseIf vFolder.IndexOf("MICROSOFT SHARED\VSTO") <> -1 Then
+        ElseIf vFolder.IndexOf("MICROSOFT SHARED\VSTO") <> AppConstants.NotFoundIndex Then
             mqSuccess = False
         End If
 
@@ -216,7 +216,7 @@ Friend Class AssemblyScanner
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Shared Function IsExcludedSystemAssembly(ByVal vName As String) As Boolean
+    Friend Shared Function IsNotRuntimeFile(ByVal vName As String) As Boolean
         ' Defaults to True, so any name not listed is treated as not being a runtime file.
         Dim mqSuccess As Boolean = True
         ' The comparison uses the lower-cased file name with ".dll" and without a folder, so new
@@ -310,11 +310,11 @@ Friend Class AssemblyScanner
     ''' <param name="vName"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Shared Function IsExcludedKnownAssembly(ByVal vName As String) As Boolean
+    Friend Shared Function IsNotKnownLibrary(ByVal vName As String) As Boolean
         ' True means the name is not in this list. A Filtered search keeps only files for which
         ' this returns True.
         Dim mqSuccess As Boolean = True
-        ' Same form as IsExcludedSystemAssembly: the lower-cased bare file name with its
+        ' Same form as IsNotRuntimeFile: the lower-cased bare file name with its
         ' extension, so entries must be in lower case.
         Dim mwName As String = vName.ToLower
 

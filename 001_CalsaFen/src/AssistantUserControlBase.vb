@@ -7,42 +7,42 @@ Friend MustInherit Class AssistantUserControlBase
     Implements IAssistantHost
 
     ''' <summary>
-    ''' Assigning this field moves every Handles VBE handler below to the new instance, and
+    ''' Assigning this field moves every Handles m_Host handler below to the new instance, and
     ''' Quit's assignment of Nothing detaches them all.
     ''' </summary>
-    Private WithEvents VBE As AddInHost
+    Private WithEvents m_Host As AddInHost
 
     ''' <summary>
-    ''' Tracks whether DisableIdle is attached to Application.Idle, so HookIdle adds it at most
+    ''' Tracks whether Application_Idle is attached to Application.Idle, so HookIdle adds it at most
     ''' once and removes it only when attached.
     ''' </summary>
     Private m_IdleEnabled As Boolean = False
     ''' <summary>
-    ''' Holds the ImportFile result from the last SetFactory that reached a designer document;
-    ''' other SetFactory paths leave it unchanged.
+    ''' Holds the ImportFile result from the last FollowWindow that reached a designer document;
+    ''' other FollowWindow paths leave it unchanged.
     ''' </summary>
     Private m_ID As Boolean
-    Private m_Behavior As DesignerContext
-    Private m_aActiveSourceModule As WindowWrapper
-    Private m_Project As ProjectItemWrapper
+    Private m_DesignerContext As DesignerContext
+    Private m_DesignerWindow As WindowWrapper
+    Private m_ProjectItem As ProjectItemWrapper
     Private m_WarningText As String = ""
     ''' <summary>
-    ''' True between DebuggingStarted and DebuggingEnded; UpdateWarning does nothing meanwhile.
+    ''' True between DebuggingStarted and DebuggingEnded; RefreshRows does nothing meanwhile.
     ''' </summary>
-    Private m_TBehaviorInactive As Boolean = False
-    Private m_TCodeModule As WindowWrapper
+    Private m_IsDebugging As Boolean = False
+    Private m_ToolWindow As WindowWrapper
     ''' <summary>
-    ''' While True, RunCommand, RunCommandList, UpdateWarning and the SelectionChanged handler
+    ''' While True, RunCommand, RunCommandList, RefreshRows and the SelectionChanged handler
     ''' do nothing, so a selection made from here is not echoed back into the rows.
     ''' </summary>
     Private m_Busy As Boolean = False
     ''' <summary>
-    ''' Starts True so SetFactory does nothing until StartSession clears it; RefreshSuspended
+    ''' Starts True so FollowWindow does nothing until StartSession clears it; RefreshSuspended
     ''' sets it again until RefreshResumed.
     ''' </summary>
     Private m_Initializing As Boolean = True
     ''' <summary>
-    ''' Must be set through SetAssistantControl before BeginPlugIn, because SetWarningOnCombo
+    ''' Must be set through SetAssistantControl before BeginPlugIn, because ShowWarning
     ''' dereferences it.
     ''' </summary>
     Private m_ControlToDisable As Control
@@ -106,8 +106,8 @@ Friend MustInherit Class AssistantUserControlBase
         ' Skipped while busy. SetBusy(False) runs OnBusyEnded once the selection is made.
         If Not m_Busy Then
             Me.SetBusy(True)
-            If m_Behavior IsNot Nothing Then
-                m_Behavior.SelectComponents(aList)
+            If m_DesignerContext IsNot Nothing Then
+                m_DesignerContext.SelectComponents(aList)
                 If ctrl IsNot Nothing Then
                     Try
                         ' A focus failure is ignored unless fatal; the designer selection is
@@ -128,12 +128,12 @@ Friend MustInherit Class AssistantUserControlBase
     Protected Sub RunCommand(ByVal aComponent As ControlWrapper, ByVal ctrl As Control)
         If Not m_Busy Then
             Me.SetBusy(True)
-            If m_Behavior IsNot Nothing Then
+            If m_DesignerContext IsNot Nothing Then
                 ' Nothing clears the selection and does not move the focus.
                 If aComponent Is Nothing Then
-                    m_Behavior.ClearSelection()
+                    m_DesignerContext.ClearSelection()
                 Else
-                    m_Behavior.SelectComponent(aComponent)
+                    m_DesignerContext.SelectComponent(aComponent)
                     If ctrl IsNot Nothing Then
                         Try
                             ctrl.Focus()
@@ -155,7 +155,7 @@ Friend MustInherit Class AssistantUserControlBase
 
         ' KeyRouter gets the key first; the base class sees it only when KeyRouter does not
         ' handle it.
-        result = KeyRouter.ProcessCommandKey(VBE, Me, msg, keyData, Me.m_TCodeModule, Definitions.FocusContext.PopupWindow, Me.m_HelpKeyword)
+        result = KeyRouter.ProcessCommandKey(m_Host, Me, msg, keyData, Me.m_ToolWindow, Definitions.FocusContext.PopupWindow, Me.m_HelpKeyword)
         If Not result Then result = MyBase.ProcessCmdKey(msg, keyData)
 
         Return result
@@ -163,28 +163,28 @@ Friend MustInherit Class AssistantUserControlBase
 
     Protected ReadOnly Property Session() As DesignerContext
         Get
-            Return Me.m_Behavior
+            Return Me.m_DesignerContext
         End Get
     End Property
 
     Protected ReadOnly Property ViewHandler() As ProjectItemWrapper
         Get
-            Return Me.m_Project
+            Return Me.m_ProjectItem
         End Get
     End Property
 
     Protected ReadOnly Property DocumentWindowProperty() As WindowWrapper
         Get
-            Return Me.m_aActiveSourceModule
+            Return Me.m_DesignerWindow
         End Get
     End Property
 
     Protected ReadOnly Property HasActiveDocument() As Boolean
         Get
             Dim result As Boolean = False
-            If Me.m_TCodeModule IsNot Nothing Then
+            If Me.m_ToolWindow IsNot Nothing Then
                 ' True only when this add-in's own window is the host's active window.
-                If Me.m_TCodeModule.IsSameWindow(Me.VBE.GetActiveWindow()) Then
+                If Me.m_ToolWindow.IsSameWindow(Me.m_Host.GetActiveWindow()) Then
                     result = True
                 End If
             End If
@@ -195,23 +195,23 @@ Friend MustInherit Class AssistantUserControlBase
 
     Friend ReadOnly Property HostProperty() As AddInHost
         Get
-            Return Me.VBE
+            Return Me.m_Host
         End Get
     End Property
 
     Friend Sub ReleaseDocument()
-        If m_TCodeModule IsNot Nothing Then
-            m_TCodeModule.Activate()
+        If m_ToolWindow IsNot Nothing Then
+            m_ToolWindow.Activate()
         End If
     End Sub
 
     ''' <summary>
-    ''' Hiding the window makes SetFactory and UpdateWarning skip all work until StartSession
+    ''' Hiding the window makes FollowWindow and RefreshRows skip all work until StartSession
     ''' shows it again.
     ''' </summary>
     Friend Sub StopSession()
-        If m_TCodeModule IsNot Nothing Then
-            m_TCodeModule.Visible = False
+        If m_ToolWindow IsNot Nothing Then
+            m_ToolWindow.Visible = False
         End If
     End Sub
 
@@ -222,19 +222,19 @@ Friend MustInherit Class AssistantUserControlBase
     Friend Sub StartSession(ByVal aModule As WindowWrapper)
         Try
             Me.FocusFirstField()
-            ' Visible and m_Initializing must be set before SetFactory, which does nothing
+            ' Visible and m_Initializing must be set before FollowWindow, which does nothing
             ' while either blocks it.
-            If Me.m_TCodeModule IsNot Nothing Then
-                Me.m_TCodeModule.Visible = True
+            If Me.m_ToolWindow IsNot Nothing Then
+                Me.m_ToolWindow.Visible = True
                 Me.m_Initializing = False
 
-                Me.SetFactory(aModule)
+                Me.FollowWindow(aModule)
 
                 'Show the control
                 Me.OnDisplayed()
             End If
         Catch ex As System.Exception
-            VBE.ShowException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -255,16 +255,16 @@ Friend MustInherit Class AssistantUserControlBase
     Protected Sub HookIdle(ByVal Value As Boolean)
         ' Hooks only when a designer context exists, so component events with no designer
         ' schedule nothing.
-        If Value And Not m_IdleEnabled And Not (m_Behavior Is Nothing) Then
+        If Value And Not m_IdleEnabled And Not (m_DesignerContext Is Nothing) Then
             m_IdleEnabled = True
-            AddHandler System.Windows.Forms.Application.Idle, AddressOf DisableIdle
+            AddHandler System.Windows.Forms.Application.Idle, AddressOf Application_Idle
         ElseIf Not Value And m_IdleEnabled Then
             m_IdleEnabled = False
-            RemoveHandler System.Windows.Forms.Application.Idle, AddressOf DisableIdle
+            RemoveHandler System.Windows.Forms.Application.Idle, AddressOf Application_Idle
         End If
     End Sub
 
-    Private Sub DisableIdle(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Application_Idle(ByVal sender As Object, ByVal e As System.EventArgs)
         If IsIdleHooked Then
             ' Runs on the first idle after a component is added, removed or renamed, so a
             ' burst of such changes rebuilds the rows once.
@@ -277,26 +277,26 @@ Friend MustInherit Class AssistantUserControlBase
     ''' <summary>
     ''' Acquire the host instance.
     ''' </summary>
-    ''' <param name="aVBE">Host instance</param>
+    ''' <param name="host">Host instance</param>
     ''' <param name="aModule">Window of the control</param>
-    Private Sub BeginPlugIn(ByVal aVBE As AddInHost, ByVal aModule As WindowWrapper) Implements IAssistantHost.Initialize
-        ' The window is stored before VBE is assigned because the event handlers attached by
-        ' that assignment read m_TCodeModule.
-        Me.m_TCodeModule = aModule
+    Private Sub BeginPlugIn(ByVal host As AddInHost, ByVal aModule As WindowWrapper) Implements IAssistantHost.Initialize
+        ' The window is stored before m_Host is assigned because the event handlers attached by
+        ' that assignment read m_ToolWindow.
+        Me.m_ToolWindow = aModule
 
-        Me.VBE = aVBE
+        Me.m_Host = host
 
-        ' The warning shows until SetFactory finds a supported designer.
-        SetWarningOnCombo(True)
+        ' The warning shows until FollowWindow finds a supported designer.
+        ShowWarning(True)
 
         LoadOptions()
 
-        aVBE.UpdateUI()
+        host.UpdateUI()
     End Sub
 
     Private Sub Display() Implements IAssistantHost.Activate
         ' Styles are applied before the rows are built so new rows get them.
-        Me.VBE.ThemeManager.ThemeUserControl(Me)
+        Me.m_Host.ThemeManager.ThemeUserControl(Me)
 
         DirtyAndBuildList()
 
@@ -304,10 +304,10 @@ Friend MustInherit Class AssistantUserControlBase
     End Sub
 
     Private Sub Quit() Implements IAssistantHost.UnInitialize
-        ' After VBE is cleared no host events arrive; DirtyAndBuildList and error display need
+        ' After m_Host is cleared no host events arrive; DirtyAndBuildList and error display need
         ' a new BeginPlugIn.
         Me.OnDeactivate()
-        Me.VBE = Nothing
+        Me.m_Host = Nothing
     End Sub
 
     Private Sub RefreshCaptions() Implements IAssistantHost.RefreshCaptions
@@ -318,38 +318,38 @@ Friend MustInherit Class AssistantUserControlBase
     ''' <summary>
     ''' Fill the rows and select those of the selected components.
     ''' </summary>
-    Friend Sub UpdateWarning()
-        ' Requires BeginPlugIn to have set m_TCodeModule.
-        If Me.m_TCodeModule.Visible AndAlso Not Me.m_Busy AndAlso Not Me.m_TBehaviorInactive Then
+    Friend Sub RefreshRows()
+        ' Requires BeginPlugIn to have set m_ToolWindow.
+        If Me.m_ToolWindow.Visible AndAlso Not Me.m_Busy AndAlso Not Me.m_IsDebugging Then
             Try
                 System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
                 ' Names are read before PopulateRows so SelectRow can restore the designer
                 ' selection on the new rows.
-                Dim aLst As System.Collections.Generic.List(Of String) = GetListFromCombo()
+                Dim aLst As System.Collections.Generic.List(Of String) = GetSelectedComponentNames()
 
                 Me.PopulateRows()
                 Me.SelectRow(aLst)
                 ' The rows are fresh, so a pending idle rebuild is dropped.
                 HookIdle(False)
             Catch ex As System.Exception
-                VBE.ShowException(ex, "")
+                m_Host.ShowException(ex, "")
             Finally
                 System.Windows.Forms.Cursor.Current = Cursors.Default
             End Try
         End If
     End Sub
 
-    Private Sub m_VBESessionStarted() Handles VBE.SessionStarted
+    Private Sub m_VBESessionStarted() Handles m_Host.SessionStarted
         Me.OnSessionStarted()
     End Sub
 
-    Private Sub m_DeactivateBehavior() Handles VBE.DebuggingStarted
-        Me.m_TBehaviorInactive = True
+    Private Sub Host_DebuggingStarted() Handles m_Host.DebuggingStarted
+        Me.m_IsDebugging = True
     End Sub
 
-    Private Sub m_ActivateBehavior() Handles VBE.DebuggingEnded
-        Me.m_TBehaviorInactive = False
+    Private Sub Host_DebuggingEnded() Handles m_Host.DebuggingEnded
+        Me.m_IsDebugging = False
 
         DirtyAndBuildList()
     End Sub
@@ -358,46 +358,46 @@ Friend MustInherit Class AssistantUserControlBase
     ''' Use the given window if the active document is a supported designer
     ''' (Windows Forms, Smart Device Forms).
     ''' </summary> 
-    ''' <param name="aTCodeModule">Window that will be used with this instance</param>
-    Private Sub SetFactory(ByVal aTCodeModule As WindowWrapper)
-        ' Every event that may change the designer funnels here; aTCodeModule may be Nothing.
-        Dim aProjectsFactory As DocumentWrapper
+    ''' <param name="window">Window that will be used with this instance</param>
+    Private Sub FollowWindow(ByVal window As WindowWrapper)
+        ' Every event that may change the designer funnels here; window may be Nothing.
+        Dim document As DocumentWrapper
 
         Try
             If Not Me.m_Initializing Then
                 ' Cleared first so an unsupported or missing document leaves no stale context
-                ' for RunCommand or GetListFromCombo.
-                Me.m_Behavior = Nothing
-                Me.m_aActiveSourceModule = Nothing
-                Me.m_Project = Nothing
+                ' for RunCommand or GetSelectedComponentNames.
+                Me.m_DesignerContext = Nothing
+                Me.m_DesignerWindow = Nothing
+                Me.m_ProjectItem = Nothing
 
                 'Only when the add-in's window is visible
-                If Me.m_TCodeModule.Visible Then
+                If Me.m_ToolWindow.Visible Then
                     ' Stays as the no-document message unless the window is a designer; an
                     ' empty text only when ComponentScope is WindowsForms.
-                    m_WarningText = VBE.GetString("MsgNoActiveDocumentWindow")
+                    m_WarningText = m_Host.GetString("MsgNoActiveDocumentWindow")
 
                     'Test the kind of the active window
-                    If aTCodeModule IsNot Nothing AndAlso aTCodeModule.Kind = Definitions.WindowKind.Designer Then
+                    If window IsNot Nothing AndAlso window.Kind = Definitions.WindowKind.Designer Then
                         'Current document is not supported by the active control
-                        m_WarningText = VBE.GetString("MsgDocumentKindNotSupportedForAssistant")
+                        m_WarningText = m_Host.GetString("MsgDocumentKindNotSupportedForAssistant")
                         m_WarningText &= vbCrLf & vbCrLf
                         m_WarningText &= "Windows Forms" & vbCrLf
                         m_WarningText &= "Smart Device Forms" & vbCrLf
 
-                        If aTCodeModule.SupportsView(Definitions.DocumentFlag.Designer) Then
-                            aProjectsFactory = aTCodeModule.Document
-                            If aProjectsFactory IsNot Nothing Then
-                                m_ID = aProjectsFactory.ImportFile(VBE, Definitions.LookupOption.[Custom])
+                        If window.SupportsView(Definitions.DocumentFlag.Designer) Then
+                            document = window.Document
+                            If document IsNot Nothing Then
+                                m_ID = document.ImportFile(m_Host, Definitions.LookupOption.[Custom])
 
                                 'Save the referenced window
-                                Me.m_aActiveSourceModule = aTCodeModule
-                                Me.m_Project = aTCodeModule.ProjectItem
+                                Me.m_DesignerWindow = window
+                                Me.m_ProjectItem = window.ProjectItem
 
-                                Me.m_Behavior = aTCodeModule.Context
-                                If Me.m_Behavior IsNot Nothing Then
+                                Me.m_DesignerContext = window.Context
+                                If Me.m_DesignerContext IsNot Nothing Then
                                     'Kind of the current designer
-                                    Dim t As Definitions.DesignerKind = Me.m_Behavior.ComponentScope
+                                    Dim t As Definitions.DesignerKind = Me.m_DesignerContext.ComponentScope
                                     If t = Definitions.DesignerKind.WindowsForms Then m_WarningText = ""
                                 End If
                             End If
@@ -406,33 +406,33 @@ Friend MustInherit Class AssistantUserControlBase
 
                     'Show the warning or the control
                     If m_WarningText <> "" Then
-                        Me.SetWarningOnCombo(True)
+                        Me.ShowWarning(True)
                     Else
-                        Me.SetWarningOnCombo(False)
+                        Me.ShowWarning(False)
                     End If
 
-                    ' SetWarningOnCombo blanks the label, so the text is set after it.
+                    ' ShowWarning blanks the label, so the text is set after it.
                     Me.SetWarning()
-                    ' Repaints before UpdateWarning, which may run long.
+                    ' Repaints before RefreshRows, which may run long.
                     Me.Refresh()
 
                     'Fill the rows
-                    Me.UpdateWarning()
+                    Me.RefreshRows()
                 End If
             End If
         Catch ex As System.Exception
-            VBE.ShowException(ex, "")
+            m_Host.ShowException(ex, "")
         End Try
     End Sub
 
     ''' <summary>
     ''' Show the warning label instead of the control, or the opposite.
     ''' </summary>
-    Private Sub SetWarningOnCombo(ByVal Visible As Boolean)
+    Private Sub ShowWarning(ByVal visible As Boolean)
         ' Blanks the label text; callers set it afterwards through SetWarning.
-        Me.m_ControlToDisable.Visible = Not Visible
+        Me.m_ControlToDisable.Visible = Not visible
 
-        Me.WarningLabel.Visible = Visible
+        Me.WarningLabel.Visible = visible
         Me.WarningLabel.Text = ""
     End Sub
 
@@ -449,7 +449,7 @@ Friend MustInherit Class AssistantUserControlBase
         WarningLabel.Text = m_WarningText
     End Sub
 
-    Private Sub m_VBEWindowActivated() Handles VBE.WindowActivated
+    Private Sub m_VBEWindowActivated() Handles m_Host.WindowActivated
         DirtyAndBuildList()
     End Sub
 
@@ -457,27 +457,27 @@ Friend MustInherit Class AssistantUserControlBase
     ''' The new window arrives with the event; the other handlers look up the active window
     ''' themselves.
     ''' </summary>
-    Private Sub m_SetFactoryHandler(ByVal aTCodeModule As WindowWrapper) Handles VBE.ActiveWindowChanged
-        SetFactory(aTCodeModule)
+    Private Sub Host_ActiveWindowChanged(ByVal window As WindowWrapper) Handles m_Host.ActiveWindowChanged
+        FollowWindow(window)
     End Sub
 
-    Private Sub m_VBEProjectRemoved() Handles VBE.ProjectRemoved
+    Private Sub m_VBEProjectRemoved() Handles m_Host.ProjectRemoved
         DirtyAndBuildList()
     End Sub
 
-    Private Sub m_VBESolutionClosed() Handles VBE.SolutionClosed
+    Private Sub m_VBESolutionClosed() Handles m_Host.SolutionClosed
         DirtyAndBuildList()
     End Sub
 
-    Private Sub m_VBESolutionOpened() Handles VBE.SolutionOpened
+    Private Sub m_VBESolutionOpened() Handles m_Host.SolutionOpened
         DirtyAndBuildList()
     End Sub
 
-    Private Sub m_DirtyAndDisableIdleHandler() Handles VBE.RefreshSuspended
+    Private Sub Host_RefreshSuspended() Handles m_Host.RefreshSuspended
         Me.m_Initializing = True
     End Sub
 
-    Private Sub m_DirtyAndEnableIdleHandler() Handles VBE.RefreshResumed
+    Private Sub Host_RefreshResumed() Handles m_Host.RefreshResumed
         ' Refresh requests during the suspension were ignored, so one rebuild is done here.
         Me.m_Initializing = False
 
@@ -488,24 +488,24 @@ Friend MustInherit Class AssistantUserControlBase
     ''' Use the active window of the host.
     ''' </summary>
     Private Sub DirtyAndBuildList()
-        ' May return Nothing; SetFactory then shows the no-document warning.
-        Dim aModule As WindowWrapper = DocumentFactory.GetWindow(VBE, Definitions.ElementSource.Active, ExecutionFlags.Option1, Definitions.ErrorPolicy.Silent)
-        SetFactory(aModule)
+        ' May return Nothing; FollowWindow then shows the no-document warning.
+        Dim aModule As WindowWrapper = DocumentFactory.GetWindow(m_Host, Definitions.ElementSource.Active, ExecutionFlags.Option1, Definitions.ErrorPolicy.Silent)
+        FollowWindow(aModule)
     End Sub
 
     ''' <summary>
     ''' Never returns Nothing; empty when there is no designer context or no selection.
     ''' </summary>
-    Private Function GetListFromCombo() As System.Collections.Generic.List(Of String)
-        Dim aProjectsFactory As NamedItemList
+    Private Function GetSelectedComponentNames() As System.Collections.Generic.List(Of String)
+        Dim selectedComponents As NamedItemList
         Dim aLst As New System.Collections.Generic.List(Of String)
         Dim aItem As ControlWrapper
         Dim aName As String
 
-        If m_Behavior IsNot Nothing Then
-            aProjectsFactory = m_Behavior.GetSelectedComponents()
-            If aProjectsFactory IsNot Nothing Then
-                For Each aItem In aProjectsFactory
+        If m_DesignerContext IsNot Nothing Then
+            selectedComponents = m_DesignerContext.GetSelectedComponents()
+            If selectedComponents IsNot Nothing Then
+                For Each aItem In selectedComponents
                     aName = aItem.Name
                     aLst.Add(aName)
                 Next
@@ -519,41 +519,41 @@ Friend MustInherit Class AssistantUserControlBase
     ''' <summary>
     ''' Select the rows of the components selected in the designer.
     ''' </summary>
-    Private Sub m_VBESelectionChanged() Handles VBE.SelectionChanged
-        If Me.m_TCodeModule.Visible AndAlso Not m_Busy AndAlso m_Behavior IsNot Nothing Then
+    Private Sub m_VBESelectionChanged() Handles m_Host.SelectionChanged
+        If Me.m_ToolWindow.Visible AndAlso Not m_Busy AndAlso m_DesignerContext IsNot Nothing Then
             Try
                 ' Any RunCommand triggered while SelectRow changes the rows is skipped, so the
                 ' selection is not pushed back to the designer.
                 Me.SetBusy(True)
 
-                Dim aLst As System.Collections.Generic.List(Of String) = GetListFromCombo()
+                Dim aLst As System.Collections.Generic.List(Of String) = GetSelectedComponentNames()
                 Me.SelectRow(aLst)
 
             Catch ex As System.Exception
-                If FilterHelper.IsFatalException(ex) Then VBE.ShowException(ex, "")
+                If FilterHelper.IsFatalException(ex) Then m_Host.ShowException(ex, "")
             Finally
                 Me.SetBusy(False)
             End Try
         End If
     End Sub
 
-    Private Sub m_ComponentRenamed(ByVal aComponent As ControlWrapper) Handles VBE.ComponentRenamed
+    Private Sub m_ComponentRenamed(ByVal aComponent As ControlWrapper) Handles m_Host.ComponentRenamed
         ' The rebuild waits for idle, so HookIdle must come after the designer change is
         ' complete.
         HookIdle(True)
     End Sub
 
-    Private Sub m_ComponentRemoved(ByVal aComponent As ControlWrapper) Handles VBE.ComponentRemoved
+    Private Sub m_ComponentRemoved(ByVal aComponent As ControlWrapper) Handles m_Host.ComponentRemoved
         HookIdle(True)
     End Sub
 
-    Private Sub m_ComponentAdded(ByVal aComponent As ControlWrapper) Handles VBE.ComponentAdded
+    Private Sub m_ComponentAdded(ByVal aComponent As ControlWrapper) Handles m_Host.ComponentAdded
         HookIdle(True)
     End Sub
 
-    Private Sub ActivateSourceModule(ByVal aModule As WindowWrapper) Handles VBE.WindowSaved
+    Private Sub Host_WindowSaved(ByVal aModule As WindowWrapper) Handles m_Host.WindowSaved
         ' Only a save of this add-in's window refreshes the session.
-        If m_TCodeModule.IsSameWindow(aModule) Then
+        If m_ToolWindow.IsSameWindow(aModule) Then
             Me.OnSessionRefreshed()
         End If
     End Sub

@@ -799,7 +799,7 @@ Friend MustInherit Class CodeOperationBase
 
 #Region " Friend members "
 
-    Friend ReadOnly Property ModelService As PageKindRequest
+    Friend ReadOnly Property ActiveDocumentKind As PageKindRequest
         Get
             Return _host.Ide.ActiveDocumentKind
         End Get
@@ -1138,8 +1138,7 @@ Friend MustInherit Class CodeOperationBase
     End Property
 
     Friend Function GetResultFor(ByVal project As ProjectInfo) As SymbolResolver
-        Dim resolver As SymbolResolver = SymbolResolver.GetOrCreateResolver(_host, ElementCache, project)
-        Return resolver
+        Return SymbolResolver.GetOrCreateResolver(_host, ElementCache, project)
     End Function
 
 #End Region

@@ -24,7 +24,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         End If
 
         ' Perform some additional validations
-        If RemoveIfDirectives(Me.Host(), codeDef, Definitions.ErrorPolicy.ShowMessage) Then
+        If FindIfDirectiveOutsideMethod(Me.Host(), codeDef, Definitions.ErrorPolicy.ShowMessage) Then
             ' A preprocessor If outside a method stops the command. The function still returns
             ' False here.
             Exit Function
@@ -112,8 +112,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                         WriteItem(toplevel, newCode, codeDef.GetProjectKind())
 
                         ' Write new code to module
-                        Dim strNewCode As String = newCode.ToString
-                        EditHelper.TryInsertText(Me.Host(), codeDef.GetStartEditPoint(), strNewCode)
+                        EditHelper.TryInsertText(Me.Host(), codeDef.GetStartEditPoint(), newCode.ToString())
                     End If
                 End If
             End If
@@ -345,7 +344,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         End If
 
         x = True
-        Dim epParentEnd As EditPoint = Nothing
+        Dim matchEnd As EditPoint = Nothing
         Dim epNameStart As EditPoint = Nothing
         Dim Found As Boolean
 
@@ -353,7 +352,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
 
             ' The search goes backwards from ep, so deleting a line never shifts the lines
             ' still to be searched.
-            If Not EditHelper.FindPatternInRange(host, Nothing, ep, pattern, AddInSupport.FindOption.LineStart Or AddInSupport.FindOption.Backwards, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, codeDef.GetProjectKind(), epNameStart, epParentEnd, Nothing, Found) Then
+            If Not EditHelper.FindPatternInRange(host, Nothing, ep, pattern, AddInSupport.FindOption.LineStart Or AddInSupport.FindOption.Backwards, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, codeDef.GetProjectKind(), epNameStart, matchEnd, Nothing, Found) Then
                 x = False
                 Exit Do
             End If
@@ -488,7 +487,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
     ''' False when there is none, when the language has no such directive, or when the document
     ''' or its end point is Nothing.
     ''' </summary>
-    Friend Shared Function RemoveIfDirectives(ByVal host As AddInHost, ByVal codeDef As DocumentWrapper, ByVal errorPolicy As Definitions.ErrorPolicy) As Boolean
+    Friend Shared Function FindIfDirectiveOutsideMethod(ByVal host As AddInHost, ByVal codeDef As DocumentWrapper, ByVal errorPolicy As Definitions.ErrorPolicy) As Boolean
         Dim Found As Boolean
         Dim Success As Boolean = False
 
@@ -496,10 +495,10 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
             Return Success
         End If
 
-        Dim cet As ExecutionFlags = codeDef.GetProjectKind()
-        Dim lang As String = LanguageSyntax.GetPreprocessorIf(cet)
+        Dim language As ExecutionFlags = codeDef.GetProjectKind()
+        Dim ifKeyword As String = LanguageSyntax.GetPreprocessorIf(language)
 
-        If lang = "" Then
+        If ifKeyword = "" Then
             Return Success
         End If
 
@@ -515,7 +514,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
 
         While parentBegin IsNot Nothing
 
-            If Not EditHelper.FindPatternInRange(host, parentBegin, parentEnd, lang, AddInSupport.FindOption.LineStart Or AddInSupport.FindOption.MatchWholeWord, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, cet, epNameStart, epNameEnd, Nothing, Found) Then
+            If Not EditHelper.FindPatternInRange(host, parentBegin, parentEnd, ifKeyword, AddInSupport.FindOption.LineStart Or AddInSupport.FindOption.MatchWholeWord, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, language, epNameStart, epNameEnd, Nothing, Found) Then
                 Exit While
             End If
 
@@ -623,15 +622,15 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
             Return result
         End If
 
-        Dim members As ProjectItemWrapper = codeDef.GetProjectItem()
-        If members Is Nothing Then
+        Dim projectItem As ProjectItemWrapper = codeDef.GetProjectItem()
+        If projectItem Is Nothing Then
             Return result
         End If
 
-        result = New SortItem(members)
+        result = New SortItem(projectItem)
 
-        AddChildItems(host, members, result, codeDef.GetTextDocument(), mode)
-        If regions = AddInSupport.RegionMode.Include AndAlso CollectRegions(host, codeDef, members.CodeElements(), L) Then
+        AddChildItems(host, projectItem, result, codeDef.GetTextDocument(), mode)
+        If regions = AddInSupport.RegionMode.Include AndAlso CollectRegions(host, codeDef, projectItem.CodeElements(), L) Then
             For Each tc As CodeElementRange In L
                 InsertRegion(tc, result)
             Next
@@ -791,24 +790,24 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
 
         Dim Success As Boolean
         Dim Found As Boolean
-        Dim LinesCodeElements As New List(Of Integer)
+        Dim regionEndLines As New List(Of Integer)
 
         Success = False
 
         Dim tc As CodeElementRange
-        Dim epNameStart As EditPoint = Nothing
+        Dim matchEnd As EditPoint = Nothing
 
-        Dim adf As EditPoint = codeDef.GetStartEditPoint()
-        Dim epNameEnd As EditPoint = Nothing
+        Dim searchStart As EditPoint = codeDef.GetStartEditPoint()
+        Dim matchStart As EditPoint = Nothing
         Dim Pattern As String = LanguageSyntax.RegionStart(codeDef.GetProjectKind())
 
-        If adf IsNot Nothing Then
+        If searchStart IsNot Nothing Then
 
             Success = True
 
             Do
 
-                If Not EditHelper.FindPatternInRange(host, adf, Nothing, Pattern, AddInSupport.FindOption.LineStart, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, codeDef.GetProjectKind(), epNameEnd, epNameStart, Nothing, Found) Then
+                If Not EditHelper.FindPatternInRange(host, searchStart, Nothing, Pattern, AddInSupport.FindOption.LineStart, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, codeDef.GetProjectKind(), matchStart, matchEnd, Nothing, Found) Then
                     Success = False
                     Exit Do
                 End If
@@ -817,25 +816,25 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                     Exit Do
                 End If
 
-                If CodeModelItem.FindElementInList(members, epNameEnd, Definitions.ElementKind.Default, AddInSupport.SearchScope.Members, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Region}) IsNot Nothing Then
+                If CodeModelItem.FindElementInList(members, matchStart, Definitions.ElementKind.Default, AddInSupport.SearchScope.Members, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Region}) IsNot Nothing Then
                 Else
-                    Dim strOutsideLine As String = EditHelper.GetLines(epNameEnd, 1)
-                    Dim rematch As String = strOutsideLine.Trim(ChrW(9), " "c)
+                    Dim strOutsideLine As String = EditHelper.GetLines(matchStart, 1)
+                    Dim trimmedLine As String = strOutsideLine.Trim(ChrW(9), " "c)
                     ' The name is the text after the start keyword, trimmed and with quotes
                     ' removed. Example: the keyword followed by "Private fields" gives Private
                     ' fields.
-                    Dim idx As Integer = rematch.IndexOf(Pattern)
+                    Dim idx As Integer = trimmedLine.IndexOf(Pattern)
                     idx += Pattern.Length
-                    Dim sub1 As String = rematch.Substring(idx).Trim
-                    sub1 = sub1.Replace("""", "")
-                    tc = New CodeElementRange(sub1)
+                    Dim regionName As String = trimmedLine.Substring(idx).Trim
+                    regionName = regionName.Replace("""", "")
+                    tc = New CodeElementRange(regionName)
                     tc.SetText(strOutsideLine)
-                    tc.SetStartLine(epNameEnd.Line)
+                    tc.SetStartLine(matchStart.Line)
                     regions.Add(tc)
                 End If
 
                 ' The search resumes on the line after this match.
-                Success = EditHelper.TryMoveTo(adf, epNameEnd.Line + 1, 1)
+                Success = EditHelper.TryMoveTo(searchStart, matchStart.Line + 1, 1)
 
             Loop While Success
 
@@ -843,11 +842,11 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
 
         If Success Then
 
-            Success = CollectRegionEndLines(host, codeDef, members, LinesCodeElements)
+            Success = CollectRegionEndLines(host, codeDef, members, regionEndLines)
 
             If Success Then
 
-                Success = MatchRegionEnds(regions, LinesCodeElements)
+                Success = MatchRegionEnds(regions, regionEndLines)
 
             End If
 
@@ -863,17 +862,17 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         Dim Found As Boolean
 
         Dim epNameEnd As EditPoint = Nothing
-        Dim adf As EditPoint = codeDef.GetStartEditPoint()
+        Dim searchStart As EditPoint = codeDef.GetStartEditPoint()
         Dim epNameStart As EditPoint = Nothing
         Dim Pattern As String = LanguageSyntax.RegionEnd(codeDef.GetProjectKind())
 
-        If adf IsNot Nothing Then
+        If searchStart IsNot Nothing Then
 
             Success = True
 
             Do
 
-                If Not EditHelper.FindPatternInRange(host, adf, Nothing, Pattern, AddInSupport.FindOption.LineStart, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, codeDef.GetProjectKind(), epNameStart, epNameEnd, Nothing, Found) Then
+                If Not EditHelper.FindPatternInRange(host, searchStart, Nothing, Pattern, AddInSupport.FindOption.LineStart, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, codeDef.GetProjectKind(), epNameStart, epNameEnd, Nothing, Found) Then
                     Success = False
                     Exit Do
                 End If
@@ -889,7 +888,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
 
                 ' Failing to move past a match counts as success only when the match is on the
                 ' document's last line.
-                If Not EditHelper.TryMoveTo(adf, epNameStart.Line + 1, 1) Then
+                If Not EditHelper.TryMoveTo(searchStart, epNameStart.Line + 1, 1) Then
                     If codeDef.GetEndEditPoint().Line <> epNameStart.Line Then
                         Success = False
                     End If
@@ -1091,10 +1090,10 @@ Friend Class SwitchAssignmentCommand : Inherits CommandBase
         Dim tmp3 As String = ""
 
         Dim result As String = ""
-        Dim n As String
+        Dim spacing As String
         Dim member As String
-        Dim attributes As String = ""
-        Dim code2 As String = ""
+        Dim trailingComment As String = ""
+        Dim terminatorText As String = ""
 
         If line = "" Then
             Return result
@@ -1137,8 +1136,8 @@ Friend Class SwitchAssignmentCommand : Inherits CommandBase
             ' The last occurrence of the comment prefix is used. A prefix at the very start of
             ' the right side is not split off.
             If Index > 0 Then
-                n = New String(" "c, code.Substring(0, Index).Length - code.Substring(0, Index).Trim.Length)
-                attributes = n & code.Substring(Index)
+                spacing = New String(" "c, code.Substring(0, Index).Length - code.Substring(0, Index).Trim.Length)
+                trailingComment = spacing & code.Substring(Index)
 
                 code = code.Substring(0, Index).Trim()
 
@@ -1150,13 +1149,13 @@ Friend Class SwitchAssignmentCommand : Inherits CommandBase
         If (terminator <> "") AndAlso (code <> "") AndAlso code.EndsWith(terminator) Then
             ' Statement terminator
             code = code.Substring(0, code.Length - terminator.Length)
-            n = code.Substring(code.Trim.Length)
+            spacing = code.Substring(code.Trim.Length)
             code = code.Trim
-            code2 = n & terminator
+            terminatorText = spacing & terminator
         End If
 
         prefix = code
-        tmp = member & code2 & attributes
+        tmp = member & terminatorText & trailingComment
         result = prefix & leadingWS & ConstEquals & postfix & tmp
 
         Return result

@@ -6,7 +6,7 @@ Imports System.Xml
 Friend Class CheckForUpdatesOptions
     Inherits OptionsPageBase
 
-    ' The first commit held placeholders here; this build's own TripleDES key (24) and vector (8).
+    ' TripleDES key (24 characters) and initialization vector (8 characters).
     ''' <summary>
     ''' Key and vector must stay the same as when passwords were saved, or stored passwords no
     ''' longer decrypt.
@@ -19,7 +19,7 @@ Friend Class CheckForUpdatesOptions
     ''' </summary>
     Private Const mc_key_ExecOptions As String = "CheckForUpdatesAdminOptions"
     Private Const mc_key_CheckOnStartup As String = "CheckForUpdatesOnStartup"
-    Private Const mc_key_S As String = "ProxyServer"
+    Private Const mc_key_Server As String = "ProxyServer"
     Private Const mc_key_Port As String = "ProxyPort"
     Private Const mc_key_User As String = "ProxyUser"
     Private Const mc_key_Password As String = "ProxyPassword"
@@ -32,8 +32,8 @@ Friend Class CheckForUpdatesOptions
     Private m_Password As String
 #End Region
 
-    Friend Sub New(ByVal vbe As AddInHost, ByVal aType As Definitions.ResourceProvider)
-        MyBase.New(vbe, mc_key_ExecOptions, aType, "", "TextCommandCheckForUpdates", 30, AddInSupport.OptionsCategory.[Global])
+    Friend Sub New(ByVal host As AddInHost, ByVal resources As Definitions.ResourceProvider)
+        MyBase.New(host, mc_key_ExecOptions, resources, "", "TextCommandCheckForUpdates", 30, AddInSupport.OptionsCategory.[Global])
     End Sub
 
     Protected Overrides Function CreateOptionsControl() As System.Windows.Forms.UserControl
@@ -47,7 +47,7 @@ Friend Class CheckForUpdatesOptions
     Protected Overrides Sub LoadSettings(ByVal aXmlNode As XmlNode)
         ' The current field value is passed as the fallback for each key.
         m_CheckForUpdatesOnStartup = MyBase.ReadValue(aXmlNode, mc_key_CheckOnStartup, m_CheckForUpdatesOnStartup)
-        m_Server = MyBase.ReadValue(aXmlNode, mc_key_S, m_Server)
+        m_Server = MyBase.ReadValue(aXmlNode, mc_key_Server, m_Server)
         m_Port = MyBase.ReadValue(aXmlNode, mc_key_Port, m_Port)
         m_User = MyBase.ReadValue(aXmlNode, mc_key_User, m_User)
         Dim strTemp As String = MyBase.ReadValue(aXmlNode, mc_key_Password, m_Password)
@@ -66,7 +66,7 @@ Friend Class CheckForUpdatesOptions
     ''' <param name="aXmlTextWriter">Writer of the settings</param>
     Protected Overrides Sub SaveSettings(ByVal aXmlTextWriter As XmlTextWriter)
         MyBase.WriteValue(aXmlTextWriter, mc_key_CheckOnStartup, m_CheckForUpdatesOnStartup)
-        MyBase.WriteValue(aXmlTextWriter, mc_key_S, m_Server)
+        MyBase.WriteValue(aXmlTextWriter, mc_key_Server, m_Server)
         MyBase.WriteValue(aXmlTextWriter, mc_key_Port, m_Port)
         MyBase.WriteValue(aXmlTextWriter, mc_key_User, m_User)
 

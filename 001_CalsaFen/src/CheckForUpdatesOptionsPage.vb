@@ -29,28 +29,28 @@ Friend Class CheckForUpdatesOptionsPage
         InitializeComponent()
     End Sub
 
-    Private Sub IOptionsPropertyPage_Apply() Implements IOptionsPage.DisposePage
+    Private Sub IOptionsPage_DisposePage() Implements IOptionsPage.DisposePage
     End Sub
 
-    Private ReadOnly Property IOptionsPropertyPage_Category() As String Implements IOptionsPage.HelpKeyword
+    Private ReadOnly Property IOptionsPage_HelpKeyword() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Check_for_Updates_Options"
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPropertyPage_Comment() As String Implements IOptionsPage.Description
+    Private ReadOnly Property IOptionsPage_Description() As String Implements IOptionsPage.Description
         Get
             Return _connect.GetString("TextCheckForUpdatesOptionsExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPropertyPage_pageType(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
+    Private ReadOnly Property IOptionsPage_IconIndex(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.enumGeneral
         End Get
     End Property
 
-    Private Sub IOptionsPropertyPage_LoadSettings(parent As OptionsPageBase) Implements IOptionsPage.LoadOptions
+    Private Sub IOptionsPage_LoadOptions(parent As OptionsPageBase) Implements IOptionsPage.LoadOptions
         ' Narrowing cast: an InvalidCastException is thrown if the parent is not a
         ' CheckForUpdatesOptions. This sets _connect, which every other member here relies on.
         Dim generalForm As CheckForUpdatesOptions = parent
@@ -92,10 +92,10 @@ Friend Class CheckForUpdatesOptionsPage
         End If
     End Sub
 
-    Private Sub IOptionsPropertyPage_ApplyLanguage(ByVal enable As Boolean) Implements IOptionsPage.SetReadOnly
-        ' This may be called before LoadSettings has set _connect.
+    Private Sub IOptionsPage_SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
+        ' This may be called before IOptionsPage_LoadOptions has set _connect.
         If _connect IsNot Nothing Then
-            _connect.ThemeManager.SetControlsEnabled(Controls, Not enable)
+            _connect.ThemeManager.SetControlsEnabled(Controls, Not isReadOnly)
         End If
     End Sub
 
@@ -122,13 +122,13 @@ Friend Class CheckForUpdatesOptionsPage
         FormLayout.SetLocalizedCaption(_connect, LabelProxyPassword, "TextPassword")
     End Sub
 
-    Private Sub IOptionsPropertyPage_LoadResources(resources As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
+    Private Sub IOptionsPage_SetPageHosts(resources As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub IOptionsPropertyPage_Dispose(parent As Object) Implements IOptionsPage.Navigate
+    Private Sub IOptionsPage_Navigate(target As Object) Implements IOptionsPage.Navigate
     End Sub
 
-    Private Sub IOptionsPropertyPage_SaveSettings(ByVal item As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
+    Private Sub IOptionsPage_SaveOptions(ByVal item As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
 
         Dim options As CheckForUpdatesOptions = item
 

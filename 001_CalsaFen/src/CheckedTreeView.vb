@@ -247,8 +247,7 @@ Friend Class CheckedTreeView
         ' GetStateImageNodeAt works in client coordinates, so the screen point is converted
         ' first.
         Dim clientPoint As Point = Me.PointToClient(screenPoint)
-        Dim result As TreeNode = ColumnSorting.GetStateImageNodeAt(Me, clientPoint.X, clientPoint.Y)
-        Return result
+        Return ColumnSorting.GetStateImageNodeAt(Me, clientPoint.X, clientPoint.Y)
     End Function
 
     Protected Overrides Sub OnKeyUp(ByVal e As KeyEventArgs)

@@ -35,7 +35,7 @@ Friend Class ChildrenOrderControl
 
 #Region "IOptionsPage interface"
 
-    Private Sub ApplyToLanguageRelativeEditors() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
         ChildrenEditor.ClearCollection()
         ' Nothing when Initialize never ran.
         If mLanguageRelativeEditor IsNot Nothing Then
@@ -128,7 +128,7 @@ Friend Class ChildrenOrderControl
         End Get
     End Property
 
-    Private Sub [Return](ByVal options As OptionsPageBase, ByRef pCancel As Boolean, ByRef pErrorMessage As String) Implements IOptionsPage.SaveOptions
+    Private Sub SaveOptions(ByVal options As OptionsPageBase, ByRef pCancel As Boolean, ByRef pErrorMessage As String) Implements IOptionsPage.SaveOptions
         ' The shown list is only written back when the kind changes, so it must be saved here or
         ' the edits to the current kind are lost.
         SetCurrentCodeElementOrderProperties(ParentKindComboBox.SelectedIndex)
@@ -141,11 +141,11 @@ Friend Class ChildrenOrderControl
         Next
     End Sub
 
-    Private Sub SetErrors(ByVal errors As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
+    Private Sub SetPageHosts(ByVal pages As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
 
     End Sub
 
-    Private Sub ShowToolTip(ByVal tooltip As Object) Implements IOptionsPage.Navigate
+    Private Sub Navigate(ByVal target As Object) Implements IOptionsPage.Navigate
 
     End Sub
 

@@ -66,12 +66,12 @@ Partial Friend Class CodeElementHeadersReviewPage
 
     End Sub
 
-    Private Sub ApplyEnabled(ByVal enabled As Boolean) Implements IOptionsPage.SetReadOnly
+    Private Sub SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
         If m_helper IsNot Nothing Then
-            m_helper.SetCheckModeEnabled(enabled)
+            m_helper.SetCheckModeEnabled(isReadOnly)
         End If
         If m_lang IsNot Nothing Then
-            m_lang.ThemeManager.SetControlsEnabled(Controls, Not enabled)
+            m_lang.ThemeManager.SetControlsEnabled(Controls, Not isReadOnly)
         End If
     End Sub
 
@@ -96,7 +96,7 @@ Partial Friend Class CodeElementHeadersReviewPage
     End Sub
 #End Region
 
-    Private Sub ButtonModuleMembers_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ActionButton.Click
+    Private Sub ActionButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ActionButton.Click
         Try
             ' A parent that is not a HostForm throws InvalidCastException, and no parent leaves
             ' form as Nothing so SelectPage throws; both reach ErrorHandler.

@@ -3,9 +3,9 @@
 ''' </summary>
 Friend Class CodeElementRange
     Private m_Text As String
-    Private m_Col0 As Integer
-    Private m_Line1 As Integer
-    Private m_Line0 As Integer
+    Private m_StartColumn As Integer
+    Private m_EndLine As Integer
+    Private m_StartLine As Integer
     Private m_Name As String = ""
 
     Friend ReadOnly Property Name() As String
@@ -15,19 +15,19 @@ Friend Class CodeElementRange
     End Property
     Friend ReadOnly Property StartLine() As Integer
         Get
-            Return Me.m_Line0
+            Return Me.m_StartLine
         End Get
     End Property
     Friend Sub SetStartLine(ByVal Value As Integer)
-        Me.m_Line0 = Value
+        Me.m_StartLine = Value
     End Sub
     Friend ReadOnly Property EndLine() As Integer
         Get
-            Return Me.m_Line1
+            Return Me.m_EndLine
         End Get
     End Property
     Friend Sub SetEndLine(ByVal Value As Integer)
-        Me.m_Line1 = Value
+        Me.m_EndLine = Value
     End Sub
 
     Friend ReadOnly Property Text() As String
@@ -42,7 +42,7 @@ Friend Class CodeElementRange
     ''' <summary>
     ''' Only the name is set here; both lines stay 0 and Text stays Nothing until the setters run.
     ''' </summary>
-    Friend Sub New(ByVal N As String)
-        Me.m_Name = N
+    Friend Sub New(ByVal rangeName As String)
+        Me.m_Name = rangeName
     End Sub
 End Class

@@ -42,10 +42,10 @@ Partial Friend Class CodeElementsOrderPage
         OrderButton.Left = OrderLabel.Left
     End Sub
 
-    Private Sub ApplyEnabled(ByVal enabled As Boolean) Implements IOptionsPage.SetReadOnly
+    Private Sub SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
         ' The guard lets this run before InitPropertyPage has set m_lang.
         If m_lang IsNot Nothing Then
-            m_lang.ThemeManager.SetControlsEnabled(Controls, Not enabled)
+            m_lang.ThemeManager.SetControlsEnabled(Controls, Not isReadOnly)
         End If
     End Sub
 

@@ -23,9 +23,9 @@ Friend Class CodeElementsOrderRule
             Dim currentTree As SortItem
             Dim comparer As SortItemComparer
             Dim document As DocumentWrapper = item.Document
-            ' Documents for which RemoveIfDirectives returns True are not checked and produce no
+            ' Documents for which FindIfDirectiveOutsideMethod returns True are not checked and produce no
             ' result.
-            If document IsNot Nothing AndAlso Not SortCodeElementsCommand.RemoveIfDirectives(Me.Host, document, Definitions.ErrorPolicy.Silent) Then
+            If document IsNot Nothing AndAlso Not SortCodeElementsCommand.FindIfDirectiveOutsideMethod(Me.Host, document, Definitions.ErrorPolicy.Silent) Then
                 Dim expectedTree As SortItem
                 Dim sortOptions As SortOptionsBase
                 Dim adminPage As SortCodeElementsAdminOptionsPage = Me.Host.OptionsManager.GetPage(Of SortCodeElementsAdminOptionsPage)()

@@ -15,15 +15,13 @@ Friend MustInherit Class CodeTemplateBase
     ''' <summary>
     ''' Constructor
     ''' </summary>
-    Friend Sub New(ByVal host As AddInHost, ByVal name As String, ByVal stringId As Integer, ByVal menuPosition As AddInSupport.CommandFlags2, ByVal keyBinding As AddInSupport.CommandFlags2)
-        MyBase.New(host, name, stringId, menuPosition, keyBinding, SearchOptions.Option1, AddInSupport.CommandCategory.CodeTemplates)
+    Friend Sub New(ByVal host As AddInHost, ByVal name As String, ByVal bitmapId As Integer, ByVal barFlags As AddInSupport.CommandFlags2, ByVal commandFlags As AddInSupport.CommandFlags2)
+        MyBase.New(host, name, bitmapId, barFlags, commandFlags, SearchOptions.Option1, AddInSupport.CommandCategory.CodeTemplates)
     End Sub
 
     Protected Overrides Function Execute() As Boolean
-        Dim result As Boolean = False
         Dim method As CodeMethod = Me.GetCurrentMethod()
-        result = Me.InsertTemplate(method)
-        Return result
+        Return Me.InsertTemplate(method)
     End Function
 
     ''' <summary>
@@ -57,7 +55,6 @@ Friend MustInherit Class CodeTemplateBase
             result = EditHelper.IsLanguageAllowed(Host, language, template.Language(), doc.GetName(), Definitions.ErrorPolicy.Silent)
             If Not result Then
                 Dim languageName As String = LanguageNameMap.GetDisplayName(Host, doc.GetProjectKind(), AddInSupport.DisplayScope.FullName)
-                Dim addIn As AddInHost = Host
                 Dim messageKey As String = "MsgCodeTemplateLanguageDoesNotMatch"
                 Dim message As String
                 ' args(2) declares three elements, indexes 0 to 2.
@@ -65,7 +62,7 @@ Friend MustInherit Class CodeTemplateBase
                 args(0) = template.Description()
                 args(1) = template.Name()
                 args(2) = languageName
-                message = addIn.GetString(messageKey, args)
+                message = Host.GetString(messageKey, args)
                 Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         End If
@@ -73,8 +70,7 @@ Friend MustInherit Class CodeTemplateBase
     End Function
 
     Friend Function CanInsert(ByVal method As CodeMethod, Optional ByVal template As TemplateBase = Nothing) As Boolean
-        Dim result As Boolean = ApplyTemplate(method, template)
-        Return result
+        Return ApplyTemplate(method, template)
     End Function
 
     ''' <summary>

@@ -224,7 +224,7 @@ Partial Friend Class CodeTemplateKindControl
             If nodeTitle IsNot Nothing Then
                 codeTemplate.Description = nodeTitle.InnerText
             End If
-            DirectCast(codeTemplate, TemplateBase).Language = fileFilterKind
+            codeTemplate.Language = fileFilterKind
             DirectCast(codeTemplate, IDataItem).SetValue = installPath
             If nodeCode IsNot Nothing Then
                 Dim code As String = nodeCode.InnerText
@@ -233,7 +233,7 @@ Partial Friend Class CodeTemplateKindControl
                 codeTemplate.Text = code
             End If
             If nodeShortcut IsNot Nothing Then
-                DirectCast(codeTemplate, ItemBase).ExpansionKeyword = nodeShortcut.InnerText
+                codeTemplate.ExpansionKeyword = nodeShortcut.InnerText
             End If
             If nodeAuthor IsNot Nothing Then
                 codeTemplate.Notes = nodeAuthor.InnerText

@@ -128,7 +128,7 @@ Friend Class ComboBoxHelper2
         Return Equals(objItemData.Value, value)
     End Function
 
-    Friend Shared Function ItemValueEquals(ByVal item As Object, ByVal value As Object) As Boolean
+    Friend Shared Function ItemNameEquals(ByVal item As Object, ByVal value As Object) As Boolean
         Dim objItemData As NameValuePair = CType(item, NameValuePair)
         Return Equals(objItemData.Name, value)
     End Function
@@ -173,7 +173,7 @@ Friend Class ComboBoxHelper2
     End Function
 
     Friend Shared Function SelectByText(ByVal application As AddInHost, ByVal combo As ComboBox, ByVal caption As String, ByVal value As String, ByVal behavior As Definitions.CommandBarLookupError) As Boolean
-        Return SelectMatchingItem(application, combo, caption, value, AddressOf ItemValueEquals, behavior)
+        Return SelectMatchingItem(application, combo, caption, value, AddressOf ItemNameEquals, behavior)
     End Function
 
     ''' <summary>

@@ -116,8 +116,7 @@ Friend Class ComboSource
 
   Friend ReadOnly Property FullName() As String
     Get
-      Dim result As String = ReflectionHelper.NormalizeNestedTypeName(_fullName)
-      Return result
+      Return ReflectionHelper.NormalizeNestedTypeName(_fullName)
     End Get
   End Property
 
@@ -422,10 +421,9 @@ Friend Class ComboSource
 
   Private Sub AddLocalizationProperties(ByVal componentType As Type, ByVal filteredProperties As SortedList(Of String, PropertyDescriptor))
     ' Add the localization properties
-    Dim filterSortedList As SortedList(Of String, PropertyDescriptor) = filteredProperties
     ' Indexer assignment replaces any existing entry instead of throwing on a duplicate key.
-    filterSortedList("Localizable") = TypeDescriptor.CreateProperty(componentType, "Localizable", GetType(Boolean), BrowsableAttribute.Yes, ReadOnlyAttribute.No)
-    filterSortedList("Language") = TypeDescriptor.CreateProperty(componentType, "Language", GetType(Globalization.CultureInfo), BrowsableAttribute.Yes, ReadOnlyAttribute.No)
+    filteredProperties("Localizable") = TypeDescriptor.CreateProperty(componentType, "Localizable", GetType(Boolean), BrowsableAttribute.Yes, ReadOnlyAttribute.No)
+    filteredProperties("Language") = TypeDescriptor.CreateProperty(componentType, "Language", GetType(Globalization.CultureInfo), BrowsableAttribute.Yes, ReadOnlyAttribute.No)
   End Sub
 
 

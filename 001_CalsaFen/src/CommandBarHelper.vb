@@ -482,7 +482,7 @@ Friend Class CommandBarHelper
     Friend Shared Sub SaveToolbarState(ByVal context As AddInHost, ByVal cmdbar As Microsoft.VisualStudio.CommandBars.CommandBar, ByVal key As Microsoft.Win32.RegistryHive, ByVal section As String, ByVal defaultRowIndex As Integer)
         Dim visible As Boolean
         Dim position As Microsoft.VisualStudio.CommandBars.MsoBarPosition
-        Dim positionValue, leftPosition, topPosition, rowIndexPosition, visiblePosition As Integer
+        Dim positionValue, leftPosition, topPosition, rowIndexPosition, visibleValue As Integer
         Dim height As Integer
         Dim width As Integer
 
@@ -531,13 +531,13 @@ Friend Class CommandBarHelper
 
             ' Stored as 1 or 0, and RestoreVisibleProperty only looks for 0.
             If visible Then
-                visiblePosition = 1
+                visibleValue = TrueValue
             Else
-                visiblePosition = 0
+                visibleValue = FalseValue
             End If
 
             ' Save commandbar state in the registry
-            Save(context, key, section, ToolbarVisibleValueName, visiblePosition)
+            Save(context, key, section, ToolbarVisibleValueName, visibleValue)
             Save(context, key, section, ToolbarPositionValueName, positionValue)
             Save(context, key, section, ToolbarRowIndexValueName, rowIndexPosition)
             Save(context, key, section, ToolbarLeftValueName, leftPosition)
@@ -632,7 +632,7 @@ Friend Class CommandBarHelper
         ' A missing value leaves visible True. Only a stored 0 hides, which matches the 1 or 0
         ' written by SaveToolbarState.
         If restore(context, key, section, ToolbarVisibleValueName, pos) Then
-            If pos = 0 Then visible = False
+            If pos = FalseValue Then visible = False
         End If
 
         ' Visible is only ever set to True here. For a stored 0 the bar keeps whatever visibility
@@ -794,13 +794,13 @@ Friend Class CommandBarHelper
         Dim command As EnvDTE.Command = FindCommand(context, commandName, displayError)
 
         If command IsNot Nothing Then
-            success = ExecuteCommand2(context, command, displayError)
+            success = ExecuteCommand(context, command, displayError)
         End If
 
         Return success
     End Function
 
-    Friend Shared Function ExecuteCommand2(ByVal context As AddInHost, ByVal command As EnvDTE.Command, ByVal displayError As Definitions.ErrorPolicy) As Boolean
+    Friend Shared Function ExecuteCommand(ByVal context As AddInHost, ByVal command As EnvDTE.Command, ByVal displayError As Definitions.ErrorPolicy) As Boolean
         Dim success As Boolean = False
 
         If command IsNot Nothing Then
