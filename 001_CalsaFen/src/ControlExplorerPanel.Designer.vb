@@ -3,8 +3,8 @@ Partial Friend NotInheritable Class ControlExplorerPanel
     Inherits AssistantUserControlBase
 
     'UserControl overrides dispose to clean up the component list.
-    Protected Overrides Sub Dispose(ByVal A_0 As Boolean)
-        If A_0 Then
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
 
             Me.m_propertyGrid.SelectedObject = Nothing
             Me.m_propertyGrid.Site = Nothing
@@ -15,7 +15,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                 Me.components.Dispose()
             End If
         End If
-        MyBase.Dispose(A_0)
+        MyBase.Dispose(disposing)
     End Sub
 
     'Required by the Windows Form Designer

@@ -11,8 +11,8 @@ Partial Friend NotInheritable Class ControlExplorerPanel
     Private Class ComponentTreeNode : Inherits TreeNode
         Private m_component As ControlWrapper
 
-        Friend Sub New(ByVal A_0 As ControlWrapper)
-            m_component = A_0
+        Friend Sub New(ByVal wrapper As ControlWrapper)
+            m_component = wrapper
         End Sub
 
         Friend ReadOnly Property Component() As ControlWrapper
@@ -26,18 +26,18 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
         Private m_propertiesTab As FilteredPropertiesTab
 
-        Friend Sub New(ByVal A_0 As AddInHost)
+        Friend Sub New(ByVal host As AddInHost)
             ' The base PropertyGrid constructor has already called CreatePropertyTab when this
             ' runs, so m_propertiesTab is set here. GetProperties reads m_host, so this must
             ' happen before any object is selected.
-            m_propertiesTab.SetServices(A_0)
+            m_propertiesTab.SetServices(host)
         End Sub
 
         ''' <summary>
         ''' Creates a custom property tab. Creating a property tab that
         ''' inherits from PropertiesTab gives us free handling of the property tab button.
         ''' </summary>
-        Protected Overrides Function CreatePropertyTab(ByVal A_0 As Type) As System.Windows.Forms.Design.PropertyTab
+        Protected Overrides Function CreatePropertyTab(ByVal tabType As Type) As System.Windows.Forms.Design.PropertyTab
             ' The requested tab type is ignored. Every tab the grid creates is a
             ' FilteredPropertiesTab, and the field keeps the last one created.
             m_propertiesTab = New FilteredPropertiesTab
@@ -48,8 +48,8 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
             Private m_host As AddInHost
 
-            Friend Sub SetServices(ByVal A_0 As AddInHost)
-                m_host = A_0
+            Friend Sub SetServices(ByVal host As AddInHost)
+                m_host = host
             End Sub
 
             ''' <summary>
@@ -63,10 +63,10 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                 End Get
             End Property
 
-            Public Overloads Overrides Function GetProperties(ByVal A_0 As Object, ByVal A_1() As Attribute) As PropertyDescriptorCollection
+            Public Overloads Overrides Function GetProperties(ByVal objComponent As Object, ByVal attributes() As Attribute) As PropertyDescriptorCollection
                 ' A call without a context passes Nothing, which IsRootEntry treats as non-root,
                 ' so this overload always returns the unfiltered list.
-                Return GetProperties(Nothing, A_0, A_1)
+                Return GetProperties(Nothing, objComponent, attributes)
             End Function
 
             Public Overloads Overrides Function GetProperties(ByVal objComponent As Object) As PropertyDescriptorCollection
@@ -78,41 +78,41 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             ''' Filtering applies only at the root entry of a single or multiple selection. Nested
             ''' entries, such as the sub-properties of an expanded property, get the full base list.
             ''' </summary>
-            Public Overloads Overrides Function GetProperties(ByVal A_0 As ITypeDescriptorContext, ByVal A_1 As Object, ByVal A_2() As Attribute) As PropertyDescriptorCollection
+            Public Overloads Overrides Function GetProperties(ByVal context As ITypeDescriptorContext, ByVal objComponent As Object, ByVal attributes() As Attribute) As PropertyDescriptorCollection
 
-                Dim v_7 As New Dictionary(Of String, PropertyDescriptor)
+                Dim visibleProperties As New Dictionary(Of String, PropertyDescriptor)
 
                 Try
 
                     ' The entries are read from the selection service on every call, so changes to
                     ' that list take effect at the next refresh without rebuilding the tab.
-                    Dim v_0 As SelectionService = m_host.OptionsManager.GetPage(Of SelectionService)()
-                    Dim v_6 As List(Of FavoriteProperty) = v_0.FavoriteProperties
+                    Dim selectionPage As SelectionService = m_host.OptionsManager.GetPage(Of SelectionService)()
+                    Dim favorites As List(Of FavoriteProperty) = selectionPage.FavoriteProperties
 
-                    Dim v_1 As PropertyDescriptorCollection = MyBase.GetProperties(A_0, A_1, A_2)
-                    If IsRootEntry(A_0) Then
+                    Dim allProperties As PropertyDescriptorCollection = MyBase.GetProperties(context, objComponent, attributes)
+                    If IsRootEntry(context) Then
 
-                        For Each v_2 As PropertyDescriptor In v_1
+                        For Each descriptor As PropertyDescriptor In allProperties
                             ' When a name repeats, the first descriptor is kept and later ones are
                             ' dropped.
-                            If v_7.ContainsKey(v_2.Name) Then
+                            If visibleProperties.ContainsKey(descriptor.Name) Then
                                 ' * For some reason duplicate properties can show up in the PropertyGrid
-                            ElseIf IsPropertyVisible(A_1, v_2, v_6) Then
-                                v_7.Add(v_2.Name, v_2)
+                            ElseIf IsPropertyVisible(objComponent, descriptor, favorites) Then
+                                visibleProperties.Add(descriptor.Name, descriptor)
                             End If
-                        Next v_2
+                        Next descriptor
 
                         ' With no visible properties Count is 0, so the upper bound is -1 and the
                         ' array is empty. The result is then an empty collection, not Nothing.
-                        Dim v_5(v_7.Count - 1) As PropertyDescriptor
-                        v_7.Values.CopyTo(v_5, 0)
-                        Return New PropertyDescriptorCollection(v_5)
+                        Dim visibleArray(visibleProperties.Count - 1) As PropertyDescriptor
+                        visibleProperties.Values.CopyTo(visibleArray, 0)
+                        Return New PropertyDescriptorCollection(visibleArray)
                     Else
-                        Return v_1
+                        Return allProperties
                     End If
 
-                Catch v_4 As Exception
-                    m_host.ShowException(v_4, "")
+                Catch ex As Exception
+                    m_host.ShowException(ex, "")
                 End Try
 
                 ' Reached only after an exception has been reported, so the caller gets Nothing
@@ -121,18 +121,18 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
             End Function
 
-            Private Function IsRootEntry(ByVal A_0 As ITypeDescriptorContext) As Boolean
-                Dim v_0 As Boolean = False
-                If A_0 IsNot Nothing Then
+            Private Function IsRootEntry(ByVal context As ITypeDescriptorContext) As Boolean
+                Dim isRoot As Boolean = False
+                If context IsNot Nothing Then
                     ' The context is recognised only by its type's full name. Any other context
                     ' type, and a Nothing context, count as non-root and stay unfiltered.
-                    Dim v_1 As String = A_0.GetType.FullName
-                    Select Case v_1
+                    Dim contextTypeName As String = context.GetType.FullName
+                    Select Case contextTypeName
                         Case "System.Windows.Forms.PropertyGridInternal.SingleSelectRootGridEntry", "System.Windows.Forms.PropertyGridInternal.MultiSelectRootGridEntry"
-                            v_0 = True
+                            isRoot = True
                     End Select
                 End If
-                Return v_0
+                Return isRoot
             End Function
 
             ''' <summary>
@@ -142,18 +142,18 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             ''' and Control do not count. For a Button, entries for Button and for Control apply,
             ''' but entries for ButtonBase do not.
             ''' </summary>
-            Private Function IsPropertyVisible(ByVal A_0 As Object, ByVal A_1 As PropertyDescriptor, ByVal A_2 As List(Of FavoriteProperty)) As Boolean
+            Private Function IsPropertyVisible(ByVal objComponent As Object, ByVal descriptor As PropertyDescriptor, ByVal favorites As List(Of FavoriteProperty)) As Boolean
 
-                Dim v_6 As New Dictionary(Of String, PropertyDescriptor)
-                Dim v_8 As Boolean
+                Dim unusedProperties As New Dictionary(Of String, PropertyDescriptor)
+                Dim typeMatches As Boolean
 
                 ' Hidden by default. A Nothing component, or a property that matches no entry, is
                 ' left out of the grid.
                 IsPropertyVisible = False
-                If A_0 IsNot Nothing Then
+                If objComponent IsNot Nothing Then
 
                     ' * Some common properties are always shown or hidden
-                    Select Case A_1.Name
+                    Select Case descriptor.Name
                         Case "Name"
                             Return True
                         Case "Modifiers"
@@ -162,27 +162,27 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                             Return False
                     End Select
 
-                    Dim v_9 As Type = A_0.GetType
+                    Dim componentType As Type = objComponent.GetType
 
-                    Dim v_7 As String = v_9.Assembly.GetName().Name
-                    Dim v_1 As String = v_9.FullName
+                    Dim assemblyName As String = componentType.Assembly.GetName().Name
+                    Dim typeFullName As String = componentType.FullName
 
-                    Dim v_4 As String = GetType(Control).Assembly.GetName().Name
-                    Dim v_5 As String = GetType(Control).FullName
+                    Dim controlAssemblyName As String = GetType(Control).Assembly.GetName().Name
+                    Dim controlTypeFullName As String = GetType(Control).FullName
 
-                    For Each v_10 As FavoriteProperty In A_2
-                        v_8 = False
-                        If v_10.AssemblyName = v_7 AndAlso v_10.ComponentTypeFullName = v_1 Then
-                            v_8 = True
-                        ElseIf TypeOf A_0 Is Control AndAlso v_10.AssemblyName = v_4 AndAlso v_10.ComponentTypeFullName = v_5 Then
-                            v_8 = True
+                    For Each favorite As FavoriteProperty In favorites
+                        typeMatches = False
+                        If favorite.AssemblyName = assemblyName AndAlso favorite.ComponentTypeFullName = typeFullName Then
+                            typeMatches = True
+                        ElseIf TypeOf objComponent Is Control AndAlso favorite.AssemblyName = controlAssemblyName AndAlso favorite.ComponentTypeFullName = controlTypeFullName Then
+                            typeMatches = True
                         End If
-                        If v_8 Then
-                            If A_1.Name = v_10.Name Then
+                        If typeMatches Then
+                            If descriptor.Name = favorite.Name Then
                                 Return True
                             End If
                         End If
-                    Next v_10
+                    Next favorite
 
                 End If
 
@@ -300,39 +300,39 @@ Partial Friend NotInheritable Class ControlExplorerPanel
     ''' <summary>
     ''' Used to recreate the treeview.
     ''' </summary>
-    ''' <param name="A_0"></param>
-    ''' <param name="A_1"></param>
-    Private Sub AddNodes(ByVal A_0 As TreeNodeCollection, ByVal A_1 As NamedItemList)
+    ''' <param name="nodes"></param>
+    ''' <param name="componentList"></param>
+    Private Sub AddNodes(ByVal nodes As TreeNodeCollection, ByVal componentList As NamedItemList)
 
-        Dim v_0 As TreeNode
-        If A_1 IsNot Nothing Then
-            For Each v_1 As ControlWrapper In A_1
+        Dim node As TreeNode
+        If componentList IsNot Nothing Then
+            For Each wrapper As ControlWrapper In componentList
                 ' When a component has no name, AddNode returns Nothing and the component's whole
                 ' subtree is left out as well.
-                v_0 = Me.AddNode(A_0, v_1)
-                If v_0 IsNot Nothing Then
-                    Me.AddNodes(v_0.Nodes, v_1.Children)
-                    v_0.Expand()
+                node = Me.AddNode(nodes, wrapper)
+                If node IsNot Nothing Then
+                    Me.AddNodes(node.Nodes, wrapper.Children)
+                    node.Expand()
                 End If
-            Next v_1
+            Next wrapper
         End If
 
     End Sub
 
-    Private Function AddNode(ByVal A_0 As TreeNodeCollection, ByVal A_1 As ControlWrapper) As TreeNode
+    Private Function AddNode(ByVal nodes As TreeNodeCollection, ByVal wrapper As ControlWrapper) As TreeNode
 
-        If A_1 IsNot Nothing AndAlso A_0 IsNot Nothing Then
+        If wrapper IsNot Nothing AndAlso nodes IsNot Nothing Then
 
-            Dim v_0 As String = A_1.Name
+            Dim componentName As String = wrapper.Name
             ' A component with an empty name gets no node.
-            If v_0 = "" Then
+            If componentName = "" Then
             Else
-                Dim v_1 As New ComponentTreeNode(A_1)
-                v_1.Text = v_0
-                v_1.ImageIndex = Me.HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).GetImageIndex(A_1)
-                v_1.SelectedImageIndex = v_1.ImageIndex
-                A_0.Add(v_1)
-                Return v_1
+                Dim node As New ComponentTreeNode(wrapper)
+                node.Text = componentName
+                node.ImageIndex = Me.HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).GetImageIndex(wrapper)
+                node.SelectedImageIndex = node.ImageIndex
+                nodes.Add(node)
+                Return node
             End If
 
         End If
@@ -343,20 +343,20 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Private Sub SelectComponentsInDesigner()
 
-        Dim v_0 As New NamedItemList()
+        Dim componentList As New NamedItemList()
 
-        Dim v_1 As List(Of TreeNode) = Me.ControlTree.SelectionList
+        Dim selectedNodes As List(Of TreeNode) = Me.ControlTree.SelectionList
 
-        For Each v_2 As TreeNode In v_1
-            Dim v_3 As ComponentTreeNode = DirectCast(v_2, ComponentTreeNode)
-            Dim v_4 As ControlWrapper = v_3.Component
-            If v_4 Is Nothing Then
+        For Each node As TreeNode In selectedNodes
+            Dim componentNode As ComponentTreeNode = DirectCast(node, ComponentTreeNode)
+            Dim wrapper As ControlWrapper = componentNode.Component
+            If wrapper Is Nothing Then
             Else
-                v_0.Add(v_4)
+                componentList.Add(wrapper)
             End If
-        Next v_2
+        Next node
 
-        Me.RunCommandList(v_0, Me.ControlTree)
+        Me.RunCommandList(componentList, Me.ControlTree)
 
     End Sub
 
@@ -366,85 +366,85 @@ Partial Friend NotInheritable Class ControlExplorerPanel
     ''' </summary>
     Private Function GetSelectedComponents() As NamedItemList
 
-        Dim v_1 As ControlWrapper
-        For Each v_2 As TreeNode In Me.ControlTree.SelectionList
-            Dim v_3 As ComponentTreeNode = DirectCast(v_2, ComponentTreeNode)
-            v_1 = v_3.Component
+        Dim wrapper As ControlWrapper
+        For Each node As TreeNode In Me.ControlTree.SelectionList
+            Dim componentNode As ComponentTreeNode = DirectCast(node, ComponentTreeNode)
+            wrapper = componentNode.Component
             If GetSelectedComponents Is Nothing Then
                 GetSelectedComponents = New NamedItemList
             End If
-            GetSelectedComponents.Add(v_1)
-        Next v_2
+            GetSelectedComponents.Add(wrapper)
+        Next node
 
     End Function
 
     Private Function GetFirstSelectedNode() As TreeNode
 
-        Dim v_0 As List(Of TreeNode) = Me.ControlTree.SelectionList
-        Dim v_1 As TreeNode = Nothing
-        If v_0 IsNot Nothing AndAlso v_0.Count > 0 Then
-            v_1 = v_0(0)
+        Dim selectedNodes As List(Of TreeNode) = Me.ControlTree.SelectionList
+        Dim firstNode As TreeNode = Nothing
+        If selectedNodes IsNot Nothing AndAlso selectedNodes.Count > 0 Then
+            firstNode = selectedNodes(0)
         End If
-        Return v_1
+        Return firstNode
 
     End Function
 
     Private Function HasSelection() As Boolean
 
-        Dim v_0 As Boolean = False
-        Dim v_1 As NamedItemList = Me.GetSelectedComponents()
-        If v_1 IsNot Nothing AndAlso v_1.Count > 0 Then
-            v_0 = True
+        Dim result As Boolean = False
+        Dim selected As NamedItemList = Me.GetSelectedComponents()
+        If selected IsNot Nothing AndAlso selected.Count > 0 Then
+            result = True
         End If
-        Return v_0
+        Return result
 
     End Function
 
     Private Function CanEditSelection() As Boolean
 
-        Dim v_0 As Boolean = False
-        Dim v_1 As NamedItemList = Me.GetSelectedComponents()
-        If v_1 IsNot Nothing AndAlso v_1.Count > 0 Then
-            For Each v_2 As ControlWrapper In v_1
+        Dim result As Boolean = False
+        Dim selected As NamedItemList = Me.GetSelectedComponents()
+        If selected IsNot Nothing AndAlso selected.Count > 0 Then
+            For Each wrapper As ControlWrapper In selected
                 ' True as soon as one selected item is not the designer root. A selection holding
                 ' only the root disables Cut, Copy, Copy with code and Delete.
-                If Not v_2.IsDesignerRoot Then
-                    v_0 = True
+                If Not wrapper.IsDesignerRoot Then
+                    result = True
                     Exit For
                 End If
-            Next v_2
+            Next wrapper
         End If
-        Return v_0
+        Return result
 
     End Function
 
     Private Function CanReorderSelection() As Boolean
 
-        Dim v_0 As Boolean = False
-        Dim v_1 As NamedItemList = Me.GetSelectedComponents()
-        If v_1 IsNot Nothing AndAlso v_1.Count > 0 Then
-            For Each v_2 As ControlWrapper In v_1
-                If Not v_2.IsDesignerRoot Then
+        Dim result As Boolean = False
+        Dim selected As NamedItemList = Me.GetSelectedComponents()
+        If selected IsNot Nothing AndAlso selected.Count > 0 Then
+            For Each wrapper As ControlWrapper In selected
+                If Not wrapper.IsDesignerRoot Then
                     ' True as soon as one non-root item reports IsWebOrReportControl. Root items
                     ' are skipped.
-                    v_0 = v_2.IsWebOrReportControl
-                    If v_0 Then
+                    result = wrapper.IsWebOrReportControl
+                    If result Then
                         Exit For
                     End If
                 End If
-            Next v_2
+            Next wrapper
         End If
-        Return v_0
+        Return result
 
     End Function
 
     Private Sub ViewCode()
 
-        Dim v_0 As ProjectItemWrapper = Me.ViewHandler
-        If v_0 IsNot Nothing Then
-            Dim v_1 As WindowWrapper = v_0.GetWindow(ScopeFlags.Scope4, Definitions.ErrorPolicy.ShowMessage, Definitions.LookupMode.a)
-            If v_1 IsNot Nothing Then
-                v_1.Activate()
+        Dim item As ProjectItemWrapper = Me.ViewHandler
+        If item IsNot Nothing Then
+            Dim window As WindowWrapper = item.GetWindow(ScopeFlags.Scope4, Definitions.ErrorPolicy.ShowMessage, Definitions.LookupMode.a)
+            If window IsNot Nothing Then
+                window.Activate()
             End If
         End If
 
@@ -452,30 +452,30 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Private Sub BringSelectionToFront()
 
-        Dim v_0 As NamedItemList = Me.GetSelectedComponents()
-        If v_0 IsNot Nothing Then
-            For Each v_1 As ControlWrapper In v_0
-                v_1.BringToFront()
-            Next v_1
+        Dim selected As NamedItemList = Me.GetSelectedComponents()
+        If selected IsNot Nothing Then
+            For Each wrapper As ControlWrapper In selected
+                wrapper.BringToFront()
+            Next wrapper
         End If
 
     End Sub
 
     Private Sub SendSelectionToBack()
 
-        Dim v_0 As NamedItemList = Me.GetSelectedComponents()
-        If v_0 IsNot Nothing Then
-            For Each v_1 As ControlWrapper In v_0
-                v_1.SendToBack()
-            Next v_1
+        Dim selected As NamedItemList = Me.GetSelectedComponents()
+        If selected IsNot Nothing Then
+            For Each wrapper As ControlWrapper In selected
+                wrapper.SendToBack()
+            Next wrapper
         End If
 
     End Sub
 
     Private Sub CutSelection()
 
-        Dim v_0 As NamedItemList = Me.GetSelectedComponents()
-        If v_0 IsNot Nothing AndAlso v_0.Count > 0 Then
+        Dim selected As NamedItemList = Me.GetSelectedComponents()
+        If selected IsNot Nothing AndAlso selected.Count > 0 Then
             ' Edit.Cut acts on the active window, so the designer document is activated first.
             ' What gets cut is whatever is selected in the designer; the list here only checks
             ' that something is selected.
@@ -488,8 +488,8 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Private Sub CopySelection()
 
-        Dim v_0 As NamedItemList = Me.GetSelectedComponents()
-        If v_0 IsNot Nothing AndAlso v_0.Count > 0 Then
+        Dim selected As NamedItemList = Me.GetSelectedComponents()
+        If selected IsNot Nothing AndAlso selected.Count > 0 Then
             ' Edit.Copy acts on the active window, so the designer document is activated first.
             Me.DocumentWindowProperty.Activate()
             CommandBarHelper.ExecuteCommandByName(Me.HostProperty, "Edit.Copy", Definitions.ErrorPolicy.ShowMessage)
@@ -500,8 +500,8 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Private Sub CopySelectionWithCode()
 
-        Dim v_0 As NamedItemList = Me.GetSelectedComponents()
-        If v_0 IsNot Nothing AndAlso v_0.Count > 0 Then
+        Dim selected As NamedItemList = Me.GetSelectedComponents()
+        If selected IsNot Nothing AndAlso selected.Count > 0 Then
             Me.DocumentWindowProperty.Activate()
             CodeViewService.CopyWithCode(Me.HostProperty)
             Me.ReleaseDocument()
@@ -526,36 +526,36 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Private Sub DeleteSelection()
 
-        Dim v_0 As Boolean = False
-        Dim v_1 As NamedItemList = Me.GetSelectedComponents()
-        Dim v_2 As ControlWrapper
-        Dim v_3 As DesignerTransaction = Nothing
-        Dim v_4 As String
+        Dim succeeded As Boolean = False
+        Dim selected As NamedItemList = Me.GetSelectedComponents()
+        Dim wrapper As ControlWrapper
+        Dim transaction As DesignerTransaction = Nothing
+        Dim description As String
 
-        If v_1 IsNot Nothing AndAlso v_1.Count > 0 Then
+        If selected IsNot Nothing AndAlso selected.Count > 0 Then
             Try
                 System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
-                v_4 = Me.HostProperty.GetString("TextDelete") & " " & v_1.Count.ToString() & " " & Me.HostProperty.GetString("TextControls")
+                description = Me.HostProperty.GetString("TextDelete") & " " & selected.Count.ToString() & " " & Me.HostProperty.GetString("TextControls")
                 ' All deletions share one designer transaction, so they undo as a single step. Its
                 ' description includes the number of items.
-                v_3 = Me.Session.CreateTransaction(v_4)
-                For Each v_2 In v_1
-                    Me.Session.DestroyComponent(v_2)
-                Next v_2
+                transaction = Me.Session.CreateTransaction(description)
+                For Each wrapper In selected
+                    Me.Session.DestroyComponent(wrapper)
+                Next wrapper
                 ' Set only after every component was destroyed. An exception before this point
                 ' leaves it False, so the Finally cancels the transaction and discards deletions
                 ' already made, and a non-fatal exception is then swallowed.
-                v_0 = True
-            Catch v_5 As Exception
-                If FilterHelper.IsFatalException(v_5) Then
+                succeeded = True
+            Catch ex As Exception
+                If FilterHelper.IsFatalException(ex) Then
                     Throw
                 End If
             Finally
-                If v_3 IsNot Nothing Then
-                    If v_0 Then
-                        v_3.Commit()
+                If transaction IsNot Nothing Then
+                    If succeeded Then
+                        transaction.Commit()
                     Else
-                        v_3.Cancel()
+                        transaction.Cancel()
                     End If
                 End If
                 System.Windows.Forms.Cursor.Current = Cursors.Default
@@ -566,36 +566,36 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Private Sub ApplyDefaultProperties()
 
-        Dim v_0 As DesignerTransaction = Nothing
+        Dim transaction As DesignerTransaction = Nothing
         ' Starts True so that a run in which every ApplyToComponent succeeds is committed. The
         ' first False stops the loop, and the transaction is then cancelled, discarding changes
         ' already applied to earlier components.
-        Dim v_1 As Boolean = True
-        Dim v_2 As NamedItemList = Me.GetSelectedComponents()
+        Dim succeeded As Boolean = True
+        Dim selected As NamedItemList = Me.GetSelectedComponents()
 
-        If v_2 IsNot Nothing AndAlso v_2.Count > 0 Then
+        If selected IsNot Nothing AndAlso selected.Count > 0 Then
             Try
                 System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
-                Dim v_3 As ControlWrapper
-                Dim v_4 As String = ApplyDefaultPropertiesCommand.BuildConfirmationText(Me.HostProperty, v_2.Count)
-                v_0 = Me.Session.CreateTransaction(v_4)
-                For Each v_3 In v_2
-                    v_1 = ApplyDefaultPropertiesCommand.ApplyToComponent(Me.HostProperty, Me.Session, v_3, AddInSupport.ApplyTarget.a)
-                    If Not v_1 Then
+                Dim wrapper As ControlWrapper
+                Dim description As String = ApplyDefaultPropertiesCommand.BuildConfirmationText(Me.HostProperty, selected.Count)
+                transaction = Me.Session.CreateTransaction(description)
+                For Each wrapper In selected
+                    succeeded = ApplyDefaultPropertiesCommand.ApplyToComponent(Me.HostProperty, Me.Session, wrapper, AddInSupport.ApplyTarget.a)
+                    If Not succeeded Then
                         Exit For
                     End If
-                Next v_3
-            Catch v_5 As Exception
-                v_1 = False
-                If FilterHelper.IsFatalException(v_5) Then
+                Next wrapper
+            Catch ex As Exception
+                succeeded = False
+                If FilterHelper.IsFatalException(ex) Then
                     Throw
                 End If
             Finally
-                If v_0 IsNot Nothing Then
-                    If v_1 Then
-                        v_0.Commit()
+                If transaction IsNot Nothing Then
+                    If succeeded Then
+                        transaction.Commit()
                     Else
-                        v_0.Cancel()
+                        transaction.Cancel()
                     End If
                 End If
                 System.Windows.Forms.Cursor.Current = Cursors.Default
@@ -626,9 +626,9 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Protected Overrides Sub LoadOptions()
 
-        Dim v_0 As SelectionService = Me.HostProperty.OptionsManager.GetPage(Of SelectionService)()
-        If Not v_0.IsLoaded Then
-            v_0.EnsureLoaded()
+        Dim selectionPage As SelectionService = Me.HostProperty.OptionsManager.GetPage(Of SelectionService)()
+        If Not selectionPage.IsLoaded Then
+            selectionPage.EnsureLoaded()
         End If
 
         ' The tree and the grid are created here, not in InitializeComponent, so both are Nothing
@@ -671,21 +671,21 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             Me.ControlTree.BeginUpdate()
             ' * Remove existing objects
             Me.FocusFirstField()
-            Dim v_0 As NamedItemList
-            Dim v_1 As DesignerContext = Me.Session
+            Dim componentList As NamedItemList
+            Dim currentSession As DesignerContext = Me.Session
             ' Without a session the tree stays empty.
-            If v_1 Is Nothing Then
+            If currentSession Is Nothing Then
             Else
                 ' * Create root nodes
-                v_0 = v_1.CollectComponents(Definitions.ChildScope.b, CType(3, Definitions.SelectionSource), Definitions.ArrangeFlags.a, Definitions.SortMode.a)
+                componentList = currentSession.CollectComponents(Definitions.ChildScope.b, Definitions.SelectionSource.Root Or Definitions.SelectionSource.Selection, Definitions.ArrangeFlags.a, Definitions.SortMode.a)
 
-                Me.AddNodes(Me.ControlTree.Nodes, v_0)
+                Me.AddNodes(Me.ControlTree.Nodes, componentList)
 
             End If
             ' Button states are queried again because the rebuild cleared the selection.
             Me.CommandToolbar.QueryItemStates()
-        Catch v_2 As Exception
-            Me.HostProperty.ShowException(v_2, "")
+        Catch ex As Exception
+            Me.HostProperty.ShowException(ex, "")
         Finally
             Me.ControlTree.EndUpdate()
         End Try
@@ -707,26 +707,26 @@ Partial Friend NotInheritable Class ControlExplorerPanel
         End If
     End Sub
 
-    Protected Overrides Sub SelectRow(ByVal A_0 As List(Of String))
+    Protected Overrides Sub SelectRow(ByVal names As List(Of String))
 
-        Dim v_0 As New List(Of TreeNode)
-        Dim v_1 As DesignerContext
-        Dim v_2 As TreeNode
-        Dim v_3 As String
+        Dim foundNodes As New List(Of TreeNode)
+        Dim currentSession As DesignerContext
+        Dim node As TreeNode
+        Dim componentName As String
 
-        v_1 = Me.Session
-        If v_1 IsNot Nothing Then
-            If A_0 IsNot Nothing Then
-                For Each v_3 In A_0
+        currentSession = Me.Session
+        If currentSession IsNot Nothing Then
+            If names IsNot Nothing Then
+                For Each componentName In names
                     ' Nodes are found by their text, which is the component name. Names without a
                     ' node are skipped, and an empty or Nothing list clears the tree selection.
-                    v_2 = TreeViewHelper.FindNodeByText(Me.ControlTree.Nodes, v_3, Definitions.RecurseMode.b)
-                    If v_2 IsNot Nothing Then
-                        v_0.Add(v_2)
+                    node = TreeViewHelper.FindNodeByText(Me.ControlTree.Nodes, componentName, Definitions.RecurseMode.b)
+                    If node IsNot Nothing Then
+                        foundNodes.Add(node)
                     End If
-                Next v_3
+                Next componentName
             End If
-            Me.ControlTree.SelectionList = v_0
+            Me.ControlTree.SelectionList = foundNodes
             Me.CommandToolbar.QueryItemStates()
         End If
 
@@ -735,41 +735,41 @@ Partial Friend NotInheritable Class ControlExplorerPanel
     Friend Sub UpdatePropertyGridSelection()
 
         If ControlExplorerPanel.UpdatesEnabled Then
-            Dim v_0 As NamedItemList
-            Dim v_1 As ControlWrapper
-            Dim v_2 As IComponent()
+            Dim selected As NamedItemList
+            Dim wrapper As ControlWrapper
+            Dim componentArray As IComponent()
             Try
 
-                v_0 = Me.GetSelectedComponents()
+                selected = Me.GetSelectedComponents()
 
-                If v_0 IsNot Nothing Then
+                If selected IsNot Nothing Then
 
-                    Dim v_4 As Integer = v_0.Count
+                    Dim count As Integer = selected.Count
 
-                    Select Case v_4
+                    Select Case count
 
                         Case 0
                             m_propertyGrid.SelectedObject = Nothing
 
                         Case Else
-                            ReDim v_2(v_0.Count - 1)
-                            For v_5 As Integer = 0 To v_0.Count - 1
-                                v_1 = v_0.ItemAt(v_5)
-                                v_2(v_5) = v_1.AsComponent
+                            ReDim componentArray(selected.Count - 1)
+                            For index As Integer = 0 To selected.Count - 1
+                                wrapper = selected.ItemAt(index)
+                                componentArray(index) = wrapper.AsComponent
                                 ' Each pass overwrites the grid's Site, so the site of the last
                                 ' selected component is the one kept.
-                                m_propertyGrid.Site = v_1.Site
-                            Next v_5
+                                m_propertyGrid.Site = wrapper.Site
+                            Next index
 
-                            m_propertyGrid.SelectedObjects = v_2
+                            m_propertyGrid.SelectedObjects = componentArray
 
                     End Select
 
                 End If
 
-            Catch v_3 As Exception
-                If FilterHelper.IsFatalException(v_3) Then
-                    Me.HostProperty.ShowException(v_3, "")
+            Catch ex As Exception
+                If FilterHelper.IsFatalException(ex) Then
+                    Me.HostProperty.ShowException(ex, "")
                 End If
             End Try
         End If
@@ -780,39 +780,39 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
 #Region " Event Handlers "
 
-    Private Sub CommandToolbar_ItemStateQuery(ByVal A_0 As String, ByRef A_1 As Boolean) Handles CommandToolbar.ItemStateQuery
+    Private Sub CommandToolbar_ItemStateQuery(ByVal id As String, ByRef isEnabled As Boolean) Handles CommandToolbar.ItemStateQuery
 
-        Dim v_1 As TreeNode
+        Dim node As TreeNode
         Try
 
-            Select Case A_0
+            Select Case id
 
                 Case ExpandNodeId
 
-                    v_1 = Me.GetFirstSelectedNode()
+                    node = Me.GetFirstSelectedNode()
                     ' Enabled only when the first selected node has children and is collapsed.
                     ' With no selection the flag is left as the caller set it.
-                    If v_1 IsNot Nothing AndAlso v_1.Nodes.Count > 0 Then
-                        A_1 = Not (v_1.IsExpanded)
+                    If node IsNot Nothing AndAlso node.Nodes.Count > 0 Then
+                        isEnabled = Not (node.IsExpanded)
                     End If
 
                 Case ExpandAllNodesId
 
-                    v_1 = Me.GetFirstSelectedNode()
-                    If v_1 IsNot Nothing AndAlso v_1.Nodes.Count > 0 Then
-                        A_1 = True
+                    node = Me.GetFirstSelectedNode()
+                    If node IsNot Nothing AndAlso node.Nodes.Count > 0 Then
+                        isEnabled = True
                     End If
 
                 Case CollapseNodeId
 
-                    v_1 = Me.GetFirstSelectedNode()
-                    If v_1 IsNot Nothing AndAlso v_1.Nodes.Count > 0 Then
-                        A_1 = v_1.IsExpanded
+                    node = Me.GetFirstSelectedNode()
+                    If node IsNot Nothing AndAlso node.Nodes.Count > 0 Then
+                        isEnabled = node.IsExpanded
                     End If
 
                 Case ViewCodeId
                     If Me.Session IsNot Nothing Then
-                        A_1 = True
+                        isEnabled = True
                     End If
 
                 Case BringToFrontId, SendToBackId
@@ -820,40 +820,40 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                     ' Reorder, edit, paste and default-property commands are evaluated only when
                     ' IsWindowActive is False. Otherwise the flag keeps the caller's value.
                     If Me.IsWindowActive = False Then
-                        A_1 = Me.CanReorderSelection()
+                        isEnabled = Me.CanReorderSelection()
                     End If
 
                 Case CutId, CopyId, CopyWithCodeId, DeleteId
 
                     If Me.IsWindowActive = False Then
-                        A_1 = Me.CanEditSelection()
+                        isEnabled = Me.CanEditSelection()
                     End If
 
                 Case PasteId, PasteWithCodeId
 
                     If Me.IsWindowActive = False Then
-                        A_1 = Me.HasSelection()
+                        isEnabled = Me.HasSelection()
                     End If
 
                 Case ApplyDefaultPropertiesId
 
                     If Me.IsWindowActive = False Then
-                        A_1 = Me.HasSelection()
+                        isEnabled = Me.HasSelection()
                     End If
 
             End Select
 
-        Catch v_0 As Exception
-            If FilterHelper.IsFatalException(v_0) Then
+        Catch ex As Exception
+            If FilterHelper.IsFatalException(ex) Then
                 Throw
             End If
         End Try
 
     End Sub
 
-    Private Sub CommandToolbar_ItemClicked(ByVal A_0 As String) Handles CommandToolbar.ItemClicked
+    Private Sub CommandToolbar_ItemClicked(ByVal id As String) Handles CommandToolbar.ItemClicked
         Try
-            Select Case A_0
+            Select Case id
                 Case ExpandNodeId
                     Me.ControlTree.ExpandSelectedNodes()
                 Case ExpandAllNodesId
@@ -882,8 +882,8 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                     Me.ApplyDefaultProperties()
             End Select
 
-        Catch v_0 As Exception
-            If FilterHelper.IsFatalException(v_0) Then
+        Catch ex As Exception
+            If FilterHelper.IsFatalException(ex) Then
                 Throw
             End If
         End Try
@@ -901,29 +901,29 @@ Partial Friend NotInheritable Class ControlExplorerPanel
     ''' <summary>
     ''' Show the context menu for the treenode that was clicked with the RMB
     ''' </summary>
-    ''' <param name="A_0"></param>
-    ''' <param name="A_1"></param>
-    Private Sub TreeView_MouseUp(ByVal A_0 As Object, ByVal A_1 As MouseEventArgs) Handles ControlTree.MouseUp
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    Private Sub TreeView_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles ControlTree.MouseUp
 
         Try
 
-            Dim v_0 As New Point(A_1.X, A_1.Y)
-            Dim v_2 As TreeNode = TreeViewHelper.GetNodeAtLocation(Me.ControlTree, v_0)
+            Dim clickPoint As New Point(e.X, e.Y)
+            Dim node As TreeNode = TreeViewHelper.GetNodeAtLocation(Me.ControlTree, clickPoint)
 
             ' The menu opens only for a right click on a node, and clicks on empty space are
             ' ignored. The point is in tree client coordinates, so it is converted to screen
             ' coordinates for the menu.
-            If A_1.Button = MouseButtons.Right AndAlso v_2 IsNot Nothing Then
+            If e.Button = MouseButtons.Right AndAlso node IsNot Nothing Then
                 ' * Show context menu.
-                Me.CommandToolbar.ShowWithSelectionMenu(Me.ControlTree.PointToScreen(v_0))
+                Me.CommandToolbar.ShowWithSelectionMenu(Me.ControlTree.PointToScreen(clickPoint))
             End If
-        Catch v_1 As Exception
-            Me.HostProperty.ShowException(v_1, "")
+        Catch ex As Exception
+            Me.HostProperty.ShowException(ex, "")
         End Try
 
     End Sub
 
-    Private Sub ControlTree_SelectionChanged(ByVal A_0 As Object, ByVal A_1 As AddInSupport.SelectionChangeKind) Handles ControlTree.SelectionChanged
+    Private Sub ControlTree_SelectionChanged(ByVal sender As Object, ByVal kind As AddInSupport.SelectionChangeKind) Handles ControlTree.SelectionChanged
         Try
             If Not ControlExplorerPanel.UpdatesEnabled Then
                 Exit Sub
@@ -931,7 +931,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
             ' Only these change kinds push the tree selection to the designer. Every change still
             ' refreshes toolbar states and the grid.
-            Select Case A_1
+            Select Case kind
 
                 Case AddInSupport.SelectionChangeKind.Full, AddInSupport.SelectionChangeKind.Keyboard, AddInSupport.SelectionChangeKind.Mouse
                     Me.SelectComponentsInDesigner()
@@ -941,26 +941,26 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             ' * Enable and disable menuitems in toolbar
             Me.CommandToolbar.QueryItemStates()
             Me.UpdatePropertyGridSelection()
-        Catch v_0 As Exception
-            Me.HostProperty.ShowException(v_0, "")
+        Catch ex As Exception
+            Me.HostProperty.ShowException(ex, "")
         End Try
     End Sub
 
-    Private Sub CustomizeButton_Click(ByVal A_0 As Object, ByVal A_1 As EventArgs) Handles CustomizeButton.Click
-        Dim v_0 As NamedItemList
-        Dim v_1 As ControlWrapper
-        Dim v_3 As ComponentEditorArgs = Nothing
+    Private Sub CustomizeButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CustomizeButton.Click
+        Dim selected As NamedItemList
+        Dim wrapper As ControlWrapper
+        Dim editorArgs As ComponentEditorArgs = Nothing
         Try
-            v_0 = Me.GetSelectedComponents()
+            selected = Me.GetSelectedComponents()
             ' Editor arguments name the component's type only when exactly one item is selected.
             ' Otherwise Nothing is passed.
-            If v_0 IsNot Nothing AndAlso v_0.Count = 1 Then
-                v_1 = v_0.ItemAt(0)
-                v_3 = New ComponentEditorArgs(v_1.AssemblyName, v_1.TypeFullName)
+            If selected IsNot Nothing AndAlso selected.Count = 1 Then
+                wrapper = selected.ItemAt(0)
+                editorArgs = New ComponentEditorArgs(wrapper.AssemblyName, wrapper.TypeFullName)
             End If
-            Me.HostProperty.ShowOptions(CType(Me.HostProperty, IWin32Window), GetType(SelectionService), v_3, AddInSupport.ReportMode.a, Nothing, Nothing)
-        Catch v_2 As Exception
-            Me.HostProperty.ShowException(v_2, "")
+            Me.HostProperty.ShowOptions(Me.HostProperty, GetType(SelectionService), editorArgs, AddInSupport.ReportMode.a, Nothing, Nothing)
+        Catch ex As Exception
+            Me.HostProperty.ShowException(ex, "")
         End Try
     End Sub
 #End Region

@@ -340,7 +340,7 @@ Friend NotInheritable Class ControlNameAssistantForm
             selectedItem = selectionList(0)
             Dim itemX As ControlNameRow = Me._GetControl(selectedItem)
             If itemX IsNot Nothing Then
-                itemX.FocusBox(Definitions.aa.a)
+                itemX.FocusBox(Definitions.RowBox.a)
             End If
         End If
     End Sub
@@ -356,12 +356,12 @@ Friend NotInheritable Class ControlNameAssistantForm
                 Select Case keyData
                     Case Keys.Shift Or Keys.Tab
                         item = Me._controlsX.Item(Me._controlsX.Count - 1)
-                        item.FocusBox(Definitions.aa.b)
+                        item.FocusBox(Definitions.RowBox.b)
                         _ProcessCmdKey = True
 
                     Case Keys.Tab
                         item = Me._controlsX.Item(0)
-                        item.FocusBox(Definitions.aa.a)
+                        item.FocusBox(Definitions.RowBox.a)
                         _ProcessCmdKey = True
 
                 End Select
@@ -587,7 +587,7 @@ Friend Class ControlNameRow
                 Me._originalText = _textbox.Text
             Else
                 Me._parent.RefreshRows()
-                Me.FocusBox(Definitions.aa.b)
+                Me.FocusBox(Definitions.RowBox.b)
                 Me._parent.ReleaseDocument()
                 _IsControlNameValid = False
             End If
@@ -605,7 +605,7 @@ Friend Class ControlNameRow
                 _IsControlTextValid = wrapper.SetTextValue(_textbox2.Text, Definitions.UpdateMode.b)
                 If Not _IsControlTextValid Then
                     Me._parent.RefreshRows()
-                    Me.FocusBox(Definitions.aa.a)
+                    Me.FocusBox(Definitions.RowBox.a)
                 End If
             End If
         End If
@@ -616,11 +616,11 @@ Friend Class ControlNameRow
 
 #Region "Friend methods"
 
-    Friend Function GetBox(ByVal cell As Definitions.aa) As TextBox
+    Friend Function GetBox(ByVal cell As Definitions.RowBox) As TextBox
         Select Case cell
-            Case Definitions.aa.b
+            Case Definitions.RowBox.b
                 GetBox = Me._textbox
-            Case Definitions.aa.a
+            Case Definitions.RowBox.a
                 GetBox = Me._textbox2
         End Select
     End Function
@@ -640,23 +640,23 @@ Friend Class ControlNameRow
         End If
         Me._textbox2 = textEditor
         ' The arguments cross over here: _textbox is the name editor and _textbox2 the text
-        ' editor. This matches GetBox, where aa.b returns _textbox and aa.a returns _textbox2.
+        ' editor. This matches GetBox, where RowBox.b returns _textbox and RowBox.a returns _textbox2.
         Me._textbox = nameEditor
         Me._textbox2.Text = wrapper.GetTextValue()
         Me._textbox.Text = sName
         Me._checkBox = generateCheckBox
     End Sub
 
-    Friend Sub FocusBox(ByVal selectionMade As Definitions.aa)
+    Friend Sub FocusBox(ByVal selectionMade As Definitions.RowBox)
         Me._Select(Definitions.ThemeChangeKind.b)
         Dim box As TextBox = GetBox(selectionMade)
 
         If Not box Is Nothing Then
             box.Select()
             Select Case selectionMade
-                Case Definitions.aa.a
+                Case Definitions.RowBox.a
                     box.SelectAll()
-                Case Definitions.aa.b
+                Case Definitions.RowBox.b
                     ' Only the part after the _textAdd prefix is selected, so typing replaces the
                     ' rest of the name. With prefix "btn" and name "btnSave", the selection starts
                     ' at 3 and is 4 long. An empty prefix selects the whole name.
@@ -733,33 +733,33 @@ Friend Class ControlNameRow
 
             Case Keys.Tab
                 ' Tab
-                Me.FocusBox(Definitions.aa.b)
+                Me.FocusBox(Definitions.RowBox.b)
 
             Case Keys.Shift Or Keys.Tab
                 ' Shift + Tab
                 If Me._previous IsNot Nothing Then
-                    Me._previous.FocusBox(Definitions.aa.b)
+                    Me._previous.FocusBox(Definitions.RowBox.b)
                 Else
                     Me._checkBox.Focus()
                 End If
 
             Case Keys.Up, Keys.Control Or Keys.Up
                 If Me._previous IsNot Nothing Then
-                    Me._previous.FocusBox(Definitions.aa.a)
+                    Me._previous.FocusBox(Definitions.RowBox.a)
                 End If
 
             Case Keys.Down, Keys.Control Or Keys.Down
                 If Me._next IsNot Nothing Then
-                    Me._next.FocusBox(Definitions.aa.a)
+                    Me._next.FocusBox(Definitions.RowBox.a)
                 End If
 
             Case Keys.Left, Keys.Control Or Keys.Left
                 If Me._previous IsNot Nothing Then
-                    Me._previous.FocusBox(Definitions.aa.b)
+                    Me._previous.FocusBox(Definitions.RowBox.b)
                 End If
 
             Case Keys.Right, Keys.Control Or Keys.Right
-                Me.FocusBox(Definitions.aa.b)
+                Me.FocusBox(Definitions.RowBox.b)
         End Select
 
     End Sub
@@ -778,26 +778,26 @@ Friend Class ControlNameRow
             Case Keys.Tab
                 ' Tab
                 If Me._next IsNot Nothing Then
-                    Me._next.FocusBox(Definitions.aa.a)
+                    Me._next.FocusBox(Definitions.RowBox.a)
                 Else
                     Me._checkBox.Focus()
                 End If
             Case Keys.Shift Or Keys.Tab
                 ' Shift + tab
-                Me.FocusBox(Definitions.aa.a)
+                Me.FocusBox(Definitions.RowBox.a)
             Case Keys.Up, Keys.Control Or Keys.Up
                 If Me._previous IsNot Nothing Then
-                    Me._previous.FocusBox(Definitions.aa.b)
+                    Me._previous.FocusBox(Definitions.RowBox.b)
                 End If
             Case Keys.Down, Keys.Control Or Keys.Down
                 If Me._next IsNot Nothing Then
-                    Me._next.FocusBox(Definitions.aa.b)
+                    Me._next.FocusBox(Definitions.RowBox.b)
                 End If
             Case Keys.Left, Keys.Control Or Keys.Left
-                Me.FocusBox(Definitions.aa.a)
+                Me.FocusBox(Definitions.RowBox.a)
             Case Keys.Right, Keys.Control Or Keys.Right
                 If Me._next IsNot Nothing Then
-                    Me._next.FocusBox(Definitions.aa.a)
+                    Me._next.FocusBox(Definitions.RowBox.a)
                 End If
         End Select
 
@@ -844,13 +844,13 @@ End Class
 Friend Class CatalogRegistry
 
 #Region "Members"
-    Private _xKeySource As ExecutionFlags
+    Private _activeLanguage As ExecutionFlags
     Private _dictionary As Dictionary(Of String, CatalogGroup)
 #End Region
 
 #Region "Constructor"
     Friend Sub New()
-        Me._xKeySource = ExecutionFlags.None
+        Me._activeLanguage = ExecutionFlags.None
         Me._dictionary = New Dictionary(Of String, CatalogGroup)
     End Sub
 #End Region
@@ -858,10 +858,10 @@ Friend Class CatalogRegistry
 #Region "Properties"
     Friend Property ActiveLanguage() As ExecutionFlags
         Get
-            Return _xKeySource
+            Return _activeLanguage
         End Get
         Set(ByVal Value As ExecutionFlags)
-            _xKeySource = Value
+            _activeLanguage = Value
         End Set
     End Property
 
@@ -882,7 +882,7 @@ Friend Class CatalogGroup
 
 #Region "Members"
     Private _sKey As String
-    Private _xGhostedControls As List(Of h1)
+    Private _items As List(Of h1)
 #End Region
 
 #Region "Constructor"
@@ -895,7 +895,7 @@ Friend Class CatalogGroup
 
     Friend Sub New(ByVal sKey As String)
         Me._sKey = sKey
-        Me._xGhostedControls = New List(Of h1)
+        Me._items = New List(Of h1)
     End Sub
 #End Region
 
@@ -909,7 +909,7 @@ Friend Class CatalogGroup
 
     Friend ReadOnly Property Items() As List(Of h1)
         Get
-            Return Me._xGhostedControls
+            Return Me._items
         End Get
     End Property
 #End Region

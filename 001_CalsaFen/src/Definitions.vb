@@ -1,7 +1,7 @@
 ' Enumerations the add-in uses through the Definitions namespace.
 Namespace Global.Definitions
 
-    Friend Enum aa As Integer
+    Friend Enum RowBox As Integer
         a = 0
         b = 1
     End Enum

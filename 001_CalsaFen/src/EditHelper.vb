@@ -398,7 +398,7 @@ Friend Class EditHelper
     ''' block-comment test searches the document.
     ''' </summary>
     Friend Shared Function IsInsideComment(ByVal fm As AddInHost, ByVal ep As EditPoint, ByVal oLang As ExecutionFlags) As Boolean
-        Dim bResult As Boolean = IsInStringLiteral(fm, ep, oLang)
+        Dim bResult As Boolean = IsInLineComment(fm, ep, oLang)
         If Not bResult Then
             bResult = IsInBlockComment(fm, ep, oLang)
         End If
@@ -410,7 +410,7 @@ Friend Class EditHelper
     ''' StringHelpers.ReplaceLastBetween with quote delimiters. Reports True when a comment
     ''' prefix appears before the point.
     ''' </summary>
-    Friend Shared Function IsInStringLiteral(ByVal fm As AddInHost, ByVal ep As EditPoint, ByVal oLang As ExecutionFlags) As Boolean
+    Friend Shared Function IsInLineComment(ByVal fm As AddInHost, ByVal ep As EditPoint, ByVal oLang As ExecutionFlags) As Boolean
         Dim bResult As Boolean = False
         Dim sPrefix As String
         Dim sText As String = GetTextMoved(fm, ep, AddInSupport.EditAction.StartOfLine)
@@ -1586,7 +1586,7 @@ Friend Class EditHelper
     ''' <summary>
     ''' Asks the user the values of the placeholders of a text and replaces them
     ''' </summary>
-    Private Shared Function RetrieveString(ByVal fm As AddInHost, ByVal sIni As String, ByVal l As ExecutionFlags, ByVal sParam As String) As String
+    Private Shared Function RetrieveString(ByVal fm As AddInHost, ByVal sIni As String, ByVal oLang As ExecutionFlags, ByVal sParam As String) As String
         ' Placeholders have the form $U[name]. Answers are matched to names by position, so
         ' oCollNewArgs must hold one answer per name in the same order. Example: "Dim
         ' $U[Name]" with the answer "x" gives "Dim x"; every occurrence of a name is replaced.
@@ -1601,8 +1601,8 @@ Friend Class EditHelper
         ' Treat the param only if at least one placeholder was found
         If oCollIni.Count > 0 Then
             oCollNewArgs = New List(Of String)()
-            Using m As New TemplateDialog()
-                If m.AskUserVariables(fm, sIni, sParam, l, oCollIni, oCollNewArgs) = DialogResult.OK Then
+            Using oDialog As New TemplateDialog()
+                If oDialog.AskUserVariables(fm, sIni, sParam, oLang, oCollIni, oCollNewArgs) = DialogResult.OK Then
                     For i = 0 To oCollIni.Count - 1
                         sResult = sResult.Replace("$U[" & oCollIni.Item(i) & "]", oCollNewArgs.Item(i))
                     Next
