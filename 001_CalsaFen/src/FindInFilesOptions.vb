@@ -61,8 +61,7 @@ Friend Class FindInFilesOptions
     Protected Overrides Function BuildDisplayName() As String
 
         ' The search text is wrapped in double quotes so leading or trailing spaces stay visible.
-        Dim result As String = Me.Host.GetString("TextSearchedText") + ": """ + _searchText + """"
-        Return result
+        Return Me.Host.GetString("TextSearchedText") + ": """ + _searchText + """"
 
     End Function
 

@@ -9,15 +9,14 @@ Friend NotInheritable Class HtmlDocumentationGenerator
     Inherits ProjectStructureXmlWriter
 
     Private m_currentXmlPath As String
-    Private m_xmlPath As String
+    Private m_outputPath As String
     Private m_xslPath As String
 
     ''' <summary>
     ''' FindCommand treats an empty result as no automatic generation.
     ''' </summary>
     Friend Function GetOutputFileName(ByVal options As HtmlSettings) As String
-        Dim outputPath As String = ResolveOutputPath(options.Location, "htm")
-        Return outputPath
+        Return ResolveOutputPath(options.Location, "htm")
     End Function
 
     Protected Overrides Sub ExecuteCommand(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal reason As Definitions.ActivationReason, ByRef isErrorOrCancel As Boolean)
@@ -38,11 +37,11 @@ Friend NotInheritable Class HtmlDocumentationGenerator
             Exit Sub
         End If
 
-        ' m_xmlPath is the final transform output. The exported XML itself goes to the temporary
+        ' m_outputPath is the final transform output. The exported XML itself goes to the temporary
         ' file below.
-        m_xmlPath = htmlOptions.OutputFileName
+        m_outputPath = htmlOptions.OutputFileName
 
-        If Not FileHelper.CanWriteFile(Host, m_xmlPath, Definitions.ErrorPolicy.ShowMessage) Then
+        If Not FileHelper.CanWriteFile(Host, m_outputPath, Definitions.ErrorPolicy.ShowMessage) Then
             isErrorOrCancel = True
             Exit Sub
         End If
@@ -50,12 +49,12 @@ Friend NotInheritable Class HtmlDocumentationGenerator
         ' The temporary path does not depend on its argument, so every run writes to the same file
         ' in the temp folder. The deletes in PrepareCommand and CompleteCommand keep it from
         ' lingering.
-        m_currentXmlPath = GetTempXMLFilePath(m_xmlPath)
+        m_currentXmlPath = GetTempXMLFilePath(m_outputPath)
 
         Dim folder As String
         Dim subfolder As String
         Dim xmlSettings As XmlSettings = Host.OptionsManager.GetPage(Of XmlSettings)()
-        folder = FileHelper.GetFolder(m_xmlPath)
+        folder = FileHelper.GetFolder(m_outputPath)
         subfolder = o.DestinationSubfolder
         ' A non-empty subfolder is created below the output file's folder before export. An empty
         ' one exports into that folder itself.
@@ -82,7 +81,7 @@ Friend NotInheritable Class HtmlDocumentationGenerator
                 ' Errors from loading or transforming are shown rather than thrown unless fatal.
                 ' The temporary file is deleted either way.
                 xslt.Load(Me.m_xslPath)
-                xslt.Transform(m_currentXmlPath, m_xmlPath)
+                xslt.Transform(m_currentXmlPath, m_outputPath)
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
                 Host.ShowException(ex, "")
@@ -91,8 +90,8 @@ Friend NotInheritable Class HtmlDocumentationGenerator
 
             ' Open the output file
             If Host.RunMode = Definitions.CommandDefinition.Normal Then
-                If FileHelper.FileExists(Host, m_xmlPath, Definitions.FileOptions.Silent) Then
-                    FileHelper.StartProcess(Host, m_xmlPath, "open", "", ProcessWindowStyle.Maximized, Definitions.OpenOptions.NoWait, Definitions.ErrorPolicy.ShowMessage)
+                If FileHelper.FileExists(Host, m_outputPath, Definitions.FileOptions.Silent) Then
+                    FileHelper.StartProcess(Host, m_outputPath, "open", "", ProcessWindowStyle.Maximized, Definitions.OpenOptions.NoWait, Definitions.ErrorPolicy.ShowMessage)
                 End If
             End If
         End If
@@ -129,16 +128,16 @@ Friend NotInheritable Class HtmlDocumentationGenerator
     ''' </summary>
     Protected Overrides Function FindCommand(ByVal operation As ContextualOperation) As CodeCommand
         Dim htmlOptions As HtmlSettings = operation
-        Dim writer As HtmlOutputOptions
+        Dim outputOptions As HtmlOutputOptions
         Dim outputPath As String
         If htmlOptions.GenerateOnBuild Then
             outputPath = GetOutputFileName(htmlOptions)
             If outputPath <> "" Then
-                writer = New HtmlOutputOptions(Me)
-                writer.OutputFileName = outputPath
+                outputOptions = New HtmlOutputOptions(Me)
+                outputOptions.OutputFileName = outputPath
             End If
         End If
-        Return writer
+        Return outputOptions
     End Function
 
     Protected Overrides Function ResolveElement() As ContextualOperation
@@ -166,10 +165,7 @@ Friend NotInheritable Class HtmlDocumentationGenerator
     ''' fileName is not used, and the result is always MZTemp.xml in the temp folder.
     ''' </summary>
     Private Function GetTempXMLFilePath(ByVal fileName As String) As String
-        Dim outputFile As String = ""
-        Dim tempPath As String = Path.GetTempPath
-        outputFile = Path.Combine(tempPath, "MZTemp.xml")
-        Return outputFile
+        Return Path.Combine(Path.GetTempPath, "MZTemp.xml")
     End Function
 
 End Class

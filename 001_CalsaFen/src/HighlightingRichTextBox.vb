@@ -177,8 +177,8 @@ Friend Class HighlightingRichTextBox
         If Not Me.needsRender Then Return
 
         Dim previousCursor As Cursor = Nothing
-        Dim WorkingLine As Integer
-        Dim MaxParaLenWorking As Integer
+        Dim newFirstVisibleLine As Integer
+        Dim firstVisibleLine As Integer
 
         Try
             If mode = Definitions.CursorMode.Wait Then
@@ -196,14 +196,14 @@ Friend Class HighlightingRichTextBox
             Dim rtfString As String
             rtfString = "{" + Me.rtfHeader + rtfBody + "}"
 
-            ' This holds the first visible line before the Rtf is replaced, despite its name.
+            ' This holds the first visible line before the Rtf is replaced.
             If Me.Multiline Then _
-                MaxParaLenWorking = ColumnSorting.GetFirstVisibleLine(Me)
+                firstVisibleLine = ColumnSorting.GetFirstVisibleLine(Me)
             Me.Rtf = rtfString
             If Me.Multiline Then
-                WorkingLine = ColumnSorting.GetFirstVisibleLine(Me)
-                If MaxParaLenWorking <> WorkingLine Then
-                    ColumnSorting.ScrollToLine(Me, MaxParaLenWorking)
+                newFirstVisibleLine = ColumnSorting.GetFirstVisibleLine(Me)
+                If firstVisibleLine <> newFirstVisibleLine Then
+                    ColumnSorting.ScrollToLine(Me, firstVisibleLine)
                 End If
             End If
 
@@ -234,38 +234,38 @@ Friend Class HighlightingRichTextBox
     ''' comment names follow the active document kind, not the template language.
     ''' </summary>
     Private Function GetColorableItemName(ByVal type As StyleItem, ByVal language As ExecutionFlags) As String
-        Dim element1 As String = Nothing
+        Dim itemName As String = Nothing
 
         Select Case type
             Case StyleItem.PlainText
                 Select Case language
                     Case ExecutionFlags.Option2048
-                        element1 = "XAML Text"
+                        itemName = "XAML Text"
                     Case Else
-                        element1 = "Plain Text"
+                        itemName = "Plain Text"
                 End Select
             Case StyleItem.Keyword
                 Select Case host.Ide.ActiveDocumentKind
                     Case PageKindRequest.Css
-                        element1 = "User Keywords"
+                        itemName = "User Keywords"
                     Case Else
-                        element1 = "Keyword"
+                        itemName = "Keyword"
                 End Select
             Case StyleItem.CodeSnippetField
-                element1 = "Code Snippet Field"
+                itemName = "Code Snippet Field"
             Case StyleItem.Literal
-                element1 = "String"
+                itemName = "String"
             Case StyleItem.SelectedText
-                element1 = "Selected Text"
+                itemName = "Selected Text"
             Case StyleItem.Comment
                 Select Case host.Ide.ActiveDocumentKind
                     Case PageKindRequest.Css
-                        element1 = "CSS Comment"
+                        itemName = "CSS Comment"
                     Case Else
-                        element1 = "Comment"
+                        itemName = "Comment"
                 End Select
         End Select
-        Return element1
+        Return itemName
     End Function
 
     Private Function BuildRtfHeader() As String
@@ -484,13 +484,13 @@ Friend Class HighlightingRichTextBox
         ' Font family and size come from the editor's FontsAndColors/TextEditor property page.
         Dim prop As [Properties] = CType(host.Ide.Dte, _DTE).Properties("FontsAndColors", "TextEditor")
 
-        Dim value1 As Object
-        value1 = prop.Item("FontFamily").Value
-        fontName = value1.ToString()
-        value1 = prop.Item("FontSize").Value
-        fontSize = CSng(value1)
-        value1 = prop.Item("FontsAndColorsItems").Object
-        item = CType(value1, FontsAndColorsItems)
+        Dim value As Object
+        value = prop.Item("FontFamily").Value
+        fontName = value.ToString()
+        value = prop.Item("FontSize").Value
+        fontSize = CSng(value)
+        value = prop.Item("FontsAndColorsItems").Object
+        item = CType(value, FontsAndColorsItems)
     End Sub
 
     Private Sub AppendColor(ByVal sb As StringBuilder, ByVal color As Color)
@@ -580,39 +580,39 @@ Friend Class HighlightingRichTextBox
     ''' <param name="removeEnd">Tag removed from the delimited parts</param>
     Private Function HighlightDelimited(ByVal text As String, ByVal startMarker As String, ByVal endMarker As String, _
                        ByVal startTag As String, ByVal endTag As String, ByVal removeStart As String, ByVal removeEnd As String) As String
-        Dim found1 As Integer
-        Dim found2 As Integer
-        Dim len1 As Integer
+        Dim startIndex As Integer
+        Dim endIndex As Integer
+        Dim position As Integer
         Dim endPosition As Integer
 
         Dim sb As StringBuilder = New StringBuilder
 
-        len1 = 0
+        position = 0
 
         ' Scans left to right. Text between matches is copied unchanged, and each match runs
         ' from its start marker through its end marker inclusive.
-        Do While len1 < text.Length
-            found1 = text.IndexOf(startMarker, len1)
-            If found1 = -1 Then
+        Do While position < text.Length
+            startIndex = text.IndexOf(startMarker, position)
+            If startIndex = -1 Then
                 'No start marker anymore
-                sb.Append(text.Substring(len1))
+                sb.Append(text.Substring(position))
                 Exit Do
             Else
-                If found1 > len1 Then sb.Append(text.Substring(len1, found1 - len1))
+                If startIndex > position Then sb.Append(text.Substring(position, startIndex - position))
 
-                endPosition = found1 + startMarker.Length
+                endPosition = startIndex + startMarker.Length
                 ' A start marker at the very end of the text has no room for an end marker.
                 If endPosition < text.Length Then
-                    found2 = text.IndexOf(endMarker, endPosition)
+                    endIndex = text.IndexOf(endMarker, endPosition)
                 Else
-                    found2 = -1
+                    endIndex = -1
                 End If
 
                 ' An unclosed marker tags all of the remaining text. For example, an
                 ' unterminated quote colours everything after it.
-                If found2 = -1 Then
+                If endIndex = -1 Then
                     'No close marker
-                    Dim s As String = text.Substring(found1)
+                    Dim s As String = text.Substring(startIndex)
                     ' removeEnd is stripped only when removeStart is not empty.
                     If removeStart <> "" Then
                         s = s.Replace(removeStart, "")
@@ -624,7 +624,7 @@ Friend Class HighlightingRichTextBox
 
                     Exit Do
                 Else
-                    Dim s As String = text.Substring(found1, found2 - found1 + endMarker.Length)
+                    Dim s As String = text.Substring(startIndex, endIndex - startIndex + endMarker.Length)
                     If removeStart <> "" Then
                         s = s.Replace(removeStart, "")
                         s = s.Replace(removeEnd, "")
@@ -635,7 +635,7 @@ Friend Class HighlightingRichTextBox
 
                     ' Searching resumes after the end marker, so "a "b" c" becomes a + tag +
                     ' "b" + end tag + c.
-                    len1 = found2 + endMarker.Length
+                    position = endIndex + endMarker.Length
                 End If
 
             End If
@@ -649,8 +649,7 @@ Friend Class HighlightingRichTextBox
         iRgb = Convert.ToInt32(rgb)
         ' OLE colours hold the red component in the low byte, which FromOle converts to a
         ' Color.
-        Dim col As Color = System.Drawing.ColorTranslator.FromOle(iRgb)
-        Return col
+        Return System.Drawing.ColorTranslator.FromOle(iRgb)
     End Function
 
     Private Function ToBackgroundColor(ByVal rgb As UInt32, ByVal defColor As Color) As Color
@@ -683,7 +682,7 @@ Friend Class HighlightingRichTextBox
     ''' </summary>
     ''' <param name="type">Element type</param>
     ''' <param name="item">FontsAndColorsItem from which the values are taken</param>
-    Private Function CreateStyle(ByVal type As StyleItem, ByVal item As FontsAndColorsItems, ByVal c1 As Color, ByVal c2 As Color) As ItemStyle
+    Private Function CreateStyle(ByVal type As StyleItem, ByVal item As FontsAndColorsItems, ByVal defaultBackground As Color, ByVal defaultForeground As Color) As ItemStyle
         Dim ci As ColorableItems
         Dim element As ItemStyle = New ItemStyle
 
@@ -693,8 +692,8 @@ Friend Class HighlightingRichTextBox
         ci = item.Item(typeName)
 
         element.Bold = ci.Bold
-        element.Background = Me.ToBackgroundColor(ci.Background, c1)
-        element.Foreground = Me.ToForegroundColor(ci.Foreground, c2)
+        element.Background = Me.ToBackgroundColor(ci.Background, defaultBackground)
+        element.Foreground = Me.ToForegroundColor(ci.Foreground, defaultForeground)
 
         Return element
     End Function

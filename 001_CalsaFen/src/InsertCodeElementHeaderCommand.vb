@@ -105,8 +105,7 @@ Friend Class InsertCodeElementHeaderCommand
     ''' </summary>
     ''' <remarks></remarks>
     Friend Shared Function GetElementEnd(ByVal activeCodeElement As CodeModelItem) As EditPoint
-        Dim result As EditPoint = activeCodeElement.GetEditPoint(Definitions.BoundaryKind.EndPoint, ElementPart.Whole)
-        Return result
+        Return activeCodeElement.GetEditPoint(Definitions.BoundaryKind.EndPoint, ElementPart.Whole)
     End Function
 
     ''' <summary>
@@ -114,8 +113,7 @@ Friend Class InsertCodeElementHeaderCommand
     ''' </summary>
     ''' <remarks></remarks>
     Friend Shared Function GetElementStart(ByVal activeCodeElement As CodeModelItem) As EditPoint
-        Dim result As EditPoint = activeCodeElement.GetEditPoint(Definitions.BoundaryKind.StartPoint, ElementPart.Declaration)
-        Return result
+        Return activeCodeElement.GetEditPoint(Definitions.BoundaryKind.StartPoint, ElementPart.Declaration)
     End Function
 
     Protected Overrides Function GetTemplate(ByVal args As CodeMethod) As TemplateBase

@@ -54,16 +54,16 @@ Friend Class InsertHeadersCommand
         Dim fileCodeModelWasOpen As Boolean
 
         Try
-            codeElement.Prepare(1)
+            codeElement.Prepare(ScopeFlags.Scope1)
 
             Dim codeElements As List(Of CodeModelItem)
             Dim currentHeaderLines As List(Of String)
-            Dim myDUControl As InsertHeadersOptions
+            Dim options As InsertHeadersOptions
             Dim fileCodeModel As DocumentWrapper
             Dim commandCaption As String
 
             fileCodeModel = codeElement.Document
-            myDUControl = DirectCast(command, InsertHeadersOptions)
+            options = DirectCast(command, InsertHeadersOptions)
             commandCaption = StringHelpers.RemoveAccelerators(Me.GetToolName())
 
             ' The flag records whether the document was already open and is passed back to
@@ -71,14 +71,14 @@ Friend Class InsertHeadersCommand
             EditHelper.OpenDocumentIfNeeded(Me.Host, commandCaption, fileCodeModelWasOpen)
 
             ' Get current doc. header
-            If (myDUControl.HeaderKinds And AddInSupport.HeaderKinds.Kind1) <> 0 Then
+            If (options.HeaderKinds And AddInSupport.HeaderKinds.Kind1) <> 0 Then
                 currentHeaderLines = EditHelper.CollectBlockLines(Me.Host, ePFirstNonWhiteSpaceCharOfStatement, codeElement.Language, Definitions.ElementQuery.Standard, Definitions.ClearMode.Standard, 1)
 
                 ' Now add the documentation if it doesn't already exist
                 If currentHeaderLines Is Nothing OrElse currentHeaderLines.Count = 0 Then
                     ' handled becomes True only when the insert fails, which skips the member
                     ' pass below.
-                    handled = Not help(fileCodeModel, ePFirstNonWhiteSpaceCharOfStatement)
+                    handled = Not InsertHeader(fileCodeModel, ePFirstNonWhiteSpaceCharOfStatement)
                 End If
             End If
 
@@ -90,7 +90,7 @@ Friend Class InsertHeadersCommand
                 If codeElements IsNot Nothing Then
                     ' InsertOnMember returns False at the first failed insert, so handled True
                     ' means later elements got no header.
-                    handled = Not InsertOnMember(fileCodeModel, codeElements, myDUControl.HeaderKinds)
+                    handled = Not InsertOnMember(fileCodeModel, codeElements, options.HeaderKinds)
                 End If
             End If
 
@@ -117,8 +117,8 @@ Friend Class InsertHeadersCommand
                 If result Then
                     ' Members are visited only when the parent step returned True, which
                     ' includes a skipped parent.
-                    Dim codeElements2 As List(Of CodeModelItem) = codeElement.GetChildren(AddInSupport.SearchScope.Standard, Definitions.ChildQuery.Members)
-                    result = InsertOnMember(cm, codeElements2, kinds)
+                    Dim members As List(Of CodeModelItem) = codeElement.GetChildren(AddInSupport.SearchScope.Standard, Definitions.ChildQuery.Members)
+                    result = InsertOnMember(cm, members, kinds)
                 End If
                 If Not result Then
                     Exit For
@@ -149,12 +149,12 @@ Friend Class InsertHeadersCommand
                 If _modifiedDocumentShouldBeLeftOpen AndAlso codeElement.IsMultiLineRange(Definitions.ErrorPolicy.Normal) Then
                     currentHeaderLines = codeElement.GetTextLines(Definitions.ElementQuery.Standard, Definitions.ClearMode.Extended, 1)
                 Else
-                    currentHeaderLines = codeElement.GetTextLines(Definitions.ElementQuery.Standard, 1)
+                    currentHeaderLines = codeElement.GetTextLines(Definitions.ElementQuery.Standard, Definitions.ClearMode.b)
                 End If
 
                 If currentHeaderLines Is Nothing OrElse currentHeaderLines.Count = 0 Then
                     Dim startLine As EditPoint = InsertCodeElementHeaderCommand.GetElementStart(codeElement)
-                    result = help(cm, startLine)
+                    result = InsertHeader(cm, startLine)
                 End If
             End If
         End If
@@ -165,12 +165,10 @@ Friend Class InsertHeadersCommand
     ''' <summary>
     ''' Builds the header for startLine and returns whether the text editor insert succeeded.
     ''' </summary>
-    Private Function help(ByVal cm As DocumentWrapper, ByVal startLine As EditPoint) As Boolean
-        Dim result As Boolean
+    Private Function InsertHeader(ByVal cm As DocumentWrapper, ByVal startLine As EditPoint) As Boolean
         Dim header As CodeMethod = InsertCodeElementHeaderCommand.CreateArgs(cm, startLine)
 
-        result = Me.Host.GetCommand(Of InsertCodeElementHeaderCommand)().InsertTemplate(header)
-        Return result
+        Return Me.Host.GetCommand(Of InsertCodeElementHeaderCommand)().InsertTemplate(header)
     End Function
 
 End Class

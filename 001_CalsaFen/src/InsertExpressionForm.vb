@@ -9,8 +9,8 @@ Friend Class InsertExpressionForm
     ''' Column 0 is captioned as the description and column 1 as the value. Column 1's text is what
     ''' the dialog returns and what replay matches.
     ''' </summary>
-    Private Const _ColumnIndexCode As Integer = 0
-    Private Const _ColumnIndexDescription As Integer = 1
+    Private Const _DescriptionColumnIndex As Integer = 0
+    Private Const _ValueColumnIndex As Integer = 1
 
     Private _Connect As AddInHost
     Private WithEvents _PreviousUserDefinedVariablesManager As ListViewController
@@ -128,7 +128,7 @@ Friend Class InsertExpressionForm
                         ' If no row matches, FillList's first-item selection stays, and OK returns
                         ' that first value.
                         For Each item In ExpressionList.Items
-                            If item.SubItems(_ColumnIndexDescription).Text = _Section Then
+                            If item.SubItems(_ValueColumnIndex).Text = _Section Then
                                 ListViewHelper.SelectAndFocus(item)
                                 Exit For
                             End If
@@ -193,8 +193,8 @@ Friend Class InsertExpressionForm
         Me.Text = title
         Me.ExplanationLabel.Text = explanation
 
-        Me.ExpressionList.Columns(_ColumnIndexCode).Text = _Connect.GetString("TextDescription")
-        Me.ExpressionList.Columns(_ColumnIndexDescription).Text = _Connect.GetString("TextValue")
+        Me.ExpressionList.Columns(_DescriptionColumnIndex).Text = _Connect.GetString("TextDescription")
+        Me.ExpressionList.Columns(_ValueColumnIndex).Text = _Connect.GetString("TextValue")
         Me.OkButton.Text = _Connect.GetString("TextOK")
         Me.CancelButton.Text = _Connect.GetString("TextCancel")
         ' Runs last, after every caption and column title has its final text.
@@ -262,14 +262,14 @@ Friend Class InsertExpressionForm
         AddLine(_Connect.GetString("TextNetRegularExpressionMatchAnyDecimalDigit"), "\d")
         AddLine(_Connect.GetString("TextNetRegularExpressionMatchAnyWhitespaceCharacter"), "[\s^\r^\n]")
 
-        AddVBScriptSeparatorLine()
+        AddSeparatorLine()
 
         AddLine(_Connect.GetString("TextNetRegularExpressionMatchBeginningOrEndOfWord"), "\b")
         AddLine(_Connect.GetString("TextNetRegularExpressionMatchBeginningOfLine"), "^")
         AddLine(_Connect.GetString("TextNetRegularExpressionMatchLineBreak"), "\r?\n")
         AddLine(_Connect.GetString("TextNetRegularExpressionMatchEndOfLine"), "\r?$")
 
-        AddVBScriptSeparatorLine()
+        AddSeparatorLine()
 
         ' The example patterns are built from the same localized words as their captions, so each
         ' pattern matches the text that describes it.
@@ -293,7 +293,7 @@ Friend Class InsertExpressionForm
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionZeroOrMore"), "*")
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionOneOrMore"), "+")
 
-        AddVBScriptSeparatorLine()
+        AddSeparatorLine()
 
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionBeginningOfLine"), "^")
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionEndOfLine"), "$")
@@ -301,7 +301,7 @@ Friend Class InsertExpressionForm
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionEndOfWord"), ">")
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionLineBreak"), "\n")
 
-        AddVBScriptSeparatorLine()
+        AddSeparatorLine()
 
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionAnyOneCharacterInTheSet"), "[]")
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionAnyOneCharacterNotInTheSet"), "[^]")
@@ -309,7 +309,7 @@ Friend Class InsertExpressionForm
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionEscapeSpecialCharacter"), "\")
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionTagExpression"), "{}")
 
-        AddVBScriptSeparatorLine()
+        AddSeparatorLine()
 
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionCCPlusPlusIdentifier"), ":i")
         AddLine(_Connect.GetString("TextVisualStudioRegularExpressionQuotedString"), ":q")
@@ -522,7 +522,7 @@ Friend Class InsertExpressionForm
         first = False
     End Sub
 
-    Private Sub AddVBScriptSeparatorLine()
+    Private Sub AddSeparatorLine()
         AddLine(_Separator, "", "")
     End Sub
 
@@ -535,15 +535,15 @@ Friend Class InsertExpressionForm
     ''' <summary>
     ''' Add a line in the result list.
     ''' </summary>
-    Private Sub AddLine(ByVal code As String, ByVal description As String, Optional ByVal sample As String = "")
+    Private Sub AddLine(ByVal description As String, ByVal value As String, Optional ByVal sample As String = "")
         Dim item As ListViewItem
 
-        item = ExpressionList.Items.Add(code)
+        item = ExpressionList.Items.Add(description)
 
         ' Subitems are added only up to the current column count, so each row has exactly as many
         ' cells as the list has columns.
         If ExpressionList.Columns.Count > 1 Then
-            item.SubItems.Add(description)
+            item.SubItems.Add(value)
         End If
         If ExpressionList.Columns.Count > 2 Then
             item.SubItems.Add(sample)
@@ -562,18 +562,16 @@ Friend Class InsertExpressionForm
     Private Function GetTextFromListItem(ByVal item As ListViewItem) As String
         Dim text As String = ""
         If item IsNot Nothing Then
-            text = item.SubItems(_ColumnIndexDescription).Text
+            text = item.SubItems(_ValueColumnIndex).Text
         End If
         Return text
     End Function
 
     Private Function AddDollarUAndBrackets(ByVal text As String) As String
-        Dim result As String = ""
-        result = "$U[" & text & "]"
-        Return result
+        Return "$U[" & text & "]"
     End Function
 
-    Private Sub ListViewExpressions_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExpressionList.SelectedIndexChanged
+    Private Sub ExpressionList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExpressionList.SelectedIndexChanged
         SetWhatWeHaveToInsert()
     End Sub
 
@@ -602,7 +600,7 @@ Friend Class InsertExpressionForm
             If _ExpressionType = Definitions.ExpressionKind.UserDefinedVariable Then
                 ' Copies the raw name from column 0. OK wraps it again, so the result never gets a
                 ' double $U[...] wrap.
-                VariableNameBox.Text = item.SubItems(0).Text
+                VariableNameBox.Text = item.SubItems(_DescriptionColumnIndex).Text
             End If
 
             selected = True

@@ -25,16 +25,16 @@ Partial Friend Class InsertHeadersPage
     ''' The controls are set to implement the options
     ''' </remarks>
     Private Sub Setup(ByVal operation As CodeOperationBase, ByVal page As OptionsPageBase, ByVal command As CodeCommand) Implements ICommandHost.Connect
-        ' Fills the page from the options object; EndCancel writes the same values back.
+        ' Fills the page from the options object; Apply writes the same values back.
         Dim currentOption As ListViewHelper.ElementListItem
 
-        Dim myDUControl = DirectCast(command, InsertHeadersOptions)
+        Dim options = DirectCast(command, InsertHeadersOptions)
         _oConnect = operation.Host
 
         SetupText()
 
         ' Setup "Keep modified document open" checkbox
-        Dim currentMode As DisplayMode = myDUControl.ModifiedDocumentAction
+        Dim currentMode As DisplayMode = options.ModifiedDocumentAction
         ' The Display mode carries the keep-open flag: Default means checked, any other mode
         ' unchecked.
         If currentMode = DisplayMode.Default Then
@@ -53,7 +53,7 @@ Partial Friend Class InsertHeadersPage
         For Each currentOption In ElementList.Items
             ' An item is checked when its option shares a bit with the stored kinds; the rest
             ' keep their state as added.
-            If (myDUControl.HeaderKinds And currentOption.LanguageElement) <> 0 Then
+            If (options.HeaderKinds And currentOption.LanguageElement) <> 0 Then
                 currentOption.Checked = True
             End If
         Next currentOption
@@ -63,11 +63,11 @@ Partial Friend Class InsertHeadersPage
     ''' Ends the page. Implements the options.
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub EndCancel(ByVal command As CodeCommand, ByRef Cancel As Boolean, ByRef pageId As String) Implements ICommandHost.Apply
+    Private Sub Apply(ByVal command As CodeCommand, ByRef cancel As Boolean, ByRef errorMessage As String) Implements ICommandHost.Apply
 
         ' Rebuilds the kinds from checked items only, so unchecking every item stores None and
         ' no element gets a header.
-        Dim myDUControl = DirectCast(command, InsertHeadersOptions)
+        Dim options = DirectCast(command, InsertHeadersOptions)
 
         ' Collect all options
         Dim selectedKinds As AddInSupport.HeaderKinds = AddInSupport.HeaderKinds.None
@@ -79,15 +79,15 @@ Partial Friend Class InsertHeadersPage
         Next currentOption
 
         ' Update the options
-        myDUControl.HeaderKinds = selectedKinds
+        options.HeaderKinds = selectedKinds
 
         ' Update "Keep modified document open" option
         If (KeepOpenCheckBox.Checked) Then
             ' Checked maps to Default and unchecked to Compact, the reverse of the mapping in
             ' Setup.
-            myDUControl.ModifiedDocumentAction = DisplayMode.Default
+            options.ModifiedDocumentAction = DisplayMode.Default
         Else
-            myDUControl.ModifiedDocumentAction = DisplayMode.Compact
+            options.ModifiedDocumentAction = DisplayMode.Compact
         End If
     End Sub
 
@@ -97,7 +97,7 @@ Partial Friend Class InsertHeadersPage
         End If
     End Sub
 
-    Private ReadOnly Property myDUControlID() As String Implements ICommandHost.Tooltip
+    Private ReadOnly Property HelpKeyword() As String Implements ICommandHost.Tooltip
         Get
             ' A fixed identifier, unlike the other texts, which come from localized resources.
             Return ("Insert_Code_Element_Headers")

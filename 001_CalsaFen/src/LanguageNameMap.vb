@@ -5,7 +5,7 @@
 Friend Class LanguageNameMap
 
     Private mApp As AddInHost
-    Private FDI As ExecutionFlags
+    Private mLanguage As ExecutionFlags
 
     Private Const ANY_DDI = "Any"
     Private Const VB_NET_DDI = "VB.NET"
@@ -26,12 +26,12 @@ Friend Class LanguageNameMap
 
     Friend Sub New(ByVal host As AddInHost, ByVal language As ExecutionFlags)
         mApp = host
-        Me.FDI = language
+        Me.mLanguage = language
     End Sub
 
     Friend ReadOnly Property Language() As ExecutionFlags
         Get
-            Return FDI
+            Return mLanguage
         End Get
     End Property
 
@@ -39,7 +39,7 @@ Friend Class LanguageNameMap
     ''' Uses DisplayScope.All, so Option1 shows its localized description here.
     ''' </summary>
     Public Overrides Function ToString() As String
-        Return GetDisplayName(mApp, FDI, AddInSupport.DisplayScope.All)
+        Return GetDisplayName(mApp, mLanguage, AddInSupport.DisplayScope.All)
     End Function
 
     ''' <summary>

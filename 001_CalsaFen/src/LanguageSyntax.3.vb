@@ -28,13 +28,13 @@ Partial Friend Class LanguageSyntax
     Private Const RefKeyword As String = "ref"
     Private Const OutKeyword As String = "out"
     Private Const ParamsKeyword As String = "params"
-    Private Const OperatorKeyword2 As String = "operator"
+    Private Const CsOperatorKeyword As String = "operator"
     Private Const CsEventKeyword As String = "event"
 
-    Private Const ColonSeparator2 As String = ": "
+    Private Const ColonSpace As String = ": "
 
     Private Const ExtendsKeyword As String = "extends"
-    Private Const ImplementsKeyword2 As String = "implements"
+    Private Const JSharpImplementsKeyword As String = "implements"
     Private Const FinalKeyword As String = "final"
 
     Private Const AttributeDocOpen As String = "/** attribute"
@@ -190,7 +190,7 @@ Partial Friend Class LanguageSyntax
             Case ExecutionFlags.Option2
                 Return NamedArgOperator
             Case ExecutionFlags.Option4
-                Return ColonSeparator2
+                Return ColonSpace
             Case ExecutionFlags.Option8
                 Return ""
             Case ExecutionFlags.Option32, ExecutionFlags.Option16
@@ -370,7 +370,7 @@ Partial Friend Class LanguageSyntax
     Friend Shared Function ImplementsClause(ByVal nLanguage As ExecutionFlags) As String
 
         ' Option2 and Option8 have a keyword distinct from BaseTypeSeparator ("Implements" against
-        ' "Inherits", ImplementsKeyword2 against ExtendsKeyword). The other listed languages share
+        ' "Inherits", JSharpImplementsKeyword against ExtendsKeyword). The other listed languages share
         ' ":".
         Select Case nLanguage
             Case ExecutionFlags.Option2
@@ -378,7 +378,7 @@ Partial Friend Class LanguageSyntax
             Case ExecutionFlags.Option4
                 Return ":"
             Case ExecutionFlags.Option8
-                Return ImplementsKeyword2
+                Return JSharpImplementsKeyword
             Case ExecutionFlags.Option32, ExecutionFlags.Option16
                 Return ":"
             Case Else
@@ -1348,7 +1348,7 @@ Partial Friend Class LanguageSyntax
                             Case ExecutionFlags.Option2
                                 Return "Operator"
                             Case ExecutionFlags.Option4
-                                Return OperatorKeyword2
+                                Return CsOperatorKeyword
                             Case ExecutionFlags.Option32, ExecutionFlags.Option16
                                 Return ""
                         End Select
@@ -1615,7 +1615,7 @@ Partial Friend Class LanguageSyntax
     ''' <param name="nLanguage">The language</param>
     ''' <returns>The string</returns>
     ''' -----------------------------------------------------------------------------
-    Friend Shared Function RemoveHandlerKeyword2(ByVal nLanguage As ExecutionFlags) As String
+    Friend Shared Function RemoveHandlerKeyword(ByVal nLanguage As ExecutionFlags) As String
 
         ' These are the same strings DeclarationKeyword gives for MemberRole.EventRemove; keep
         ' both in step.
@@ -1666,7 +1666,7 @@ Partial Friend Class LanguageSyntax
     ''' <param name="nLanguage">The language</param>
     ''' <returns>The string</returns>
     ''' -----------------------------------------------------------------------------
-    Friend Shared Function RaiseEventKeyword2(ByVal nLanguage As ExecutionFlags) As String
+    Friend Shared Function RaiseEventKeyword(ByVal nLanguage As ExecutionFlags) As String
 
         ' These are the same strings DeclarationKeyword gives for MemberRole.EventRaise. Unlike
         ' the add and remove forms, Option4 gets "" here.

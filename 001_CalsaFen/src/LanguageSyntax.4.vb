@@ -191,11 +191,9 @@ Partial Friend Class LanguageSyntax
     ''' </summary>
     Friend Shared Function BuildMethodText(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal language As ExecutionFlags, ByVal name As String, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal parameters As String, ByVal implementation As Definitions.ImplementationKind) As String
         Dim procedureEnd As String
-        Dim result As String = ""
         Dim keyword As String = GetVoidKeyword(language)
         procedureEnd = GetProcedureEnd(language)
-        result = BuildMemberBody(host, settings, AddInSupport.MemberRole.Procedure, language, access, modifiers, keyword, name, parameters, "", "", "", "", isAbstract, procedureEnd, implementation)
-        Return result
+        Return BuildMemberBody(host, settings, AddInSupport.MemberRole.Procedure, language, access, modifiers, keyword, name, parameters, "", "", "", "", isAbstract, procedureEnd, implementation)
     End Function
 
     ''' <summary>
@@ -204,7 +202,7 @@ Partial Friend Class LanguageSyntax
     ''' method. For any other style lineEnd stays Nothing, and nothing is written where the line end
     ''' belongs.
     ''' </summary>
-    Private Shared Function BuildPropertyAccessor(ByVal host As AddInHost, ByVal settings As EditorSettingsForKindC, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
+    Private Shared Function BuildVbPropertyAccessor(ByVal host As AddInHost, ByVal settings As EditorSettingsForKindC, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
         Dim builder As New StringBuilder(2000)
         Dim endKeyword As String, keyword As String
         Select Case kind
@@ -224,7 +222,7 @@ Partial Friend Class LanguageSyntax
                 ' With a four-space indent, field "_count", value name "value" and type "Integer",
                 ' the setter becomes "    Set(ByVal value As Integer): _count = value: End Set"
                 ' followed by CRLF.
-                lineEnd = ColonSeparator2
+                lineEnd = ColonSpace
         End Select
         indent = GetIndentText(host, settings)
         If Not isAbstract Then
@@ -248,7 +246,7 @@ Partial Friend Class LanguageSyntax
                 builder.Append(")")
             End If
             If style = Definitions.BodyStyle.SingleLine Then
-                builder.Append(ColonSeparator2)
+                builder.Append(ColonSpace)
             Else
                 builder.Append(vbCrLf)
             End If
@@ -291,9 +289,9 @@ Partial Friend Class LanguageSyntax
     ''' CRLF for MultiLine or a space for SingleLine. A non-abstract SingleLine getter with field
     ''' "_x" and a four-space indent gives "    get { return _x; }" plus CRLF. AutoImplemented gives
     ''' "get; " with any access modifier in front, e.g. "private set; ", so the accessors share one
-    ''' line inside the braces written by BuildMethodHeader.
+    ''' line inside the braces written by BuildCsPropertyHeader.
     ''' </summary>
-    Private Shared Function BuildMethodAccessor(ByVal host As AddInHost, ByVal settings As EditorSettingsForKindD, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
+    Private Shared Function BuildCsPropertyAccessor(ByVal host As AddInHost, ByVal settings As EditorSettingsForKindD, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
         Dim keyword As String, indent As String, separator As String
         Dim builder As New StringBuilder(2000)
         Select Case kind
@@ -415,13 +413,13 @@ Partial Friend Class LanguageSyntax
     ''' like "" and skip them.
     ''' </summary>
     Friend Shared Function BuildPropertyText(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal language As ExecutionFlags, ByVal name As String, ByVal access As AddInSupport.AccessLevel, ByVal getAccess As AddInSupport.AccessLevel, ByVal setAccess As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal typeName As String, ByVal fieldName As String, ByVal initialValue As String, ByVal parameters As String, ByVal canRead As Boolean, ByVal canWrite As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
-        Dim methodSettings As EditorSettingsForKindD
-        Dim propertySettings As EditorSettingsForKindC
+        Dim csSettings As EditorSettingsForKindD
+        Dim vbSettings As EditorSettingsForKindC
         Dim indexName As String, getter As String, typeClause As String, keyword As String, setter As String
         Dim result As String = ""
         Select Case language
             Case ExecutionFlags.Option2
-                propertySettings = CType(settings, EditorSettingsForKindC)
+                vbSettings = CType(settings, EditorSettingsForKindC)
                 ' keyword starts as Nothing, which &= treats as "", so a write-only property
                 ' yields "WriteOnly Property".
                 If Not canRead Then
@@ -435,10 +433,10 @@ Partial Friend Class LanguageSyntax
                 Select Case style
                     Case Definitions.BodyStyle.MultiLine, Definitions.BodyStyle.SingleLine
                         If canRead Then
-                            getter = BuildPropertyAccessor(host, propertySettings, AccessorKind.Primary, getAccess, fieldName, typeName, isAbstract, style, valueName)
+                            getter = BuildVbPropertyAccessor(host, vbSettings, AccessorKind.Primary, getAccess, fieldName, typeName, isAbstract, style, valueName)
                         End If
                         If canWrite Then
-                            setter = BuildPropertyAccessor(host, propertySettings, AccessorKind.Secondary, setAccess, fieldName, typeName, isAbstract, style, valueName)
+                            setter = BuildVbPropertyAccessor(host, vbSettings, AccessorKind.Secondary, setAccess, fieldName, typeName, isAbstract, style, valueName)
                         End If
                     ' An auto-implemented property gets no accessor blocks. Its initial value
                     ' rides on the type clause, so "As Integer" with "0" becomes "As Integer = 0".
@@ -448,11 +446,11 @@ Partial Friend Class LanguageSyntax
                             typeClause = typeClause & " = " & initialValue
                         End If
                 End Select
-                result = BuildPropertyHeader(host, access, modifiers, isAbstract, style, keyword, name, parameters, typeClause, getter, setter)
+                result = BuildVbPropertyHeader(host, access, modifiers, isAbstract, style, keyword, name, parameters, typeClause, getter, setter)
             Case ExecutionFlags.Option4
-                methodSettings = CType(settings, EditorSettingsForKindD)
+                csSettings = CType(settings, EditorSettingsForKindD)
                 ' C# puts the type before the name, so the type goes into the keyword slot.
-                ' typeClause stays Nothing, and BuildMethodHeader writes no type clause because
+                ' typeClause stays Nothing, and BuildCsPropertyHeader writes no type clause because
                 ' Visual Basic compares Nothing as equal to "".
                 keyword = typeName
                 ' An indexer's accessors have to reach one element, so the field is indexed by the
@@ -463,12 +461,12 @@ Partial Friend Class LanguageSyntax
                     fieldName = fieldName & "[" & indexName & "]"
                 End If
                 If canRead Then
-                    getter = BuildMethodAccessor(host, methodSettings, AccessorKind.Primary, getAccess, fieldName, typeName, isAbstract, style, valueName)
+                    getter = BuildCsPropertyAccessor(host, csSettings, AccessorKind.Primary, getAccess, fieldName, typeName, isAbstract, style, valueName)
                 End If
                 If canWrite Then
-                    setter = BuildMethodAccessor(host, methodSettings, AccessorKind.Secondary, setAccess, fieldName, typeName, isAbstract, style, valueName)
+                    setter = BuildCsPropertyAccessor(host, csSettings, AccessorKind.Secondary, setAccess, fieldName, typeName, isAbstract, style, valueName)
                 End If
-                result = BuildMethodHeader(host, access, modifiers, isAbstract, style, keyword, name, parameters, typeClause, getter, setter)
+                result = BuildCsPropertyHeader(host, access, modifiers, isAbstract, style, keyword, name, parameters, typeClause, getter, setter)
         End Select
         Return result
     End Function
@@ -480,7 +478,6 @@ Partial Friend Class LanguageSyntax
     ''' </summary>
     Friend Shared Function BuildFunctionText(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal language As ExecutionFlags, ByVal name As String, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal resultVariable As String, ByVal returnType As String, ByVal initialValue As String, ByVal parameters As String, ByVal implementation As Definitions.ImplementationKind) As String
         Dim functionEnd As String, typeClause As String, keyword As String
-        Dim result As String = ""
         functionEnd = GetFunctionEnd(language)
         Select Case language
             Case ExecutionFlags.Option2
@@ -490,8 +487,7 @@ Partial Friend Class LanguageSyntax
                 keyword = returnType
                 typeClause = ""
         End Select
-        result = BuildMemberBody(host, settings, AddInSupport.MemberRole.Function, language, access, modifiers, keyword, name, parameters, typeClause, resultVariable, returnType, initialValue, isAbstract, functionEnd, implementation)
-        Return result
+        Return BuildMemberBody(host, settings, AddInSupport.MemberRole.Function, language, access, modifiers, keyword, name, parameters, typeClause, resultVariable, returnType, initialValue, isAbstract, functionEnd, implementation)
     End Function
 
     ''' <summary>
@@ -536,7 +532,7 @@ Partial Friend Class LanguageSyntax
     ''' properties take a single line with no accessors and no End Property, e.g. "Public Property
     ''' Count As Integer" plus CRLF.
     ''' </summary>
-    Private Shared Function BuildPropertyHeader(ByVal host As AddInHost, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
+    Private Shared Function BuildVbPropertyHeader(ByVal host As AddInHost, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
         Dim builder As New StringBuilder(2000)
         builder.Append(ResolveContainerPrefix(access, ExecutionFlags.Option2))
         If modifiers <> "" Then
@@ -585,7 +581,7 @@ Partial Friend Class LanguageSyntax
     ''' property keeps the braces on the header line: "public int Count { get; set; }" plus CRLF.
     ''' The closing "}" and its CRLF are always written.
     ''' </summary>
-    Private Shared Function BuildMethodHeader(ByVal host As AddInHost, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
+    Private Shared Function BuildCsPropertyHeader(ByVal host As AddInHost, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
         Dim builder As New StringBuilder(2000)
         builder.Append(ResolveContainerPrefix(access, ExecutionFlags.Option4))
         If modifiers <> "" Then

@@ -442,9 +442,9 @@ Partial Friend Class LanguageSyntax
             Case AddInSupport.MemberRole.EventAdd
                 GetKindKeyword = AddHandlerKeyword(lang)
             Case AddInSupport.MemberRole.EventRemove
-                GetKindKeyword = RemoveHandlerKeyword2(lang)
+                GetKindKeyword = RemoveHandlerKeyword(lang)
             Case AddInSupport.MemberRole.EventRaise
-                GetKindKeyword = RaiseEventKeyword2(lang)
+                GetKindKeyword = RaiseEventKeyword(lang)
         End Select
     End Function
 

@@ -46,7 +46,7 @@ Partial Friend Class LanguageSyntax
    Private Const QuoteText As String = """"
    Private Const EqualsSign As String = "="
    Private Const CommaChar As Char = ","c
-   Private Const NewKeyword2 As String = "New"
+   Private Const VbNewKeyword As String = "New"
    Private Const VbRegionStart As String = "#Region"
    Private Const VbRegionEnd As String = "#End Region"
    Private Const OpenBrace2 As String = "{"
@@ -80,13 +80,13 @@ Partial Friend Class LanguageSyntax
    Private Const EndPropertyKeyword As String = "End Property"
    Private Const EndGetKeyword2 As String = "End Get"
    Private Const NamespaceKeyword As String = "Namespace"
-   Private Const ClassKeyword2 As String = "Class"
+   Private Const VbClassKeyword As String = "Class"
    Private Const ModuleKeyword As String = "Module"
    Private Const StructureKeyword As String = "Structure"
    Private Const InterfaceKeyword As String = "Interface"
    Private Const DelegateKeyword As String = "Delegate"
    Private Const EnumKeyword As String = "Enum"
-   Private Const CaseKeyword3 As String = "Case"
+   Private Const VbCaseKeyword As String = "Case"
    Private Const SelectCaseKeyword As String = "Select Case"
    Private Const EndSelectKeyword As String = "End Select"
    Private Const CaseElseKeyword As String = "Case Else"
@@ -106,13 +106,13 @@ Partial Friend Class LanguageSyntax
    Private Const WriteOnlyKeyword As String = "WriteOnly"
    Private Const ReturnKeyword As String = "Return"
    Private Const GetKeyword2 As String = "Get"
-   Private Const SetKeyword2 As String = "Set"
+   Private Const VbSetKeyword As String = "Set"
    Private Const EndSetKeyword2 As String = "End Set"
    Private Const AddHandlerKeyword2 As String = "AddHandler"
    Private Const EndAddHandlerKeyword As String = "End AddHandler"
-   Private Const RemoveHandlerKeyword As String = "RemoveHandler"
+   Private Const VbRemoveHandlerKeyword As String = "RemoveHandler"
    Private Const EndRemoveHandlerKeyword As String = "End RemoveHandler"
-   Private Const RaiseEventKeyword As String = "RaiseEvent"
+   Private Const VbRaiseEventKeyword As String = "RaiseEvent"
    Private Const EndRaiseEventKeyword As String = "End RaiseEvent"
    Private Const OperatorKeyword As String = "Operator"
    Private Const EndOperatorKeyword As String = "End Operator"
@@ -126,7 +126,7 @@ Partial Friend Class LanguageSyntax
    Private Const OpenParenThird As String = "("
    Private Const CloseParenThird As String = ")"
    Private Const MeKeyword As String = "Me"
-   Private Const HandlesKeyword2 As String = "Handles"
+   Private Const VbHandlesKeyword As String = "Handles"
 #End Region
 
 #Region " Private constants "
@@ -290,7 +290,7 @@ Partial Friend Class LanguageSyntax
                VbReservedWords.Add("Byte")
                VbReservedWords.Add("ByVal")
                VbReservedWords.Add("Call")
-               VbReservedWords.Add(CaseKeyword3)
+               VbReservedWords.Add(VbCaseKeyword)
                VbReservedWords.Add("Catch")
                VbReservedWords.Add("CBool")
                VbReservedWords.Add("CByte")
@@ -300,7 +300,7 @@ Partial Friend Class LanguageSyntax
                VbReservedWords.Add("CDbl")
                VbReservedWords.Add("Char")
                VbReservedWords.Add("CInt")
-               VbReservedWords.Add(ClassKeyword2)
+               VbReservedWords.Add(VbClassKeyword)
                VbReservedWords.Add("CLng")
                VbReservedWords.Add("CObj")
                VbReservedWords.Add(ConstKeyword)
@@ -343,7 +343,7 @@ Partial Friend Class LanguageSyntax
                VbReservedWords.Add("Global")
                VbReservedWords.Add("GoSub")
                VbReservedWords.Add("GoTo")
-               VbReservedWords.Add(HandlesKeyword2)
+               VbReservedWords.Add(VbHandlesKeyword)
                VbReservedWords.Add("If")
                VbReservedWords.Add("Implements")
                VbReservedWords.Add("Imports")
@@ -368,7 +368,7 @@ Partial Friend Class LanguageSyntax
                VbReservedWords.Add(MyClassKeyword)
                VbReservedWords.Add(NamespaceKeyword)
                VbReservedWords.Add("Narrowing")
-               VbReservedWords.Add(NewKeyword2)
+               VbReservedWords.Add(VbNewKeyword)
                VbReservedWords.Add("Next")
                VbReservedWords.Add("Not")
                VbReservedWords.Add(NothingKeyword)
@@ -391,17 +391,17 @@ Partial Friend Class LanguageSyntax
                VbReservedWords.Add("Property")
                VbReservedWords.Add(ProtectedKeyword)
                VbReservedWords.Add(PublicKeyword)
-               VbReservedWords.Add(RaiseEventKeyword)
+               VbReservedWords.Add(VbRaiseEventKeyword)
                VbReservedWords.Add(ReadOnlyModifier)
                VbReservedWords.Add("ReDim")
                VbReservedWords.Add("Region")
                VbReservedWords.Add("REM")
-               VbReservedWords.Add(RemoveHandlerKeyword)
+               VbReservedWords.Add(VbRemoveHandlerKeyword)
                VbReservedWords.Add("Resume")
                VbReservedWords.Add(ReturnKeyword)
                VbReservedWords.Add("SByte")
                VbReservedWords.Add("Select")
-               VbReservedWords.Add(SetKeyword2)
+               VbReservedWords.Add(VbSetKeyword)
                VbReservedWords.Add(ShadowsKeyword)
                VbReservedWords.Add(SharedKeyword)
                VbReservedWords.Add("Short")
@@ -491,7 +491,7 @@ Partial Friend Class LanguageSyntax
                CSharpKeywords.Add("new")
                CSharpKeywords.Add(NullKeyword)
                CSharpKeywords.Add("object")
-               CSharpKeywords.Add(OperatorKeyword2)
+               CSharpKeywords.Add(CsOperatorKeyword)
                CSharpKeywords.Add("orderby")
                CSharpKeywords.Add(OutKeyword)
                CSharpKeywords.Add(OverrideKeyword)
@@ -607,8 +607,8 @@ Partial Friend Class LanguageSyntax
          ' language has no such marker here.
          Case ExecutionFlags.Option2 : str = ""
          Case ExecutionFlags.Option4 : str = BlockCommentOpen
-         Case ExecutionFlags.Option8 : str = BlockCommentOpenAlt
-         Case ExecutionFlags.Option32, ExecutionFlags.Option16 : str = BlockCommentOpenThird
+         Case ExecutionFlags.Option8 : str = BlockCommentOpen
+         Case ExecutionFlags.Option32, ExecutionFlags.Option16 : str = BlockCommentOpen
          ' Option128 uses the same opening marker as Option4.
          Case ExecutionFlags.Option128 : str = BlockCommentOpen
       End Select
@@ -624,8 +624,8 @@ Partial Friend Class LanguageSyntax
          ' Empty for VB and for unlisted languages, matching GetBlockCommentStart.
          Case ExecutionFlags.Option2 : str = ""
          Case ExecutionFlags.Option4 : str = BlockCommentClose
-         Case ExecutionFlags.Option8 : str = BlockCommentCloseAlt
-         Case ExecutionFlags.Option32, ExecutionFlags.Option16 : str = BlockCommentCloseFourth
+         Case ExecutionFlags.Option8 : str = BlockCommentClose
+         Case ExecutionFlags.Option32, ExecutionFlags.Option16 : str = BlockCommentClose
          Case ExecutionFlags.Option128 : str = BlockCommentClose
       End Select
 
@@ -637,20 +637,20 @@ Partial Friend Class LanguageSyntax
 #Region " Parse text "
 
    ''' <summary> Appends a value to a comma-separated list when the flag is set. </summary>
-   Friend Shared Function AppendWhenFlagSet(ByVal list As String, ByVal value As Long, ByVal andValue As Long, ByVal value2 As String) As String
+   Friend Shared Function AppendWhenFlagSet(ByVal list As String, ByVal value As Long, ByVal flag As Long, ByVal text As String) As String
       ' The result starts as the input list, so when the flag is clear the list comes back
       ' unchanged.
       AppendWhenFlagSet = list   ' return value
 
-      ' Any shared bit counts, and an andValue of 0 never appends. Example: list "Read", value 5,
-      ' andValue 4, value2 "Write" gives "Read, Write". With an empty list the result is just
+      ' Any shared bit counts, and a flag of 0 never appends. Example: list "Read", value 5,
+      ' flag 4, text "Write" gives "Read, Write". With an empty list the result is just
       ' "Write", with no leading separator.
-      If (value And andValue) <> 0 Then
+      If (value And flag) <> 0 Then
          If AppendWhenFlagSet <> "" Then
             AppendWhenFlagSet = AppendWhenFlagSet & ", "
          End If
 
-         AppendWhenFlagSet = AppendWhenFlagSet & value2
+         AppendWhenFlagSet = AppendWhenFlagSet & text
       End If
    End Function
 
@@ -664,7 +664,7 @@ Partial Friend Class LanguageSyntax
       Dim line As String = EditHelper.GetTextMoved(host, caretPos, AddInSupport.EditAction.StartOfLine)
 
       If line <> "" Then
-         Dim line2 As String = line.Trim()
+         Dim trimmedLine As String = line.Trim()
 
          Select Case language
             Case ExecutionFlags.Option2
@@ -673,7 +673,7 @@ Partial Friend Class LanguageSyntax
                   EndsInOpenTypeClause = True
                ElseIf line.EndsWith(" New ") Then
                   EndsInOpenTypeClause = True
-               ElseIf line2.EndsWith("GetType(") Then
+               ElseIf trimmedLine.EndsWith("GetType(") Then
                   EndsInOpenTypeClause = True
                ElseIf line.EndsWith("(Of ") Then
                   EndsInOpenTypeClause = True
@@ -795,9 +795,9 @@ Partial Friend Class LanguageSyntax
    Friend Shared Function FindDeclarationNameByScan(ByVal host As AddInHost, ByVal language As ExecutionFlags, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal valueCS As String) As String
       Dim found As Boolean
       Dim matchEnd As EditPoint = Nothing, matchStart As EditPoint = Nothing
-      Dim sv1 As String = Nothing, sv2 As String = Nothing
+      Dim variableName As String = Nothing, typeName As String = Nothing
       Dim flags As AddInSupport.FindOption
-      Dim pattern As String, line1 As String
+      Dim pattern As String, rest As String
       Dim res As String = ""
 
       ' If the language has no catch keyword here, nothing is searched and "" is returned.
@@ -813,7 +813,7 @@ Partial Friend Class LanguageSyntax
          End If
 
          Do
-            Dim line4 As String, line6 As String
+            Dim firstWord As String, secondWord As String
             Dim ranges As TextRanges = Nothing
 
             ' Comments and strings are skipped, so a catch inside either is ignored. The loop
@@ -821,40 +821,40 @@ Partial Friend Class LanguageSyntax
             If Not EditHelper.FindPatternInRange(host, startPoint, endPoint, pattern, flags, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.SkipStrings, language, matchStart, matchEnd, ranges, found) Then Exit Do
             If Not found Then Exit Do
 
-            line1 = EditHelper.GetTextMoved(host, matchEnd, AddInSupport.EditAction.EndOfLine)
+            rest = EditHelper.GetTextMoved(host, matchEnd, AddInSupport.EditAction.EndOfLine)
 
             ' Examples: C-style " (Exception ex)" becomes "Exception ex". VB " ex As Exception"
             ' becomes "ex Exception" after the " As " removal below. Both leave two words, with
             ' the variable first in VB and the type first in C-style code.
-            line1 = line1.Trim(" "c, ChrW(9), "("c)
-            line1 = line1.Replace("(", "")
-            line1 = line1.Replace(")", "")
+            rest = rest.Trim(" "c, ChrW(9), "("c)
+            rest = rest.Replace("(", "")
+            rest = rest.Replace(")", "")
             If language = ExecutionFlags.Option2 Then
                ' Replace is case-sensitive, so only " As " with this casing is removed.
-               line1 = line1.Replace(" As ", " ")  ' Catch ex As Exception
+               rest = rest.Replace(" As ", " ")  ' Catch ex As Exception
             End If
 
-            ' With no space, as in "catch (Exception)" with no variable, line4 is "" and this
+            ' With no space, as in "catch (Exception)" with no variable, firstWord is "" and this
             ' match is skipped.
-            line4 = StringHelpers.TextBeforeFirst(line1, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
-            If line4 <> "" Then
-               line1 = StringHelpers.TextAfterFirst(line1, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
-               If line1 <> "" Then
-                  line1 = line1.Trim(" "c, ChrW(9))
+            firstWord = StringHelpers.TextBeforeFirst(rest, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+            If firstWord <> "" Then
+               rest = StringHelpers.TextAfterFirst(rest, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture)
+               If rest <> "" Then
+                  rest = rest.Trim(" "c, ChrW(9))
                   ' The second word may end the line, so the whole text is kept when no space
                   ' follows. Any further words, such as a VB When filter, are ignored.
-                  line6 = StringHelpers.TextBeforeFirst(line1, " ", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
-                  If line6 <> "" Then
+                  secondWord = StringHelpers.TextBeforeFirst(rest, " ", Definitions.NotFoundBehavior.ReturnText, StringComparison.InvariantCulture)
+                  If secondWord <> "" Then
                      ' VB: "Catch ex As Exception", C-style: "catch (Exception ex)"
                      Select Case language
                         Case ExecutionFlags.Option4, ExecutionFlags.Option8, ExecutionFlags.Option32, ExecutionFlags.Option16
-                           sv1 = line6 : sv2 = line4
+                           variableName = secondWord : typeName = firstWord
                         Case ExecutionFlags.Option2
-                           sv1 = line4 : sv2 = line6
+                           variableName = firstWord : typeName = secondWord
                      End Select
-                     ' sv1 always holds the variable name and sv2 the type, whatever the
-                     ' language's word order.
-                     If sv1 = valueCS Then res = sv2
+                     ' Whatever the language's word order, variableName holds the variable name and
+                     ' typeName the type.
+                     If variableName = valueCS Then res = typeName
                   End If
                End If
             End If
