@@ -606,9 +606,9 @@ Friend MustInherit Class LineJoiningCommandBase
         result = True
 
         Dim textLine As String
-        Dim nextLinePrefix As String = LanguageSyntax.GetContinuationSuffix(language)
+        Dim continuationSuffix As String = LanguageSyntax.GetContinuationSuffix(language)
 
-        If nextLinePrefix <> "" Then
+        If continuationSuffix <> "" Then
 
             matchStartPoint = EditHelper.CreateEditPoint(Me.Host, startPoint)
             currentPoint = EditHelper.CreateEditPoint(Me.Host, startPoint)
@@ -626,9 +626,9 @@ Friend MustInherit Class LineJoiningCommandBase
 
                     matchStartPoint = EditHelper.CreateEditPoint(Me.Host, currentPoint)
 
-                ElseIf textLine.EndsWith(nextLinePrefix) Then
+                ElseIf textLine.EndsWith(continuationSuffix) Then
 
-                    processedText = AddString(processedText, textLine, nextLinePrefix)
+                    processedText = AddString(processedText, textLine, continuationSuffix)
 
                     If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.EditAction.NextLineStart) Then
                         Exit Do
@@ -638,7 +638,7 @@ Friend MustInherit Class LineJoiningCommandBase
 
                     ' reached last line of code block to combine
                     If processedText <> "" Then
-                        processedText = AddString(processedText, textLine, nextLinePrefix)
+                        processedText = AddString(processedText, textLine, continuationSuffix)
                         result = EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.EditAction.EndOfLine)
                         If result Then
                             result = EditHelper.ReplaceTextBetween(Me.Host, matchStartPoint, currentPoint, processedText, Definitions.ReplaceFlags.None)
@@ -724,10 +724,10 @@ Friend MustInherit Class LineJoiningCommandBase
     ''' piece keeps its indentation, and later pieces lose their leading whitespace. For a suffix S,
     ''' "  a,S" followed by "    b" gives "  a, b".
     ''' </summary>
-    Private Function AddString(ByVal alreadyAddedText As String, ByVal removableText As String, ByVal lineNumberPrefix As String) As String
+    Private Function AddString(ByVal alreadyAddedText As String, ByVal removableText As String, ByVal continuationSuffix As String) As String
 
-        If removableText.EndsWith(lineNumberPrefix) Then
-            removableText = removableText.Substring(0, removableText.Length - lineNumberPrefix.Length) + " "
+        If removableText.EndsWith(continuationSuffix) Then
+            removableText = removableText.Substring(0, removableText.Length - continuationSuffix.Length) + " "
             If alreadyAddedText <> "" Then
                 removableText = removableText.TrimStart()
             End If

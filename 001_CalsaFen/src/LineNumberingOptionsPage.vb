@@ -23,7 +23,7 @@ Friend Class LineNumberingOptionsPage
     End Sub
 
 
-    Private Sub Cancel() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
     End Sub
 
 
@@ -110,10 +110,10 @@ Friend Class LineNumberingOptionsPage
     End Sub
 
 
-    Private Sub SetEnabled(ByVal enabled As Boolean) Implements IOptionsPage.SetReadOnly
+    Private Sub SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
 
         If _host IsNot Nothing Then
-            _host.ThemeManager.SetControlsEnabled(Me.Controls, Not enabled)
+            _host.ThemeManager.SetControlsEnabled(Me.Controls, Not isReadOnly)
         End If
 
     End Sub
@@ -138,7 +138,7 @@ Friend Class LineNumberingOptionsPage
     End Sub
 
 
-    Private Sub SaveOptions(ByVal settings As OptionsPageBase, ByRef isValid As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
+    Private Sub SaveOptions(ByVal settings As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
 
         Dim state As LineNumberingState = DirectCast(settings, LineNumberingState)
 
@@ -162,7 +162,7 @@ Friend Class LineNumberingOptionsPage
     End Sub
 
 
-    Private Sub Activate(ByVal sender As Object) Implements IOptionsPage.Navigate
+    Private Sub Navigate(ByVal target As Object) Implements IOptionsPage.Navigate
     End Sub
 
 End Class

@@ -11,9 +11,9 @@ Friend Class LineSplitAdminOptionsPage
 #Region "Fields"
 
     ''' <summary>
-    ''' Set only in AssignAddinOptions; Nothing until then.
+    ''' Set only in LoadOptions; Nothing until then.
     ''' </summary>
-    Private m_optionsManager As AddInHost
+    Private m_host As AddInHost
 
 #End Region
 
@@ -29,7 +29,7 @@ Friend Class LineSplitAdminOptionsPage
 
     Private Sub InitLineSplittingCheckFrame()
 
-        FormLayout.SetLocalizedCaption(m_optionsManager, SplitLinesLabel, "TextMaxNumberOfCharactersPerLine")
+        FormLayout.SetLocalizedCaption(m_host, SplitLinesLabel, "TextMaxNumberOfCharactersPerLine")
         MaxCharactersUpDown.Left = SplitLinesLabel.Right
         FormLayout.AlignVerticallyTo(MaxCharactersUpDown, SplitLinesLabel)
 
@@ -37,34 +37,34 @@ Friend Class LineSplitAdminOptionsPage
 #End Region
 
 #Region "IOptionsPage Interface"
-    Private Sub IOptionsPage_Initialize() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
 
     End Sub
 
-    Private ReadOnly Property IOptionsPage_Category() As String Implements IOptionsPage.HelpKeyword
+    Private ReadOnly Property HelpKeyword() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Line_Splitting_Options"
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_Help() As String Implements IOptionsPage.Description
+    Private ReadOnly Property Description() As String Implements IOptionsPage.Description
         Get
-            Return m_optionsManager.GetString("TextLineSplittingAdminOptionsExplanation")
+            Return m_host.GetString("TextLineSplittingAdminOptionsExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_PageSize(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
+    Private ReadOnly Property IconIndex(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.Always
         End Get
     End Property
 
-    Private Sub IOptionsPage_AssignAddinOptions(ByVal page As OptionsPageBase) Implements IOptionsPage.LoadOptions
+    Private Sub LoadOptions(ByVal page As OptionsPageBase) Implements IOptionsPage.LoadOptions
 
         Dim options = CType(page, LineSplitOptions)
 
-        m_optionsManager = options.Host
-        ' Must run after m_optionsManager is set, because the caption is looked up through it.
+        m_host = options.Host
+        ' Must run after m_host is set, because the caption is looked up through it.
         InitLineSplittingCheckFrame()
 
         Try
@@ -77,16 +77,16 @@ Friend Class LineSplitAdminOptionsPage
 
     End Sub
 
-    Private Sub IOptionsPage_DisplayOptions(ByVal readOnlyState As Boolean) Implements IOptionsPage.SetReadOnly
+    Private Sub SetReadOnly(ByVal readOnlyState As Boolean) Implements IOptionsPage.SetReadOnly
 
-        ' Before AssignAddinOptions has run there is no host, so the controls are left as they
+        ' Before LoadOptions has run there is no host, so the controls are left as they
         ' are.
-        If m_optionsManager IsNot Nothing Then
-            m_optionsManager.ThemeManager.SetControlsEnabled(Me.Controls, Not readOnlyState)
+        If m_host IsNot Nothing Then
+            m_host.ThemeManager.SetControlsEnabled(Me.Controls, Not readOnlyState)
         End If
     End Sub
 
-    Private Sub IOptionsPage_EnsureOptions(ByVal page As OptionsPageBase, ByRef isValid As Boolean, ByRef control As String) Implements IOptionsPage.SaveOptions
+    Private Sub SaveOptions(ByVal page As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
 
         Dim options = CType(page, LineSplitOptions)
 
@@ -96,11 +96,11 @@ Friend Class LineSplitAdminOptionsPage
 
     End Sub
 
-    Private Sub IOptionsPage_RefreshData(ByVal pages As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
+    Private Sub SetPageHosts(ByVal pages As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
 
     End Sub
 
-    Private Sub IOptionsPage_UpdateSite(ByVal site As Object) Implements IOptionsPage.Navigate
+    Private Sub Navigate(ByVal target As Object) Implements IOptionsPage.Navigate
 
     End Sub
 

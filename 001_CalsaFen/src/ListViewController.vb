@@ -16,10 +16,10 @@ Friend Class ListViewController
     Private p_IsDisposed As Boolean = False
 
     ' Constructor
-    Friend Sub New(ByVal A_0 As AddInHost, ByVal A_1 As ListView, ByVal A_2 As ToolbarManager)
-        p_ElementHost = A_0
-        ListView = A_1
-        p_MemberContextMenu = A_2
+    Friend Sub New(ByVal host As AddInHost, ByVal list As ListView, ByVal contextMenu As ToolbarManager)
+        p_ElementHost = host
+        ListView = list
+        p_MemberContextMenu = contextMenu
         ' With MultiSelect off, at most one item is selected, so Delete and Enter have a single
         ' target.
         ListView.MultiSelect = False
@@ -39,9 +39,9 @@ Friend Class ListViewController
     End Sub
 
     ' Called when a key is pressed
-    Private Sub ListView_KeyDown(ByVal A_0 As Object, ByVal A_1 As System.Windows.Forms.KeyEventArgs) Handles ListView.KeyDown
+    Private Sub ListView_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ListView.KeyDown
         Try
-            Select Case A_1.KeyCode
+            Select Case e.KeyCode
                 Case Keys.Delete
                     Dim o_Item As ListViewItem = ListViewHelper.GetFirstSelectedItem(ListView)
                     If o_Item IsNot Nothing Then
@@ -62,7 +62,7 @@ Friend Class ListViewController
     End Sub
 
     ' Called when the listview is double-clicked
-    Private Sub ListView_DoubleClick(ByVal A_0 As Object, ByVal A_1 As System.EventArgs) Handles ListView.DoubleClick
+    Private Sub ListView_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListView.DoubleClick
         Try
             ' DoubleClick carries no position, so the cursor's screen position is converted to
             ' client coordinates. A double-click on empty space raises nothing.
@@ -77,7 +77,7 @@ Friend Class ListViewController
     End Sub
 
     ' Called when the selection changes
-    Private Sub ListView_SelectedIndexChanged(ByVal A_0 As Object, ByVal A_1 As EventArgs) Handles ListView.SelectedIndexChanged
+    Private Sub ListView_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ListView.SelectedIndexChanged
         Try
             ListViewHelper.ClearUnselectedFocus(ListView)
             If p_MemberContextMenu IsNot Nothing Then
@@ -89,12 +89,12 @@ Friend Class ListViewController
     End Sub
 
     ' Called when a mouse button is released
-    Private Sub ListView_MouseUp(ByVal A_0 As Object, ByVal A_1 As System.Windows.Forms.MouseEventArgs) Handles ListView.MouseUp
+    Private Sub ListView_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ListView.MouseUp
         Try
             ' The button comes straight from the MouseUp arguments, and the selection is left
             ' unchanged.
-            If p_MemberContextMenu IsNot Nothing AndAlso A_1.Button = MouseButtons.Right Then
-                Dim o_Position As Point = New Point(A_1.X, A_1.Y)
+            If p_MemberContextMenu IsNot Nothing AndAlso e.Button = MouseButtons.Right Then
+                Dim o_Position As Point = New Point(e.X, e.Y)
                 ' X and Y are client coordinates; they are converted to screen coordinates only
                 ' for placing the menu.
                 Dim o_Item As ListViewItem = ListView.GetItemAt(o_Position.X, o_Position.Y)
@@ -109,7 +109,7 @@ Friend Class ListViewController
         End Try
     End Sub
 
-    Friend Delegate Sub ItemDeletedHandler(ByVal A_0 As ListViewItem)
-    Friend Delegate Sub ItemActivatedHandler(ByVal A_0 As ListViewItem)
+    Friend Delegate Sub ItemDeletedHandler(ByVal item As ListViewItem)
+    Friend Delegate Sub ItemActivatedHandler(ByVal item As ListViewItem)
 
 End Class

@@ -47,13 +47,13 @@ Friend Class MessageBoxAssistant
         Dim res As Boolean = False
 
         ' When no active document is found, no dialog opens and the command returns False.
-        Dim prework As DocumentWrapper = DocumentFactory.GetDocument(Host, Definitions.ElementSource.ActiveDocument, ExecutionFlags.Option1, Definitions.ErrorPolicy.ShowMessage)
-        If Not prework Is Nothing Then
+        Dim document As DocumentWrapper = DocumentFactory.GetDocument(Host, Definitions.ElementSource.ActiveDocument, ExecutionFlags.Option1, Definitions.ErrorPolicy.ShowMessage)
+        If Not document Is Nothing Then
             ' The Using block disposes the form once Initialize has returned the dialog result.
             Using displayForm As New MessageBoxDialog
                 ' Only OK counts as accepted. Cancel or any other result leaves the command
                 ' returning False.
-                If displayForm.Initialize(Host, prework, _replaceModeArg, _caption, _insertComment, _commentStart, _buttons, _icon, _defaultButton, _options) = Windows.Forms.DialogResult.OK Then
+                If displayForm.Initialize(Host, document, _replaceModeArg, _caption, _insertComment, _commentStart, _buttons, _icon, _defaultButton, _options) = Windows.Forms.DialogResult.OK Then
                     res = True
                 Else
                     res = False

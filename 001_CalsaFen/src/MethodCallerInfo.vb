@@ -92,8 +92,7 @@ Friend Class MethodCallersResult
 
     Friend Overrides ReadOnly Property Details() As String
         Get
-            Dim name As String = mMethodName
-            Dim description As String = Me.Host.GetString("TextCallsToMethod") & " '" & name & "'"
+            Dim description As String = Me.Host.GetString("TextCallsToMethod") & " '" & mMethodName & "'"
 
             ' Overloaded methods are marked in the description, because the search matches by
             ' name and reaches every overload.

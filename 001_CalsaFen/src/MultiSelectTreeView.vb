@@ -22,8 +22,8 @@ Friend Class MultiSelectTreeView
     ''' <summary>
     ''' initialise les variables d'objet interne
     ''' </summary>
-    Friend Sub SetOwner(ByVal p1 As AddInHost)
-        Hote = p1
+    Friend Sub SetOwner(ByVal host As AddInHost)
+        Hote = host
     End Sub
 
     ''' <summary>
@@ -91,7 +91,7 @@ Friend Class MultiSelectTreeView
     ''' <summary>
     ''' méthode interne de gestion de la séléction
     ''' </summary>
-    Private Sub _Choisir(ByVal nodeselect As TreeNode, ByVal b As MouseButtons, ByVal z As AddInSupport.SelectionChangeKind)
+    Private Sub _Choisir(ByVal nodeselect As TreeNode, ByVal button As MouseButtons, ByVal changeKind As AddInSupport.SelectionChangeKind)
 
         Dim ctrlPressed As Boolean = False, shiftpresse As Boolean = False
 
@@ -102,7 +102,7 @@ Friend Class MultiSelectTreeView
             If ModifierKeys = Keys.Control Then ctrlPressed = True
             If ModifierKeys = Keys.Shift Then shiftpresse = True
 
-            Select Case b
+            Select Case button
 
                 Case MouseButtons.Left
 
@@ -121,7 +121,7 @@ Friend Class MultiSelectTreeView
                     End If
 
                     ' Raise the event
-                    RaiseEvent SelectionChanged(Me, z)
+                    RaiseEvent SelectionChanged(Me, changeKind)
 
                 Case MouseButtons.Right
 
@@ -133,7 +133,7 @@ Friend Class MultiSelectTreeView
                         Me.SelectedNodes_AjouterUnique(nodeselect)
 
                         ' Raise the event
-                        RaiseEvent SelectionChanged(Me, z)
+                        RaiseEvent SelectionChanged(Me, changeKind)
                     End If
 
             End Select

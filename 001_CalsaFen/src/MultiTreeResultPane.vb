@@ -394,7 +394,7 @@ Partial Friend Class MultiTreeResultPane
                     UnsubscribeTreeEvents(tree)
 
                     ' Remove the tree from the UI
-                    tabPage.Controls.Remove(CType(tree, Control))
+                    tabPage.Controls.Remove(tree)
 
                     ' Free its resources
                     tree.Dispose()

@@ -17,22 +17,22 @@ Imports System.Collections.ObjectModel
 ''' </summary>
 Friend Class MultiValueEditor
 
-    Private pDialogEx As AddInHost
+    Private pHost As AddInHost
     Private pLinkControlVisibility As Definitions.ConditionFlags
     Private pValueType As Definitions.EditFlags
     Private WithEvents pInsertButtonHandler As DocumentationBinder
 
 #Region "New"
 
-    Friend Sub BindContext(ByVal dialog As AddInHost, ByVal controlName As String)
-        pDialogEx = dialog
+    Friend Sub BindContext(ByVal host As AddInHost, ByVal controlName As String)
+        pHost = host
 
         ' Setup main editor
-        Me.CollectionEditorWithToolbarMultipleValues.DisplayCollection(pDialogEx, _
+        Me.CollectionEditorWithToolbarMultipleValues.DisplayCollection(pHost, _
                                                        ExecutionFlags.Option1, _
                                                        Nothing, controlName, _
-                                                       pDialogEx.GetString("TextValue"), _
-                                                       pDialogEx.GetString("TextValueEditorExplanation"), _
+                                                       pHost.GetString("TextValue"), _
+                                                       pHost.GetString("TextValueEditorExplanation"), _
                                                        GetType(PropertyValue), "Values", "Values", _
                                                        Definitions.EditorStyle.List, Nothing, _
                                                        Definitions.ConditionTypes.Text, Nothing, _
@@ -42,14 +42,14 @@ Friend Class MultiValueEditor
 
         ' Setup controls state and behavior
         UpdateUseThisValueControlsState(Me.RadioButtonThisValue.Checked)
-        ' Runs after pDialogEx is assigned, so the text box and Insert button states are actually
+        ' Runs after pHost is assigned, so the text box and Insert button states are actually
         ' applied. With the designer defaults, the collection editor starts cleared and disabled.
         UpdateUseTheseValuesControlState(Me.RadioButtonTheseValues.Checked)
         pLinkControlVisibility = Definitions.ConditionFlags.None
         pValueType = Definitions.EditFlags.None
         ' RefreshLabels and ClearValues use this handler, so BindContext must run before either of
         ' them.
-        pInsertButtonHandler = New DocumentationBinder(Me, pDialogEx, "MultiValueEditorInsertButton" & controlName, _
+        pInsertButtonHandler = New DocumentationBinder(Me, pHost, "MultiValueEditorInsertButton" & controlName, _
                                           Me.TextBoxThisValue, Me.ButtonInsert)
 
     End Sub
@@ -74,13 +74,13 @@ Friend Class MultiValueEditor
                 ' Single value
                 Me.RadioButtonThisValue.Checked = True
                 Dim value As Object
-                Dim object1 As PropertyValue = metadata.SingleValue
-                If (Not object1 Is Nothing) Then
-                    value = object1.Text
+                Dim singleValue As PropertyValue = metadata.SingleValue
+                If (Not singleValue Is Nothing) Then
+                    value = singleValue.Text
                     If (Not value Is Nothing) Then
                         ' If the display value is Nothing, or ThisValue was already checked so no
                         ' CheckedChanged fired, the text box keeps its previous text.
-                        DocumentationBinder.SetText(pDialogEx, Me.TextBoxThisValue, value.ToString, pInsertButtonHandler)
+                        DocumentationBinder.SetText(pHost, Me.TextBoxThisValue, value.ToString, pInsertButtonHandler)
                     End If
                 End If
             End If
@@ -88,11 +88,11 @@ Friend Class MultiValueEditor
 
         ' Set controls state and behavior
         If (mode = Definitions.EditMode.Browse) Then
-            pDialogEx.ThemeManager.SetControlEnabled(Me.RadioButtonThisValue, False)
-            pDialogEx.ThemeManager.SetControlEnabled(Me.TextBoxThisValue, False)
-            pDialogEx.ThemeManager.SetControlEnabled(Me.RadioButtonTheseValues, False)
-            pDialogEx.ThemeManager.SetControlEnabled(Me.CollectionEditorWithToolbarMultipleValues, False)
-            pDialogEx.ThemeManager.SetControlEnabled(Me.ButtonInsert, False)
+            pHost.ThemeManager.SetControlEnabled(Me.RadioButtonThisValue, False)
+            pHost.ThemeManager.SetControlEnabled(Me.TextBoxThisValue, False)
+            pHost.ThemeManager.SetControlEnabled(Me.RadioButtonTheseValues, False)
+            pHost.ThemeManager.SetControlEnabled(Me.CollectionEditorWithToolbarMultipleValues, False)
+            pHost.ThemeManager.SetControlEnabled(Me.ButtonInsert, False)
         End If
 
         Return success
@@ -122,8 +122,8 @@ Friend Class MultiValueEditor
 
     Friend Sub RefreshLabels()
         ' Update controls
-        FormLayout.SetCaption(Me.RadioButtonThisValue, pDialogEx.GetString("TextThisValue"))
-        FormLayout.SetCaption(Me.RadioButtonTheseValues, pDialogEx.GetString("TextAnyOfTheseValues"))
+        FormLayout.SetCaption(Me.RadioButtonThisValue, pHost.GetString("TextThisValue"))
+        FormLayout.SetCaption(Me.RadioButtonTheseValues, pHost.GetString("TextAnyOfTheseValues"))
         pInsertButtonHandler.UpdateTexts()
     End Sub
 
@@ -182,17 +182,17 @@ Friend Class MultiValueEditor
 
     ''' <summary>
     ''' The null check matters because the designer's Checked = True fires this handler before
-    ''' BindContext assigns pDialogEx.
+    ''' BindContext assigns pHost.
     ''' </summary>
     Private Sub UpdateUseThisValueControlsState(ByVal checked As Boolean)
         If (Not checked) Then
             Me.TextBoxThisValue.Text = ""
         End If
 
-        If (Not pDialogEx Is Nothing) Then
+        If (Not pHost Is Nothing) Then
             ' this value control state
-            pDialogEx.ThemeManager.SetControlEnabled(Me.TextBoxThisValue, checked)
-            pDialogEx.ThemeManager.SetControlEnabled(Me.ButtonInsert, checked)
+            pHost.ThemeManager.SetControlEnabled(Me.TextBoxThisValue, checked)
+            pHost.ThemeManager.SetControlEnabled(Me.ButtonInsert, checked)
         End If
     End Sub
 

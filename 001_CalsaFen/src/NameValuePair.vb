@@ -19,8 +19,7 @@ Friend Class NameValuePair
     End Sub
 
     Public Overrides Function ToString() As String
-        Dim result As String = _name
-        Return result
+        Return _name
     End Function
 
     Friend ReadOnly Property Name() As String

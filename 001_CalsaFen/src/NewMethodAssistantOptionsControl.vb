@@ -154,9 +154,9 @@ Friend Class NewMethodAssistantOptionsControl
     ''' Makes every control read-only when disabled. Does nothing before LoadSettings has set
     ''' theApplication.
     ''' </summary>
-    Private Sub SetEnabled(ByVal value As Boolean) Implements IOptionsPage.SetReadOnly
+    Private Sub SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
         If theApplication IsNot Nothing Then
-            theApplication.ThemeManager.SetControlsEnabled(Me.Controls, Not value)
+            theApplication.ThemeManager.SetControlsEnabled(Me.Controls, Not isReadOnly)
         End If
     End Sub
 

@@ -7,7 +7,7 @@ Partial Friend Class NewMethodAssistantOptionsPage
     ''' </summary>
     Private _host As AddInHost
 
-    Private Sub ActivatePage() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
     End Sub
 
     Private ReadOnly Property HelpKeyword() As String Implements IOptionsPage.HelpKeyword
@@ -49,13 +49,13 @@ Partial Friend Class NewMethodAssistantOptionsPage
         FormLayout.SetLocalizedCaption(_host, Me.TypeTagsButton, "TextTypeTags")
     End Sub
 
-    Private Sub ValidatePage(ByVal page As OptionsPageBase, ByRef isValid As Boolean, ByRef message As String) Implements IOptionsPage.SaveOptions
+    Private Sub SaveOptions(ByVal page As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
     End Sub
 
     Private Sub SetPages(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub ApplySettings(ByVal value As Object) Implements IOptionsPage.Navigate
+    Private Sub Navigate(ByVal target As Object) Implements IOptionsPage.Navigate
     End Sub
 
     ''' <summary>

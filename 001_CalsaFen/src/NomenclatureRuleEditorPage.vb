@@ -26,14 +26,14 @@ Friend Class NomenclatureRuleEditorPage
     Private WithEvents contextSuffix2 As DocumentationBinder
 
     Private context As AddInHost
-    Private isLoading As Boolean = False
+    Private isDataLoaded As Boolean = False
     Private conditionType As Definitions.RuleKind
 
 
 #Region "IDocumentManager Implementation"
     ''' <summary>
     ''' Order matters here. context is stored first because the case combo's texts and the binders
-    ''' read it. The combo is filled before EnableCondition, so that method can select its first
+    ''' read it. The combo is filled before EnablePrefixSuffixCase, so that method can select its first
     ''' item.
     ''' </summary>
     Private Function LoadRules(ByVal aContext As AddInHost) As Boolean Implements IDocumentManager.IsRegistered
@@ -47,8 +47,8 @@ Friend Class NomenclatureRuleEditorPage
 
         ' The designer checks the prefix/suffix radio, so at this point the condition panel starts
         ' out cleared and disabled.
-        EnableCondition(PrefixSuffixCaseRadio.Checked)
-        EnableCondition1(NameConditionRadio.Checked)
+        EnablePrefixSuffixCase(PrefixSuffixCaseRadio.Checked)
+        EnableNameCondition(NameConditionRadio.Checked)
 
         contextPrefix1 = CreateContext("InsertButtonPrefix1", Prefix1TextBox, InsertPrefix1Button)
         contextPrefix2 = CreateContext("InsertButtonPrefix2", Prefix2TextBox, InsertPrefix2Button)
@@ -87,7 +87,7 @@ Friend Class NomenclatureRuleEditorPage
             NameConditionRadio.Checked = True
             Dim aRule As NameLengthRule
             aRule = rule
-            If result Then result = ConditionPanel.ApplyCondition(aRule.Level, isReadonlyValue, Nothing)
+            If result Then result = ConditionPanel.ApplyCondition(aRule.Condition, isReadonlyValue, Nothing)
         End If
 
         ' This runs after the radios are set, because their CheckedChanged handlers enable panels
@@ -101,7 +101,7 @@ Friend Class NomenclatureRuleEditorPage
 
         ' UpdateExample does nothing while this flag is False. The text changes made above leave
         ' the example untouched until this point; after it, every edit refreshes it.
-        isLoading = True
+        isDataLoaded = True
         UpdateExample()
         Return result
     End Function
@@ -169,7 +169,7 @@ Friend Class NomenclatureRuleEditorPage
         ElseIf TypeOf rule Is NameLengthRule Then
             Dim aRule As NameLengthRule
             aRule = rule
-            result = ConditionPanel.CommitCondition(aRule.Level)
+            result = ConditionPanel.CommitCondition(aRule.Condition)
         End If
 
         Return result
@@ -237,9 +237,8 @@ Friend Class NomenclatureRuleEditorPage
 
     ''' <summary>
     ''' Replaces one insert variable with a sample value so the example reads like a real name.
-    ''' Inside this function, context is the TypeTagsEditor parameter, not the page's AddInHost field.
     ''' </summary>
-    Private Function replaceInsertVariable(ByVal text As String, ByVal hashtableValue As DocumentState, ByVal context As TypeTagsEditor, ByVal optionsContext As ComponentTagsEditor) As String
+    Private Function replaceInsertVariable(ByVal text As String, ByVal hashtableValue As DocumentState, ByVal typeTags As TypeTagsEditor, ByVal componentTags As ComponentTagsEditor) As String
         Dim result As String = text
 
         If text <> "" Then
@@ -248,8 +247,8 @@ Friend Class NomenclatureRuleEditorPage
                     Dim value As String = ""
                     ' The first entry's prefix is used. If the list is empty or that prefix is
                     ' empty, "btn" is used instead.
-                    If optionsContext.Tags.Count > 0 Then
-                        Dim level0 As ItemTypeTag = optionsContext.Tags(0)
+                    If componentTags.Tags.Count > 0 Then
+                        Dim level0 As ItemTypeTag = componentTags.Tags(0)
                         value = level0.Tag
                     End If
                     If value = "" Then value = "btn"
@@ -259,7 +258,7 @@ Friend Class NomenclatureRuleEditorPage
 
                 Case Definitions.ExpressionItemId.VariablePrefix, Definitions.ExpressionItemId.TypePrefix
                     Dim value As String
-                    value = context.ClassTypeTag
+                    value = typeTags.ClassTypeTag
                     If value = "" Then value = "obj"
                     result = result.Replace(hashtableValue.Name, value)
 
@@ -284,15 +283,15 @@ Friend Class NomenclatureRuleEditorPage
         If text <> "" Then
             result = text
 
-            Dim kindContext As TypeTagsEditor
-            kindContext = context.OptionsManager.GetPage(Of TypeTagsEditor)()
-            Dim optionsContext As ComponentTagsEditor
-            optionsContext = context.OptionsManager.GetPage(Of ComponentTagsEditor)()
+            Dim typeTags As TypeTagsEditor
+            typeTags = context.OptionsManager.GetPage(Of TypeTagsEditor)()
+            Dim componentTags As ComponentTagsEditor
+            componentTags = context.OptionsManager.GetPage(Of ComponentTagsEditor)()
             For Each hashtableValue As DocumentState In context.Placeholders.Values
                 ' Only IDE-level variables that occur in the text are replaced. Each replacement
                 ' works on the output of the one before it.
                 If hashtableValue.Level = Definitions.DeclarationKind2.Ide AndAlso result.IndexOf(hashtableValue.Name) <> -1 Then
-                    result = replaceInsertVariable(result, hashtableValue, kindContext, optionsContext)
+                    result = replaceInsertVariable(result, hashtableValue, typeTags, componentTags)
                 End If
             Next
         End If
@@ -340,7 +339,7 @@ Friend Class NomenclatureRuleEditorPage
     ''' "m_", then the selected case's sample, then "List".
     ''' </summary>
     Private Sub UpdateExample()
-        If isLoading Then
+        If isDataLoaded Then
             Dim example As String
             example = replaceInsertVariables(Prefix1TextBox.Text)
             example += replaceInsertVariables(Prefix2TextBox.Text)
@@ -358,13 +357,13 @@ Friend Class NomenclatureRuleEditorPage
     ''' </summary>
     Private Sub PrefixSuffixCaseRadio_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PrefixSuffixCaseRadio.CheckedChanged
         If PrefixSuffixCaseRadio.Enabled Then
-            EnableCondition(PrefixSuffixCaseRadio.Checked)
+            EnablePrefixSuffixCase(PrefixSuffixCaseRadio.Checked)
         End If
     End Sub
 
     Private Sub NameConditionRadio_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NameConditionRadio.CheckedChanged
         If NameConditionRadio.Enabled Then
-            EnableCondition1(NameConditionRadio.Checked)
+            EnableNameCondition(NameConditionRadio.Checked)
         End If
     End Sub
 
@@ -373,7 +372,7 @@ Friend Class NomenclatureRuleEditorPage
     ''' lost. Switching back selects the first case if none is selected. Until LoadRules sets
     ''' context, only the values change, not the enabled state.
     ''' </summary>
-    Private Sub EnableCondition(ByVal value As Boolean)
+    Private Sub EnablePrefixSuffixCase(ByVal value As Boolean)
         If value = False Then
             Prefix1TextBox.Text = ""
             Prefix2TextBox.Text = ""
@@ -392,7 +391,7 @@ Friend Class NomenclatureRuleEditorPage
     ''' <summary>
     ''' Switching away clears the condition panel's selections.
     ''' </summary>
-    Private Sub EnableCondition1(ByVal value As Boolean)
+    Private Sub EnableNameCondition(ByVal value As Boolean)
         If value = False Then
             ConditionPanel.ClearSelections()
         End If
@@ -404,7 +403,7 @@ Friend Class NomenclatureRuleEditorPage
 
     ''' <summary>
     ''' The add order fixes the combo indexes. Index 0, PascalCase, is the default here and in
-    ''' EnableCondition.
+    ''' EnablePrefixSuffixCase.
     ''' </summary>
     Private Sub InitComboBoxNameCase()
         CaseComboBox.Items.Clear()

@@ -11,10 +11,10 @@ Friend Class NomenclatureRulesOptionsPage
 #Region "IOptionsPage members"
 
     ''' <summary>
-    ''' Only the rules editor is applied here; the acronyms text is written back only in
+    ''' Only the rules editor is cleared here; the acronyms text is written back only in
     ''' SaveOptions.
     ''' </summary>
-    Private Sub IOptionsPage_ApplyChanges() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
         RulesEditor.ClearCollection()
     End Sub
 
@@ -24,7 +24,7 @@ Friend Class NomenclatureRulesOptionsPage
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_Name() As String Implements IOptionsPage.Description
+    Private ReadOnly Property Description() As String Implements IOptionsPage.Description
         Get
             Return _host.GetString("TextNomenclatureRulesReviewExplanation")
         End Get
@@ -38,7 +38,7 @@ Friend Class NomenclatureRulesOptionsPage
 
     Private Sub IOptionsPage_LoadOptions(ByVal Options As OptionsPageBase) Implements IOptionsPage.LoadOptions
         Dim opt As PageContext = CType(Options, PageContext)
-        ' The host is set only here, so Enable does nothing until options have been loaded.
+        ' The host is set only here, so SetReadOnly does nothing until options have been loaded.
         _host = opt.Host
 
         ' Strings
@@ -73,20 +73,20 @@ Friend Class NomenclatureRulesOptionsPage
         AllowedAcronymsBox.Text = opt.AllowedAcronyms
     End Sub
 
-    Private Sub IOptionsPage_Enable(ByVal Enable As Boolean) Implements IOptionsPage.SetReadOnly
+    Private Sub SetReadOnly(ByVal IsReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
         If _host Is Nothing Then
             Return
         End If
 
-        _host.ThemeManager.SetControlEnabled(NomenclatureGroup, Not Enable)
+        _host.ThemeManager.SetControlEnabled(NomenclatureGroup, Not IsReadOnly)
 
-        RulesEditor.ShowNewSimpleItemDialog(Not Enable)
+        RulesEditor.ShowNewSimpleItemDialog(Not IsReadOnly)
 
-        _host.ThemeManager.SetControlEnabled(AllowedAcronymsLabel, Not Enable)
-        _host.ThemeManager.SetControlEnabled(AllowedAcronymsBox, Not Enable)
+        _host.ThemeManager.SetControlEnabled(AllowedAcronymsLabel, Not IsReadOnly)
+        _host.ThemeManager.SetControlEnabled(AllowedAcronymsBox, Not IsReadOnly)
     End Sub
 
-    Private Sub IOptionsPage_SaveOptions(ByVal Options As OptionsPageBase, ByRef EndOfEdit As Boolean, ByRef ErrorMessage As String) _
+    Private Sub IOptionsPage_SaveOptions(ByVal Options As OptionsPageBase, ByRef Cancel As Boolean, ByRef ErrorMessage As String) _
         Implements IOptionsPage.SaveOptions
         Dim opt As PageContext = CType(Options, PageContext)
 
@@ -97,10 +97,10 @@ Friend Class NomenclatureRulesOptionsPage
         opt.AllowedAcronyms = AllowedAcronymsBox.Text
     End Sub
 
-    Private Sub IOptionsPage_UpdateValues(ByVal Tokens As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
+    Private Sub SetPageHosts(ByVal Pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub IOptionsPage_UpdateControls(ByVal Value As Object) Implements IOptionsPage.Navigate
+    Private Sub Navigate(ByVal Target As Object) Implements IOptionsPage.Navigate
     End Sub
 
 #End Region

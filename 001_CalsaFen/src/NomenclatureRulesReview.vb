@@ -12,13 +12,13 @@ Friend MustInherit Class NomenclatureRule
     Protected Const AffixCaseRuleType As String = "1"
     Protected Const NameLengthRuleType As String = "2"
 
-    Protected MustOverride Function IsEnabled() As Boolean
+    Protected MustOverride Function ContainsVariables() As Boolean
 
     ''' <summary>
     ''' Returns False only to stop the whole review; every caller turns False into cancel.
-    ''' record is Nothing unless IsEnabled returned True.
+    ''' record is Nothing unless ContainsVariables returned True.
     ''' </summary>
-    Protected MustOverride Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As Definitions.RuleKind, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
+    Protected MustOverride Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As Definitions.RuleKind, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
 
     Protected Sub New(ByVal host As AddInHost)
         MyBase.New(host, RuleNodeName)
@@ -32,10 +32,10 @@ Friend MustInherit Class NomenclatureRule
     ''' Tries the "Name" property first, then Properties.Item("Name").Value. Returns "" rather
     ''' than Nothing when neither lookup yields a value.
     ''' </summary>
-    Protected Function GetName(ByVal locator As Definitions.RuleKind, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As String
-        Dim value As Object = Me.GetRuleValue(locator, "Name", "", AddInSupport.PropertyKind.Text, solution, name1, name2, project, name3, name4, configuration, reference, projectItem, designer, control, codeItem)
+    Protected Function GetName(ByVal locator As Definitions.RuleKind, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As String
+        Dim value As Object = Me.GetRuleValue(locator, "Name", "", AddInSupport.PropertyKind.Text, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, projectItem, designer, control, codeItem)
         If value Is Nothing Then
-            value = Me.GetRuleValue(locator, "Properties.Item(""Name"").Value", "", AddInSupport.PropertyKind.Text, solution, name1, name2, project, name3, name4, configuration, reference, projectItem, designer, control, codeItem)
+            value = Me.GetRuleValue(locator, "Properties.Item(""Name"").Value", "", AddInSupport.PropertyKind.Text, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, projectItem, designer, control, codeItem)
         End If
         Dim result As String
         If value Is Nothing Then
@@ -47,11 +47,11 @@ Friend MustInherit Class NomenclatureRule
     End Function
 
     ''' <summary>
-    ''' Returns what IsEnabled returns, that is, True when the rule's values contain variables.
+    ''' Returns what ContainsVariables returns, that is, True when the rule's values contain variables.
     ''' UsesExtendedReview stops at the first rule for which this is True.
     ''' </summary>
-    Friend Function IsViolated() As Boolean
-        Dim result As Boolean = Me.IsEnabled()
+    Friend Function UsesVariables() As Boolean
+        Dim result As Boolean = Me.ContainsVariables()
         Return result
     End Function
 
@@ -106,18 +106,18 @@ Friend MustInherit Class NomenclatureRule
 
     ''' <summary>
     ''' Returns True when the rule does not target the item or EvaluateAll fails, so a rule that
-    ''' does not apply never stops the review. The record is built only when IsEnabled is True;
+    ''' does not apply never stops the review. The record is built only when ContainsVariables is True;
     ''' otherwise Evaluate receives Nothing.
     ''' </summary>
-    Friend Function Validate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal typeTags As TypeTagsEditor, ByVal componentTags As ComponentTagsEditor, ByVal locator As Definitions.RuleKind, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
+    Friend Function Validate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal typeTags As TypeTagsEditor, ByVal componentTags As ComponentTagsEditor, ByVal locator As Definitions.RuleKind, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
         Dim result As Boolean = True
         Dim record As ParsedRecord = Nothing
 
-        If Me.MatchesTarget(locator, control, codeItem) AndAlso Me.EvaluateAll(locator, solution, name1, name2, project, name3, name4, configuration, reference, projectItem, designer, control, codeItem) Then
-            If Me.IsEnabled() Then
+        If Me.MatchesTarget(locator, control, codeItem) AndAlso Me.EvaluateAll(locator, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, projectItem, designer, control, codeItem) Then
+            If Me.ContainsVariables() Then
                 record = Me.CreateRecord(review, typeTags, componentTags, projectItem, control, codeItem)
             End If
-            result = Me.Evaluate(review, context, locator, record, solution, name1, name2, project, name3, name4, configuration, reference, projectItem, scope, designer, control, codeItem)
+            result = Me.Evaluate(review, context, locator, record, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, projectItem, scope, designer, control, codeItem)
         End If
         Return result
     End Function
@@ -155,7 +155,7 @@ Friend Class NameLengthRule
         _condition = New ItemCondition(host)
     End Sub
 
-    Friend ReadOnly Property Level() As ItemCondition
+    Friend ReadOnly Property Condition() As ItemCondition
         Get
             Return _condition
         End Get
@@ -167,14 +167,14 @@ Friend Class NameLengthRule
     ''' </summary>
     Protected Overrides Sub WriteNode(ByVal node As XmlNode)
         Dim conditionNode As XmlNode = node.SelectSingleNode(ConditionNodeName)
-        Me.Level.LoadFromXml(conditionNode)
+        Me.Condition.LoadFromXml(conditionNode)
     End Sub
 
     Protected Overrides Sub WriteTo(ByVal writer As XmlTextWriter)
         ' The Type value is written first so that Create can choose the subclass when the rule
         ' is loaded.
         OptionsPageBase.WriteValue(writer, TypeAttribute, NameLengthRuleType)
-        Me.Level.SaveToXml(writer, ConditionNodeName)
+        Me.Condition.SaveToXml(writer, ConditionNodeName)
     End Sub
 
     ''' <summary>
@@ -182,9 +182,9 @@ Friend Class NameLengthRule
     ''' For "NameLength", the name "btnOk" is compared as 5. A failed condition is reported with
     ''' the rule title only.
     ''' </summary>
-    Protected Overrides Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As Definitions.RuleKind, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
+    Protected Overrides Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As Definitions.RuleKind, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
         Dim result As Boolean = True
-        Dim actualName As String = GetName(locator, solution, name1, name2, project, name3, name4, configuration, reference, projectItem, designer, control, codeItem)
+        Dim actualName As String = GetName(locator, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, projectItem, designer, control, codeItem)
         Dim description As String
         Dim conditionResult As ParseResult = Nothing
 
@@ -199,7 +199,7 @@ Friend Class NameLengthRule
                 description = Me.GetDisplayTitle()
                 ' AddResultNode's return becomes this method's result, and False makes the
                 ' caller stop the review.
-                result = Me.AddResultNode(CType(review, ReviewItem), locator, name1, name2, project, name3, name4, Nothing, projectItem, scope, designer, control, codeItem, "", 0, description)
+                result = Me.AddResultNode(CType(review, ReviewItem), locator, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, Nothing, projectItem, scope, designer, control, codeItem, "", 0, description)
             End If
         End If
         Return result
@@ -211,7 +211,7 @@ Friend Class NameLengthRule
     ''' unchanged. When nothing needs expanding, the original set is compared directly.
     ''' </summary>
     Private Function EvaluateNameCondition(ByVal actualName As String, ByVal record As ParsedRecord) As ParseResult
-        Dim values As PropertyValueSet = Me.Level.Values
+        Dim values As PropertyValueSet = Me.Condition.Values
         Dim expanded As PropertyValueSet
         Dim newValue As PropertyValue
         Dim text As String
@@ -245,9 +245,9 @@ Friend Class NameLengthRule
     ''' True when any listed condition value contains variables, or the single value when the
     ''' list is empty. This decides whether Validate builds the record those variables need.
     ''' </summary>
-    Protected Overrides Function IsEnabled() As Boolean
+    Protected Overrides Function ContainsVariables() As Boolean
         Dim result As Boolean = False
-        Dim values As PropertyValueSet = Me.Level.Values
+        Dim values As PropertyValueSet = Me.Condition.Values
 
         If values.MultipleValues.Count > 0 Then
             For Each value As PropertyValue In values.MultipleValues
@@ -350,7 +350,7 @@ Friend Class AffixCaseRule
     End Function
 
     Protected Overrides Sub WriteNode(ByVal node As XmlNode)
-        ' Missing values default to "". IsEnabled and InternalCheck call string methods on the
+        ' Missing values default to "". ContainsVariables and InternalCheck call string methods on the
         ' affixes and rely on this.
         Me.Prefix1 = OptionsPageBase.ReadValue(node, Prefix1Key, "")
         Me.Prefix2 = OptionsPageBase.ReadValue(node, Prefix2Key, "")
@@ -370,17 +370,17 @@ Friend Class AffixCaseRule
         OptionsPageBase.WriteValue(writer, Suffix2Key, Me.Suffix2)
     End Sub
 
-    Protected Overrides Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As Definitions.RuleKind, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal name1 As String, ByVal name2 As String, ByVal project As ProjectInfo, ByVal name3 As String, ByVal name4 As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
+    Protected Overrides Function Evaluate(ByVal review As NomenclatureRulesReview, ByVal context As PageContext, ByVal locator As Definitions.RuleKind, ByVal record As ParsedRecord, ByVal solution As SolutionManager, ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, ByVal configuration As EnvDTE.Configuration, ByVal reference As ReferenceInfo, ByVal projectItem As ProjectItemWrapper, ByVal scope As ScopeFlags, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem) As Boolean
         Dim result As Boolean = True
         Dim message As String
-        Dim actualName As String = Me.GetName(locator, solution, name1, name2, project, name3, name4, configuration, reference, projectItem, designer, control, codeItem)
+        Dim actualName As String = Me.GetName(locator, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, projectItem, designer, control, codeItem)
 
         message = Me.InternalCheck(review, context, actualName, record)
         If message <> "" Then
             ' The message from InternalCheck is added to the rule title in parentheses. A
             ' Nothing message equals "" in Visual Basic, so an empty name is never reported.
             Dim description As String = Me.GetDisplayTitle() & " (" & message & ")"
-            result = Me.AddResultNode(CType(review, ReviewItem), locator, name1, name2, project, name3, name4, Nothing, projectItem, scope, designer, control, codeItem, "", 0, description)
+            result = Me.AddResultNode(CType(review, ReviewItem), locator, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, Nothing, projectItem, scope, designer, control, codeItem, "", 0, description)
         End If
         Return result
     End Function
@@ -390,7 +390,7 @@ Friend Class AffixCaseRule
     ''' is not considered. A True result makes Validate build the ParsedRecord the variables are
     ''' expanded from. The affixes must not be Nothing; loading sets each missing one to "".
     ''' </summary>
-    Protected Overrides Function IsEnabled() As Boolean
+    Protected Overrides Function ContainsVariables() As Boolean
         Dim result As Boolean
 
         ' Check if one item of the name is going to be checked
@@ -648,7 +648,7 @@ Friend Class NomenclatureRulesReview
         Dim context As PageContext = CType(CObj(page), PageContext)
 
         For Each rule In context.Rules
-            result = rule.IsViolated()
+            result = rule.UsesVariables()
             If result Then
                 Exit For
             End If
@@ -704,9 +704,9 @@ Friend Class NomenclatureRulesReview
             For Each name As String In names
                 If _activeRules IsNot Nothing Then
                     For Each rule As NomenclatureRule In _activeRules
-                        ' Each locator fills its own name slot: name1 for
-                        ' SolutionConfiguration, name2 for SolutionPlatform, name3 for
-                        ' ProjectConfiguration and name4 for ProjectPlatform.
+                        ' Each locator fills its own name slot: solutionConfigurationName for
+                        ' SolutionConfiguration, solutionPlatformName for SolutionPlatform, projectConfigurationName for
+                        ' ProjectConfiguration and projectPlatformName for ProjectPlatform.
                         cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.SolutionBuildConfigurationName, _solution, name, "", Nothing, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                         ' cancel is overwritten for every rule, so a passing rule sets it back
                         ' to False.
@@ -727,7 +727,7 @@ Friend Class NomenclatureRulesReview
             For Each name As String In names
                 If _activeRules IsNot Nothing Then
                     For Each rule As NomenclatureRule In _activeRules
-                        ' Solution platform names go in the name2 slot.
+                        ' Solution platform names go in the solutionPlatformName slot.
                         cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.SolutionBuildPlatformName, _solution, "", name, Nothing, "", "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                         If cancel Then
                             Exit For
@@ -757,7 +757,7 @@ Friend Class NomenclatureRulesReview
             For Each name As String In names
                 If _activeRules IsNot Nothing Then
                     For Each rule As NomenclatureRule In _activeRules
-                        ' Project configuration names go in the name3 slot, together with
+                        ' Project configuration names go in the projectConfigurationName slot, together with
                         ' their project.
                         cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.ProjectConfiguration, _solution, "", "", project, name, "", Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                         If cancel Then
@@ -776,7 +776,7 @@ Friend Class NomenclatureRulesReview
         For Each name As String In names
             If _activeRules IsNot Nothing Then
                 For Each rule As NomenclatureRule In _activeRules
-                    ' Project platform names go in the name4 slot, together with their
+                    ' Project platform names go in the projectPlatformName slot, together with their
                     ' project.
                     cancel = Not rule.Validate(Me, CType(CObj(page), PageContext), _typeTagsEditor, _componentTagsEditor, Definitions.RuleKind.ProjectBuildPlatformName, _solution, "", "", project, "", name, Nothing, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
                     If cancel Then

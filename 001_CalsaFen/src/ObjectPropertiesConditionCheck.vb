@@ -24,10 +24,10 @@ Friend Class ObjectPropertiesConditionCheck
 #End Region
 
 #Region "Constructors"
-    Friend Sub New(ByVal vsHelper As AddInHost)
-        MyBase.New(vsHelper)
+    Friend Sub New(ByVal host As AddInHost)
+        MyBase.New(host)
 
-        Me.condition = New ItemCondition(vsHelper)
+        Me.condition = New ItemCondition(host)
     End Sub
 #End Region
 
@@ -38,31 +38,31 @@ Friend Class ObjectPropertiesConditionCheck
     ''' caller goes on.
     ''' </summary>
     Friend Function Evaluate(ByVal review As ProgrammingRulesReviewCheck, ByVal kind As RuleKind, _
-            ByVal reviewManager As SolutionManager, _
-            ByVal projectName As String, ByVal projectItemFullName As String, ByVal project As ProjectInfo, _
-            ByVal config As EnvDTE.Configuration, ByVal solutionFullName As String, ByVal platform As String, _
-            ByVal selectedProjectItem As ReferenceInfo, ByVal selectedCodeElement As ProjectItemWrapper, ByVal changeSet As ScopeFlags, _
-            ByVal selectedLine As DesignerContext, ByVal selectedFunction As ControlWrapper, ByVal selectedRegion As CodeModelItem) As Boolean
+            ByVal solution As SolutionManager, _
+            ByVal solutionConfigurationName As String, ByVal solutionPlatformName As String, ByVal project As ProjectInfo, _
+            ByVal configuration As EnvDTE.Configuration, ByVal projectConfigurationName As String, ByVal projectPlatformName As String, _
+            ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, ByVal scope As ScopeFlags, _
+            ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
         Dim result As Boolean = True
         Dim objectPropertiesConditionDescription As String
         Dim evaluation As ParseResult
-        If MatchesTarget(kind, selectedFunction, selectedRegion) AndAlso _
-            EvaluateAll(kind, reviewManager, projectName, projectItemFullName, project, solutionFullName, _
-            platform, config, selectedProjectItem, selectedCodeElement, selectedLine, selectedFunction, selectedRegion) Then
+        If MatchesTarget(kind, control, element) AndAlso _
+            EvaluateAll(kind, solution, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, _
+            projectPlatformName, configuration, reference, item, designer, control, element) Then
 
             evaluation.IsValid = EvaluateNode(kind, _
-                Me.condition, reviewManager, projectName, _
-                projectItemFullName, project, solutionFullName, platform, config, selectedProjectItem, selectedCodeElement, _
-                selectedLine, selectedFunction, selectedRegion)
+                Me.condition, solution, solutionConfigurationName, _
+                solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, item, _
+                designer, control, element)
 
             'Checks object properties condition
             If Not evaluation.IsValid Then
                 ' The rule's own display title becomes the description of the reported violation.
                 objectPropertiesConditionDescription = Me.GetDisplayTitle()
 
-                result = AddResultNode(DirectCast(review, ReviewItem), kind, projectName, projectItemFullName, project, solutionFullName, _
-                    platform, selectedProjectItem, selectedCodeElement, _
-                    changeSet, selectedLine, selectedFunction, selectedRegion, evaluation.Text, evaluation.Code, _
+                result = AddResultNode(DirectCast(review, ReviewItem), kind, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, _
+                    projectPlatformName, reference, item, _
+                    scope, designer, control, element, evaluation.Text, evaluation.Code, _
                     objectPropertiesConditionDescription)
             End If
         End If
@@ -80,7 +80,7 @@ Friend Class ObjectPropertiesConditionCheck
     End Sub
 
     Protected Overrides Sub WriteTo(ByVal xml As System.Xml.XmlTextWriter)
-        OptionsPageBase.WriteValue(xml, ProgrammingRuleBase.TypeAttributeName, "1")
+        OptionsPageBase.WriteValue(xml, ProgrammingRuleBase.TypeAttributeName, ProgrammingRuleBase.KindOneValue)
         Me.IsEnabled.SaveToXml(xml, ConditionNodeName)
     End Sub
 #End Region

@@ -401,7 +401,7 @@ Partial Class OperationScopeSelector
         End If
     End Sub
 
-    Friend Sub ApplySelectionChange() Implements ICommandHost.Initialize
+    Friend Sub Initialize() Implements ICommandHost.Initialize
     End Sub
 
     Private Sub ApplyOptions(ByVal options As OptionFlags)

@@ -30,17 +30,17 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
     ''' <summary>
     ''' The language flag picks both the value keyword and the display name.
     ''' </summary>
-    Private m_codeElementKind As ExecutionFlags
+    Private m_language As ExecutionFlags
     Private m_fieldDeclarationAbovePropertyDeclaration As Boolean = False
     Private m_propertyValueParameterNomenclature As String
     Private m_propertyFieldNomenclature As String
     Private m_resultVariableNomenclature As String
 
-    Friend Sub New(ByVal addin As AddInHost, ByVal xmlRoot As String, ByVal config As Definitions.ResourceProvider, ByVal codeElementKind As ExecutionFlags, ByVal id As Integer)
+    Friend Sub New(ByVal addin As AddInHost, ByVal xmlRoot As String, ByVal config As Definitions.ResourceProvider, ByVal languageFlag As ExecutionFlags, ByVal id As Integer)
         MyBase.New(addin, xmlRoot, config, "", "TextNone", id, AddInSupport.OptionsCategory.Assistants)
 
-        m_codeElementKind = codeElementKind
-        m_propertyValueParameterNomenclature = LanguageSyntax.ValueKeyword(codeElementKind)
+        m_language = languageFlag
+        m_propertyValueParameterNomenclature = LanguageSyntax.ValueKeyword(languageFlag)
         ' The default prefix is an underscore plus the company initials, so initials "AB" give
         ' "_AB".
         m_propertyFieldNomenclature = "_" & addin.Placeholders()(Definitions.ExpressionItemId.Initials).GetValue()
@@ -49,7 +49,7 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
 
     Friend Overrides ReadOnly Property Title() As String
         Get
-            Return LanguageNameMap.GetDisplayName(Me.Host, m_codeElementKind, AddInSupport.DisplayScope.Default)
+            Return LanguageNameMap.GetDisplayName(Me.Host, m_language, AddInSupport.DisplayScope.Default)
         End Get
     End Property
 
@@ -63,7 +63,7 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
         m_propertyValueParameterNomenclature = OptionsPageBase.ReadValue(xmlElement, XML_PROPERTY_VALUE_PARAMETER_NOMENCLATURE, m_propertyValueParameterNomenclature)
         ' Only this setting falls back to the language's value keyword when the stored text is
         ' empty. An empty field prefix or result variable name is kept as read.
-        If m_propertyValueParameterNomenclature = "" Then m_propertyValueParameterNomenclature = LanguageSyntax.ValueKeyword(m_codeElementKind)
+        If m_propertyValueParameterNomenclature = "" Then m_propertyValueParameterNomenclature = LanguageSyntax.ValueKeyword(m_language)
         m_propertyFieldNomenclature = OptionsPageBase.ReadValue(xmlElement, XML_PROPERTY_FIELD_NOMENCLATURE, m_propertyFieldNomenclature)
         m_resultVariableNomenclature = OptionsPageBase.ReadValue(xmlElement, XML_RESULT_VARIABLE_NOMENCLATURE, m_resultVariableNomenclature)
     End Sub
@@ -85,7 +85,7 @@ Friend MustInherit Class NewMethodAssistantOptionsBase
 
     Friend ReadOnly Property Language() As ExecutionFlags
         Get
-            Return m_codeElementKind
+            Return m_language
         End Get
     End Property
 

@@ -7,7 +7,7 @@ Friend Class OptionsTabPage
 
     Private _appObject As AddInHost
     Private _readonlyVisible As Boolean = False           ' True when the CheckReadOnly checkbox is visible
-    Private _checkReadOnlyClicked As Boolean = False      ' Used to suppress the events of the CheckReadOnly checkbox
+    Private _settingReadOnlyChecked As Boolean = False    ' Used to suppress the events of the CheckReadOnly checkbox
 
     ' Forward the selection of a node
     Private Sub TreeViewFeatures_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeViewFeatures.AfterSelect
@@ -59,7 +59,7 @@ Friend Class OptionsTabPage
     ' Raise an event when the Checked status changed
     Private Sub CheckBoxReadOnly_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBoxReadOnly.CheckedChanged
         Try
-            If Not _checkReadOnlyClicked Then
+            If Not _settingReadOnlyChecked Then
                 RaiseEvent ReadOnlyChanged(CheckBoxReadOnly.Checked)
             End If
         Catch ex As Exception
@@ -95,10 +95,10 @@ Friend Class OptionsTabPage
             ' The flag is raised before Checked changes, so CheckedChanged skips ReadOnlyChanged.
             ' Finally clears it even on an exception, otherwise later user clicks would raise
             ' nothing.
-            _checkReadOnlyClicked = True
+            _settingReadOnlyChecked = True
             Me.CheckBoxReadOnly.Checked = isChecked
         Finally
-            _checkReadOnlyClicked = False
+            _settingReadOnlyChecked = False
         End Try
     End Sub
 

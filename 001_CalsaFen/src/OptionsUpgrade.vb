@@ -731,18 +731,18 @@ Friend Class OptionsUpgrade
 
     Private Function ConvertWildcards(ByVal pattern As String, ByVal flags As FindOption) As String
 
-        Dim xx As String
-        xx = pattern
+        Dim result As String
+        result = pattern
 
         ' This runs only when the Wildcards flag is set. "?" becomes ".+" and "*" becomes ".*", so
         ' "Msg*Box" becomes "Msg.*Box". No other character is escaped.
         If (flags And FindOption.Wildcards) <> 0 Then
             ' Wildcards to regular expression
-            xx = xx.Replace("?", ".+")
-            xx = xx.Replace("*", ".*")
+            result = result.Replace("?", ".+")
+            result = result.Replace("*", ".*")
         End If
 
-        Return xx
+        Return result
     End Function
 
     ''' <summary>
@@ -750,10 +750,10 @@ Friend Class OptionsUpgrade
     ''' text. "MY_PROCEDURE_NAME_X" becomes "MY_CODE_ELEMENT_NAME_X". No search string is a
     ''' substring of another, so their order does not change the result.
     ''' </summary>
-    Private Function ReplaceOldTokens(ByVal regularExpression As String) As String
+    Private Function ReplaceOldTokens(ByVal text As String) As String
         ' Replace certain tokens
         Dim result As String
-        result = regularExpression
+        result = text
         result = result.Replace("PROJECT_ITEM_NAME", "PROJECT_ITEM_FILENAME")
         result = result.Replace("NAMESPACE_FULL_NAME", "CODE_ELEMENT_FULL_NAME")
         result = result.Replace("NAMESPACE_NAME", "CODE_ELEMENT_NAME")
@@ -1128,19 +1128,19 @@ Friend Class OptionsUpgrade
         Return text
     End Function
 
-    Private Sub AddTypeTag(ByVal xmlParentNode As XmlNode, ByVal ruleConfiguration As TypeTagsEditor, ByVal innerNodeName As String)
-        Dim regularExpression As String
+    Private Sub AddTypeTag(ByVal xmlParentNode As XmlNode, ByVal typeTags As TypeTagsEditor, ByVal innerNodeName As String)
+        Dim tagText As String
         Dim tag As ItemTypeTag
 
-        regularExpression = Me.ReadLanguageText(xmlParentNode, innerNodeName)
+        tagText = Me.ReadLanguageText(xmlParentNode, innerNodeName)
         ' Only resource tables with a non-empty tag in the old file become type tags. The assembly
         ' name is left empty because the old format stored none.
-        If regularExpression <> "" Then
+        If tagText <> "" Then
             tag = New ItemTypeTag()
             tag.AssemblyName = ""
             tag.TypeName = innerNodeName
-            tag.Tag = regularExpression
-            ruleConfiguration.TypeTags.Add(tag)
+            tag.Tag = tagText
+            typeTags.TypeTags.Add(tag)
         End If
     End Sub
 
@@ -1374,7 +1374,7 @@ Friend Class OptionsUpgrade
     End Function
 
     Private Function GetTextOperator(ByVal xmlNode As XmlNode, ByVal reviewKind As TextReviewKind, ByVal options As FindOption) As CountOperatorKind
-        Dim ruleId As CountOperatorKind
+        Dim textOperator As CountOperatorKind
         Select Case reviewKind
             ' Wildcard text has already been turned into a regular expression, so wildcard and
             ' regex reviews both use the plain regex operators. Only literal text gets the
@@ -1382,26 +1382,26 @@ Friend Class OptionsUpgrade
             Case TextReviewKind.Forbidden
                 ' Forbidden text
                 If (options And FindOption.Wildcards) <> 0 Then
-                    ruleId = CountOperatorKind.OperatorNotMatching
+                    textOperator = CountOperatorKind.OperatorNotMatching
                 ElseIf (options And FindOption.RegularExpression) <> 0 Then
-                    ruleId = CountOperatorKind.OperatorNotMatching
+                    textOperator = CountOperatorKind.OperatorNotMatching
                 Else
                     ' match everywhere except in strings
-                    ruleId = CountOperatorKind.NotMatchesOutsideStrings
+                    textOperator = CountOperatorKind.NotMatchesOutsideStrings
                 End If
             Case TextReviewKind.Mandatory
                 ' Mandatory text
                 If (options And FindOption.Wildcards) <> 0 Then
-                    ruleId = CountOperatorKind.OperatorMatching
+                    textOperator = CountOperatorKind.OperatorMatching
                 ElseIf (options And FindOption.RegularExpression) <> 0 Then
-                    ruleId = CountOperatorKind.OperatorMatching
+                    textOperator = CountOperatorKind.OperatorMatching
                 Else
                     ' match everywhere except in strings
-                    ruleId = CountOperatorKind.MatchesOutsideStrings
+                    textOperator = CountOperatorKind.MatchesOutsideStrings
                 End If
         End Select
 
-        Return ruleId
+        Return textOperator
     End Function
 
     Private Sub ImportTextReview(ByVal options As ReviewContext, ByVal xmlNode As XmlNode, ByVal reviewKind As TextReviewKind)
@@ -1792,11 +1792,11 @@ Friend Class OptionsUpgrade
     ''' element kind. Otherwise it returns Unspecified, which AddByScope skips. The access passed in
     ''' as value does not affect the result.
     ''' </summary>
-    Private Function GetAccessIfAllowed(ByVal language As ExecutionFlags, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal value As AccessLevel, ByVal defaultValueIfUnset As AccessLevel) As AccessLevel
+    Private Function GetAccessIfAllowed(ByVal language As ExecutionFlags, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal value As AccessLevel, ByVal requestedAccess As AccessLevel) As AccessLevel
         Dim newValue As AccessLevel
 
-        If Me.HasAccess(containerKind, elementKind, defaultValueIfUnset) Then
-            newValue = defaultValueIfUnset
+        If Me.HasAccess(containerKind, elementKind, requestedAccess) Then
+            newValue = requestedAccess
         Else
             newValue = AccessLevel.NotSet
         End If
@@ -1838,14 +1838,14 @@ Friend Class OptionsUpgrade
     ''' combined with it. For example, ReturnsValue Or NotExtern with Shared becomes ReturnsValue Or
     ''' NotExtern Or Shared. When the rules do not allow it, the context is returned unchanged.
     ''' </summary>
-    Private Function GetContextIfAllowed(ByVal language As ExecutionFlags, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal context As ChildContextKind, ByVal defaultValueIfUnset As ChildContextKind) As ChildContextKind
+    Private Function GetContextIfAllowed(ByVal language As ExecutionFlags, ByVal containerKind As DeclarationKind, ByVal elementKind As CodeElementKind, ByVal context As ChildContextKind, ByVal requestedContext As ChildContextKind) As ChildContextKind
         Dim newValue As ChildContextKind
-        If Me.HasContext(containerKind, elementKind, defaultValueIfUnset, language) Then
+        If Me.HasContext(containerKind, elementKind, requestedContext, language) Then
 
             If context = ChildContextKind.ccfAny Then
-                newValue = defaultValueIfUnset
+                newValue = requestedContext
             Else
-                newValue = context Or defaultValueIfUnset
+                newValue = context Or requestedContext
             End If
         Else
             newValue = context

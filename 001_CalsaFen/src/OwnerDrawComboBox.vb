@@ -11,23 +11,23 @@ Friend Class OwnerDrawComboBox
     Private p_ElementHost As AddInHost
 
     ''' <summary>Set the element host</summary>
-    Friend Sub SetHost(ByVal A_0 As AddInHost)
-        p_ElementHost = A_0
+    Friend Sub SetHost(ByVal host As AddInHost)
+        p_ElementHost = host
     End Sub
 
     ' Raised when an item of the ComboBox must be drawn
-    Private Sub fp_DrawItem(ByVal A_0 As Object, ByVal A_1 As DrawItemEventArgs) Handles Me.DrawItem
+    Private Sub fp_DrawItem(ByVal sender As Object, ByVal e As DrawItemEventArgs) Handles Me.DrawItem
         ' Until SetHost is called this handler draws nothing.
         If p_ElementHost IsNot Nothing Then
             Dim o_Text As String
             ' Index is -1 when no item is being drawn, so an empty string is passed rather than
             ' indexing Items.
-            If A_1.Index >= 0 Then
-                o_Text = Items(A_1.Index).ToString
+            If e.Index >= 0 Then
+                o_Text = Items(e.Index).ToString
             Else
                 o_Text = ""
             End If
-            p_ElementHost.ThemeManager.DrawListItem(A_1, o_Text, 0)
+            p_ElementHost.ThemeManager.DrawListItem(e, o_Text, 0)
         End If
     End Sub
 

@@ -35,11 +35,11 @@ Friend Class ProgrammingRulesReviewCheck
 #End Region
 
 #Region "Protected methods"
-    Protected Overrides Sub ConfigureRule(ByVal columnNames As RuleBuilder)
-        columnNames.SetName(ReviewName)
-        columnNames.SetTitleKey("TextProgrammingRulesReview")
-        columnNames.SetScope(ScopeFlags.Scope2 Or ScopeFlags.Scope4)
-        columnNames.SetImageIndex(40)
+    Protected Overrides Sub ConfigureRule(ByVal builder As RuleBuilder)
+        builder.SetName(ReviewName)
+        builder.SetTitleKey("TextProgrammingRulesReview")
+        builder.SetScope(ScopeFlags.Scope2 Or ScopeFlags.Scope4)
+        builder.SetImageIndex(40)
     End Sub
 
     Protected Overrides Function CreateContext() As SymbolNodeBase
@@ -163,7 +163,7 @@ Friend Class ProgrammingRulesReviewCheck
     ''' project properties, then references, then project files are checked, each only after the
     ''' previous one passed.
     ''' </summary>
-    Protected Overrides Sub CheckSubjectItems(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal selectedProjectItems As List(Of ReferenceInfo), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckSubjectItems(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal references As List(Of ReferenceInfo), ByRef cancel As Boolean)
         Dim value As Boolean = True
 
         If Not targetProject Is Nothing Then
@@ -172,7 +172,7 @@ Friend Class ProgrammingRulesReviewCheck
             If value Then
                 ' Nine arguments: references go through CheckItems only and are not applied one by
                 ' one.
-                value = CheckProgRules(selectedProjectItems, RuleKind.s, targetProject, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+                value = CheckProgRules(references, RuleKind.s, targetProject, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
             End If
 
             If value Then
@@ -189,7 +189,7 @@ Friend Class ProgrammingRulesReviewCheck
     ''' Three operator-only checks run in order, and a failure skips the rest. targetProject is
     ''' passed on even when it is Nothing.
     ''' </summary>
-    Protected Overrides Sub CheckProjectItemNames(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal selectedItems As List(Of ReferenceInfo), ByRef cancel As Boolean)
+    Protected Overrides Sub CheckProjectItemNames(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal references As List(Of ReferenceInfo), ByRef cancel As Boolean)
         Dim value As Boolean = True
 
         value = CheckProgRule(RuleKind.w, targetProject, Nothing, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
@@ -245,9 +245,9 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckItemCondition(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal selectedConfiguration As ReferenceInfo, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckItemCondition(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal reference As ReferenceInfo, ByRef cancel As Boolean)
         CheckProgRule(RuleKind.s, RuleKind.t, "", _
-            "", targetProject, Nothing, "", "", selectedConfiguration, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
+            "", targetProject, Nothing, "", "", reference, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
     End Sub
 
     Protected Overrides Sub CheckProjectItems(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByRef cancel As Boolean)
@@ -277,26 +277,26 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckElementFilter(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal selectedLine As DesignerContext, ByVal elements As NamedItemList, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckElementFilter(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal elements As NamedItemList, ByRef cancel As Boolean)
         Dim value As Boolean = True
 
         If Not selectedItem Is Nothing Then
             Dim projFile As ProjectInfo = selectedItem.Project()
             ' Without a designer context, neither check runs.
-            If Not projFile Is Nothing AndAlso Not selectedLine Is Nothing Then
-                Dim selectedClass As ControlWrapper = selectedLine.RootComponent()
+            If Not projFile Is Nothing AndAlso Not designer Is Nothing Then
+                Dim rootComponent As ControlWrapper = designer.RootComponent()
                 ' The RuleKind.y object-property check runs only when the root component is a
                 ' form. The element rules below still run otherwise, because value stays True.
-                If Not selectedClass Is Nothing AndAlso selectedClass.IsForm() Then
+                If Not rootComponent Is Nothing AndAlso rootComponent.IsForm() Then
                     value = CheckObjectProperties(RuleKind.y, "", _
                         "", projFile, "", "", Nothing, _
                         Nothing, selectedItem, _
-                        ScopeFlags.Scope2, selectedLine, selectedClass, Nothing)
+                        ScopeFlags.Scope2, designer, rootComponent, Nothing)
                 End If
                 If value Then
                     ' Nine arguments: elements go through CheckItems only.
                     value = CheckProgRules(elements, RuleKind.z, projFile, Nothing, selectedItem, _
-                        ScopeFlags.Scope2, selectedLine, Nothing, Nothing)
+                        ScopeFlags.Scope2, designer, Nothing, Nothing)
                 End If
             End If
         End If
@@ -306,16 +306,16 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckElementAttributes(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal selectedLine As DesignerContext, ByVal elements As NamedItemList, ByRef cancel As Boolean)
+    Protected Overrides Sub CheckElementAttributes(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal elements As NamedItemList, ByRef cancel As Boolean)
         Dim value As Boolean = True
 
         If Not selectedItem Is Nothing Then
             Dim projFile As ProjectInfo = selectedItem.Project()
             If Not projFile Is Nothing Then
-                ' selectedLine is passed on even when it is Nothing.
+                ' designer is passed on even when it is Nothing.
                 value = CheckProgRule(RuleKind.z, projFile, _
                     Nothing, selectedItem, _
-                    ScopeFlags.Scope2, selectedLine, _
+                    ScopeFlags.Scope2, designer, _
                     Nothing, Nothing)
             End If
         End If
@@ -325,8 +325,8 @@ Friend Class ProgrammingRulesReviewCheck
         End If
     End Sub
 
-    Protected Overrides Sub CheckControl(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal selectedLine As DesignerContext, ByVal selectedClass As ControlWrapper, ByRef cancel As Boolean)
-        If Not selectedClass Is Nothing AndAlso Not selectedItem Is Nothing Then
+    Protected Overrides Sub CheckControl(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByRef cancel As Boolean)
+        If Not control Is Nothing AndAlso Not selectedItem Is Nothing Then
             Dim projFile As ProjectInfo = selectedItem.Project()
             If Not projFile Is Nothing Then
                 ' The RuleKind.aa object properties are checked first, then the automation rules
@@ -336,44 +336,44 @@ Friend Class ProgrammingRulesReviewCheck
                                        "", projFile, Nothing, _
                                            "", "", Nothing, _
                                            selectedItem, _
-                                           ScopeFlags.Scope2, selectedLine, selectedClass, Nothing)
+                                           ScopeFlags.Scope2, designer, control, Nothing)
                 If Not cancel Then
                     cancel = Not CheckObjectProperties(RuleKind.ab, "", _
                                      "", projFile, "", _
                                      "", Nothing, _
-                                     Nothing, selectedItem, ScopeFlags.Scope2, selectedLine, selectedClass, Nothing)
+                                     Nothing, selectedItem, ScopeFlags.Scope2, designer, control, Nothing)
                 End If
             End If
         End If
     End Sub
 
-    Protected Overrides Sub CheckElement(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal selectedRegion As CodeModelItem, ByVal otherRegion As CodeModelItem, ByRef cancel As Boolean)
-        If Not selectedRegion Is Nothing AndAlso Not selectedItem Is Nothing Then
+    Protected Overrides Sub CheckElement(ByVal objects As OptionsPageBase, ByVal selectedItem As ProjectItemWrapper, ByVal element As CodeModelItem, ByVal parent As CodeModelItem, ByRef cancel As Boolean)
+        If Not element Is Nothing AndAlso Not selectedItem Is Nothing Then
             Dim procedures As List(Of CodeModelItem)
-            Dim regionType As AddInSupport.DeclarationKind
+            Dim elementKind As AddInSupport.DeclarationKind
             Dim kind As RuleKind
             Dim projFile As ProjectInfo = selectedItem.Project()
             If Not projFile Is Nothing Then
 
-                regionType = selectedRegion.GetKind()
+                elementKind = element.GetKind()
                 ' The rule kind comes from the region's code element kind, so this one method
                 ' serves every kind FromCodeElementKind maps.
-                kind = RuleNode.FromCodeElementKind(regionType)
+                kind = RuleNode.FromCodeElementKind(elementKind)
                 cancel = Not CheckObjectProperties(kind, "", _
                                 "", projFile, "", _
                                 "", Nothing, _
                                 Nothing, selectedItem, _
-                                ScopeFlags.Scope4, Nothing, Nothing, selectedRegion)
+                                ScopeFlags.Scope4, Nothing, Nothing, element)
 
                 If Not cancel Then
                     ' A Nothing parameter list skips the procedure check, leaving cancel as the
                     ' object-property check set it.
-                    procedures = selectedRegion.Parameters()
+                    procedures = element.Parameters()
                     If Not procedures Is Nothing Then
                         ' Eight arguments: each procedure is applied to the automation rules as
                         ' the region, then the operator is checked.
                         cancel = Not CheckProgRules(procedures, RuleKind.aw, projFile, selectedItem, ScopeFlags.Scope4, _
-                                    Nothing, Nothing, selectedRegion)
+                                    Nothing, Nothing, element)
                     End If
                 End If
             End If
@@ -417,9 +417,9 @@ Friend Class ProgrammingRulesReviewCheck
             ByVal objectFullName As String, ByVal objectProject As ProjectInfo, _
             ByVal parentName As String, ByVal parentFullName As String, _
             ByVal config As Configuration, _
-            ByVal selectedProjectItem As ReferenceInfo, ByVal selectedTreeItem As ProjectItemWrapper, _
-            ByVal changeSet As ScopeFlags, ByVal selectedLine As DesignerContext, _
-            ByVal selectedFunction As ControlWrapper, ByVal selectedRegion As CodeModelItem) As Boolean
+            ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, _
+            ByVal scope As ScopeFlags, ByVal designer As DesignerContext, _
+            ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
         Dim result As Boolean = True
 
         For Each obj As ProgrammingRuleBase In Me.ObjectPropertiesCriteria
@@ -427,8 +427,8 @@ Friend Class ProgrammingRulesReviewCheck
             result = condition.Evaluate(Me, objectType, Me.solution, _
                 objectName, objectFullName, _
                 objectProject, config, parentName, parentFullName, _
-                selectedProjectItem, selectedTreeItem, _
-                changeSet, selectedLine, selectedFunction, selectedRegion)
+                reference, item, _
+                scope, designer, control, element)
 
             If Not result Then
                 Exit For
@@ -445,16 +445,16 @@ Friend Class ProgrammingRulesReviewCheck
     Private Function CheckProgRule(ByVal ruletype As RuleKind, ByVal propertiesType As RuleKind, _
             ByVal elementToBeAnalysedName As String, ByVal elementFolderName As String, _
             ByVal targetProject As ProjectInfo, ByVal config As Configuration, _
-            ByVal projectPlatform As String, ByVal projectConfiguration As String, _
-            ByVal selectedProjectItem As ReferenceInfo, ByVal selectedCodeElement As ProjectItemWrapper, _
-            ByVal changeSet As ScopeFlags, ByVal selectedCodeLine As DesignerContext, _
-            ByVal selectedCodeElementBlock As ControlWrapper, ByVal selectedRegion As CodeModelItem) As Boolean
+            ByVal projectConfigurationName As String, ByVal projectPlatformName As String, _
+            ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, _
+            ByVal scope As ScopeFlags, ByVal designer As DesignerContext, _
+            ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
         Dim value As Boolean = True
 
         If propertiesType <> RuleKind.None Then
             value = CheckObjectProperties(propertiesType, elementToBeAnalysedName, elementFolderName, targetProject, _
-                projectPlatform, projectConfiguration, config, selectedProjectItem, selectedCodeElement, changeSet, _
-                selectedCodeLine, selectedCodeElementBlock, selectedRegion)
+                projectConfigurationName, projectPlatformName, config, reference, item, scope, _
+                designer, control, element)
         End If
 
         If value AndAlso ruletype <> RuleKind.None Then
@@ -463,9 +463,9 @@ Friend Class ProgrammingRulesReviewCheck
 
                 currautomcond.ApplyItems2(Me, ruletype, propertiesType, Me.solution, _
                                 elementToBeAnalysedName, elementFolderName, targetProject, _
-                                projectPlatform, projectConfiguration, _
-                                config, selectedProjectItem, _
-                                selectedCodeElement, selectedCodeLine, selectedCodeElementBlock, selectedRegion)
+                                projectConfigurationName, projectPlatformName, _
+                                config, reference, _
+                                item, designer, control, element)
             Next
         End If
 
@@ -477,20 +477,20 @@ Friend Class ProgrammingRulesReviewCheck
     ''' paired kind, and then the operator is checked. The first False is returned at once. Kinds
     ''' outside the Select Case apply nothing. Returns True with no rules, no items or RuleKind.None.
     ''' </summary>
-    Private Function CheckProgRules(ByVal projectItemFullNames As System.Collections.IEnumerable, _
+    Private Function CheckProgRules(ByVal items As System.Collections.IEnumerable, _
             ByVal objectType As RuleKind, ByVal targetProject As ProjectInfo, _
-            ByVal selectedTreeItem As ProjectItemWrapper, _
-            ByVal changeSet As ScopeFlags, ByVal selectedLine As DesignerContext, _
-            ByVal selectedFunction As ControlWrapper, ByVal selectedRegion As CodeModelItem) As Boolean
+            ByVal item As ProjectItemWrapper, _
+            ByVal scope As ScopeFlags, ByVal designer As DesignerContext, _
+            ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
         Dim value As Boolean = True
 
-        If objectType <> RuleKind.None AndAlso Not projectItemFullNames Is Nothing Then
+        If objectType <> RuleKind.None AndAlso Not items Is Nothing Then
             For Each rule As ProgrammingRuleBase In Me.AutomationCriteria
                 Dim currautomcond As ConditionRuleBase = DirectCast(rule, ConditionRuleBase)
 
-                value = currautomcond.CheckItems(Me, objectType, projectItemFullNames, Me.solution, _
-                    targetProject, selectedTreeItem, _
-                    changeSet, selectedLine, selectedFunction, selectedRegion)
+                value = currautomcond.CheckItems(Me, objectType, items, Me.solution, _
+                    targetProject, item, _
+                    scope, designer, control, element)
 
                 If value Then
 
@@ -499,61 +499,61 @@ Friend Class ProgrammingRulesReviewCheck
                     ' other item type throws InvalidCastException.
                     Select Case objectType
                         Case RuleKind.e
-                            For Each projectItemFullName As String In projectItemFullNames
+                            For Each projectItemFullName As String In items
                                 currautomcond.ApplyItems2(Me, RuleKind.e, RuleKind.f, Me.solution, _
                                                    projectItemFullName, "", Nothing, "", "", _
                                                    Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.g
-                            For Each folderFullName As String In projectItemFullNames
+                            For Each folderFullName As String In items
                                 currautomcond.ApplyItems2(Me, RuleKind.g, RuleKind.h, Me.solution, _
                                                                     "", folderFullName, Nothing, "", "", _
                                                                     Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.i
-                            For Each projectFile As ProjectInfo In projectItemFullNames
+                            For Each projectFile As ProjectInfo In items
                                 currautomcond.ApplyItems2(Me, RuleKind.i, RuleKind.j, Me.solution, _
                                                                "", "", projectFile, "", "", _
                                                                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.m
-                            For Each projectSubFolderFullName As String In projectItemFullNames
+                            For Each projectSubFolderFullName As String In items
                                 currautomcond.ApplyItems2(Me, RuleKind.m, RuleKind.n, Me.solution, _
                                                              "", "", targetProject, projectSubFolderFullName, "", _
                                                              Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.o
-                            For Each projectFileFullName As String In projectItemFullNames
+                            For Each projectFileFullName As String In items
                                 currautomcond.ApplyItems2(Me, RuleKind.o, RuleKind.p, Me.solution, _
                                                                "", "", targetProject, "", projectFileFullName, _
                                                                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.q
-                            For Each config As Configuration In projectItemFullNames
+                            For Each config As Configuration In items
                                 currautomcond.ApplyItems2(Me, RuleKind.q, RuleKind.r, Me.solution, _
                                                                 "", "", targetProject, config.ConfigurationName, config.PlatformName, _
                                                                 config, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.aw
-                            For Each procedure As CodeModelItem In projectItemFullNames
+                            For Each procedure As CodeModelItem In items
                                 ' The procedure is passed as the region, and the tree item as the
                                 ' code element.
                                 currautomcond.ApplyItems2(Me, RuleKind.aw, RuleKind.ax, Me.solution, _
                                                                 "", "", targetProject, "", "", _
-                                                                Nothing, Nothing, selectedTreeItem, Nothing, Nothing, procedure)
+                                                                Nothing, Nothing, item, Nothing, Nothing, procedure)
                             Next
                     End Select
 
                 End If
                 If value Then
-                    value = currautomcond.CheckOperator(Me, objectType, Me.solution, targetProject, selectedTreeItem, _
-                                           changeSet, selectedLine, selectedFunction, selectedRegion)
+                    value = currautomcond.CheckOperator(Me, objectType, Me.solution, targetProject, item, _
+                                           scope, designer, control, element)
                 End If
                 If Not value Then Return value
             Next
@@ -566,19 +566,19 @@ Friend Class ProgrammingRulesReviewCheck
     ''' Runs CheckItems only. Items are neither applied one by one nor followed by an operator
     ''' check.
     ''' </summary>
-    Private Function CheckProgRules(ByVal projectItemFullNames As System.Collections.IEnumerable, _
+    Private Function CheckProgRules(ByVal items As System.Collections.IEnumerable, _
             ByVal objectType As RuleKind, ByVal targetProject As ProjectInfo, _
-            ByVal selectedProjectItem As ReferenceInfo, ByVal selectedTreeItem As ProjectItemWrapper, _
-            ByVal changeSet As ScopeFlags, ByVal selectedLine As DesignerContext, _
-            ByVal selectedFunction As ControlWrapper, ByVal selectedRegion As CodeModelItem) As Boolean
+            ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, _
+            ByVal scope As ScopeFlags, ByVal designer As DesignerContext, _
+            ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
         Dim value As Boolean = True
 
-        If objectType <> RuleKind.None AndAlso Not projectItemFullNames Is Nothing Then
+        If objectType <> RuleKind.None AndAlso Not items Is Nothing Then
             For Each rule As ProgrammingRuleBase In Me.AutomationCriteria
                 Dim currautomcond As ConditionRuleBase = DirectCast(rule, ConditionRuleBase)
-                value = currautomcond.CheckItems(Me, objectType, projectItemFullNames, Me.solution, _
-                    targetProject, selectedTreeItem, _
-                    changeSet, selectedLine, selectedFunction, selectedRegion)
+                value = currautomcond.CheckItems(Me, objectType, items, Me.solution, _
+                    targetProject, item, _
+                    scope, designer, control, element)
 
                 If Not value Then Return value
             Next
@@ -592,16 +592,16 @@ Friend Class ProgrammingRulesReviewCheck
     ''' RuleKind.None guard.
     ''' </summary>
     Private Function CheckProgRule(ByVal objectType As RuleKind, ByVal targetProject As ProjectInfo, _
-            ByVal selectedProjectItem As ReferenceInfo, ByVal selectedCodeElement As ProjectItemWrapper, _
-            ByVal changeSet As ScopeFlags, ByVal selectedCodeLine As DesignerContext, _
-            ByVal selectedCodeElementBlock As ControlWrapper, ByVal selectedRegion As CodeModelItem) As Boolean
+            ByVal reference As ReferenceInfo, ByVal item As ProjectItemWrapper, _
+            ByVal scope As ScopeFlags, ByVal designer As DesignerContext, _
+            ByVal control As ControlWrapper, ByVal element As CodeModelItem) As Boolean
         Dim value As Boolean = True
 
         For Each rule As ProgrammingRuleBase In Me.AutomationCriteria
             Dim currautomcond As ConditionRuleBase = DirectCast(rule, ConditionRuleBase)
 
-            value = currautomcond.CheckOperator(Me, objectType, Me.solution, targetProject, selectedCodeElement, _
-                changeSet, selectedCodeLine, selectedCodeElementBlock, selectedRegion)
+            value = currautomcond.CheckOperator(Me, objectType, Me.solution, targetProject, item, _
+                scope, designer, control, element)
 
             If Not value Then Return value
         Next
@@ -640,16 +640,16 @@ Friend Class ProgrammingRulesReviewCheck
 
         ' A Nothing list counts as passed. The collection of loaded projects is checked first,
         ' then each project under RuleKind.j until one fails.
-        Dim subDirs As List(Of ProjectInfo) = Me.solution.GetLoadedProjects()
-        If Not subDirs Is Nothing Then
-            value = CheckProgRules(subDirs, _
+        Dim loadedProjects As List(Of ProjectInfo) = Me.solution.GetLoadedProjects()
+        If Not loadedProjects Is Nothing Then
+            value = CheckProgRules(loadedProjects, _
                                         RuleKind.i, Nothing, _
                                          Nothing, _
                                          ScopeFlags.Scope1, _
                                          Nothing, Nothing, Nothing)
 
             If value Then
-                For Each projectFile As ProjectInfo In subDirs
+                For Each projectFile As ProjectInfo In loadedProjects
                     value = CheckObjectProperties(RuleKind.j, "", _
                     "", projectFile, "", _
                     "", Nothing, _
