@@ -18,7 +18,7 @@ Partial Friend Class ProgrammingRulesReviewOptionsControl
     End Sub
 
 #Region "IOptionsPropertyPage"
-    Private Sub HelpKeyword() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
         Me.CollectionEditor.ClearCollection()
     End Sub
 
@@ -58,20 +58,20 @@ Partial Friend Class ProgrammingRulesReviewOptionsControl
                 New CollectionEditorControl.NodeItemFactory(AddressOf ProgrammingRuleBase.CreateFromXml))
     End Sub
 
-    Private Sub SetEnabled(ByVal value As Boolean) Implements IOptionsPage.SetReadOnly
+    Private Sub SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
         ' Allows calls made before Init, while host is still Nothing.
         If Me.host IsNot Nothing Then
-            Me.host.ThemeManager.SetControlsEnabled(Me.Controls, Not value)
+            Me.host.ThemeManager.SetControlsEnabled(Me.Controls, Not isReadOnly)
         End If
     End Sub
 
-    Private Sub LoadData(ByVal objects As OptionsPageBase, ByRef value As Boolean, ByRef propertyStatus As String) Implements IOptionsPage.SaveOptions
+    Private Sub SaveOptions(ByVal objects As OptionsPageBase, ByRef value As Boolean, ByRef propertyStatus As String) Implements IOptionsPage.SaveOptions
         Dim page As ReviewSession = DirectCast(objects, ReviewSession)
 
         Me.CollectionEditor.FilterCollectionItems(page.Rules, ItemRemoval.a)
     End Sub
 
-    Private Sub LoadLocalizedData(ByVal itemData As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
+    Private Sub SetPageHosts(ByVal pageHosts As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
 
     End Sub
 

@@ -891,7 +891,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                             ' not allowed in XML 1.0 character data.
                             If Not TypeOf (value) Is Char OrElse CType(value, Char) <> Chr(0) Then
                                 Try
-                                    valueText = CType(value, System.Object).ToString
+                                    valueText = value.ToString
                                 Catch ex As Exception
                                     If FilterHelper.IsFatalException(ex) Then Throw
                                 End Try
@@ -977,7 +977,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
                         Case AddInSupport.DeclarationKind.Property
 
                             ' Property
-                            Me.WriteMember(element, FileNameOption.Include, OverloadScope.Overloadable)
+                            Me.WriteMember(element, ParametersOption.Include, OverloadScope.Overloadable)
 
                         ' These are the kinds that GetKindName labels as constant, field or
                         ' enum item. Keep the two lists in step.
@@ -1159,11 +1159,11 @@ Friend MustInherit Class ProjectStructureXmlWriter
         If Not (element Is Nothing) Then
             ' The signature text becomes the MethodKind value.
             Dim methodKind As String = element.GetSignatureText
-            Me.WriteMember(element, methodKind, FileNameOption.Include, scope)
+            Me.WriteMember(element, methodKind, ParametersOption.Include, scope)
         End If
     End Sub
 
-    Private Sub WriteMember(ByVal element As CodeModelItem, ByVal parameterOption As FileNameOption, ByVal scope As OverloadScope)
+    Private Sub WriteMember(ByVal element As CodeModelItem, ByVal parameterOption As ParametersOption, ByVal scope As OverloadScope)
         If Not (element Is Nothing) Then
             ' An empty method kind means no MethodKind element is written, which is the case
             ' for properties.
@@ -1171,7 +1171,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         End If
     End Sub
 
-    Private Sub WriteMember(ByVal element As CodeModelItem, ByVal methodKind As String, ByVal parameterOption As FileNameOption, ByVal scope As OverloadScope)
+    Private Sub WriteMember(ByVal element As CodeModelItem, ByVal methodKind As String, ByVal parameterOption As ParametersOption, ByVal scope As OverloadScope)
 
         If Not (element Is Nothing) Then
 
@@ -1185,7 +1185,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
             Me.WriteAttributes(element.GetAttributes)
 
             ' Parameters
-            If parameterOption = FileNameOption.Include Then
+            If parameterOption = ParametersOption.Include Then
                 Me.WriteParameters(element.Parameters)
             End If
         End If
@@ -2047,7 +2047,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
     ''' <summary>
     ''' These values are only compared, never stored or written to the output.
     ''' </summary>
-    Private Enum FileNameOption
+    Private Enum ParametersOption
         Omit = 0
         Include = 1
     End Enum

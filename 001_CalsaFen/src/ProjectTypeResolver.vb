@@ -15,7 +15,7 @@ Friend Class ProjectTypeResolver
     ' ***********************************************************
     '  Find the type for an element.
     ' -----------------------------------------------------------
-    Friend Function ResolveType(ByVal TypeName As String, ByVal FileCodeModel As Definitions.DeclarationRole, ByVal File As ProjectItemWrapper, ByVal CodeElement As CodeModelItem, ByVal Point As EnvDTE.EditPoint, Optional ByVal Options As Definitions.ErrorPolicy = Definitions.ErrorPolicy.Silent) As ResolvedSymbol
+    Friend Function ResolveType(ByVal TypeName As String, ByVal Role As Definitions.DeclarationRole, ByVal File As ProjectItemWrapper, ByVal CodeElement As CodeModelItem, ByVal Point As EnvDTE.EditPoint, Optional ByVal Policy As Definitions.ErrorPolicy = Definitions.ErrorPolicy.Silent) As ResolvedSymbol
         Dim language As ExecutionFlags
         Dim project As ProjectInfo
         Dim result As ResolvedSymbol
@@ -35,11 +35,11 @@ Friend Class ProjectTypeResolver
                     ' FindInNamespace is passed twice by name: the first delegate binds the
                     ' assembly overload and the second binds the project and file overload, each
                     ' chosen by the delegate's signature.
-                    result = MyBase.Resolve(TypeName, language, FileCodeModel, project, File, CodeElement, New TypeResolver.AssemblyTypeLookup(AddressOf FindInNamespace), New TypeResolver.ScopedTypeLookup(AddressOf FindInNamespace))
+                    result = MyBase.Resolve(TypeName, language, Role, project, File, CodeElement, New TypeResolver.AssemblyTypeLookup(AddressOf FindInNamespace), New TypeResolver.ScopedTypeLookup(AddressOf FindInNamespace))
                 End If
             End If
         End If
-        If result Is Nothing AndAlso MyBase.Host.RunMode = Definitions.CommandDefinition.Yes AndAlso Options = Definitions.ErrorPolicy.Silent Then
+        If result Is Nothing AndAlso MyBase.Host.RunMode = Definitions.CommandDefinition.Yes AndAlso Policy = Definitions.ErrorPolicy.Silent Then
             ' Not found: build the error message
             Dim lineText As String
             lineText = EditHelper.GetLines(Point, 1)
@@ -73,9 +73,9 @@ Friend Class ProjectTypeResolver
     ' ***********************************************************
     '  Find a type inside a namespace in an assembly
     ' -----------------------------------------------------------
-    Private Function FindInNamespace(ByVal TypeName As String, ByVal DeclareType As Definitions.LookupMode2, ByVal Language As ExecutionFlags, ByVal Assembly As System.Reflection.Assembly) As ResolvedSymbol
+    Private Function FindInNamespace(ByVal TypeName As String, ByVal Mode As Definitions.LookupMode2, ByVal Language As ExecutionFlags, ByVal Assembly As System.Reflection.Assembly) As ResolvedSymbol
         Dim foundType As System.Type
-        foundType = ReflectionHelper.FindType(MyBase.Host, Assembly, TypeName, DeclareType)
+        foundType = ReflectionHelper.FindType(MyBase.Host, Assembly, TypeName, Mode)
         If Not foundType Is Nothing Then
             FindInNamespace = New ResolvedSymbol(foundType)
         End If
@@ -84,7 +84,7 @@ Friend Class ProjectTypeResolver
     ' ***********************************************************
     '  Find a type inside a namespace in source files
     ' -----------------------------------------------------------
-    Private Function FindInNamespace(ByVal TypeName As String, ByVal DeclareType As Definitions.LookupMode2, ByVal Language As ExecutionFlags, ByVal Project As ProjectInfo, ByVal File As ProjectItemWrapper) As ResolvedSymbol
+    Private Function FindInNamespace(ByVal TypeName As String, ByVal Mode As Definitions.LookupMode2, ByVal Language As ExecutionFlags, ByVal Project As ProjectInfo, ByVal File As ProjectItemWrapper) As ResolvedSymbol
         ' First search in namespaces declared in the same file
         ' Search then namespaces visible from the project
         Dim items As List(Of CodeModelItem)

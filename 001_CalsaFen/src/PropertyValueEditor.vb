@@ -13,7 +13,7 @@ Imports System.Xml.Serialization
 ''' reads and writes whichever one is visible.
 ''' </summary>
 Friend Class PropertyValueEditor
-    Private pDialogEx As AddInHost
+    Private _host As AddInHost
 
     Friend Enum EditorKind
         None = 0
@@ -24,9 +24,9 @@ Friend Class PropertyValueEditor
 
 #Region "New"
 
-    Friend Sub BindContext(ByVal dialog As AddInHost)
-        pDialogEx = dialog
-        Me.ColorSelectorPropertyValue.SetImageManager(dialog)
+    Friend Sub BindContext(ByVal host As AddInHost)
+        _host = host
+        Me.ColorSelectorPropertyValue.SetImageManager(host)
     End Sub
 
 #End Region
@@ -101,9 +101,9 @@ Friend Class PropertyValueEditor
             If (Me.ComboBoxPropertyValue.Visible) Then
                 ' combo box
                 If (TypeOf (Me.ComboBoxPropertyValue.Items(0)) Is NameValuePair) Then
-                    ComboBoxHelper2.SelectByText(pDialogEx, ComboBoxPropertyValue, pDialogEx.GetString("TextValue"), value, Definitions.CommandBarLookupError.Ignore)
+                    ComboBoxHelper2.SelectByText(_host, ComboBoxPropertyValue, _host.GetString("TextValue"), value, Definitions.CommandBarLookupError.Ignore)
                 Else
-                    ComboBoxHelper2.SelectByStringValue(pDialogEx, ComboBoxPropertyValue, pDialogEx.GetString("TextValue"), value, Definitions.CommandBarLookupError.Ignore)
+                    ComboBoxHelper2.SelectByStringValue(_host, ComboBoxPropertyValue, _host.GetString("TextValue"), value, Definitions.CommandBarLookupError.Ignore)
                 End If
 
                 Me.ComboBoxPropertyValue.Focus()
@@ -129,12 +129,12 @@ Friend Class PropertyValueEditor
     End Property
 
     Friend Sub ResetEditor()
-        ShowTextBox(EditorKind.TextInput)
+        ShowEditor(EditorKind.TextInput)
         Me.TextBoxPropertyValue.Text = ""
     End Sub
 
     ''' <summary>
-    ''' ShowTextBox runs first because it clears the combo before it is refilled. Non-fatal
+    ''' ShowEditor runs first because it clears the combo before it is refilled. Non-fatal
     ''' exceptions are swallowed and can leave the editor partly filled. A kind of None leaves the
     ''' previously visible editor showing.
     ''' </summary>
@@ -142,10 +142,10 @@ Friend Class PropertyValueEditor
 
         Try
             Dim kind As EditorKind = GetEditorKind(metadata)
-            ShowTextBox(kind)
+            ShowEditor(kind)
 
             If (metadata.Kind = Definitions.NameSource.Enumeration) Then
-                LoadPropertyEnum(pDialogEx, ComboBoxPropertyValue, metadata)
+                LoadPropertyEnum(_host, ComboBoxPropertyValue, metadata)
             ElseIf (metadata.TypeCode = TypeCode.Boolean) Then
                 ComboBoxPropertyValue.Items.Clear()
                 ComboBoxPropertyValue.Items.Add("False")
@@ -165,7 +165,7 @@ Friend Class PropertyValueEditor
     ''' <summary>
     ''' A Nothing list leaves the combo empty with no selection.
     ''' </summary>
-    Private Sub LoadPropertyEnum(ByVal dialog As AddInHost, ByVal comboBox As System.Windows.Forms.ComboBox, ByVal metadata As ComboSource)
+    Private Sub LoadPropertyEnum(ByVal host As AddInHost, ByVal comboBox As System.Windows.Forms.ComboBox, ByVal metadata As ComboSource)
         comboBox.Items.Clear()
         Dim values As List(Of NameValuePair) = metadata.GetEnumMembers()
         If (Not values Is Nothing) Then
@@ -214,7 +214,7 @@ Friend Class PropertyValueEditor
     ''' <summary>
     ''' None changes nothing. Every other case also resets the content of the editor it shows.
     ''' </summary>
-    Private Sub ShowTextBox(ByVal kind As EditorKind)
+    Private Sub ShowEditor(ByVal kind As EditorKind)
         Select Case kind
             Case EditorKind.TextInput
                 Me.TextBoxPropertyValue.Visible = True

@@ -157,10 +157,10 @@ Friend Class ReflectionHelper
     ''' <summary>
     ''' Fills a combobox with the names of the string resource tables
     ''' </summary>
-    ''' <param name="project"></param>
+    ''' <param name="host"></param>
     ''' <param name="combo"></param>
     ''' <remarks></remarks>
-    Friend Shared Sub FillComboBoxWithNames(ByVal project As AddInHost, ByVal combo As ComboBox, ByVal elementToShow As ExecutionFlags)
+    Friend Shared Sub FillComboBoxWithNames(ByVal host As AddInHost, ByVal combo As ComboBox, ByVal elementToShow As ExecutionFlags)
 
         Dim cls As StringResourceTable
         Dim name As String
@@ -170,7 +170,7 @@ Friend Class ReflectionHelper
         ' Clear the combo
         comboItems.Clear()
 
-        For Each cls In project.GetStringResourceTables()
+        For Each cls In host.GetStringResourceTables()
             ' With ExecutionFlags.None every table is listed by full name. Otherwise the chosen
             ' value is listed, and tables whose value is empty are skipped.
             If elementToShow = ExecutionFlags.None Then
@@ -201,18 +201,18 @@ Friend Class ReflectionHelper
     ''' <summary>
     ''' Fills a combobox with the names of the types of a project and, optionally, of its references
     ''' </summary>
-    ''' <param name="project"></param>
+    ''' <param name="host"></param>
     ''' <param name="combo"></param>
-    ''' <param name="element"></param>
+    ''' <param name="project"></param>
     ''' <remarks></remarks>
-    Friend Shared Sub FillComboBoxFromProject(ByVal project As AddInHost, ByVal combo As ComboBox, ByVal element As ProjectInfo, _
+    Friend Shared Sub FillComboBoxFromProject(ByVal host As AddInHost, ByVal combo As ComboBox, ByVal project As ProjectInfo, _
                                ByVal elementToShow As Definitions.TypeFilter, ByVal elementToShow2 As ExecutionFlags, ByVal listMembersOption As Definitions.ReferenceScope, _
                                ByVal clearItems As Definitions.ClearMode2)
 
         Dim appendedName As String
-        Dim fileCodeModels As List(Of CodeModelItem)
+        Dim codeElements As List(Of CodeModelItem)
         Dim listOfItems As New List(Of String)
-        Dim typesFromClasses As List(Of ReferenceInfo)
+        Dim references As List(Of ReferenceInfo)
 
         ' Clearing happens before the Nothing check, so ClearItems empties the combo even when
         ' there is no project to list.
@@ -220,7 +220,7 @@ Friend Class ReflectionHelper
             combo.Items.Clear()
         End If
 
-        If element Is Nothing Then
+        If project Is Nothing Then
             Exit Sub
         End If
 
@@ -235,13 +235,13 @@ Friend Class ReflectionHelper
             combo.Sorted = False
 
             If elementToShow = Definitions.TypeFilter.ResourceNames Then
-                FillComboBoxWithNames(project, combo, elementToShow2)
+                FillComboBoxWithNames(host, combo, elementToShow2)
             Else
 
                 ' Create a list of all items first
-                fileCodeModels = element.ProjectCodeElements()
-                If fileCodeModels IsNot Nothing Then
-                    AddTypesToItemsFromFileCodeModels(listOfItems, fileCodeModels, elementToShow)
+                codeElements = project.ProjectCodeElements()
+                If codeElements IsNot Nothing Then
+                    AddTypesToItemsFromFileCodeModels(listOfItems, codeElements, elementToShow)
                 End If
 
                 ' Project types are added as name strings, while assembly types are added as
@@ -259,25 +259,25 @@ Friend Class ReflectionHelper
                     Dim assembly As System.Reflection.Assembly = AssemblyScanner.GetCoreLibraryAssembly()
                     If assembly IsNot Nothing Then
 
-                        Dim assemblyInspector As New LoadedAssembly(project, assembly)
-                        AddAssemblyTypeItems(project, combo, assemblyInspector, elementToShow)
+                        Dim assemblyInspector As New LoadedAssembly(host, assembly)
+                        AddAssemblyTypeItems(host, combo, assemblyInspector, elementToShow)
 
                     End If
 
                     ' Add the types of the references
-                    typesFromClasses = element.References()
-                    If typesFromClasses IsNot Nothing Then
+                    references = project.References()
+                    If references IsNot Nothing Then
 
-                        For Each reference As ReferenceInfo In typesFromClasses
+                        For Each reference As ReferenceInfo In references
 
                             If reference.IsExternal() Then
-                                AddReferenceTypeItems(project, combo, reference, elementToShow)
+                                AddReferenceTypeItems(host, combo, reference, elementToShow)
                             Else
                                 ' Project-to-project references recurse with ProjectOnly and
                                 ' KeepItems, so their own references are not followed and the
                                 ' items gathered so far are kept. A type reachable through several
                                 ' references can appear more than once.
-                                FillComboBoxFromProject(project, combo, reference.Project(), elementToShow, elementToShow2, Definitions.ReferenceScope.ProjectOnly, Definitions.ClearMode2.KeepItems)
+                                FillComboBoxFromProject(host, combo, reference.Project(), elementToShow, elementToShow2, Definitions.ReferenceScope.ProjectOnly, Definitions.ClearMode2.KeepItems)
                             End If
                         Next
                     End If
@@ -288,12 +288,12 @@ Friend Class ReflectionHelper
             combo.Text = ""
 
             ' The drop-down opens by itself only when the active command is ListMembers.
-            If project.RunMode = Definitions.CommandDefinition.ListMembers Then
+            If host.RunMode = Definitions.CommandDefinition.ListMembers Then
                 combo.DroppedDown = True
             End If
 
         Catch ex As Exception
-            project.ShowException(ex, "")
+            host.ShowException(ex, "")
         Finally
             ' The previous cursor is restored even when listing fails; errors are shown to the
             ' user and not rethrown.
@@ -318,11 +318,11 @@ Friend Class ReflectionHelper
     ''' <summary>
     ''' Adds the types found in an Assembly to a Combo 
     ''' </summary>
-    ''' <param name="project"></param>
+    ''' <param name="host"></param>
     ''' <param name="combo"></param>
     ''' <param name="assemblyInspector"></param>
     ''' <remarks></remarks>
-    Friend Shared Sub AddAssemblyTypeItems(ByVal project As AddInHost, ByVal combo As ComboBox, ByVal assemblyInspector As LoadedAssembly, ByVal elementToShow As Definitions.TypeFilter)
+    Friend Shared Sub AddAssemblyTypeItems(ByVal host As AddInHost, ByVal combo As ComboBox, ByVal assemblyInspector As LoadedAssembly, ByVal elementToShow As Definitions.TypeFilter)
 
         Dim addItem As Boolean
         Dim comboItems As ComboBox.ObjectCollection
@@ -404,7 +404,7 @@ Friend Class ReflectionHelper
 
     End Sub
 
-    Friend Shared Sub AddReferenceTypeItems(ByVal project As AddInHost, ByVal combo As ComboBox, ByVal type As ReferenceInfo, ByVal elementToShow As Definitions.TypeFilter)
+    Friend Shared Sub AddReferenceTypeItems(ByVal host As AddInHost, ByVal combo As ComboBox, ByVal reference As ReferenceInfo, ByVal elementToShow As Definitions.TypeFilter)
 
         Dim addItem As Boolean = True
 
@@ -412,19 +412,19 @@ Friend Class ReflectionHelper
             ' For creatable and visual class lists these assemblies are skipped without being
             ' loaded, and the name test ignores case. Other filters always load the reference.
             Case Definitions.TypeFilter.CreatableClasses, Definitions.TypeFilter.VisualClasses
-                Select Case type.AssemblyName().ToUpper()
+                Select Case reference.AssemblyName().ToUpper()
                     Case "SYSTEM.DRAWING", "SYSTEM.XML", "VJSLIB"
                         addItem = False
                 End Select
         End Select
 
         If addItem Then
-            Dim referencedAssembly As System.Reflection.Assembly = AssemblyScanner.LoadReferencedAssembly(type, Definitions.AssemblyPathKind.Default)
+            Dim referencedAssembly As System.Reflection.Assembly = AssemblyScanner.LoadReferencedAssembly(reference, Definitions.AssemblyPathKind.Default)
             ' A reference that cannot be loaded adds nothing.
             If referencedAssembly IsNot Nothing Then
 
-                Dim assemblyInspector As New LoadedAssembly(project, referencedAssembly)
-                ReflectionHelper.AddAssemblyTypeItems(project, combo, assemblyInspector, elementToShow)
+                Dim assemblyInspector As New LoadedAssembly(host, referencedAssembly)
+                ReflectionHelper.AddAssemblyTypeItems(host, combo, assemblyInspector, elementToShow)
 
             End If
         End If
@@ -435,32 +435,32 @@ Friend Class ReflectionHelper
     ''' Adds to the list of names the full names of the types contained in the code elements
     ''' that match the kind of types to show, looking also inside namespaces, classes and modules.
     ''' </summary>
-    ''' <param name="fileCodeModels">The list to be updated</param>
-    ''' <param name="namespaces">The input code elements</param>
+    ''' <param name="typeNames">The list to be updated</param>
+    ''' <param name="elements">The input code elements</param>
     ''' <param name="scopeToShow">Indicates which kind of types we are looking for</param>
     ''' <remarks></remarks>
-    Private Shared Sub AddTypesToItemsFromFileCodeModels(ByVal fileCodeModels As List(Of String), ByVal namespaces As List(Of CodeModelItem), ByVal scopeToShow As Definitions.TypeFilter)
+    Private Shared Sub AddTypesToItemsFromFileCodeModels(ByVal typeNames As List(Of String), ByVal elements As List(Of CodeModelItem), ByVal scopeToShow As Definitions.TypeFilter)
 
         Dim codeElement As CodeModelItem
         Dim codeElements As List(Of CodeModelItem)
-        Dim element As AddInSupport.DeclarationKind
+        Dim kind As AddInSupport.DeclarationKind
 
         ' The first parameter is the output list of names and the second the code elements to
         ' scan. A Nothing input adds nothing.
-        If namespaces Is Nothing Then
+        If elements Is Nothing Then
             Exit Sub
         End If
 
-        For Each codeElement In namespaces
+        For Each codeElement In elements
 
-            element = codeElement.GetKind()
+            kind = codeElement.GetKind()
 
-            Select Case element
+            Select Case kind
                 Case AddInSupport.DeclarationKind.Namespace
 
                     ' Namespace
                     codeElements = codeElement.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.Types)
-                    AddTypesToItemsFromFileCodeModels(fileCodeModels, codeElements, scopeToShow)
+                    AddTypesToItemsFromFileCodeModels(typeNames, codeElements, scopeToShow)
 
                 Case AddInSupport.DeclarationKind.Class
 
@@ -470,47 +470,47 @@ Friend Class ReflectionHelper
                         ' only components and user controls. Other filters add no classes.
                         Case Definitions.TypeFilter.Classes
                             ' Add all classes
-                            fileCodeModels.Add(codeElement.FullName())
+                            typeNames.Add(codeElement.FullName())
                         Case Definitions.TypeFilter.CreatableClasses, Definitions.TypeFilter.VisualClasses
                             ' Only add components and user controls
                             If codeElement.IsComponentType() Then
-                                fileCodeModels.Add(codeElement.FullName())
+                                typeNames.Add(codeElement.FullName())
                             ElseIf codeElement.IsUserControlType() Then
-                                fileCodeModels.Add(codeElement.FullName())
+                                typeNames.Add(codeElement.FullName())
                             End If
                     End Select
 
                     ' Analyze if the class has nested classes
                     codeElements = codeElement.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.Types)
                     ' Nested types are searched whether or not the class itself was added.
-                    AddTypesToItemsFromFileCodeModels(fileCodeModels, codeElements, scopeToShow)
+                    AddTypesToItemsFromFileCodeModels(typeNames, codeElements, scopeToShow)
 
                 Case AddInSupport.DeclarationKind.Enum
 
                     ' Enums
                     If scopeToShow = Definitions.TypeFilter.Enums Then
-                        fileCodeModels.Add(codeElement.FullName())
+                        typeNames.Add(codeElement.FullName())
                     End If
 
                 Case AddInSupport.DeclarationKind.Structure
 
                     ' Structs
                     If scopeToShow = Definitions.TypeFilter.Structures Then
-                        fileCodeModels.Add(codeElement.FullName())
+                        typeNames.Add(codeElement.FullName())
                     End If
 
                 Case AddInSupport.DeclarationKind.Interface
 
                     ' Interfaces
                     If scopeToShow = Definitions.TypeFilter.Interfaces Then
-                        fileCodeModels.Add(codeElement.FullName())
+                        typeNames.Add(codeElement.FullName())
                     End If
 
                 Case AddInSupport.DeclarationKind.Delegate
 
                     ' Delegates
                     If scopeToShow = Definitions.TypeFilter.Delegates Then
-                        fileCodeModels.Add(codeElement.FullName())
+                        typeNames.Add(codeElement.FullName())
                     End If
 
                 Case AddInSupport.DeclarationKind.Module
@@ -519,7 +519,7 @@ Friend Class ReflectionHelper
                     codeElements = codeElement.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.Types)
                     ' Modules and namespaces are never listed themselves; only the types inside
                     ' them are.
-                    AddTypesToItemsFromFileCodeModels(fileCodeModels, codeElements, scopeToShow)
+                    AddTypesToItemsFromFileCodeModels(typeNames, codeElements, scopeToShow)
 
             End Select
 
@@ -580,15 +580,15 @@ Friend Class ReflectionHelper
 
         Dim separatorIndex As Integer
 
-        Dim fullTypeName As String = ""
+        Dim result As String = ""
         Dim appendedText As String = ""
-        Dim removedSeparatorText As String = ""
+        Dim openBracket As String = ""
 
         If fullOrPartialTypeName <> "" Then
-            removedSeparatorText = LanguageSyntax.GetOpenBracket(options)
-            If removedSeparatorText <> "" Then
+            openBracket = LanguageSyntax.GetOpenBracket(options)
+            If openBracket <> "" Then
                 ' Get only the type name
-                separatorIndex = fullOrPartialTypeName.IndexOf(removedSeparatorText)
+                separatorIndex = fullOrPartialTypeName.IndexOf(openBracket)
                 ' The name is split only when the bracket is found after position 0; a name
                 ' starting with the bracket is converted whole. The part from the bracket on is
                 ' appended back unchanged. With "(" as the bracket, "System.Int32()" is converted
@@ -601,17 +601,17 @@ Friend Class ReflectionHelper
 
             ' A language keyword is preferred; otherwise the qualifier is removed. Empty input
             ' gives "".
-            fullTypeName = LanguageSyntax.GetTypeKeyword(fullOrPartialTypeName, options)
-            If fullTypeName = "" Then
-                fullTypeName = StringHelpers.RemoveQualifierBefore(fullOrPartialTypeName, options)
+            result = LanguageSyntax.GetTypeKeyword(fullOrPartialTypeName, options)
+            If result = "" Then
+                result = StringHelpers.RemoveQualifierBefore(fullOrPartialTypeName, options)
             End If
 
             If appendedText <> "" Then
-                fullTypeName &= appendedText
+                result &= appendedText
             End If
         End If
 
-        Return fullTypeName
+        Return result
 
     End Function
 
@@ -694,30 +694,30 @@ Friend Class ReflectionHelper
     ''' <remarks></remarks>
     Friend Shared Function FindPrimitiveTypeFullName(ByVal name As String, ByVal options As ExecutionFlags) As String
 
-        Dim assemblyName As String
-        Dim fullName As String
-        Dim assemblyNames() As String
+        Dim typeFullName As String
+        Dim keyword As String
+        Dim typeFullNames() As String
 
-        Dim type As String = ""
+        Dim result As String = ""
 
         ' Names containing a dot are taken as already qualified and are never matched. The first
         ' entry whose language keyword equals the name wins. The name must not be Nothing.
         If name.IndexOf(".") = -1 Then
 
-            assemblyNames = ReflectionHelper.GetPrimitiveTypeNames()
+            typeFullNames = ReflectionHelper.GetPrimitiveTypeNames()
 
-            For Each assemblyName In assemblyNames
-                fullName = LanguageSyntax.GetTypeKeyword(assemblyName, options)
-                If fullName <> "" Then
-                    If name = fullName Then
-                        type = assemblyName
+            For Each typeFullName In typeFullNames
+                keyword = LanguageSyntax.GetTypeKeyword(typeFullName, options)
+                If keyword <> "" Then
+                    If name = keyword Then
+                        result = typeFullName
                         Exit For
                     End If
                 End If
             Next
         End If
 
-        Return type
+        Return result
 
     End Function
 
@@ -818,20 +818,20 @@ Friend Class ReflectionHelper
     ''' <summary>
     ''' Get the type with a specific name contained in an assemmbly
     ''' </summary>
-    ''' <param name="project"></param>
+    ''' <param name="host"></param>
     ''' <param name="assembly"></param>
     ''' <param name="name">The name of the type to retrieve. This parameter can contain the simple name or the full name depending on nameMatch parameter</param>
     ''' <param name="nameMatch">Specifies if the name parameter contains the full name of the type or only the simple name</param>
     ''' <returns>A Type object for the specified class</returns>
     ''' <remarks></remarks>
-    Friend Shared Function FindType(ByVal project As AddInHost, ByVal assembly As System.Reflection.Assembly, ByVal name As String, ByVal nameMatch As Definitions.LookupMode2) As System.Type
+    Friend Shared Function FindType(ByVal host As AddInHost, ByVal assembly As System.Reflection.Assembly, ByVal name As String, ByVal nameMatch As Definitions.LookupMode2) As System.Type
 
-        Dim genericTypes() As Type
+        Dim exportedTypes() As Type
         Dim genericType As Type
         Dim outerType As Type
         Dim full As String
         Dim nestedName As String
-        Dim nestedTypeRef As String
+        Dim outerTypeName As String
 
         Dim type As System.Type = Nothing
 
@@ -847,10 +847,10 @@ Friend Class ReflectionHelper
                         type = assembly.GetType(name, False, True)
                     Case Definitions.LookupMode2.SimpleName
                         ' Find a generic type whose full name starts with the name
-                        genericTypes = ReflectionHelper.GetExportedTypesSafe(project, assembly, Definitions.ErrorPolicy.Silent)
-                        If genericTypes IsNot Nothing Then
+                        exportedTypes = ReflectionHelper.GetExportedTypesSafe(host, assembly, Definitions.ErrorPolicy.Silent)
+                        If exportedTypes IsNot Nothing Then
 
-                            For Each genericType In genericTypes
+                            For Each genericType In exportedTypes
                                 If genericType.IsGenericType Then
 
                                     full = genericType.FullName
@@ -875,9 +875,9 @@ Friend Class ReflectionHelper
                 If type Is Nothing Then
                     ' Check the case of nested types
                     ' Get the outer type first
-                    nestedTypeRef = StringHelpers.TextBeforeLast(name, ".", Definitions.NotFoundBehavior.Standard, StringComparison.InvariantCulture)
-                    If nestedTypeRef <> "" Then
-                        outerType = ReflectionHelper.FindType(project, assembly, nestedTypeRef, Definitions.LookupMode2.FullName)
+                    outerTypeName = StringHelpers.TextBeforeLast(name, ".", Definitions.NotFoundBehavior.Standard, StringComparison.InvariantCulture)
+                    If outerTypeName <> "" Then
+                        outerType = ReflectionHelper.FindType(host, assembly, outerTypeName, Definitions.LookupMode2.FullName)
                         If outerType IsNot Nothing Then
                             nestedName = StringHelpers.TextAfterLast(name, ".", Definitions.NotFoundBehavior.Standard, StringComparison.InvariantCulture)
                             ' Nested types declared on a base class are also found. Each miss
@@ -909,12 +909,12 @@ Friend Class ReflectionHelper
     ''' <summary>
     ''' Attempts to get assembly types or returns nothing if not possible
     ''' </summary>
-    ''' <param name="project"></param>
+    ''' <param name="host"></param>
     ''' <param name="assembly"></param>
     ''' <param name="options"></param>
     ''' <returns>The list of types or nothing</returns>
     ''' <remarks></remarks>
-    Friend Shared Function GetExportedTypesSafe(ByVal project As AddInHost, ByVal assembly As System.Reflection.Assembly, ByVal options As Definitions.ErrorPolicy) As System.Type()
+    Friend Shared Function GetExportedTypesSafe(ByVal host As AddInHost, ByVal assembly As System.Reflection.Assembly, ByVal options As Definitions.ErrorPolicy) As System.Type()
 
         Dim types() As System.Type = Nothing
 
@@ -931,7 +931,7 @@ Friend Class ReflectionHelper
                 End If
                 Select Case options
                     Case Definitions.ErrorPolicy.ShowMessage
-                        project.ShowException(ex, "")
+                        host.ShowException(ex, "")
                     Case Definitions.ErrorPolicy.Silent
                 End Select
             End Try

@@ -337,20 +337,20 @@ Partial Friend Class RegistryReviewRule
     ''' it is True only in Show mode. When all rules pass, a message appears only in Show mode.
     ''' </summary>
     Friend Shared Sub ReportReviewResults(ByVal host As AddInHost, ByVal reviews As List(Of RegistryReviewRule), ByVal scope As Definitions.ReviewScope, ByVal mode As AddInSupport.ReportMode)
-        Dim successful As Boolean
+        Dim requested As Boolean
         Dim failedReviews As List(Of RegistryReviewRule)
 
         failedReviews = GetFailedReviews(host, reviews, scope)
 
         If failedReviews.Count > 0 Then
             If mode = AddInSupport.ReportMode.Show Then
-                successful = True
+                requested = True
             Else
-                successful = False
+                requested = False
             End If
 
             Using reviewForm As New ReviewDialog
-                reviewForm.ShowResults(host, failedReviews, successful)
+                reviewForm.ShowResults(host, failedReviews, requested)
             End Using
         Else
             If mode = AddInSupport.ReportMode.Show Then
@@ -368,8 +368,8 @@ Partial Friend Class RegistryReviewRule
     ''' False, so the rule counts as failed.
     ''' </summary>
     Private Shared Function IsValidReview(ByVal host As AddInHost, ByVal review As RegistryReviewRule, ByVal scope As Definitions.ReviewScope) As Boolean
-        Dim baseKey As Microsoft.Win32.RegistryKey = Nothing
-        Dim baseKey2 As Microsoft.Win32.RegistryKey = Nothing
+        Dim hiveKey As Microsoft.Win32.RegistryKey = Nothing
+        Dim subKey As Microsoft.Win32.RegistryKey = Nothing
         Dim comparisonResultExpected As Boolean
         Dim returnValue As Boolean = False
 
@@ -377,9 +377,9 @@ Partial Friend Class RegistryReviewRule
 
         Select Case review.RegistryHive
             Case Definitions.RegistryHive2.LocalMachine
-                baseKey = Registry.LocalMachine
+                hiveKey = Registry.LocalMachine
             Case Definitions.RegistryHive2.CurrentUser
-                baseKey = Registry.CurrentUser
+                hiveKey = Registry.CurrentUser
         End Select
 
         Try
@@ -392,8 +392,8 @@ Partial Friend Class RegistryReviewRule
             If comparisonResultExpected Then
                 ' The key is opened read-only. A missing key fails the rule for every operator,
                 ' Exists included.
-                baseKey2 = baseKey.OpenSubKey(review.RegistryKey, False)
-                If Not baseKey2 Is Nothing Then
+                subKey = hiveKey.OpenSubKey(review.RegistryKey, False)
+                If Not subKey Is Nothing Then
                     If review.Operator = AddInSupport.CountOperatorKind.OperatorMustExist Then
                         returnValue = True
                     Else
@@ -404,7 +404,7 @@ Partial Friend Class RegistryReviewRule
                             value1 = value1.ToUpper
                         End If
 
-                        Dim value2 As Object = baseKey2.GetValue(review.ValueName, Nothing)
+                        Dim value2 As Object = subKey.GetValue(review.ValueName, Nothing)
                         Dim value2Str As String
                         If value2 Is Nothing Then
                             value2Str = ""
@@ -427,8 +427,8 @@ Partial Friend Class RegistryReviewRule
 
         Finally
             ' Only the opened subkey is closed; the hive root from Registry stays open.
-            If Not baseKey2 Is Nothing Then
-                baseKey2.Close()
+            If Not subKey Is Nothing Then
+                subKey.Close()
             End If
         End Try
 

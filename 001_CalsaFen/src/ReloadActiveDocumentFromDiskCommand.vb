@@ -24,7 +24,7 @@ Friend Class ReloadActiveDocumentFromDiskCommand
     ''' declined confirmation all return False.
     ''' </summary>
     Protected Overrides Function Execute() As Boolean
-        Dim returnResult As Boolean
+        Dim confirmed As Boolean
         Dim success As Boolean = False
         Dim document As DocumentWrapper
         Dim projectItem As ProjectItemWrapper
@@ -48,21 +48,21 @@ Friend Class ReloadActiveDocumentFromDiskCommand
                     Me.Host().ShowMessage(Me.Host().GetString("MsgExecuteCommandOnSelectedFilesFailed", New String() {message}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Else
                     ' Confirm
-                    returnResult = False
+                    confirmed = False
                     ' In AutomaticYes reporting mode the confirmation prompt is skipped and the
                     ' reload goes ahead.
                     If Me.Host().RunMode = Definitions.CommandDefinition.AutomaticYes Then
-                        returnResult = True
+                        confirmed = True
                     Else
                         If Me.Host().ShowMessage(Me.Host().GetString("MsgConfirmReload"), _
                                                  MessageBoxButtons.YesNo, _
                                                  MessageBoxIcon.Exclamation) = DialogResult.Yes Then
-                            returnResult = True
+                            confirmed = True
                         End If
                     End If
 
                     ' Reload and activate the window again
-                    If returnResult Then
+                    If confirmed Then
                         success = ReloadDocuments(document)
                         ' Activates the first open window whose caption equals the saved one; if
                         ' none matches, no window is activated.

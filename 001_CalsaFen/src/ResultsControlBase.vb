@@ -182,7 +182,7 @@ Friend MustInherit Class ResultsControlBase
     Protected Overridable Sub RegisterCommands()
     End Sub
 
-    Protected Overridable Sub QueryCommandState(ByVal commandName As String, ByRef handled As Boolean)
+    Protected Overridable Sub QueryCommandState(ByVal commandName As String, ByRef enabled As Boolean)
     End Sub
 
     Protected Overridable Sub ExecuteCommand(ByVal commandName As String)
@@ -399,7 +399,7 @@ Friend MustInherit Class ResultsControlBase
     ''' <summary>
     ''' True once the user asked to cancel the run.
     ''' </summary>
-    Private ReadOnly Property IsVisible As Boolean Implements IDisplaySettings.IsVisible
+    Private ReadOnly Property CancelRequested As Boolean Implements IDisplaySettings.IsVisible
         Get
             Return _cancelRequested
         End Get

@@ -140,7 +140,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
     ''' <summary>
     ''' Updates commands
     ''' </summary>
-    Protected Overrides Sub QueryCommandState(ByVal commandName As String, ByRef handled As Boolean)
+    Protected Overrides Sub QueryCommandState(ByVal commandName As String, ByRef enabled As Boolean)
 
         Dim treeView As ResultTreeView = GetTreeView()
         If treeView Is Nothing Then Return
@@ -152,33 +152,33 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             Case ExpandNodeId
                 ' Expand and collapse apply only to nodes with children. Expand is offered
                 ' when the node is collapsed and collapse when it is expanded. Without a
-                ' qualifying node, handled keeps its incoming value.
+                ' qualifying node, enabled keeps its incoming value.
                 If Not selectedTreeNode Is Nothing AndAlso selectedTreeNode.Nodes.Count > 0 Then
-                    handled = Not selectedTreeNode.IsExpanded
+                    enabled = Not selectedTreeNode.IsExpanded
                 End If
 
             Case ExpandAllNodesId
                 ' Expand-all is offered for any node with children, whatever its current
                 ' state.
                 If Not selectedTreeNode Is Nothing AndAlso selectedTreeNode.Nodes.Count > 0 Then
-                    handled = True
+                    enabled = True
                 End If
 
             Case CollapseNodeId
                 If Not selectedTreeNode Is Nothing AndAlso selectedTreeNode.Nodes.Count > 0 Then
-                    handled = selectedTreeNode.IsExpanded
+                    enabled = selectedTreeNode.IsExpanded
                 End If
 
             Case LocateResultId, RemoveResultId
                 ' Any selected node qualifies, group nodes included. Removing a group removes
                 ' its results.
                 If Not selectedTreeNode Is Nothing Then
-                    handled = True
+                    enabled = True
                 End If
 
             ' IDs not listed go to the base class, which keeps its commands working.
             Case Else
-                MyBase.QueryCommandState(commandName, handled)
+                MyBase.QueryCommandState(commandName, enabled)
 
         End Select
 
@@ -257,7 +257,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
     End Sub
 
-    Protected Sub NotifyHostChanged()
+    Protected Sub UpdateCommandStates()
 
         Me.ResultsWindow().UpdateCommandStates()
 
@@ -1341,7 +1341,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Try
             ' Selection drives command availability, so every selection change refreshes
             ' command states.
-            NotifyHostChanged()
+            UpdateCommandStates()
         Catch ex As Exception
             Me.Connect().ShowException(ex, "")
         End Try

@@ -23,18 +23,18 @@ Friend NotInheritable Class ReviewQualityCommand
     Private parametersText As String
     Private methodContentsText As String
     Private membersText As String
-    Private isEnabled As Boolean
+    Private buildBeforeAutomatedRun As Boolean
 
-    Friend Function GetEnabled() As Boolean
-        Return isEnabled
+    Friend Function GetBuildBeforeAutomatedRun() As Boolean
+        Return buildBeforeAutomatedRun
     End Function
 
     ''' <summary>
     ''' Controls only whether automated runs build the solution first. Interactive runs always
     ''' prompt.
     ''' </summary>
-    Friend Sub SetEnabled(ByVal value As Boolean)
-        isEnabled = value
+    Friend Sub SetBuildBeforeAutomatedRun(ByVal value As Boolean)
+        buildBeforeAutomatedRun = value
     End Sub
 
     Private Sub CreateRules()
@@ -132,10 +132,10 @@ Friend NotInheritable Class ReviewQualityCommand
         Dim result As Boolean = True
         Dim commandText As String = Host.GetString("TextCommandReviewQuality")
 
-        ' In automated runs no prompt is shown. The build happens only while isEnabled is
-        ' True, and isEnabled starts True in the constructor.
+        ' In automated runs no prompt is shown. The build happens only while buildBeforeAutomatedRun is
+        ' True, and buildBeforeAutomatedRun starts True in the constructor.
         If Host.RunMode = Definitions.CommandDefinition.Automated Then
-            build = isEnabled
+            build = buildBeforeAutomatedRun
         Else
             If Host.ShowMessage(Host.GetString("MsgSolutionMustBeBuilt", New String() {commandText}), MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) = DialogResult.Cancel Then
                 build = False
@@ -853,11 +853,11 @@ Friend NotInheritable Class ReviewQualityCommand
     End Function
 
     ''' <summary>
-    ''' Enabled by default, so an automated run builds before reviewing unless SetEnabled(False)
+    ''' Enabled by default, so an automated run builds before reviewing unless SetBuildBeforeAutomatedRun(False)
     ''' is called.
     ''' </summary>
     Friend Sub New(ByVal commandName As String)
-        isEnabled = True
+        buildBeforeAutomatedRun = True
         Me.commandName = commandName
     End Sub
 

@@ -177,9 +177,9 @@ Partial Friend Class RuleEditorPropertyPage
     End Function
 
     ''' <summary>
-    ''' Each collection kind is followed by its item kind, matching the pairs in GetNextExpression.
+    ''' Each collection kind is followed by its item kind, matching the pairs in GetItemKind.
     ''' </summary>
-    Private Sub FillComparisons(ByVal combo As ComboBox) Implements IDocumentManager.FillList
+    Private Sub FillRuleKinds(ByVal combo As ComboBox) Implements IDocumentManager.FillList
         RuleNode.AddComboItem(_extension, combo, Definitions.RuleKind.Solution, 0)
         RuleNode.AddComboItem(_extension, combo, Definitions.RuleKind.SolutionFolder, 0)
         RuleNode.AddComboItem(_extension, combo, Definitions.RuleKind.Projects, 1)
@@ -274,8 +274,8 @@ Partial Friend Class RuleEditorPropertyPage
             Case Definitions.RuleCategory.Collection
                 ' Applied directly because the radios keep their state here, so no CheckedChanged
                 ' is raised.
-                SetCollectionItemConditionsMode(CollectionCountRadio.Checked)
-                SetCollectionItemConditionMode(CollectionItemRadio.Checked)
+                SetCollectionCountMode(CollectionCountRadio.Checked)
+                SetCollectionItemMode(CollectionItemRadio.Checked)
 
                 CollectionEditor.ClearTree()
                 ObjectPanel.Visible = False
@@ -299,21 +299,21 @@ Partial Friend Class RuleEditorPropertyPage
         End Try
     End Sub
 
-    Private Sub UseCollectionItemConditions(ByVal sender As Object, ByVal e As System.EventArgs) Handles CollectionCountRadio.CheckedChanged
+    Private Sub CollectionCountRadio_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CollectionCountRadio.CheckedChanged
         ' While the radio is disabled, a change of its state leaves the controls' enabled state
         ' untouched.
         If CollectionCountRadio.Enabled Then
-            SetCollectionItemConditionsMode(CollectionCountRadio.Checked)
+            SetCollectionCountMode(CollectionCountRadio.Checked)
         End If
     End Sub
 
-    Private Sub UseCollectionItemCondition(ByVal sender As Object, ByVal e As System.EventArgs) Handles CollectionItemRadio.CheckedChanged
+    Private Sub CollectionItemRadio_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CollectionItemRadio.CheckedChanged
         If CollectionItemRadio.Enabled Then
-            SetCollectionItemConditionMode(CollectionItemRadio.Checked)
+            SetCollectionItemMode(CollectionItemRadio.Checked)
         End If
     End Sub
 
-    Private Sub SetCollectionItemConditionsMode(ByVal value As Boolean)
+    Private Sub SetCollectionCountMode(ByVal value As Boolean)
         ' The designer's Checked = True on the count radio raises CheckedChanged inside
         ' InitializeComponent. That happens before Initialize has assigned _extension.
         If _extension IsNot Nothing Then
@@ -322,7 +322,7 @@ Partial Friend Class RuleEditorPropertyPage
         End If
     End Sub
 
-    Private Sub SetCollectionItemConditionMode(ByVal value As Boolean)
+    Private Sub SetCollectionItemMode(ByVal value As Boolean)
         ' No Nothing test here; only reached after Initialize, since the item radio is never
         ' checked during InitializeComponent.
         _extension.ThemeManager.SetControlEnabled(CollectionItemOperator, value)
@@ -339,10 +339,10 @@ Partial Friend Class RuleEditorPropertyPage
     ''' Maps a collection kind to the kind of its items. Any other kind returns the enum's zero
     ''' value.
     ''' </summary>
-    Private Function GetNextExpression(ByVal expression As Definitions.RuleKind) As Definitions.RuleKind
+    Private Function GetItemKind(ByVal collectionKind As Definitions.RuleKind) As Definitions.RuleKind
         Dim nextKind As Definitions.RuleKind
 
-        Select Case expression
+        Select Case collectionKind
             Case Definitions.RuleKind.Projects : nextKind = Definitions.RuleKind.Project
             Case Definitions.RuleKind.ProjectConfigurations : nextKind = Definitions.RuleKind.ProjectConfiguration
             Case Definitions.RuleKind.ProjectReferences : nextKind = Definitions.RuleKind.ProjectReference
@@ -362,7 +362,7 @@ Partial Friend Class RuleEditorPropertyPage
 
     Private Sub CollectionEditor_PropertiesRequired(ByVal sender As Object, ByVal e As Definitions.PropertySpecEventArgs, ByRef properties As Object) Handles CollectionEditor.ItemAction
         ' Item conditions list the properties of the item kind, e.g. Project for Projects.
-        Dim propertyType As Definitions.RuleKind = GetNextExpression(_type)
+        Dim propertyType As Definitions.RuleKind = GetItemKind(_type)
         properties = RuleNode.GetRuleProperties(_extension, propertyType, "", "")
     End Sub
 

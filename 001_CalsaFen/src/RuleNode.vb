@@ -240,7 +240,7 @@ Partial Friend MustInherit Class RuleNode
         m_ControlTypeFullName = value
     End Sub
 
-    Friend Function Key() As AddInSupport.ConditionsOperator
+    Friend Function GetConditionsOperator() As AddInSupport.ConditionsOperator
         Return m_ConditionsOperator
     End Function
 
@@ -308,7 +308,7 @@ Partial Friend MustInherit Class RuleNode
 
     Private ReadOnly Property GlyphIndex() As Integer
         Get
-            Return CInt(BuildChildRules(m_Host, Me.GetRuleKind()))
+            Return CInt(GetRuleKindGlyph(m_Host, Me.GetRuleKind()))
         End Get
     End Property
 
@@ -361,7 +361,7 @@ Partial Friend MustInherit Class RuleNode
         OptionsPageBase.WriteValue(writer, cAssemblyNameProperty, Me.GetAssemblyName())
         OptionsPageBase.WriteValue(writer, cControlTypeFullNameProperty, Me.GetControlTypeFullName())
         ' Unknown is saved as "", which reads back as Unknown.
-        Dim conditionsOperator As String = Me.ConditionsOperatorName(Me.Key())
+        Dim conditionsOperator As String = Me.ConditionsOperatorName(Me.GetConditionsOperator())
         OptionsPageBase.WriteValue(writer, cWhenConditionsOperatorProperty, conditionsOperator)
 
         FilterHelper.WriteItems(writer, Me.Order(), cWhenConditionsProperty)
@@ -523,7 +523,7 @@ Partial Friend MustInherit Class RuleNode
         ElseIf m_Conditions.Count = 0 Then
             result = True
         Else
-            Select Case Me.Key()
+            Select Case Me.GetConditionsOperator()
                 Case AddInSupport.ConditionsOperator.All
                     result = True
                     For Each condition As WhenCondition In m_Conditions
@@ -883,11 +883,11 @@ Partial Friend MustInherit Class RuleNode
                     ' the getter is tested first. These numbers are compared with the Integer
                     ' values listed from EnvDTE80.vsCMPropertyKind.
                     If element.GetGetterMember() Is Nothing Then
-                        result = 2
+                        result = CInt(EnvDTE80.vsCMPropertyKind.vsCMPropertyKindWriteOnly)
                     ElseIf element.GetSetterMember() Is Nothing Then
-                        result = 1
+                        result = CInt(EnvDTE80.vsCMPropertyKind.vsCMPropertyKindReadOnly)
                     Else
-                        result = 0
+                        result = CInt(EnvDTE80.vsCMPropertyKind.vsCMPropertyKindReadWrite)
                     End If
 
                 Case Else
@@ -1627,7 +1627,7 @@ Partial Friend MustInherit Class RuleNode
     ''' the control glyph, the parent form kind uses the form glyph, and the parent code element
     ''' kinds get none.
     ''' </summary>
-    Friend Shared Function BuildChildRules(ByVal host As AddInHost, ByVal kind As Definitions.RuleKind) As AddInSupport.GlyphKind
+    Friend Shared Function GetRuleKindGlyph(ByVal host As AddInHost, ByVal kind As Definitions.RuleKind) As AddInSupport.GlyphKind
         Dim result As AddInSupport.GlyphKind
         Select Case kind
             Case Definitions.RuleKind.AnyItemProperties
@@ -1740,11 +1740,11 @@ Partial Friend MustInherit Class RuleNode
             Case Definitions.RuleKind.ParentCodeElementProperties, Definitions.RuleKind.ParameterCollectionParentCodeElementProperties
                 result = AddInSupport.GlyphKind.None
             Case Definitions.RuleKind.ContainerControlProperties
-                result = BuildChildRules(host, Definitions.RuleKind.ControlProperties)
+                result = GetRuleKindGlyph(host, Definitions.RuleKind.ControlProperties)
             Case Definitions.RuleKind.ParentFormProperties
-                result = BuildChildRules(host, Definitions.RuleKind.FormProperties)
+                result = GetRuleKindGlyph(host, Definitions.RuleKind.FormProperties)
             Case Definitions.RuleKind.ParentUserControlProperties
-                result = BuildChildRules(host, Definitions.RuleKind.ControlProperties)
+                result = GetRuleKindGlyph(host, Definitions.RuleKind.ControlProperties)
             Case Else
                 result = AddInSupport.GlyphKind.None
         End Select

@@ -24,9 +24,9 @@ Friend Class SelectOperation
                 ' Flags are tested in the order Scope4, Scope8, Scope2, so only the first one
                 ' set takes effect.
                 If (flags And ScopeFlags.Scope4) <> 0 Then
-                    item.ShowView(1)
+                    item.ShowView(ScopeFlags.Scope1)
                 ElseIf (flags And ScopeFlags.Scope8) <> 0 Then
-                    item.ShowView(1)
+                    item.ShowView(ScopeFlags.Scope1)
                 ElseIf (flags And ScopeFlags.Scope2) <> 0 Then
                     Dim designer As DesignerContext = window.Context()
                     If designer IsNot Nothing Then

@@ -15,8 +15,8 @@ Friend MustInherit Class SolutionListOptions
         End Get
     End Property
 
-    Friend Sub New(ByVal addIn As AddInHost, ByVal id As String, ByVal solutionType As Definitions.ResourceProvider)
-        MyBase.New(addIn, id, solutionType, "", "TextNone", -1, AddInSupport.OptionsCategory.None)
+    Friend Sub New(ByVal addIn As AddInHost, ByVal id As String, ByVal resources As Definitions.ResourceProvider)
+        MyBase.New(addIn, id, resources, "", "TextNone", -1, AddInSupport.OptionsCategory.None)
         _solutions = New Dictionary(Of String, String)
     End Sub
 

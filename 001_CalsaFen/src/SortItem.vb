@@ -5,11 +5,11 @@
 Friend Class SortItem
 
     Private m_Ref As Object
-    Private m_Area As List(Of SortItem)
+    Private m_Children As List(Of SortItem)
     Private m_Name As String
     Private m_AnchorName As String
     Private m_StartLine As Integer
-    Private m_InsertLine As Integer
+    Private m_EndLine As Integer
     Private m_BeforeCodeComments As String = ""
     Private m_AfterComment As String = ""
 
@@ -29,7 +29,7 @@ Friend Class SortItem
         Dim StartPoint As EnvDTE.EditPoint = C.FindDeclarationStart(StartWay)
         Dim EndPoint As EnvDTE.EditPoint = C.GetEditPoint(Definitions.BoundaryKind.Body, AddInSupport.ElementPart.Body)
         Me.m_StartLine = StartPoint.Line
-        Me.m_InsertLine = EndPoint.Line
+        Me.m_EndLine = EndPoint.Line
     End Sub
 
     Friend Sub New(ByVal Imp As CodeElementRange)
@@ -39,20 +39,20 @@ Friend Class SortItem
         ' An import has no anchor name, so its name also serves as its sort name.
         Me.m_AnchorName = Me.m_Name
         Me.m_StartLine = Imp.StartLine
-        Me.m_InsertLine = Imp.EndLine
+        Me.m_EndLine = Imp.EndLine
     End Sub
 
-    Friend Sub New(ByVal Var As ProjectItemWrapper)
-        Me.m_Ref = Var
+    Friend Sub New(ByVal Item As ProjectItemWrapper)
+        Me.m_Ref = Item
         Me.m_Name = ""
         Me.m_AnchorName = ""
-        Me.m_StartLine = Var.Document.GetStartEditPoint().Line
-        Dim O As EnvDTE.EditPoint = Var.Document.GetEndEditPoint()
+        Me.m_StartLine = Item.Document.GetStartEditPoint().Line
+        Dim EndPoint As EnvDTE.EditPoint = Item.Document.GetEndEditPoint()
 
-        If O.AtStartOfLine Then
-            Me.m_InsertLine = O.Line - 1
+        If EndPoint.AtStartOfLine Then
+            Me.m_EndLine = EndPoint.Line - 1
         Else
-            Me.m_InsertLine = O.Line
+            Me.m_EndLine = EndPoint.Line
         End If
     End Sub
 
@@ -84,7 +84,7 @@ Friend Class SortItem
 
     Friend ReadOnly Property EndLine() As Integer
         Get
-            Return Me.m_InsertLine
+            Return Me.m_EndLine
         End Get
     End Property
 
@@ -92,10 +92,10 @@ Friend Class SortItem
     Friend ReadOnly Property Children() As List(Of SortItem)
         Get
             ' Created on first read, so Children never returns Nothing.
-            If Me.m_Area Is Nothing Then
-                Me.m_Area = New List(Of SortItem)
+            If Me.m_Children Is Nothing Then
+                Me.m_Children = New List(Of SortItem)
             End If
-            Return Me.m_Area
+            Return Me.m_Children
         End Get
     End Property
 

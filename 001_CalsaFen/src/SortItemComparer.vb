@@ -4,10 +4,10 @@
 Friend Class SortItemComparer
     Implements IComparer(Of SortItem)
 
-    Private m_Admin As SortOptionsBase
+    Private m_Options As SortOptionsBase
 
-    Friend Sub New(ByVal Admin As SortOptionsBase)
-        Me.m_Admin = Admin
+    Friend Sub New(ByVal SortOptions As SortOptionsBase)
+        Me.m_Options = SortOptions
     End Sub
 
     ''' <summary>
@@ -85,8 +85,8 @@ Friend Class SortItemComparer
         Dim I As Integer
         Dim Obj1, Obj2 As TextChildCodeElement
         Dim F1, F2, F3, F4 As Integer
-        Dim ProcName1 As String = ""
-        Dim ProcName2 As String = ""
+        Dim TypeName1 As String = ""
+        Dim TypeName2 As String = ""
         Dim EmSortBy As AddInSupport.SortingCriteria
 
         ' An item compares equal to itself without any rule lookup.
@@ -94,10 +94,10 @@ Friend Class SortItemComparer
             I = 0
 
         Else
-            Obj1 = Me.m_Admin.FindMatchingRule(Declaration1)
+            Obj1 = Me.m_Options.FindMatchingRule(Declaration1)
             F1 = Me.GetRulePriority(Declaration1, Obj1)
 
-            Obj2 = Me.m_Admin.FindMatchingRule(Declaration2)
+            Obj2 = Me.m_Options.FindMatchingRule(Declaration2)
             F2 = Me.GetRulePriority(Declaration2, Obj2)
 
             '1- The top priority is the priority of the matching rule.
@@ -123,16 +123,16 @@ Friend Class SortItemComparer
                         Case AddInSupport.SortingCriteria.SortByTypeRef
                             '3.b- The sorting key is the type, then the name
                             If TypeOf Declaration1.Source Is CodeModelItem Then
-                                ProcName1 = CType(Declaration1.Source, CodeModelItem).GetRawTypeString
+                                TypeName1 = CType(Declaration1.Source, CodeModelItem).GetRawTypeString
                             End If
 
                             If TypeOf Declaration2.Source Is CodeModelItem Then
-                                ProcName2 = CType(Declaration2.Source, CodeModelItem).GetRawTypeString
+                                TypeName2 = CType(Declaration2.Source, CodeModelItem).GetRawTypeString
                             End If
 
                             ' An item whose source isn't a CodeModelItem compares with an empty
                             ' type string.
-                            I = CaseInsensitiveComparer.CompareIgnoreCase(ProcName1, ProcName2)
+                            I = CaseInsensitiveComparer.CompareIgnoreCase(TypeName1, TypeName2)
 
                             If I = 0 Then
                                 I = Me.CompareNames(Declaration1, Declaration2)
@@ -156,7 +156,7 @@ Friend Class SortItemComparer
     '<summary>The options used to sort the variables.</summary>
     Friend ReadOnly Property Options() As SortOptionsBase
         Get
-            Return Me.m_Admin
+            Return Me.m_Options
         End Get
     End Property
 End Class

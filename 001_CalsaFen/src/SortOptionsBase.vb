@@ -6,32 +6,32 @@ Friend MustInherit Class SortOptionsBase
     Inherits OptionsPageBase
 
     Private m_Language As ExecutionFlags
-    Private m_DeclarationsByLine As Dictionary(Of AddInSupport.DeclarationKind, List(Of TextChildCodeElement))
+    Private m_RulesByContainerKind As Dictionary(Of AddInSupport.DeclarationKind, List(Of TextChildCodeElement))
 
     Friend Sub New( _
-        ByVal Admin As AddInHost, _
-        ByVal VsCompletion As Definitions.ResourceProvider, _
+        ByVal Host As AddInHost, _
+        ByVal Resources As Definitions.ResourceProvider, _
         ByVal Language As ExecutionFlags, _
         ByVal SerializationKey As String, _
-        ByVal DialogKey As Integer)
+        ByVal Order As Integer)
 
-        MyBase.New(Admin, SerializationKey, VsCompletion, "", "TextNone", DialogKey, AddInSupport.OptionsCategory.CodeElements)
+        MyBase.New(Host, SerializationKey, Resources, "", "TextNone", Order, AddInSupport.OptionsCategory.CodeElements)
         ' The keys added here are the only container kinds that can hold rules; LoadFromXml and
         ' SaveToXml walk these same keys, so a kind missing here is never read or written.
-        Me.m_DeclarationsByLine = New Dictionary(Of AddInSupport.DeclarationKind, List(Of TextChildCodeElement))
+        Me.m_RulesByContainerKind = New Dictionary(Of AddInSupport.DeclarationKind, List(Of TextChildCodeElement))
 
         Me.m_Language = Language
-        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Namespace, New List(Of TextChildCodeElement))
-        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Class, New List(Of TextChildCodeElement))
-        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Structure, New List(Of TextChildCodeElement))
-        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Interface, New List(Of TextChildCodeElement))
+        Me.m_RulesByContainerKind.Add(AddInSupport.DeclarationKind.Namespace, New List(Of TextChildCodeElement))
+        Me.m_RulesByContainerKind.Add(AddInSupport.DeclarationKind.Class, New List(Of TextChildCodeElement))
+        Me.m_RulesByContainerKind.Add(AddInSupport.DeclarationKind.Structure, New List(Of TextChildCodeElement))
+        Me.m_RulesByContainerKind.Add(AddInSupport.DeclarationKind.Interface, New List(Of TextChildCodeElement))
         ' Only options built with Option2 get a Module group; for other languages, members of a
         ' module find no group and so match no rule.
         If Language = ExecutionFlags.Option2 Then
-            Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Module, New List(Of TextChildCodeElement))
+            Me.m_RulesByContainerKind.Add(AddInSupport.DeclarationKind.Module, New List(Of TextChildCodeElement))
         End If
-        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Property, New List(Of TextChildCodeElement))
-        Me.m_DeclarationsByLine.Add(AddInSupport.DeclarationKind.Event, New List(Of TextChildCodeElement))
+        Me.m_RulesByContainerKind.Add(AddInSupport.DeclarationKind.Property, New List(Of TextChildCodeElement))
+        Me.m_RulesByContainerKind.Add(AddInSupport.DeclarationKind.Event, New List(Of TextChildCodeElement))
     End Sub
 
     Friend Overrides ReadOnly Property Title() As String
@@ -44,29 +44,29 @@ Friend MustInherit Class SortOptionsBase
         Return New ChildrenOrderControl
     End Function
 
-    Protected Overrides Sub LoadSettings(ByVal M As System.Xml.XmlNode)
+    Protected Overrides Sub LoadSettings(ByVal Node As System.Xml.XmlNode)
         Dim Key As AddInSupport.DeclarationKind
-        Dim UcKey As String
+        Dim ElementName As String
 
         ' Only the lists change inside this loop, never the dictionary, so enumerating Keys stays
         ' valid.
-        For Each Key In Me.m_DeclarationsByLine.Keys
-            UcKey = CodeModelItem.GetElementKindName(Key)
+        For Each Key In Me.m_RulesByContainerKind.Keys
+            ElementName = CodeModelItem.GetElementKindName(Key)
             ' Cleared first so that loading again replaces the rules instead of appending copies.
-            Me.m_DeclarationsByLine(Key).Clear()
+            Me.m_RulesByContainerKind(Key).Clear()
             ' Each group is read from the XML under its element kind name, the same name SaveToXml
             ' writes it under.
-            FilterHelper.LoadChildItems(Me.Host, Me.m_Language, M, CType(Me.m_DeclarationsByLine(Key), IList), UcKey, AddressOf TextChildCodeElement.CreateChild)
+            FilterHelper.LoadChildItems(Me.Host, Me.m_Language, Node, Me.m_RulesByContainerKind(Key), ElementName, AddressOf TextChildCodeElement.CreateChild)
         Next
     End Sub
 
-    Protected Overrides Sub SaveSettings(ByVal X As System.Xml.XmlTextWriter)
+    Protected Overrides Sub SaveSettings(ByVal Writer As System.Xml.XmlTextWriter)
         Dim Key As AddInSupport.DeclarationKind
-        Dim UcKey As String
+        Dim ElementName As String
 
-        For Each Key In Me.m_DeclarationsByLine.Keys
-            UcKey = CodeModelItem.GetElementKindName(Key)
-            FilterHelper.WriteItems(X, CType(Me.m_DeclarationsByLine(Key), IList), UcKey)
+        For Each Key In Me.m_RulesByContainerKind.Keys
+            ElementName = CodeModelItem.GetElementKindName(Key)
+            FilterHelper.WriteItems(Writer, Me.m_RulesByContainerKind(Key), ElementName)
         Next
     End Sub
 
@@ -85,7 +85,7 @@ Friend MustInherit Class SortOptionsBase
     Friend ReadOnly Property GetElementGroups() As Dictionary(Of AddInSupport.DeclarationKind, List(Of TextChildCodeElement))
         Get
             Me.EnsureLoaded()
-            Return Me.m_DeclarationsByLine
+            Return Me.m_RulesByContainerKind
         End Get
     End Property
 
@@ -94,16 +94,16 @@ Friend MustInherit Class SortOptionsBase
     ''' least one flag with the member's access level, and every context flag set on the rule holds.
     ''' Res starts False, so a kind or access mismatch returns False.
     ''' </summary>
-    Private Function MatchesRule(ByVal Var As CodeModelItem, ByVal Wrapper As TextChildCodeElement) As Boolean
+    Private Function MatchesRule(ByVal Member As CodeModelItem, ByVal Rule As TextChildCodeElement) As Boolean
         Dim Res As Boolean
-        Dim V As AddInSupport.CodeElementKind
+        Dim MemberKind As AddInSupport.CodeElementKind
         Dim Flag As AddInSupport.ChildContextKind
 
-        V = Me.GetCodeElementKind(Var)
+        MemberKind = Me.GetCodeElementKind(Member)
 
-        If Wrapper.Kind = V Then
-            If Wrapper.Accesses = AddInSupport.AccessLevel.NoModifier OrElse (Wrapper.Accesses And Var.GetAccessLevel) <> 0 Then
-                If Wrapper.Contexts = AddInSupport.ChildContextKind.ccfAny Then
+        If Rule.Kind = MemberKind Then
+            If Rule.Accesses = AddInSupport.AccessLevel.NoModifier OrElse (Rule.Accesses And Member.GetAccessLevel) <> 0 Then
+                If Rule.Contexts = AddInSupport.ChildContextKind.ccfAny Then
                     Res = True
 
                 Else
@@ -111,8 +111,8 @@ Friend MustInherit Class SortOptionsBase
                     ' Only the enum values whose bits are set in Contexts are tested, and the
                     ' first one that fails stops the loop.
                     For Each Flag In System.Enum.GetValues(GetType(AddInSupport.ChildContextKind))
-                        If (Wrapper.Contexts And Flag) <> 0 Then
-                            If Not Me.MatchesContext(Var, Flag) Then
+                        If (Rule.Contexts And Flag) <> 0 Then
+                            If Not Me.MatchesContext(Member, Flag) Then
                                 Res = False
                                 Exit For
                             End If
@@ -247,16 +247,16 @@ Friend MustInherit Class SortOptionsBase
     Friend Function FindMatchingRule(ByVal Decl As SortItem) As TextChildCodeElement
         Dim Res As TextChildCodeElement = Nothing
         Dim Key As AddInSupport.DeclarationKind
-        Dim ObjBloc As List(Of TextChildCodeElement)
-        Dim Var As CodeModelItem
-        Dim W As TextChildCodeElement
+        Dim Rules As List(Of TextChildCodeElement)
+        Dim Member As CodeModelItem
+        Dim Rule As TextChildCodeElement
 
         If Decl IsNot Nothing Then
             If TypeOf Decl.Source Is CodeElementRange Then
                 '< c'est un import
             ElseIf TypeOf Decl.Source Is CodeModelItem Then
-                Var = CType(Decl.Source, CodeModelItem)
-                Dim Block As CodeModelItem = Var.GetParent
+                Member = CType(Decl.Source, CodeModelItem)
+                Dim Block As CodeModelItem = Member.GetParent
                 If Block IsNot Nothing Then
                     Key = Block.GetKind
                 Else
@@ -265,15 +265,15 @@ Friend MustInherit Class SortOptionsBase
                 End If
 
                 If Me.GetElementGroups.ContainsKey(Key) Then
-                    ObjBloc = Me.GetElementGroups.Item(Key)
-                    For I As Integer = 0 To ObjBloc.Count - 1
-                        W = ObjBloc.Item(I)
+                    Rules = Me.GetElementGroups.Item(Key)
+                    For I As Integer = 0 To Rules.Count - 1
+                        Rule = Rules.Item(I)
 
-                        If Me.MatchesRule(Var, W) Then
+                        If Me.MatchesRule(Member, Rule) Then
                             ' The rule's Index is overwritten with its list position on every
                             ' match; the rule object is shared by all members that match it.
-                            W.Index = I
-                            Res = W
+                            Rule.Index = I
+                            Res = Rule
                             Exit For
                         End If
                     Next

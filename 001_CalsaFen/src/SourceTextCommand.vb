@@ -134,8 +134,8 @@ Partial Friend MustInherit Class TextCommandBase
     Protected Overridable Sub OnExecuteWithKind(ByVal context As ContextualOperation, ByVal command As CodeCommand, ByVal controlId As String, ByVal item As CodeModelItem, ByVal customIn As Object)
     End Sub
 
-    Protected Overridable Sub OnExecuteInDocument(ByVal context As ContextualOperation, ByVal command As CodeCommand, ByVal controlId As String, ByVal pDocument As TextDocument, _
-                        ByVal pszText As String, ByVal dwIndex As Integer, ByVal lLine As Integer, ByVal lIndex As Integer, ByVal lLineText As Integer, ByVal customIn As Object)
+    Protected Overridable Sub OnExecuteInDocument(ByVal context As ContextualOperation, ByVal command As CodeCommand, ByVal controlId As String, ByVal document As TextDocument, _
+                        ByVal text As String, ByVal startLine As Integer, ByVal startColumn As Integer, ByVal endLine As Integer, ByVal endColumn As Integer, ByVal customIn As Object)
     End Sub
 
     ''' <summary>
@@ -325,10 +325,10 @@ Partial Friend MustInherit Class TextCommandBase
     End Sub
 
     Friend Sub InvokeExecuteInDocument(ByVal context As ContextualOperation, ByVal command As CodeCommand, ByVal controlId As String, _
-                   ByVal pDocument As TextDocument, ByVal pszText As String, ByVal dwIndex As Integer, _
-                   ByVal lLine As Integer, ByVal lIndex As Integer, ByVal lLineText As Integer, ByVal customIn As Object)
+                   ByVal document As TextDocument, ByVal text As String, ByVal startLine As Integer, _
+                   ByVal startColumn As Integer, ByVal endLine As Integer, ByVal endColumn As Integer, ByVal customIn As Object)
         Try
-            OnExecuteInDocument(context, command, controlId, pDocument, pszText, dwIndex, lLine, lIndex, lLineText, customIn)
+            OnExecuteInDocument(context, command, controlId, document, text, startLine, startColumn, endLine, endColumn, customIn)
         Catch ex As Exception
             LogException(ex)
         End Try

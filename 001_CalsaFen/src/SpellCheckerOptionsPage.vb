@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Options page for the spell checker. Initialize loads the controls from a SpellCheckContext, and
-''' Apply1 writes them back to it.
+''' SaveOptions writes them back to it.
 ''' </summary>
 Friend Class SpellCheckerOptionsPage
     Implements IOptionsPage
@@ -37,9 +37,9 @@ Friend Class SpellCheckerOptionsPage
 
     End Class
 
-    Private m_language As AddInHost
+    Private m_host As AddInHost
 
-    Private Sub IOptionsPage_Apply() Implements IOptionsPage.DisposePage
+    Private Sub IOptionsPage_DisposePage() Implements IOptionsPage.DisposePage
     End Sub
 
     Private ReadOnly Property IOptionsPage_HelpKeyword() As String Implements IOptionsPage.HelpKeyword
@@ -50,11 +50,11 @@ Friend Class SpellCheckerOptionsPage
 
     Private ReadOnly Property IOptionsPage_HelpText() As String Implements IOptionsPage.Description
         Get
-            Return m_language.GetString("TextSpellCheckerExplanation")
+            Return m_host.GetString("TextSpellCheckerExplanation")
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_HelpType(ByVal pageKind As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
+    Private ReadOnly Property IOptionsPage_IconIndex(ByVal pageKind As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.SpellChecker
         End Get
@@ -63,26 +63,26 @@ Friend Class SpellCheckerOptionsPage
     Private Sub IOptionsPage_Initialize(ByVal options As OptionsPageBase) Implements IOptionsPage.LoadOptions
         With CType(options, SpellCheckContext)
             ' Initialize member variables
-            m_language = .Host
+            m_host = .Host
             Me.HintPictureBox.Image = .Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList.Images(5)
 
-            ' Must run after m_language is assigned, because the captions are read through it.
-            FillCombo()
+            ' Must run after m_host is assigned, because the captions are read through it.
+            SetCaptions()
 
             SelectLanguageInComboBox(.LanguageId)
             ReviewControlTextCheckBox.Checked = .LookInCode
             ' Reads the checkbox state loaded just above, so it must stay after that assignment.
-            m_language.ThemeManager.SetControlEnabled(SkipReviewLabel, ReviewControlTextCheckBox.Checked)
+            m_host.ThemeManager.SetControlEnabled(SkipReviewLabel, ReviewControlTextCheckBox.Checked)
             ReviewMsgBoxCheckBox.Checked = .LookInMessageBox
             ReviewDescriptionCheckBox.Checked = .LookInDescriptions
         End With
     End Sub
 
-    Private Sub IOptionsPage_SetDirty(ByVal isDirty As Boolean) Implements IOptionsPage.SetReadOnly
-        ' SetDirty can arrive before Initialize. m_language is Nothing then, and the call is
+    Private Sub IOptionsPage_SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
+        ' SetReadOnly can arrive before Initialize. m_host is Nothing then, and the call is
         ' skipped.
-        If m_language IsNot Nothing Then
-            m_language.ThemeManager.SetControlsEnabled(Me.Controls, Not isDirty)
+        If m_host IsNot Nothing Then
+            m_host.ThemeManager.SetControlsEnabled(Me.Controls, Not isReadOnly)
         End If
     End Sub
 
@@ -116,27 +116,27 @@ Friend Class SpellCheckerOptionsPage
     ''' <summary>
     ''' Sets captions and positions only. The language items are added by SelectLanguageInComboBox.
     ''' </summary>
-    Private Sub FillCombo()
+    Private Sub SetCaptions()
         ' Set captions
-        LanguageGroup.Text = m_language.GetString("TextLanguage2")
+        LanguageGroup.Text = m_host.GetString("TextLanguage2")
         ' The caption is set before the combo is placed, because the combo's Left comes from the
         ' label's Right. With the designer size, 8 + 100 = 108 gives Left 118.
-        FormLayout.SetLocalizedCaption(m_language, LanguageLabel, "TextUseThisLanguage")
+        FormLayout.SetLocalizedCaption(m_host, LanguageLabel, "TextUseThisLanguage")
 
         ' Align controls
         LanguageComboBox.Left = LanguageLabel.Right + 10
         FormLayout.AlignVerticallyTo(LanguageComboBox, LanguageLabel)
 
-        ItemsGroup.Text = m_language.GetString("TextItemsToSpellCheck")
-        FormLayout.SetLocalizedCaption(m_language, ReviewControlTextCheckBox, "TextTextPropertyOfControls")
+        ItemsGroup.Text = m_host.GetString("TextItemsToSpellCheck")
+        FormLayout.SetLocalizedCaption(m_host, ReviewControlTextCheckBox, "TextTextPropertyOfControls")
         ' The literal is the tag name shown to the user. It must match the tag the spell check
         ' skips.
-        SkipReviewLabel.Text = m_language.GetString("TextSkipControlsWithSkipReviewInTag", New String() {"SkipCalsaFenSpellChecker"})
-        FormLayout.SetLocalizedCaption(m_language, ReviewMsgBoxCheckBox, "TextTextOfMessageBoxes")
-        FormLayout.SetLocalizedCaption(m_language, ReviewDescriptionCheckBox, "TextTextOfDescriptionAttribute")
+        SkipReviewLabel.Text = m_host.GetString("TextSkipControlsWithSkipReviewInTag", New String() {"SkipCalsaFenSpellChecker"})
+        FormLayout.SetLocalizedCaption(m_host, ReviewMsgBoxCheckBox, "TextTextOfMessageBoxes")
+        FormLayout.SetLocalizedCaption(m_host, ReviewDescriptionCheckBox, "TextTextOfDescriptionAttribute")
     End Sub
 
-    Private Sub IOptionsPage_Apply1(ByVal options As OptionsPageBase, ByRef pfCancelled As Boolean, ByRef pvarRst As String) Implements IOptionsPage.SaveOptions
+    Private Sub IOptionsPage_SaveOptions(ByVal options As OptionsPageBase, ByRef pfCancelled As Boolean, ByRef pvarRst As String) Implements IOptionsPage.SaveOptions
         Dim item As CultureItem
         With CType(options, SpellCheckContext)
             ' Relies on Initialize having selected an item. Without one, SelectedItem is Nothing
@@ -149,11 +149,11 @@ Friend Class SpellCheckerOptionsPage
         End With
     End Sub
 
-    Private Sub IOptionsPage_InitializeActiveCodeReview(ByVal codeReviews As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
+    Private Sub IOptionsPage_SetPageHosts(ByVal pageHosts As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
         ' Nothing to do
     End Sub
 
-    Private Sub IOptionsPage_Initialize1(ByVal codeReview As Object) Implements IOptionsPage.Navigate
+    Private Sub IOptionsPage_Navigate(ByVal item As Object) Implements IOptionsPage.Navigate
         ' Nothing to do
     End Sub
 End Class

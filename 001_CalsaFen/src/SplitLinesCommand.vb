@@ -42,16 +42,16 @@ Friend NotInheritable Class SplitLinesCommand
 
     End Function
 
-    Protected Overrides Function JoinRange(ByVal selectionStart As EnvDTE.EditPoint, ByVal selectionEnd As EnvDTE.EditPoint, ByVal opt As ContextualOperation, ByVal scope As ExecutionFlags, ByVal selection As TextEditorSettings) As Boolean
+    Protected Overrides Function JoinRange(ByVal selectionStart As EnvDTE.EditPoint, ByVal selectionEnd As EnvDTE.EditPoint, ByVal operation As ContextualOperation, ByVal language As ExecutionFlags, ByVal editorSettings As TextEditorSettings) As Boolean
 
         Dim result As Boolean
 
-        Dim options = CType(opt, LineSplitOptions)
+        Dim options = CType(operation, LineSplitOptions)
         ' Splitting runs only when the join succeeded.
-        result = MyBase.JoinLines(selectionStart, selectionEnd, scope)
+        result = MyBase.JoinLines(selectionStart, selectionEnd, language)
         If result Then
 
-            result = SplitLongLines(selectionStart, selectionEnd, scope, options.MaxCharactersPerLine, selection)
+            result = SplitLongLines(selectionStart, selectionEnd, language, options.MaxCharactersPerLine, editorSettings)
 
         End If
 
@@ -65,9 +65,9 @@ Friend NotInheritable Class SplitLinesCommand
     Private Function SplitLongLines( _
      ByVal selectionStart As EditPoint, _
      ByVal selectionEnd As EditPoint, _
-     ByVal scope As ExecutionFlags, _
+     ByVal language As ExecutionFlags, _
      ByVal maxLength As Integer, _
-     ByVal selection As TextEditorSettings) As Boolean
+     ByVal editorSettings As TextEditorSettings) As Boolean
 
         Dim result As Boolean
         Dim lineLen As Integer
@@ -78,13 +78,13 @@ Friend NotInheritable Class SplitLinesCommand
         Dim restOfLine As String
         Dim firstLineBeginning As String
         Dim linesBeginning As String
-        Dim tab As String
-        Dim cleanTab As String
+        Dim continuation As String
+        Dim trimmedContinuation As String
 
         ' Get the line continuation suffix of the language
-        tab = LanguageSyntax.GetContinuationSuffix(scope)
+        continuation = LanguageSyntax.GetContinuationSuffix(language)
         ' Used when the previous piece already ends in a space; a suffix such as " _" becomes "_".
-        cleanTab = tab.Trim
+        trimmedContinuation = continuation.Trim
 
         ' Start with the first line of the scope
         startPoint = EditHelper.CreateEditPoint(Me.Host, selectionStart)
@@ -99,10 +99,10 @@ Friend NotInheritable Class SplitLinesCommand
             ' On an empty line the cursor is not moved and result keeps its previous value.
             If curLine <> "" Then result = EditHelper.MoveCursor(Me.Host, endPoint, AddInSupport.EditAction.EndOfLine)
             ' Blank lines and lines holding only a comment are never split.
-            If result AndAlso curLine.Trim.Length > 0 AndAlso Not LanguageSyntax.IsCommentLine(scope, curLine.Trim) Then
+            If result AndAlso curLine.Trim.Length > 0 AndAlso Not LanguageSyntax.IsCommentLine(language, curLine.Trim) Then
 
                 ' Remove the trailing comment
-                Dim codeWithoutComment As String = EditHelper.StripTrailingComment(scope, curLine)
+                Dim codeWithoutComment As String = EditHelper.StripTrailingComment(language, curLine)
 
                 ' Keep the trailing comment to append it at the end
                 If curLine.Length > codeWithoutComment.Length Then
@@ -118,7 +118,7 @@ Friend NotInheritable Class SplitLinesCommand
                 If codeWithoutComment.Length > maxLength Then
 
                     ' Reevaluate length available to compensate for tabs depending on the language
-                    Call GetAvailableTextLength(curLine, maxLength, selection, lineLen, firstLineBeginning, linesBeginning)
+                    Call GetAvailableTextLength(curLine, maxLength, editorSettings, lineLen, firstLineBeginning, linesBeginning)
 
                     ' Zero or less when the indentation alone uses up maxLength; such lines are
                     ' left unchanged.
@@ -166,9 +166,9 @@ Friend NotInheritable Class SplitLinesCommand
                             ElseIf insertedText.EndsWith(" ") Then
                                 ' A piece split at a space already ends with one, so the suffix is
                                 ' added without its surrounding spaces.
-                                insertedText &= cleanTab & vbCrLf
+                                insertedText &= trimmedContinuation & vbCrLf
                             Else
-                                insertedText &= tab & vbCrLf
+                                insertedText &= continuation & vbCrLf
                             End If
                             If insertedText = "" Then
                                 insertedText &= firstLineBeginning & firstLine
@@ -211,7 +211,7 @@ Friend NotInheritable Class SplitLinesCommand
     Private Sub GetAvailableTextLength( _
      ByVal line As String, _
      ByVal maxLength As Integer, _
-     ByVal selection As TextEditorSettings, _
+     ByVal editorSettings As TextEditorSettings, _
      ByRef realMaxLength As Integer, _
      ByRef firstLineBeginning As String, _
      ByRef linesBeginning As String)
@@ -228,15 +228,15 @@ Friend NotInheritable Class SplitLinesCommand
             firstLineBeginning = line.Substring(0, firstNonTabCharPos)
 
             ' The tab string of the next lines will be one indent longer than on the continued line
-            linesBeginning = firstLineBeginning & New String(" "c, selection.IndentSize)
+            linesBeginning = firstLineBeginning & New String(" "c, editorSettings.IndentSize)
 
             ' Compute the length of the strings "as if" the file contained the total number of tabSize spaces instead of the tab character(s)
             Dim numberOfTabsInLine As Integer = StringHelpers.CountOccurrences(firstLineBeginning, vbTab)
             Dim numberOfCharsInTabBeforeFirstNonTabChar As Integer = firstNonTabCharPos - numberOfTabsInLine
-            Dim tabMinusOneLen As Integer = numberOfTabsInLine * selection.TabSize
+            Dim tabsWidth As Integer = numberOfTabsInLine * editorSettings.TabSize
 
             ' Subtract the width of the leading whitespace from the maximum length
-            realMaxLength = maxLength - (numberOfCharsInTabBeforeFirstNonTabChar + tabMinusOneLen)
+            realMaxLength = maxLength - (numberOfCharsInTabBeforeFirstNonTabChar + tabsWidth)
         End If
 
     End Sub
@@ -247,16 +247,16 @@ Friend NotInheritable Class SplitLinesCommand
     Private Function GetFirstCharacterBeforeMaxLength(ByVal text As String, ByVal maxLength As Integer, ByVal ParamArray characters As String()) As Integer
 
         ' Search backward first
-        Dim character = GetFirstCharacterPositionBeforeMaxLength(SearchDirection.Backward, text, maxLength, characters)
+        Dim position = GetFirstCharacterPositionBeforeMaxLength(SearchDirection.Backward, text, maxLength, characters)
         ' The forward search runs only when nothing is found at or before maxLength, and then
         ' yields a piece longer than maxLength.
-        If character = -1 Then
+        If position = -1 Then
 
             ' Not found, search forward
-            character = GetFirstCharacterPositionBeforeMaxLength(SearchDirection.Forward, text, maxLength, characters)
+            position = GetFirstCharacterPositionBeforeMaxLength(SearchDirection.Forward, text, maxLength, characters)
         End If
 
-        Return character
+        Return position
 
     End Function
 
