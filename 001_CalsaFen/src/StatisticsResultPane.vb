@@ -484,9 +484,9 @@ Friend NotInheritable Class StatisticsResultPane
     End Function
 
     Friend Sub SortByColumn(ByVal columnIndex As Integer, ByVal order As SortOrder)
-        Dim padding As String = Nothing
+        Dim sortKey As String = Nothing
         Dim newOrder As SortOrder
-        Dim c As ColumnHeader, c2 As ColumnHeader
+        Dim sortColumn As ColumnHeader, keyColumn As ColumnHeader
         Dim group As Integer
         Dim level As Integer
         Dim item As StatisticsListItem
@@ -496,7 +496,7 @@ Friend NotInheritable Class StatisticsResultPane
             If columnIndex >= 0 Then
                 Cursor.Current = Cursors.WaitCursor
 
-                c = ResultsList.Columns(columnIndex)
+                sortColumn = ResultsList.Columns(columnIndex)
                 ' EndUpdate and the cursor reset sit in Finally, so painting resumes even when
                 ' building the keys fails part-way.
                 ResultsList.BeginUpdate()
@@ -510,7 +510,7 @@ Friend NotInheritable Class StatisticsResultPane
                         ' each row. One string comparison then keeps the solution first and each
                         ' project or folder ahead of its files, while files reorder only inside
                         ' their group.
-                        c2 = .Columns.Add("", 0, HorizontalAlignment.Left)
+                        keyColumn = .Columns.Add("", 0, HorizontalAlignment.Left)
                         group = 0
                         For Each item In .Items
                             With item
@@ -518,9 +518,9 @@ Friend NotInheritable Class StatisticsResultPane
                                     Case Definitions.ReferenceMessageKind.Solution
                                         Select Case newOrder
                                             Case SortOrder.Ascending
-                                                padding = "S0-"
+                                                sortKey = "S0-"
                                             Case SortOrder.Descending
-                                                padding = "S1-"
+                                                sortKey = "S1-"
                                         End Select
                                     Case Definitions.ReferenceMessageKind.Project, Definitions.ReferenceMessageKind.ProjectFile, Definitions.ReferenceMessageKind.Folder
                                         group += 1
@@ -531,20 +531,20 @@ Friend NotInheritable Class StatisticsResultPane
                                                 ' projects in list order, and the "-P0-" suffix puts
                                                 ' the project ahead of its files, whose keys end in
                                                 ' "-P1-".
-                                                padding = "S1-" & OrderNumber(group, newOrder) & "-P0-"
+                                                sortKey = "S1-" & OrderNumber(group, newOrder) & "-P0-"
                                             Case SortOrder.Descending
                                                 ' Descending keys invert every part. "S0-" falls
                                                 ' behind the solution's "S1-", 999 minus the group
                                                 ' keeps the original group order, and "-P1-" puts
                                                 ' the project ahead of its files' "-P0-".
-                                                padding = "S0-" & OrderNumber(group, newOrder) & "-P1-"
+                                                sortKey = "S0-" & OrderNumber(group, newOrder) & "-P1-"
                                         End Select
                                     Case Else
                                         level = ColumnSorting.GetIndentLevel(item)
                                         ' Walks back to the nearest earlier row with a smaller
                                         ' indent level. That row's key was already written in this
                                         ' pass, because items are visited in list order. If no
-                                        ' such row exists, padding still holds the previous row's
+                                        ' such row exists, sortKey still holds the previous row's
                                         ' key.
                                         For i As Integer = .Index - 1 To 0 Step -1
                                             If ColumnSorting.GetIndentLevel(ResultsList.Items(i)) < level Then
@@ -554,9 +554,9 @@ Friend NotInheritable Class StatisticsResultPane
                                                 ' column value is appended below, so files order
                                                 ' among themselves.
                                                 If text.EndsWith("-P1-") Then
-                                                    padding = text.Substring(0, text.Length - "-P1-".Length) & "-P0-"
+                                                    sortKey = text.Substring(0, text.Length - "-P1-".Length) & "-P0-"
                                                 Else
-                                                    padding = text.Substring(0, text.Length - "-P0-".Length) & "-P1-"
+                                                    sortKey = text.Substring(0, text.Length - "-P0-".Length) & "-P1-"
                                                 End If
 
                                                 Exit For
@@ -565,23 +565,23 @@ Friend NotInheritable Class StatisticsResultPane
                                         ' Name and type columns sort as text. Every other column
                                         ' is numeric and goes through Format, so string order
                                         ' matches numeric order.
-                                        Select Case c.Index
+                                        Select Case sortColumn.Index
                                             Case COLUMN_HEADER
-                                                padding = padding & .SubItems(COLUMN_HEADER).Text
+                                                sortKey = sortKey & .SubItems(COLUMN_HEADER).Text
                                             Case COLUMN_FILE_TYPE
-                                                padding = padding & .SubItems(COLUMN_FILE_TYPE).Text
+                                                sortKey = sortKey & .SubItems(COLUMN_FILE_TYPE).Text
                                             Case Else
-                                                padding = padding & Format(.SubItems(c.Index))
+                                                sortKey = sortKey & Format(.SubItems(sortColumn.Index))
                                         End Select
                                 End Select
 
                                 ' Rows are built with one sub-item per visible column, so the
-                                ' first sort appends the key. The key sub-item stays after c2 is
+                                ' first sort appends the key. The key sub-item stays after keyColumn is
                                 ' removed, so later sorts overwrite it in the last slot instead.
                                 If .SubItems.Count < ResultsList.Columns.Count Then
-                                    .SubItems.Add(padding)
+                                    .SubItems.Add(sortKey)
                                 Else
-                                    .SubItems(.SubItems.Count - 1).Text = padding
+                                    .SubItems(.SubItems.Count - 1).Text = sortKey
                                 End If
                             End With
                         Next
@@ -592,9 +592,9 @@ Friend NotInheritable Class StatisticsResultPane
                         ' Assigning a non-null ListViewItemSorter sorts the list at once on the
                         ' helper column. It is cleared right after, so rows added later are not
                         ' re-sorted, and then the helper column is dropped.
-                        .ListViewItemSorter = New ItemSorter(c2.Index, c2.Index, newOrder)
+                        .ListViewItemSorter = New ItemSorter(keyColumn.Index, keyColumn.Index, newOrder)
                         .ListViewItemSorter = Nothing
-                        .Columns.Remove(c2)
+                        .Columns.Remove(keyColumn)
                     End If
                 End With
             End If
@@ -876,7 +876,7 @@ Friend NotInheritable Class StatisticsResultPane
         If listViewItem IsNot Nothing Then
             ' Every row comes from CreateListItem, so the cast to StatisticsListItem holds.
             statisticsItem = CType(listViewItem, StatisticsListItem)
-            builder = statisticsItem.Command
+            builder = statisticsItem.Builder
             If builder IsNot Nothing Then
                 builder.GoToItem(Nothing, Nothing, _node, "", Nothing)
             End If
@@ -917,7 +917,7 @@ Friend NotInheritable Class StatisticsResultPane
             End Get
         End Property
 
-        Friend ReadOnly Property Command() As INodeBuilder
+        Friend ReadOnly Property Builder() As INodeBuilder
             Get
                 Return itemBuilder
             End Get

@@ -7,7 +7,7 @@ Friend Class SymbolTreeNode
     Inherits TreeNode
 
     Private nodeKind As Definitions.NodeKind
-    Private sourceName As String
+    Private nodeKey As String
     Private ownerBuilder As INodeBuilder
     Private nodeData As Object
     Private prefixText As String
@@ -20,7 +20,7 @@ Friend Class SymbolTreeNode
     Private Sub New()
     End Sub
 
-    Friend Sub New(ByVal label As String, ByVal prefix As String, ByVal imageIndexCollapsed As Integer, ByVal imageIndexExpanded As Integer, ByVal kind As Definitions.NodeKind, ByVal source As String, _
+    Friend Sub New(ByVal label As String, ByVal prefix As String, ByVal imageIndexCollapsed As Integer, ByVal imageIndexExpanded As Integer, ByVal kind As Definitions.NodeKind, ByVal key As String, _
 ByVal owner As INodeBuilder, ByVal data As Object)
         ' The prefix is kept separately as well as shown in the caption. For example, prefix P and
         ' label Foo give "[P] Foo".
@@ -38,7 +38,7 @@ ByVal owner As INodeBuilder, ByVal data As Object)
         ApplyImageIndex()
 
         nodeKind = kind
-        sourceName = source
+        nodeKey = key
         ownerBuilder = owner
 
         nodeData = data
@@ -78,9 +78,9 @@ ByVal owner As INodeBuilder, ByVal data As Object)
         End Get
     End Property
 
-    Friend ReadOnly Property GetSourceName() As String
+    Friend ReadOnly Property GetKey() As String
         Get
-            Return sourceName
+            Return nodeKey
         End Get
     End Property
 

@@ -28,8 +28,7 @@ Friend Class TabIndexAssistantCommand
         If mMyUserControl Is Nothing Then
             mMyUserControl = New TabIndexAssistantView()
 
-            Dim t As String = Host.GetString("TextCommandTabIndexAssistant")
-            Host.CreateToolWindow(mMyUserControl, Name, t, ImageId, Definitions.ToolWindowKind.Dockable)
+            Host.CreateToolWindow(mMyUserControl, Name, Host.GetString("TextCommandTabIndexAssistant"), ImageId, Definitions.ToolWindowKind.Dockable)
         End If
 
         If Not mMyUserControl Is Nothing Then

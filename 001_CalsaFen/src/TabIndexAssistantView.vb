@@ -5,12 +5,12 @@ Partial Friend NotInheritable Class TabIndexAssistantView
 
     Private Const HorizontalSpace As Integer = 3
     Private Const VerticalSpace As Integer = 2
-    Private WithEvents _wizardPanel As ItemMover
+    Private WithEvents _itemMover As ItemMover
     ''' <summary>
     ''' Starts True so list selections run the control command. SelectRow and item moves set it
     ''' False for their duration to stop that.
     ''' </summary>
-    Private _performingAutomaticTabIndexChange As Boolean = True
+    Private _selectionRunsCommand As Boolean = True
 
     Public Sub New()
         InitializeComponent()
@@ -26,13 +26,13 @@ Partial Friend NotInheritable Class TabIndexAssistantView
         Inherits ListViewItem
 
         Private _item As ControlWrapper
-        Private _readOnly As Boolean
+        Private _canWriteTabIndex As Boolean
 
         Friend Sub New(ByVal item As ControlWrapper)
             _item = item
-            ' _readOnly takes CanWriteTabIndex as is. FilterItem and AssignNewTabIndex act only on
+            ' _canWriteTabIndex takes CanWriteTabIndex as is. FilterItem and AssignNewTabIndex act only on
             ' rows where this is True.
-            _readOnly = item.CanWriteTabIndex
+            _canWriteTabIndex = item.CanWriteTabIndex
         End Sub
 
         Friend ReadOnly Property GetControl() As ControlWrapper
@@ -41,9 +41,9 @@ Partial Friend NotInheritable Class TabIndexAssistantView
             End Get
         End Property
 
-        Friend ReadOnly Property IsReadOnly() As Boolean
+        Friend ReadOnly Property CanWriteTabIndex() As Boolean
             Get
-                Return _readOnly
+                Return _canWriteTabIndex
             End Get
         End Property
     End Class
@@ -58,16 +58,16 @@ Partial Friend NotInheritable Class TabIndexAssistantView
         TextColumn.Text = "Text"
         TabIndexColumn.Text = "TabIndex"
 
-        ' This needs _wizardPanel, which LoadOptions creates. If captions are applied first, this
+        ' This needs _itemMover, which LoadOptions creates. If captions are applied first, this
         ' line throws.
-        _wizardPanel.UpdateToolTips()
+        _itemMover.UpdateToolTips()
     End Sub
 
     Protected Overrides Sub LoadOptions()
-        _wizardPanel = New ItemMover(HostProperty)
+        _itemMover = New ItemMover(HostProperty)
         ' The move buttons and the tooltip are handed to the mover, which raises BeforeMove,
         ' AfterMove, ItemFilter and ItemRenumbered back to this view.
-        _wizardPanel.Initialize(TabIndexList, Me.ToolTip, MoveUpButton, MoveDownButton, HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.MoveableItemsListView).ImageList, AddInSupport.ItemLevelMode.Indentation)
+        _itemMover.Initialize(TabIndexList, Me.ToolTip, MoveUpButton, MoveDownButton, HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.MoveableItemsListView).ImageList, AddInSupport.ItemLevelMode.Indentation)
         TabIndexList.SmallImageList = HostProperty.ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
     End Sub
 
@@ -93,7 +93,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
         Try
             ' Turned off so the selection changes below don't run a command. Finally turns it back
             ' on even if the lookup throws.
-            _performingAutomaticTabIndexChange = False
+            _selectionRunsCommand = False
             TabIndexList.SelectedItems.Clear()
             ListViewHelper.ClearUnselectedFocus(TabIndexList)
             If names.Count > 0 Then
@@ -108,15 +108,15 @@ Partial Friend NotInheritable Class TabIndexAssistantView
                 End If
             End If
         Finally
-            _performingAutomaticTabIndexChange = True
+            _selectionRunsCommand = True
         End Try
     End Sub
 
     Protected Overrides Sub OnDeactivate()
         HostProperty.ThemeManager.ReleaseListView(TabIndexList)
         ' The mover exists only after LoadOptions has run.
-        If _wizardPanel IsNot Nothing Then
-            _wizardPanel.Detach()
+        If _itemMover IsNot Nothing Then
+            _itemMover.Detach()
         End If
     End Sub
 
@@ -125,21 +125,21 @@ Partial Friend NotInheritable Class TabIndexAssistantView
 #Region "Fill"
 
     Private Sub FillList(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AutomaticButton.Click
-        Dim cch As DesignerTransaction = Nothing
+        Dim transaction As DesignerTransaction = Nothing
         Dim commit As Boolean = False
 
         Try
             ' This runs only with a session, a non-empty list and IsWindowActive False.
             ' EnableButtons keeps the button enabled under the same conditions.
             If Not Session Is Nothing AndAlso Not IsWindowActive AndAlso TabIndexList.Items.Count > 0 Then
-                Dim vd As ControlWrapper = Session.RootComponent
-                If Not vd Is Nothing Then
+                Dim rootControl As ControlWrapper = Session.RootComponent
+                If Not rootControl Is Nothing Then
                     Try
                         Cursor.Current = Cursors.WaitCursor
                         ' The transaction groups all anchor changes into one undoable step named
                         ' after the command.
-                        cch = Session.CreateTransaction(HostProperty.GetString("TextCommandTabIndexAssistant"))
-                        AnchorLayout.ReapplyChildAnchors(vd, Definitions.RecurseMode.Recursive, Definitions.UpdateMode.Immediate)
+                        transaction = Session.CreateTransaction(HostProperty.GetString("TextCommandTabIndexAssistant"))
+                        AnchorLayout.ReapplyChildAnchors(rootControl, Definitions.RecurseMode.Recursive, Definitions.UpdateMode.Immediate)
                         ' Set only after ReapplyChildAnchors returns. Any exception leaves it
                         ' False, so Finally cancels the transaction instead of committing it.
                         commit = True
@@ -148,11 +148,11 @@ Partial Friend NotInheritable Class TabIndexAssistantView
                         ' here, and the cancelled transaction discards the partial changes.
                         If FilterHelper.IsFatalException(ex) Then Throw
                     Finally
-                        If Not cch Is Nothing Then
+                        If Not transaction Is Nothing Then
                             If commit Then
-                                cch.Commit()
+                                transaction.Commit()
                             Else
-                                cch.Cancel()
+                                transaction.Cancel()
                             End If
                         End If
                         ' The list is rebuilt whether the change was committed or cancelled, so it
@@ -212,24 +212,24 @@ Partial Friend NotInheritable Class TabIndexAssistantView
             TabIndexList.BeginUpdate()
             TabIndexList.Items.Clear()
 
-            Dim l As NamedItemList = GetControlsWithRightTabIndex(Definitions.SortMode.ByTabIndex)
-            If l IsNot Nothing Then
+            Dim controls As NamedItemList = GetControlsWithRightTabIndex(Definitions.SortMode.ByTabIndex)
+            If controls IsNot Nothing Then
                 Dim lvi As TabIndexListItem
-                For Each cel2 As ControlWrapper In l
-                    Dim eventName As String = cel2.Name
-                    Dim itemText As String = cel2.GetTextValue
-                    lvi = New TabIndexListItem(cel2)
+                For Each control As ControlWrapper In controls
+                    Dim controlName As String = control.Name
+                    Dim itemText As String = control.GetTextValue
+                    lvi = New TabIndexListItem(control)
                     ' Each row is indented by nesting depth. For example, Index 2 gives 6 spaces
                     ' before the name, and MarkControls trims them off again.
-                    lvi.Text = New String(" "c, cel2.Index * HorizontalSpace) & eventName
+                    lvi.Text = New String(" "c, control.Index * HorizontalSpace) & controlName
                     Dim tmpLvi As ListViewItem = TabIndexList.Items.Add(lvi)
                     With tmpLvi
                         .Selected = False
                         .SubItems.Add(itemText)
-                        Dim value As String = cel2.Note
+                        Dim value As String = control.Note
                         ' The third column shows Note, plus a read-only suffix when the tab index
                         ' can't be written.
-                        If Not cel2.CanWriteTabIndex Then value &= " (" & HostProperty.GetString("TextReadOnly") & ")"
+                        If Not control.CanWriteTabIndex Then value &= " (" & HostProperty.GetString("TextReadOnly") & ")"
                         .SubItems.Add(value)
                     End With
                 Next
@@ -241,7 +241,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
 
             EnableButtons()
 
-            _wizardPanel.RefreshButtons()
+            _itemMover.RefreshButtons()
         Catch ex As Exception
             HostProperty.ShowException(ex, "")
         Finally
@@ -251,25 +251,25 @@ Partial Friend NotInheritable Class TabIndexAssistantView
     End Sub
 
     Private Sub EnableButtons()
-        Dim canChange As Boolean = IsWindowActive
+        Dim windowActive As Boolean = IsWindowActive
 
         ' Automatic button
         If TabIndexList.Items.Count > 0 Then
-            HostProperty.ThemeManager.SetControlEnabled(AutomaticButton, Not canChange)
+            HostProperty.ThemeManager.SetControlEnabled(AutomaticButton, Not windowActive)
         Else
             HostProperty.ThemeManager.SetControlEnabled(AutomaticButton, False)
         End If
 
-        If Not _wizardPanel Is Nothing Then
+        If Not _itemMover Is Nothing Then
             ' The mover is suspended whenever the Automatic button could be disabled by
             ' IsWindowActive.
-            _wizardPanel.IsSuspended = canChange
+            _itemMover.IsSuspended = windowActive
         End If
     End Sub
 
     Private Sub ItemSelection(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabIndexList.SelectedIndexChanged
         ' Selections made by SelectRow or during a move must not run a command.
-        If Not _performingAutomaticTabIndexChange Then Exit Sub
+        If Not _selectionRunsCommand Then Exit Sub
 
         ListViewHelper.ClearUnselectedFocus(TabIndexList)
 
@@ -291,24 +291,24 @@ Partial Friend NotInheritable Class TabIndexAssistantView
     Private Sub MarkControls()
         If Not MarkCheckBox.Checked OrElse Session Is Nothing Then Exit Sub
 
-        Dim l As NamedItemList = Me.GetControlsWithRightTabIndex(Definitions.SortMode.ByPosition)
+        Dim controls As NamedItemList = Me.GetControlsWithRightTabIndex(Definitions.SortMode.ByPosition)
 
         ' Both lists must come from the same components. A count mismatch throws here, and callers
         ' show it as an error.
-        If l.Count <> TabIndexList.Items.Count Then
-            Throw New ApplicationException("The algorithm that calculates the correct TabIndex has returned a number of controls (" & l.Count.ToString & ") different to the number of controls in the TabIndex Assistant list (" & TabIndexList.Items.Count.ToString & ")")
+        If controls.Count <> TabIndexList.Items.Count Then
+            Throw New ApplicationException("The algorithm that calculates the correct TabIndex has returned a number of controls (" & controls.Count.ToString & ") different to the number of controls in the TabIndex Assistant list (" & TabIndexList.Items.Count.ToString & ")")
         End If
 
         For Each lvi As ListViewItem In TabIndexList.Items
             ' Rows are matched to components by trimmed name. With duplicate names, the first
             ' match wins because of Exit For.
             Dim itemName As String = lvi.Text.Trim
-            For Each cel2 As ControlWrapper In l
-                Dim elName As String = cel2.Name
+            For Each control As ControlWrapper In controls
+                Dim elName As String = control.Name
                 If elName = itemName Then
                     ' A control is marked when its current order differs from the position
                     ' computed from its location.
-                    If cel2.SortKey <> cel2.Position Then
+                    If control.SortKey <> control.Position Then
                         SetWrongTabIndexMark(lvi, True)
                     Else
                         SetWrongTabIndexMark(lvi, False)
@@ -333,33 +333,33 @@ Partial Friend NotInheritable Class TabIndexAssistantView
 
 #Region "Buttons"
 
-    Private Sub OnBeforeMove() Handles _wizardPanel.BeforeMove
-        _performingAutomaticTabIndexChange = False
+    Private Sub OnBeforeMove() Handles _itemMover.BeforeMove
+        _selectionRunsCommand = False
     End Sub
 
-    Private Sub OnAfterMove() Handles _wizardPanel.AfterMove
+    Private Sub OnAfterMove() Handles _itemMover.AfterMove
         ' Tab indexes are rewritten from the new list order before selection handling resumes.
         RenumberTabIndexes()
-        _performingAutomaticTabIndexChange = True
+        _selectionRunsCommand = True
     End Sub
 
-    Private Sub FilterItem(ByVal item As ListViewItem, ByRef canMove As Boolean) Handles _wizardPanel.ItemFilter
-        ' Rows are movable only when IsReadOnly is True. Nothing is movable by default.
+    Private Sub FilterItem(ByVal item As ListViewItem, ByRef canMove As Boolean) Handles _itemMover.ItemFilter
+        ' Rows are movable only when CanWriteTabIndex is True. Nothing is movable by default.
         canMove = False
         If item IsNot Nothing Then
             Dim lvi As TabIndexListItem = CType(item, TabIndexListItem)
-            If lvi.IsReadOnly Then
+            If lvi.CanWriteTabIndex Then
                 canMove = True
             End If
         End If
     End Sub
 
-    Private Sub AssignNewTabIndex(ByVal item As ListViewItem, ByVal tabIndex As Integer) Handles _wizardPanel.ItemRenumbered
+    Private Sub AssignNewTabIndex(ByVal item As ListViewItem, ByVal tabIndex As Integer) Handles _itemMover.ItemRenumbered
         If item Is Nothing Then Exit Sub
 
         Dim lvi As TabIndexListItem = CType(item, TabIndexListItem)
 
-        If Not lvi.IsReadOnly Then Exit Sub
+        If Not lvi.CanWriteTabIndex Then Exit Sub
 
         Dim ce As ControlWrapper = lvi.GetControl
 
@@ -386,7 +386,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
     Private Sub RenumberTabIndexes()
         Try
             SetBusy(True)
-            _wizardPanel.RenumberItems(TabIndexList, 2, 3, 0)
+            _itemMover.RenumberItems(TabIndexList, 2, 3, 0)
         Catch ex As Exception
             HostProperty.ShowException(ex, "")
         Finally

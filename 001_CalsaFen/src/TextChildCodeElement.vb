@@ -223,68 +223,67 @@ Friend Class TextChildCodeElement
 
 #Region "Properties"
     Private Function GetDisplayableSettings() As Object() Implements IItemProvider.IsEnabled
-        Dim s As String = ""
-        Dim s2 As String
-        Dim c As String = ""
-        Dim o As AddInSupport.ChildContextKind
-        Dim x As String = ""
+        Dim kindText As String = ""
+        Dim nameText As String
+        Dim accessText As String = ""
+        Dim contextKind As AddInSupport.ChildContextKind
+        Dim contextText As String = ""
 
         ' Kind
-        s = GetKindDisplayName(_addIn, Me.Kind, _language)
+        kindText = GetKindDisplayName(_addIn, Me.Kind, _language)
 
         ' Accesses
         If Me.Accesses = AddInSupport.AccessLevel.NoModifier Then
-            c = _addIn.GetString("TextChildCodeElementAccessAny")
+            accessText = _addIn.GetString("TextChildCodeElementAccessAny")
         Else
             ' Each mask is paired with the label of its access level, and labels are appended in
             ' this order: public, friend, private, protected, protected friend. Example: Accesses
-            ' = 20 (16 + 4) yields the public label followed by the private one. Keep the mask and
-            ' the level in each call in step.
-            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 16L, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.PublicAccess, _language))
-            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 8L, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.FriendAccess, _language))
-            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 4L, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.PrivateAccess, _language))
-            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 32L, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.ProtectedAccess, _language))
-            c = LanguageSyntax.AppendWhenFlagSet(c, CInt(Me.Accesses), 64L, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.ProtectedFriendAccess, _language))
+            ' = 20 (16 + 4) yields the public label followed by the private one.
+            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.PublicAccess, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.PublicAccess, _language))
+            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.FriendAccess, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.FriendAccess, _language))
+            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.PrivateAccess, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.PrivateAccess, _language))
+            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.ProtectedAccess, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.ProtectedAccess, _language))
+            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.ProtectedFriendAccess, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.ProtectedFriendAccess, _language))
         End If
 
         ' Context
         If Me.Contexts = AddInSupport.ChildContextKind.ccfAny Then
-            x = _addIn.GetString("TextChildCodeElementContextAny")
+            contextText = _addIn.GetString("TextChildCodeElementContextAny")
         Else
             ' Labels come out in the order System.Enum.GetValues returns them, which is ascending
             ' order of the underlying values. They do not follow declaration order.
-            For Each o In System.Enum.GetValues(GetType(AddInSupport.ChildContextKind))
-                x = LanguageSyntax.AppendWhenFlagSet(x, CLng(Me.Contexts), CLng(o), GetContextDescription(_addIn, o, _language))
+            For Each contextKind In System.Enum.GetValues(GetType(AddInSupport.ChildContextKind))
+                contextText = LanguageSyntax.AppendWhenFlagSet(contextText, CLng(Me.Contexts), CLng(contextKind), GetContextDescription(_addIn, contextKind, _language))
             Next
         End If
 
         ' Name
         If Me.Name = "" Then
-            s2 = ""
+            nameText = ""
         Else
-            s2 = """" & Me.Name & """"
+            nameText = """" & Me.Name & """"
         End If
 
         ' Sorting criteria
-        Dim y As String
-        ' A criterion other than these three leaves y as Nothing, and that Nothing is placed in
+        Dim sortingText As String
+        ' A criterion other than these three leaves sortingText as Nothing, and that Nothing is placed in
         ' the returned array.
         Select Case Me.SortingCriteria
             Case AddInSupport.SortingCriteria.SortByNameWithoutPrefixSuffixAndAttributes
-                y = _addIn.GetString("TextChildCodeElementSortByName")
+                sortingText = _addIn.GetString("TextChildCodeElementSortByName")
             Case AddInSupport.SortingCriteria.SortByTypeRef
-                y = _addIn.GetString("TextChildCodeElementSortByTypeRef")
+                sortingText = _addIn.GetString("TextChildCodeElementSortByTypeRef")
             Case AddInSupport.SortingCriteria.SortByExistingOrder
-                y = _addIn.GetString("TextChildCodeElementSortByExistingOrder")
+                sortingText = _addIn.GetString("TextChildCodeElementSortByExistingOrder")
         End Select
 
         ' Return an array containing the codeElements settings
         Dim settings(4) As Object
-        settings(0) = s
-        settings(1) = c
-        settings(2) = x
-        settings(3) = y
-        settings(4) = s2
+        settings(0) = kindText
+        settings(1) = accessText
+        settings(2) = contextText
+        settings(3) = sortingText
+        settings(4) = nameText
         Return settings
     End Function
 #End Region

@@ -15,7 +15,7 @@ Friend Class TextFindResultPane
     Private m_NewText As String
     Private m_WorkspaceSubKey As String
     Private m_DefaultNewLineText As String
-    Private WithEvents m_Handler As AddInHost
+    Private WithEvents m_Host As AddInHost
 #End Region
 
 #Region "Constructor"
@@ -79,7 +79,7 @@ Friend Class TextFindResultPane
         ' Assigning the WithEvents field hooks its events, so it must come before
         ' NotifySearchPanelVisibilityChanged for this pane to receive the event and apply its
         ' theme.
-        m_Handler = Connect
+        m_Host = Connect
         m_WorkspaceSubKey = Connect.GetRegistryPath(Definitions.RegistryArea.Workspace, Connect.SolutionManager.GetSolutionName())
 
         ' Visibility is stored per workspace under the current user and defaults to hidden.
@@ -91,7 +91,7 @@ Friend Class TextFindResultPane
             ReplacePanel.Visible = False
         End If
 
-        m_Handler.NotifySearchPanelVisibilityChanged()
+        m_Host.NotifySearchPanelVisibilityChanged()
     End Sub
 
     ' Called to query the state of a command of the toolbar
@@ -158,9 +158,9 @@ Friend Class TextFindResultPane
 
     ' Detach the host before state is saved
     Protected Overrides Sub OnDeactivating()
-        ' Clearing the WithEvents field unhooks its events. SetupTheme needs m_Handler and must
+        ' Clearing the WithEvents field unhooks its events. SetupTheme needs m_Host and must
         ' not run until OnActivated sets it again.
-        m_Handler = Nothing
+        m_Host = Nothing
     End Sub
 #End Region
 
@@ -174,7 +174,7 @@ Friend Class TextFindResultPane
         Else
             enable = Not refreshTheme
         End If
-        m_Handler.ThemeManager.SetControlsEnabled(ReplacePanel.Controls, enable)
+        m_Host.ThemeManager.SetControlsEnabled(ReplacePanel.Controls, enable)
     End Sub
 
     ' Replace wild cards in a text
@@ -198,7 +198,7 @@ Friend Class TextFindResultPane
     End Function
 
     ' Return the project item of a node
-    Private Sub GetCodeDocument(ByVal node As SymbolTreeNode, ByRef projectItem As ProjectItemWrapper, ByRef scopeKind As ScopeFlags)
+    Private Sub GetProjectItem(ByVal node As SymbolTreeNode, ByRef projectItem As ProjectItemWrapper, ByRef scopeKind As ScopeFlags)
         ' With no node or no owner, the outputs are Nothing and Scope1, and callers then skip the
         ' node.
         projectItem = Nothing
@@ -216,8 +216,8 @@ Friend Class TextFindResultPane
     End Sub
 
     ' Return window and document of a project item
-    Private Function GetModuleAndDocument(ByVal projectItem As ProjectItemWrapper, ByVal scopeKind As ScopeFlags, ByRef keepOpen As Boolean, ByRef window As WindowWrapper, ByRef iDocument As TextDocument) As Boolean
-        Dim changed As Boolean = False
+    Private Function GetWindowAndDocument(ByVal projectItem As ProjectItemWrapper, ByVal scopeKind As ScopeFlags, ByRef keepOpen As Boolean, ByRef window As WindowWrapper, ByRef iDocument As TextDocument) As Boolean
+        Dim canEdit As Boolean = False
 
         window = Nothing
         iDocument = Nothing
@@ -233,19 +233,19 @@ Friend Class TextFindResultPane
                         ' The returned flag means the document can be edited. It is True when the
                         ' full-text rewrite succeeded, or when the item does not support the
                         ' option and the rewrite is skipped.
-                        changed = SaveSingleFile(iDocument)
+                        canEdit = RewriteDocumentText(iDocument)
                     Else
-                        changed = True
+                        canEdit = True
                     End If
                 End If
             End If
         End If
 
-        Return changed
+        Return canEdit
     End Function
 
     ' Rewrite the whole text of a document
-    Private Function SaveSingleFile(ByVal iDocument As TextDocument) As Boolean
+    Private Function RewriteDocumentText(ByVal iDocument As TextDocument) As Boolean
         Dim rc As Boolean = False
         If Not iDocument Is Nothing Then
             Dim iEPStart As EditPoint = EditHelper.CreateStartEditPoint(Connect, iDocument)
@@ -565,9 +565,9 @@ Friend Class TextFindResultPane
                 If projectItem Is Nothing Then
                     ' open the document of the node
                     ownsDocument = True
-                    GetCodeDocument(node, projectItem, scopeKind)
+                    GetProjectItem(node, projectItem, scopeKind)
                     If Not projectItem Is Nothing Then
-                        found = GetModuleAndDocument(projectItem, scopeKind, keepOpen, window, iDocument)
+                        found = GetWindowAndDocument(projectItem, scopeKind, keepOpen, window, iDocument)
                     End If
                 Else
                     ' the document was opened by the parent node
@@ -592,12 +592,12 @@ Friend Class TextFindResultPane
             Else
                 found = True
                 If node.GetKind() = Definitions.NodeKind.File Then
-                    GetCodeDocument(node, projectItem, scopeKind)
+                    GetProjectItem(node, projectItem, scopeKind)
                     If Not projectItem Is Nothing Then
                         ' Only code files get a window and document here. For other files found
                         ' stays True and the children are still visited.
                         If projectItem.IsCodeFile() Then
-                            found = GetModuleAndDocument(projectItem, scopeKind, keepOpen, window, iDocument)
+                            found = GetWindowAndDocument(projectItem, scopeKind, keepOpen, window, iDocument)
                         End If
                     End If
                 End If
@@ -660,7 +660,7 @@ Friend Class TextFindResultPane
         ButtonReplaceInListNode(ReplaceScope.AllNodes)
     End Sub
 
-    Private Sub m_Handler_OnSearchPanelVisibilityChanged() Handles m_Handler.OnSearchPanelVisibilityChanged
+    Private Sub m_Host_OnSearchPanelVisibilityChanged() Handles m_Host.OnSearchPanelVisibilityChanged
         SetupTheme(Me.IsBusy(), Connect.Theme)
     End Sub
 

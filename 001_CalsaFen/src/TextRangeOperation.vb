@@ -121,7 +121,7 @@ Friend Class TextRangeOperation
         FindTextLocation(window, startLine, startColumn, endLine, endColumn, foundText)
         ' A start line of 0 means the text was not found.
         If startLine <> 0 Then
-            window.ApplyLayout(startLine, startColumn, endLine, endColumn)
+            window.SelectRange(startLine, startColumn, endLine, endColumn)
             If processor IsNot Nothing Then
                 documentWrapper = window.Document()
                 If documentWrapper IsNot Nothing Then

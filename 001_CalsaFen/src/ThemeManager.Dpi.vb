@@ -10,7 +10,7 @@ Partial Friend Class ThemeManager
     ''' <summary>
     ''' Gives a text box that is not the highlighted one its normal colours again.
     ''' </summary>
-    Friend Sub Highlight(ByVal box As TextBox)
+    Friend Sub ResetTextBoxColors(ByVal box As TextBox)
         SetControlColors(box, box.Enabled)
     End Sub
 

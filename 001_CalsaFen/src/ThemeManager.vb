@@ -250,7 +250,7 @@ Partial Friend Class ThemeManager
         lv.Scrollable = False
     End Sub
 
-    Friend Sub SetScrollbarThemeProperty(ByVal targetForm As Form)
+    Friend Sub RemoveScrollbarThemeProperty(ByVal targetForm As Form)
         If IsThemingEnabled Then
             ColumnSorting.RemoveProp(targetForm.Handle, "VisualStudio.ScrollbarThemeMode")
         End If
@@ -443,10 +443,10 @@ Partial Friend Class ThemeManager
             End If
         Else
             If Not firstTextBox.ReadOnly Then
-                _host.ThemeManager.Highlight(firstTextBox)
+                _host.ThemeManager.ResetTextBoxColors(firstTextBox)
             End If
             If Not secondTextBox.ReadOnly Then
-                _host.ThemeManager.Highlight(secondTextBox)
+                _host.ThemeManager.ResetTextBoxColors(secondTextBox)
             End If
         End If
     End Sub

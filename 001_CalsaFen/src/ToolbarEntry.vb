@@ -6,9 +6,9 @@ Friend Class ToolbarEntry
     Private _manager As ToolbarManager
     Private _name As String
     Private _title As String
-    Private _order As Integer
+    Private _imageIndex As Integer
     Private _category As Definitions.CommandGroup
-    Private _source As Definitions.CheckState3
+    Private _checkMode As Definitions.CheckState3
     Private _caption As String
     Private _hint As String
     ''' <summary>
@@ -27,13 +27,13 @@ Friend Class ToolbarEntry
     ''' A new entry starts enabled, visible and unchecked, with caption and hint set to Nothing. The
     ''' button may be Nothing, and every setter checks it before use.
     ''' </summary>
-    Friend Sub New(ByVal manager As ToolbarManager, ByVal name As String, ByVal title As String, ByVal order As Integer, ByVal category As Definitions.CommandGroup, ByVal source As Definitions.CheckState3, ByVal button As ToolStripButton, ByVal command As Definitions.CommandFlags)
+    Friend Sub New(ByVal manager As ToolbarManager, ByVal name As String, ByVal title As String, ByVal imageIndex As Integer, ByVal category As Definitions.CommandGroup, ByVal checkMode As Definitions.CheckState3, ByVal button As ToolStripButton, ByVal command As Definitions.CommandFlags)
         _manager = manager
         _name = name
         _title = title
-        _order = order
+        _imageIndex = imageIndex
         _category = category
-        _source = source
+        _checkMode = checkMode
         _button = button
         _command = command
         _enabled = True
@@ -53,9 +53,9 @@ Friend Class ToolbarEntry
         End Get
     End Property
 
-    Friend ReadOnly Property Order() As Integer
+    Friend ReadOnly Property ImageIndex() As Integer
         Get
-            Return _order
+            Return _imageIndex
         End Get
     End Property
 
@@ -65,9 +65,9 @@ Friend Class ToolbarEntry
         End Get
     End Property
 
-    Friend ReadOnly Property Source() As Definitions.CheckState3
+    Friend ReadOnly Property CheckMode() As Definitions.CheckState3
         Get
-            Return _source
+            Return _checkMode
         End Get
     End Property
 

@@ -66,7 +66,7 @@ Friend Class ToolbarManager
             ' A toolbar button is created only for entries with the Toolbar flag; other entries
             ' get Nothing as their button.
             If (flags And Definitions.CommandFlags.Toolbar) <> 0 Then
-                newButton = m_owner.CopyToolStripButton(name, imageIndex, group, display)
+                newButton = m_owner.AddToolStripButton(name, imageIndex, group, display)
             End If
 
             Dim item As New ToolbarEntry( _
@@ -205,7 +205,7 @@ Friend Class ToolbarManager
         Try
             Dim item As ToolbarEntry = Me.GetItems.FindByName(name)
             ' An unknown name throws here; ShowError reports it and ItemClicked is not raised.
-            If item.Source = Definitions.CheckState3.Toggle Then
+            If item.CheckMode = Definitions.CheckState3.Toggle Then
                 ' The check mark flips before the event, so handlers see the new state.
                 item.Checked = Not item.Checked
             End If
@@ -221,19 +221,19 @@ Friend Class ToolbarManager
 
 #Region "Private methods"
 
-    Private Sub CopyToolStripSeparator()
+    Private Sub AddToolStripSeparator()
         Dim separator As New ToolStripSeparator()
         m_toolStrip.Items.Add(separator)
     End Sub
 
-    Private Function CopyToolStripButton(ByVal text As String, ByVal imageIndex As Integer, _
+    Private Function AddToolStripButton(ByVal text As String, ByVal imageIndex As Integer, _
                                          ByVal group As Definitions.CommandGroup, _
                                          ByVal display As AddInSupport.CommandCategory) As ToolStripButton
 
         ' The separator goes in before the button, so the order of AddItem calls sets the toolbar
         ' layout.
         If group = Definitions.CommandGroup.BeginGroup Then
-            CopyToolStripSeparator()
+            AddToolStripSeparator()
         End If
 
         Dim newButton As New KeyedToolStripButton(text)
@@ -269,7 +269,7 @@ Friend Class ToolbarManager
             If (item.Command And context) <> 0 Then
                 Dim newMenuItem As ToolbarButton = popup.Buttons.CreateEntry( _
                     m_addIn.GetString(item.Title), _
-                    item.Name, item.Category, item.Order)
+                    item.Name, item.Category, item.ImageIndex)
                 ' The new menu item is stored in the slot for its popup, so each entry keeps one
                 ' reference per popup.
                 Select Case context

@@ -85,14 +85,14 @@ Friend Class ToolbarOptionsPage
         End Try
     End Sub
 
-    Private Sub EnableControls(ByVal value As Boolean) Implements IOptionsPage.SetReadOnly
+    Private Sub SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
         If _host IsNot Nothing Then
-            ' DisableControls takes the opposite sense, so value is negated.
-            _host.ThemeManager.SetControlsEnabled(Me.Controls, Not value)
+            ' DisableControls takes the opposite sense, so isReadOnly is negated.
+            _host.ThemeManager.SetControlsEnabled(Me.Controls, Not isReadOnly)
         End If
     End Sub
 
-    Private ReadOnly Property IOptionsPage_CategoryName() As String Implements IOptionsPage.HelpKeyword
+    Private ReadOnly Property HelpKeyword() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Toolbars_and_Menus_Options"
         End Get
@@ -104,7 +104,7 @@ Friend Class ToolbarOptionsPage
         End Get
     End Property
 
-    Private ReadOnly Property IOptionsPage_PageKind(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
+    Private ReadOnly Property IconIndex(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.Standard
         End Get
@@ -207,7 +207,7 @@ Friend Class ToolbarOptionsPage
 
     Private Sub AddPopupNode(ByVal parentNode As ToolbarTreeNode, ByVal entry As CommandBarEntry, ByVal caption As String, ByVal popupName As String)
         Dim node As ToolbarTreeNode
-        ' The short name is the key that OptionsToProperties stores in entry.Buttons, so both must
+        ' The short name is the key that SaveOptions stores in entry.Buttons, so both must
         ' agree.
         Dim key As String = CommandBarHelper.GetCommandShortName(popupName)
 
@@ -257,7 +257,7 @@ Friend Class ToolbarOptionsPage
         End If
     End Sub
 
-    Private Sub OptionsToProperties(ByVal page As OptionsPageBase, ByRef propertyValuesChanged As Boolean, ByRef refreshLanguageElements As String) Implements IOptionsPage.SaveOptions
+    Private Sub SaveOptions(ByVal page As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
         Dim childNode As ToolbarTreeNode
         Dim entry As CommandBarEntry
         Dim options As ToolbarsAndMenusOptions = CType(page, ToolbarsAndMenusOptions)
@@ -278,7 +278,7 @@ Friend Class ToolbarOptionsPage
         Next
     End Sub
 
-    Private Sub RefreshPage() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
     End Sub
 
     Private Sub SetPageHosts(ByVal pages As Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts

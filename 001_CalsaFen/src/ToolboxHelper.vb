@@ -417,9 +417,9 @@ Friend Class ToolboxHelper
     '   Get a ComInfoCollection from types
     ' -------------------------------------------------------------------------
 
-    Friend Shared Function BuildItemList(ByVal pCommand As AddInHost, _
+    Friend Shared Function BuildItemList(ByVal pHost As AddInHost, _
                                          ByVal pTypes As System.Collections.ICollection, _
-                                         ByVal pModule As DesignerContext) As NamedItemList
+                                         ByVal pDesigner As DesignerContext) As NamedItemList
         ' Always returns a list, empty when pTypes is Nothing. Each element is wrapped as it is,
         ' and wrappers with an empty Name are dropped.
         Dim lCollection As NamedItemList
@@ -434,7 +434,7 @@ Friend Class ToolboxHelper
             ' Load the resources
             For Each lType In pTypes
 
-                lComInfo = New ControlWrapper(pCommand, lType, pModule)
+                lComInfo = New ControlWrapper(pHost, lType, pDesigner)
                 If lComInfo.Name = "" Then Continue For
                 lCollection.Add(lComInfo)
             Next
@@ -451,7 +451,7 @@ Friend Class ToolboxHelper
     '   Get the bitmap associated with a type
     ' -------------------------------------------------------------------------
 
-    Friend Overloads Shared Function GetItemBitmap(ByVal pCommand As AddInHost, ByVal pObject As Object) As System.Drawing.Bitmap
+    Friend Overloads Shared Function GetItemBitmap(ByVal pHost As AddInHost, ByVal pObject As Object) As System.Drawing.Bitmap
         ' pObject must not be Nothing. The order here is the reverse of GetBitmap(Type): embedded
         ' resource first, then the ToolboxBitmapAttribute.
         Dim lBmp As System.Drawing.Bitmap

@@ -17,10 +17,10 @@ Friend Class TreeViewController
     Private p_IsDisposed As Boolean = False
 
     ' Constructor
-    Friend Sub New(ByVal A_0 As AddInHost, ByVal A_1 As TreeView, ByVal A_2 As ToolbarManager)
-        p_ElementHost = A_0
-        TreeView = A_1
-        p_MemberContextMenu = A_2
+    Friend Sub New(ByVal host As AddInHost, ByVal tree As TreeView, ByVal contextMenu As ToolbarManager)
+        p_ElementHost = host
+        TreeView = tree
+        p_MemberContextMenu = contextMenu
     End Sub
 
     ''' <summary>
@@ -33,9 +33,9 @@ Friend Class TreeViewController
     End Sub
 
     ' Called when a key is pressed
-    Private Sub TreeView_KeyDown(ByVal A_0 As Object, ByVal A_1 As System.Windows.Forms.KeyEventArgs) Handles TreeView.KeyDown
+    Private Sub TreeView_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TreeView.KeyDown
         Try
-            Select Case A_1.KeyCode
+            Select Case e.KeyCode
                 Case Keys.Delete
                     Dim o_Node As TreeNode = TreeView.SelectedNode
                     If o_Node IsNot Nothing Then
@@ -56,7 +56,7 @@ Friend Class TreeViewController
     End Sub
 
     ' Called when the treeview is double-clicked
-    Private Sub TreeView_DoubleClick(ByVal A_0 As Object, ByVal A_1 As System.EventArgs) Handles TreeView.DoubleClick
+    Private Sub TreeView_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeView.DoubleClick
         Try
             Dim o_Node As TreeNode = TreeView.SelectedNode
             ' Only leaf nodes are activated. A double-click on a node with children leaves it to
@@ -70,7 +70,7 @@ Friend Class TreeViewController
     End Sub
 
     ' Called when a node is selected
-    Private Sub TreeView_AfterSelect(ByVal A_0 As Object, ByVal A_1 As TreeViewEventArgs) Handles TreeView.AfterSelect
+    Private Sub TreeView_AfterSelect(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles TreeView.AfterSelect
         Try
             If p_MemberContextMenu IsNot Nothing Then
                 p_MemberContextMenu.QueryItemStates()
@@ -81,16 +81,16 @@ Friend Class TreeViewController
     End Sub
 
     ' Called when a mouse button is pressed
-    Private Sub TreeView_MouseDown(ByVal A_0 As Object, ByVal A_1 As System.Windows.Forms.MouseEventArgs) Handles TreeView.MouseDown
+    Private Sub TreeView_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TreeView.MouseDown
         ' The button is remembered here because MouseUp decides on the button pressed down.
-        p_ButtonDown = A_1.Button
+        p_ButtonDown = e.Button
     End Sub
 
     ' Called when a mouse button is released
-    Private Sub TreeView_MouseUp(ByVal A_0 As Object, ByVal A_1 As System.Windows.Forms.MouseEventArgs) Handles TreeView.MouseUp
+    Private Sub TreeView_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TreeView.MouseUp
         Try
             If p_MemberContextMenu IsNot Nothing AndAlso p_ButtonDown = MouseButtons.Right Then
-                Dim o_Position As Point = New Point(A_1.X, A_1.Y)
+                Dim o_Position As Point = New Point(e.X, e.Y)
                 ' Selecting first raises AfterSelect, which refreshes the menu item states before
                 ' the menu opens for the clicked node.
                 Dim o_Node As TreeNode = TreeViewHelper.GetNodeAtPoint(TreeView, o_Position.X, o_Position.Y)
@@ -109,7 +109,7 @@ Friend Class TreeViewController
         End Try
     End Sub
 
-    Friend Delegate Sub NodeActivatedHandler(ByVal A_0 As TreeNode)
-    Friend Delegate Sub NodeDeletedHandler(ByVal A_0 As TreeNode)
+    Friend Delegate Sub NodeActivatedHandler(ByVal node As TreeNode)
+    Friend Delegate Sub NodeDeletedHandler(ByVal node As TreeNode)
 
 End Class

@@ -765,7 +765,7 @@ Friend Class TreeViewHelper
     Friend Shared Function AddNode(ByVal host As AddInHost, _
                                    ByVal tree As TreeView, _
                                    ByVal nodes As TreeNodeCollection, _
-                                   ByVal tag As String, _
+                                   ByVal prefix As String, _
                                    ByVal solutionConfiguration As String, _
                                    ByVal solutionPlatform As String, _
                                    ByVal proj As ProjectInfo, _
@@ -850,7 +850,7 @@ Friend Class TreeViewHelper
             If existingNode IsNot Nothing Then
                 newNode = existingNode
             ElseIf nodeText <> "" Then
-                newNode = New SymbolTreeNode(nodeText, tag, imageIndex, selectedImageIndex, nodeKind, key, builder, data)
+                newNode = New SymbolTreeNode(nodeText, prefix, imageIndex, selectedImageIndex, nodeKind, key, builder, data)
 
                 ' BeginUpdate here and EndUpdate below both depend on updateUI and selectNode
                 ' being TrueValue, so they stay paired. Changing the condition on one without the
@@ -1557,9 +1557,9 @@ Friend Class TreeViewHelper
     End Function
 
     ''' <summary>
-    ''' Depth-first, pre-order search of the whole subtree for a node whose GetKey matches; the
+    ''' Depth-first, pre-order search of the whole subtree for a node whose Key matches; the
     ''' first match wins. Every node visited must be a TaggedTreeNode, otherwise the loop's cast
-    ''' throws. This matches on GetKey, while AddNode's lookup matches SymbolTreeNode.GetSourceName.
+    ''' throws. This matches on TaggedTreeNode.Key, while AddNode's lookup matches SymbolTreeNode.GetKey.
     ''' </summary>
     Friend Shared Function FindNodeByKey(ByVal nodes As TreeNodeCollection, _
                                          ByVal key As String) As TreeNode
@@ -1609,7 +1609,7 @@ Friend Class TreeViewHelper
     End Function
 
     ''' <summary>
-    ''' Looks only at the direct children of nodes and returns the first whose GetSourceName equals
+    ''' Looks only at the direct children of nodes and returns the first whose GetKey equals
     ''' key. Every child must be a SymbolTreeNode, otherwise the loop's cast throws
     ''' InvalidCastException. This lookup is what lets the Build... methods be called again without
     ''' duplicating nodes.
@@ -1620,7 +1620,7 @@ Friend Class TreeViewHelper
 
         If nodes IsNot Nothing Then
             For Each node As SymbolTreeNode In nodes
-                If node.GetSourceName() = key Then
+                If node.GetKey() = key Then
                     result = node
                     Exit For
                 End If

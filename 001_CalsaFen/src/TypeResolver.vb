@@ -98,7 +98,7 @@ Friend MustInherit Class TypeResolver
     ''' finally in the project.
     ''' </summary>
     ''' <returns>A symbol or Nothing</returns>
-    Private Function GetMemberInfo(ByVal candidates As List(Of String), ByVal mode As Definitions.LookupMode2, ByVal language As ExecutionFlags, ByVal role As Definitions.DeclarationRole, ByVal project As ProjectInfo, ByVal projectItem As ProjectItemWrapper, ByVal assemblyLookup As AssemblyTypeLookup, ByVal scopedLookup As ScopedTypeLookup) As ResolvedSymbol
+    Private Function FindFirstCandidate(ByVal candidates As List(Of String), ByVal mode As Definitions.LookupMode2, ByVal language As ExecutionFlags, ByVal role As Definitions.DeclarationRole, ByVal project As ProjectInfo, ByVal projectItem As ProjectItemWrapper, ByVal assemblyLookup As AssemblyTypeLookup, ByVal scopedLookup As ScopedTypeLookup) As ResolvedSymbol
         Dim result As ResolvedSymbol = Nothing
 
         ' With no project nothing is searched, the cache included, and the result is Nothing.
@@ -175,7 +175,7 @@ Friend MustInherit Class TypeResolver
                 AddAssemblyFromLocation(path, path, Definitions.AssemblySource.FromFile)
             End If
 
-            references = GetBaseTypes(project)
+            references = GetReferences(project)
             If references IsNot Nothing Then
                 For Each reference In references
 
@@ -215,16 +215,16 @@ Friend MustInherit Class TypeResolver
         Dim language As ExecutionFlags = projectItem.Language
 
         ' Enclosing namespaces, innermost first; two of the steps below use them.
-        namespaces = GetImportsDeclarations(projectItem, element)
-        ' AddUniqueMemberInfo keeps the first entry for a target, so this order decides which
+        namespaces = GetEnclosingNamespaces(projectItem, element)
+        ' AddUniqueImport keeps the first entry for a target, so this order decides which
         ' alias survives when a target is imported twice. The order is file imports, project
         ' imports, C# namespace usings, root and enclosing namespaces, enclosing types, then
         ' modules.
-        AddProjectImports(projectItem, entries)
-        AddProjectNamespaces(project, entries)
-        AddProjectReferencesFromImportDeclarations(projectItem, namespaces, language, entries)
+        AddFileImports(projectItem, entries)
+        AddProjectImports(project, entries)
+        AddNamespaceUsings(projectItem, namespaces, language, entries)
         AddCurrentNamespace(project, namespaces, language, entries)
-        AddParentImportDeclarations(element, entries)
+        AddEnclosingTypes(element, entries)
         AddProjectModules(project, entries)
 
         Return entries
@@ -259,7 +259,7 @@ Friend MustInherit Class TypeResolver
     ''' Each visible target is joined to the identifier. For example, target System.IO and
     ''' identifier File give System.IO.File.
     ''' </summary>
-    Private Sub AddMember(ByVal identifier As String, ByVal project As ProjectInfo, ByVal projectItem As ProjectItemWrapper, ByVal element As CodeModelItem, ByVal candidates As List(Of String))
+    Private Sub AddImportedCandidates(ByVal identifier As String, ByVal project As ProjectInfo, ByVal projectItem As ProjectItemWrapper, ByVal element As CodeModelItem, ByVal candidates As List(Of String))
         Dim entries As Dictionary(Of String, ImportEntry) = GetRefElements(project, projectItem, element)
         Dim entry As ImportEntry
         Dim aliasName, target, rest As String
@@ -322,13 +322,13 @@ Friend MustInherit Class TypeResolver
             candidates.Add(identifier)
         End If
 
-        AddMember(identifier, project, projectItem, element, candidates)
+        AddImportedCandidates(identifier, project, projectItem, element, candidates)
 
         If identifier.IndexOf(".") = -1 Then
             candidates.Add(identifier)
         End If
 
-        result = GetMemberInfo(candidates, mode, language, role, project, projectItem, assemblyLookup, scopedLookup)
+        result = FindFirstCandidate(candidates, mode, language, role, project, projectItem, assemblyLookup, scopedLookup)
 
         Return result
     End Function
@@ -338,7 +338,7 @@ Friend MustInherit Class TypeResolver
     ''' parent that is not a namespace, so an element nested inside a type gets none. Returns
     ''' Nothing, not an empty list, when there are none.
     ''' </summary>
-    Private Function GetImportsDeclarations(ByVal projectItem As ProjectItemWrapper, ByVal element As CodeModelItem) As List(Of CodeModelItem)
+    Private Function GetEnclosingNamespaces(ByVal projectItem As ProjectItemWrapper, ByVal element As CodeModelItem) As List(Of CodeModelItem)
         Dim namespaces As List(Of CodeModelItem) = Nothing
 
         If projectItem IsNot Nothing AndAlso element IsNot Nothing Then
@@ -368,7 +368,7 @@ Friend MustInherit Class TypeResolver
     ''' <summary>
     ''' Adds an entry if it is not already contained in the dictionary
     ''' </summary>
-    Private Sub AddUniqueMemberInfo(ByVal entries As Dictionary(Of String, ImportEntry), ByVal target As String, ByVal aliasName As String)
+    Private Sub AddUniqueImport(ByVal entries As Dictionary(Of String, ImportEntry), ByVal target As String, ByVal aliasName As String)
         ' Keyed by target, so the first alias given for a target wins and later ones are dropped.
         If entries.ContainsKey(target) = True Then Exit Sub
 
@@ -383,11 +383,11 @@ Friend MustInherit Class TypeResolver
         If declarations Is Nothing Then Exit Sub
 
         For Each declaration In declarations
-            AddUniqueMemberInfo(entries, declaration.Target, declaration.[Alias])
+            AddUniqueImport(entries, declaration.Target, declaration.[Alias])
         Next
     End Sub
 
-    Private Sub AddProjectImports(ByVal projectItem As ProjectItemWrapper, ByVal entries As Dictionary(Of String, ImportEntry))
+    Private Sub AddFileImports(ByVal projectItem As ProjectItemWrapper, ByVal entries As Dictionary(Of String, ImportEntry))
         If projectItem IsNot Nothing Then
             ' These are the imports written in the file, cached by its full path.
             Dim declarations As List(Of AttributeDeclaration) = GetImports(projectItem)
@@ -405,7 +405,7 @@ Friend MustInherit Class TypeResolver
             Dim rootNamespace As String = project.ProjectIdentifier
 
             If rootNamespace <> "" Then
-                AddUniqueMemberInfo(entries, rootNamespace, "")
+                AddUniqueImport(entries, rootNamespace, "")
             End If
         End If
 
@@ -423,7 +423,7 @@ Friend MustInherit Class TypeResolver
                     Exit Do
                 End If
 
-                AddUniqueMemberInfo(entries, namespaceName, "")
+                AddUniqueImport(entries, namespaceName, "")
 
                 ' Each turn drops the last part: A.B.C, then A.B, then A. When no dot is left, the
                 ' empty result ends the loop.
@@ -440,10 +440,10 @@ Friend MustInherit Class TypeResolver
         ' Module full names become import targets, so module members can be named without the
         ' module. This applies only when BuildTarget is ExecutionFlags.Option2.
         If project IsNot Nothing AndAlso project.BuildTarget = ExecutionFlags.Option2 Then
-            modules = GetMemberDeclarations(project)
+            modules = GetProjectModules(project)
             If modules IsNot Nothing Then
                 For Each moduleItem In modules
-                    AddUniqueMemberInfo(entries, moduleItem.FullName, "")
+                    AddUniqueImport(entries, moduleItem.FullName, "")
                 Next
             End If
         End If
@@ -454,7 +454,7 @@ Friend MustInherit Class TypeResolver
     ''' each full name. Any other kind, namespaces included, ends the walk. The explicit structure,
     ''' interface, enum and delegate case behaves the same as Case Else.
     ''' </summary>
-    Private Sub AddParentImportDeclarations(ByVal element As CodeModelItem, ByVal entries As Dictionary(Of String, ImportEntry))
+    Private Sub AddEnclosingTypes(ByVal element As CodeModelItem, ByVal entries As Dictionary(Of String, ImportEntry))
         Dim current As CodeModelItem = element
 
         Do While True
@@ -463,7 +463,7 @@ Friend MustInherit Class TypeResolver
 
             Select Case current.GetKind()
                 Case AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Module
-                    AddUniqueMemberInfo(entries, current.FullName, "")
+                    AddUniqueImport(entries, current.FullName, "")
                     current = current.GetParent()
                 Case AddInSupport.DeclarationKind.Structure, AddInSupport.DeclarationKind.Interface, AddInSupport.DeclarationKind.Enum, AddInSupport.DeclarationKind.Delegate
                     Exit Do
@@ -475,7 +475,7 @@ Friend MustInherit Class TypeResolver
 
     End Sub
 
-    Private Sub AddProjectReferencesFromImportDeclarations(ByVal projectItem As ProjectItemWrapper, ByVal namespaces As List(Of CodeModelItem), ByVal language As ExecutionFlags, ByVal entries As Dictionary(Of String, ImportEntry))
+    Private Sub AddNamespaceUsings(ByVal projectItem As ProjectItemWrapper, ByVal namespaces As List(Of CodeModelItem), ByVal language As ExecutionFlags, ByVal entries As Dictionary(Of String, ImportEntry))
         Dim declarations As List(Of AttributeDeclaration)
         Dim namespaceItem As CodeModelItem
 
@@ -491,7 +491,7 @@ Friend MustInherit Class TypeResolver
         End If
     End Sub
 
-    Private Sub AddProjectNamespaces(ByVal project As ProjectInfo, ByVal entries As Dictionary(Of String, ImportEntry))
+    Private Sub AddProjectImports(ByVal project As ProjectInfo, ByVal entries As Dictionary(Of String, ImportEntry))
         Dim namespaceNames As List(Of String)
         Dim namespaceName As String
 
@@ -500,7 +500,7 @@ Friend MustInherit Class TypeResolver
             namespaceNames = GetProjectImports(project)
             If namespaceNames IsNot Nothing Then
                 For Each namespaceName In namespaceNames
-                    AddUniqueMemberInfo(entries, namespaceName, "")
+                    AddUniqueImport(entries, namespaceName, "")
                 Next
             End If
         End If
@@ -514,7 +514,7 @@ Friend MustInherit Class TypeResolver
         Dim result As ResolvedSymbol = Nothing
 
         If project IsNot Nothing Then
-            Dim references As List(Of ReferenceInfo) = GetBaseTypes(project)
+            Dim references As List(Of ReferenceInfo) = GetReferences(project)
             If references IsNot Nothing Then
                 For Each reference As ReferenceInfo In references
                     If Not reference.IsExternal Then
@@ -541,7 +541,7 @@ Friend MustInherit Class TypeResolver
         Dim result As ResolvedSymbol = Nothing
 
         If project IsNot Nothing Then
-            Dim references As List(Of ReferenceInfo) = GetBaseTypes(project)
+            Dim references As List(Of ReferenceInfo) = GetReferences(project)
             If references IsNot Nothing Then
                 For Each reference As ReferenceInfo In references
                     If Not reference.IsExternal Then
@@ -674,7 +674,7 @@ Friend MustInherit Class TypeResolver
 
             If result Is Nothing Then
                 '' assemblies referenced by the project
-                references = GetBaseTypes(project)
+                references = GetReferences(project)
                 If references IsNot Nothing Then
                     For Each reference As ReferenceInfo In references
 
@@ -724,7 +724,7 @@ Friend MustInherit Class TypeResolver
     ''' Recurses into namespaces and collects only modules, in source order. Types inside classes or
     ''' modules are not visited.
     ''' </summary>
-    Private Sub GetImportedClasses(ByVal elements As List(Of CodeModelItem), ByVal modules As List(Of CodeModelItem))
+    Private Sub CollectModules(ByVal elements As List(Of CodeModelItem), ByVal modules As List(Of CodeModelItem))
         Dim kind As AddInSupport.DeclarationKind
         Dim element As CodeModelItem
 
@@ -733,7 +733,7 @@ Friend MustInherit Class TypeResolver
                 kind = element.GetKind()
                 Select Case kind
                     Case AddInSupport.DeclarationKind.Namespace
-                        GetImportedClasses(element.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.All), modules)
+                        CollectModules(element.GetChildren(AddInSupport.SearchScope.DirectChildren, Definitions.ChildQuery.All), modules)
                     Case AddInSupport.DeclarationKind.Module
                         modules.Add(element)
                 End Select
@@ -745,7 +745,7 @@ Friend MustInherit Class TypeResolver
     ''' Cached per project UniqueName, and a Nothing reference list is cached too. A project with an
     ''' empty UniqueName is not asked and gets Nothing.
     ''' </summary>
-    Protected Function GetBaseTypes(ByVal project As ProjectInfo) As List(Of ReferenceInfo)
+    Protected Function GetReferences(ByVal project As ProjectInfo) As List(Of ReferenceInfo)
         Dim references As List(Of ReferenceInfo) = Nothing
 
         If project IsNot Nothing Then
@@ -767,7 +767,7 @@ Friend MustInherit Class TypeResolver
     ''' <summary>
     ''' Cached per UniqueName, possibly as an empty list. An empty key gives Nothing.
     ''' </summary>
-    Protected Function GetMemberDeclarations(ByVal project As ProjectInfo) As List(Of CodeModelItem)
+    Protected Function GetProjectModules(ByVal project As ProjectInfo) As List(Of CodeModelItem)
         Dim elements As List(Of CodeModelItem)
         Dim modules As List(Of CodeModelItem) = Nothing
 
@@ -780,7 +780,7 @@ Friend MustInherit Class TypeResolver
                 Else
                     modules = New List(Of CodeModelItem)
                     elements = project.ProjectCodeElements
-                    GetImportedClasses(elements, modules)
+                    CollectModules(elements, modules)
                     moduleCache.Add(key, modules)
                 End If
             End If
@@ -882,7 +882,7 @@ Friend MustInherit Class TypeResolver
 #Region "Accessory classes"
 
     ''' <summary>
-    ''' An empty alias means a plain import. AddMember matches only non-empty aliases.
+    ''' An empty alias means a plain import. AddImportedCandidates matches only non-empty aliases.
     ''' </summary>
     Private Class ImportEntry
         Dim targetName As String

@@ -22,14 +22,14 @@ Friend Class TypeTagsOptionsPage
     End Sub
 
     ''' <summary>
-    ''' This overload only pushes pending edits from the collection editor into its items. The
-    ''' overload that takes options writes the values back to the editor object.
+    ''' Only pushes pending edits from the collection editor into its items. SaveOptions writes
+    ''' the values back to the editor object.
     ''' </summary>
-    Private Sub ApplyChanges() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
         CollectionEditor.ClearCollection()
     End Sub
 
-    Private ReadOnly Property HelpKeyword1() As String Implements IOptionsPage.HelpKeyword
+    Private ReadOnly Property HelpKeyword() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "Type_Tags_Options"
         End Get
@@ -41,7 +41,7 @@ Friend Class TypeTagsOptionsPage
         End Get
     End Property
 
-    Private ReadOnly Property Status(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
+    Private ReadOnly Property IconIndex(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.NotApplicable
         End Get
@@ -51,7 +51,7 @@ Friend Class TypeTagsOptionsPage
         ' Throws InvalidCastException unless options is a TypeTagsEditor. This page works with no
         ' other options type.
         Dim editor As TypeTagsEditor = DirectCast(options, TypeTagsEditor)
-        ' Must be assigned before any localized string lookup below. SetState does nothing until
+        ' Must be assigned before any localized string lookup below. SetReadOnly does nothing until
         ' it is set.
         _addinModel = editor.Host
 
@@ -96,13 +96,13 @@ Friend Class TypeTagsOptionsPage
         ComponentTagsCheckBox.Checked = editor.UseComponentsTags
     End Sub
 
-    Private Sub SetState(ByVal state As Boolean) Implements IOptionsPage.SetReadOnly
-        ' SetState can arrive before LoadControls. Without the model there is nothing to switch.
+    Private Sub SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
+        ' SetReadOnly can arrive before LoadControls. Without the model there is nothing to switch.
         If _addinModel Is Nothing Then Return
-        _addinModel.ThemeManager.SetControlsEnabled(Me.Controls, Not state)
+        _addinModel.ThemeManager.SetControlsEnabled(Me.Controls, Not isReadOnly)
     End Sub
 
-    Private Sub ApplyChanges(ByVal options As OptionsPageBase, ByRef handled As Boolean, ByRef result As String) Implements IOptionsPage.SaveOptions
+    Private Sub SaveOptions(ByVal options As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions
         Dim editor As TypeTagsEditor = DirectCast(options, TypeTagsEditor)
 
         editor.ClassTypeTag = ClassTextBox.Text

@@ -61,11 +61,11 @@ Friend Class WebDownloader
     ''' <summary>
     ''' Extract the file name from an HttpWebResponse
     ''' </summary>
-    ''' <param name="project"></param>
+    ''' <param name="host"></param>
     ''' <param name="response"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Shared Function GetFileNameFromResponse(ByVal project As AddInHost, ByVal response As System.Net.HttpWebResponse) As String
+    Private Shared Function GetFileNameFromResponse(ByVal host As AddInHost, ByVal response As System.Net.HttpWebResponse) As String
 
         Dim fileName As String = ""
         Dim contentDisposition As String = ""
@@ -73,7 +73,7 @@ Friend Class WebDownloader
             contentDisposition = response.Headers.Item("Content-Disposition")
         Catch ex As Exception
             ' A failure reading the header is shown but does not stop the download.
-            project.ShowException(ex, "")
+            host.ShowException(ex, "")
         End Try
         If contentDisposition <> "" Then
             ' Takes the text between the first pair of double quotes, e.g. attachment;
@@ -91,12 +91,12 @@ Friend Class WebDownloader
     ''' <summary>
     ''' Retrieve a file given it's url. Used for retrieving the newest version from the Net.
     ''' </summary>
-    ''' <param name="project"></param>
+    ''' <param name="host"></param>
     ''' <param name="parentWindow"></param>
     ''' <param name="URL"></param>
     ''' <param name="progressBar"></param>
     ''' <remarks></remarks>
-    Friend Shared Sub DownloadFileWithProgress(ByVal project As AddInHost, ByVal parentWindow As IntPtr, ByVal URL As String, ByVal progressBar As System.Windows.Forms.ProgressBar)
+    Friend Shared Sub DownloadFileWithProgress(ByVal host As AddInHost, ByVal parentWindow As IntPtr, ByVal URL As String, ByVal progressBar As System.Windows.Forms.ProgressBar)
 
         Dim offset As Long
         Dim read As Integer
@@ -105,7 +105,7 @@ Friend Class WebDownloader
         Dim response As System.Net.HttpWebResponse = Nothing
         Dim writeStream As System.IO.FileStream = Nothing
         ' Holds 64001 bytes, since Visual Basic array bounds are inclusive.
-        Dim buffer(64000) As Byte
+        Dim buffer(MaxBufferSize) As Byte
         Dim maxValue As Long
         Dim percentage As Integer
         Dim options As CheckForUpdatesOptions
@@ -115,13 +115,13 @@ Friend Class WebDownloader
 
             request = DirectCast(System.Net.WebRequest.Create(URL), System.Net.HttpWebRequest)
 
-            options = project.OptionsManager.GetPage(Of CheckForUpdatesOptions)()
+            options = host.OptionsManager.GetPage(Of CheckForUpdatesOptions)()
             ConfigureProxy(request, options.ProxyServer(), options.ProxyPort(), options.ProxyUser(), options.ProxyPassword())
 
             response = DirectCast(request.GetResponse(), System.Net.HttpWebResponse)
-            Dim suggestedFileName As String = GetFileNameFromResponse(project, response)
+            Dim suggestedFileName As String = GetFileNameFromResponse(host, response)
 
-            fileName = FileHelper.AskSaveFileName(project, parentWindow, "", System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), "", suggestedFileName)
+            fileName = FileHelper.AskSaveFileName(host, parentWindow, "", System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), "", suggestedFileName)
 
             ' An empty name means no file was chosen, and nothing is written.
             If fileName <> "" Then

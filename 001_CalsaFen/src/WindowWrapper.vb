@@ -107,14 +107,14 @@ Friend Class WindowWrapper
 	''' Activates this window and selects a range in its document
 	''' </summary>
 	''' <remarks></remarks>
-	Friend Sub ApplyLayout(ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer)
+	Friend Sub SelectRange(ByVal startLine As Integer, ByVal startColumn As Integer, ByVal endLine As Integer, ByVal endColumn As Integer)
 		Dim oldCursor As Cursor = Cursor.Current
 		Cursor.Current = Cursors.WaitCursor
 		' Activates first so that the range is selected in this window's document.
 		Activate()
-		Dim f As DocumentWrapper = Document
-		If f IsNot Nothing Then
-			EditHelper.SelectRange(_ide, f, x, y, cx, cy, Definitions.FieldState.b)
+		Dim windowDocument As DocumentWrapper = Document
+		If windowDocument IsNot Nothing Then
+			EditHelper.SelectRange(_ide, windowDocument, startLine, startColumn, endLine, endColumn, Definitions.FieldState.b)
 		End If
 		Cursor.Current = oldCursor
 	End Sub
@@ -584,16 +584,16 @@ Friend Class WindowWrapper
     ''' Closes this window according to the specified mode
     ''' </summary>
     ''' <param name="projItem"></param>
-    ''' <param name="populateAll"></param>
-    ''' <param name="xamlCloseActionBehavior"></param>
+    ''' <param name="keepOpen"></param>
+    ''' <param name="closeMode"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-	Friend Function HandleClose(ByVal projItem As ProjectItemWrapper, ByVal populateAll As Boolean, ByVal xamlCloseActionBehavior As DisplayMode) As Boolean
+	Friend Function HandleClose(ByVal projItem As ProjectItemWrapper, ByVal keepOpen As Boolean, ByVal closeMode As DisplayMode) As Boolean
 
 		Dim success As Boolean = True
-		' With populateAll set, nothing is closed and the result is True.
-		If Not populateAll Then
-			Select Case xamlCloseActionBehavior
+		' With keepOpen set, nothing is closed and the result is True.
+		If Not keepOpen Then
+			Select Case closeMode
 				Case DisplayMode.Compact
 					' In Compact mode unsaved changes are saved on close. The window is never left
 					' open.
@@ -733,10 +733,10 @@ Friend Class WindowWrapper
 		If host Is Nothing Then
 			Return Nothing
 		Else
-			Dim rtl As ExecutionFlags = ExecutionFlags.None
+			Dim language As ExecutionFlags = ExecutionFlags.None
 			' ProjectItem builds a new wrapper on each read, so this creates two wrappers.
-			If ProjectItem IsNot Nothing Then rtl = ProjectItem.Language()
-			Return New DesignerContext(_ide, host, rtl)
+			If ProjectItem IsNot Nothing Then language = ProjectItem.Language()
+			Return New DesignerContext(_ide, host, language)
 		End If
 
 	End Function

@@ -208,9 +208,9 @@ Friend Class WordSpellChecker
 
         Try
             If element.GetKind = AddInSupport.DeclarationKind.Attribute Then
-                Dim tag As String = element.Name(AddInSupport.AttributeNameKind.AsWritten)
+                Dim attributeName As String = element.Name(AddInSupport.AttributeNameKind.AsWritten)
                 ' Only these two names, as written, are matched. Qualified names do not match.
-                If tag = "Description" OrElse tag = "DescriptionAttribute" Then
+                If attributeName = "Description" OrElse attributeName = "DescriptionAttribute" Then
                     Dim settings As SpellCheckContext = DirectCast(page, SpellCheckContext)
                     If settings.LookInDescriptions Then
                         text = element.GetAttributeValue
@@ -225,12 +225,12 @@ Friend Class WordSpellChecker
                                 ' Search the position of the text
                                 If EditHelper.FindPatternInElement(Me.Host, element, AddInSupport.ElementPart.Arguments, text, AddInSupport.FindOption.MatchCase, AddInSupport.CommentHandling.SkipComments, AddInSupport.ContentFilter.First, editPointStart, editPointEnd, Nothing, textFound) Then
                                     If textFound Then
-                                        Dim activePoint As String = EditHelper.GetTextRange(Me.Host, editPointStart, editPointEnd)
+                                        Dim rangeText As String = EditHelper.GetTextRange(Me.Host, editPointStart, editPointEnd)
                                         Dim message As String
                                         Dim languageName As String
                                         languageName = SpellingDictionaries(languageId)
                                         message = Me.Host.GetString("MsgTextWithSpellingErrors", New String() {text, languageName})
-                                        Cancel = Not Me.Operation.GetState.AddTextResult(Me.Name, item, element, message, Definitions.CommandVisibility.Normal, activePoint, editPointStart.Line, editPointStart.LineCharOffset, editPointEnd.Line, editPointEnd.LineCharOffset, Nothing, languageId)
+                                        Cancel = Not Me.Operation.GetState.AddTextResult(Me.Name, item, element, message, Definitions.CommandVisibility.Normal, rangeText, editPointStart.Line, editPointStart.LineCharOffset, editPointEnd.Line, editPointEnd.LineCharOffset, Nothing, languageId)
                                     End If
                                 End If
                             End If

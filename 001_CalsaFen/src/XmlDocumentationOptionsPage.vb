@@ -8,7 +8,7 @@ Friend Class XmlDocumentationOptionsPage
     Private host As AddInHost
     Private originalExePath As String
 
-    Private Sub IOptionsPage_SetObjects(ByVal obj As OptionsPageBase) Implements IOptionsPage.LoadOptions
+    Private Sub LoadOptions(ByVal obj As OptionsPageBase) Implements IOptionsPage.LoadOptions
         Dim o As XmlSettings = obj
 
         host = o.Host
@@ -61,28 +61,28 @@ Friend Class XmlDocumentationOptionsPage
     ''' <summary>
     ''' error and message are never set, so this page never rejects its input.
     ''' </summary>
-    Private Sub IOptionsPage_GetObjects(ByVal obj As OptionsPageBase, ByRef [error] As Boolean, ByRef [message] As String) Implements IOptionsPage.SaveOptions
-        Dim priv As Boolean
+    Private Sub SaveOptions(ByVal obj As OptionsPageBase, ByRef [error] As Boolean, ByRef [message] As String) Implements IOptionsPage.SaveOptions
+        Dim generateOnBuild As Boolean
         Dim o As XmlSettings = obj
 
         o.ExecFilePath = Me.FileTextBox.Text
 
-        Dim bookmarkPath As String
+        Dim location As String
         ' When nothing is selected, the stored encoding stays as it was.
         If Me.EncodingComboBox.SelectedItem IsNot Nothing Then
             Dim enc As String = Me.EncodingComboBox.SelectedItem.ToString
             o.Encoding = enc
         End If
 
-        Me.OptionsEditor.SaveSettings(priv, bookmarkPath)
-        o.GenerateOnBuild = priv
-        o.Location = bookmarkPath
+        Me.OptionsEditor.SaveSettings(generateOnBuild, location)
+        o.GenerateOnBuild = generateOnBuild
+        o.Location = location
 
         o.OnlyPublicDeclarations = GenerateOnlyPublicCheckBox.Checked
     End Sub
 
     ''' <summary>
-    ''' The items are WebName strings, the same form GetObjects stores and XmlDocumentationGenerator
+    ''' The items are WebName strings, the same form SaveOptions stores and XmlDocumentationGenerator
     ''' passes to Encoding.GetEncoding.
     ''' </summary>
     Private Sub FillEncodingComboBox(ByVal CtlCBO As ComboBox)
@@ -94,23 +94,23 @@ Friend Class XmlDocumentationOptionsPage
 
     End Sub
 
-    Private Sub IOptionsPage_GetDefaultSettings(ByVal defaultSettings As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
+    Private Sub SetPageHosts(ByVal pages As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub IOptionsPage_OnApply(ByVal o As Object) Implements IOptionsPage.Navigate
+    Private Sub Navigate(ByVal target As Object) Implements IOptionsPage.Navigate
     End Sub
 
-    Private Sub IOptionsPage_Close() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
         Me.OptionsEditor.UpdateHelper()
     End Sub
 
-    Private ReadOnly Property PageType(ByVal modelService As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
+    Private ReadOnly Property IconIndex(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.XmlDocumentationGeneration
         End Get
     End Property
 
-    Private ReadOnly Property PageOptionKey() As String Implements IOptionsPage.HelpKeyword
+    Private ReadOnly Property HelpKeyword() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "XML_Documentation_Options"
         End Get

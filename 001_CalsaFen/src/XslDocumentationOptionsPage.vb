@@ -2,18 +2,18 @@ Friend Class XslDocumentationOptionsPage
     Implements IOptionsPage
 
     Private host As AddInHost
-    Private originalOptPath As String
+    Private originalDestinationSubfolder As String
     Private originalXslFilePath As String
 
 #Region "IOptionsPage interface"
 
-    Private Sub IOptionsPage_SetObjects(ByVal obj As OptionsPageBase) Implements IOptionsPage.LoadOptions
+    Private Sub LoadOptions(ByVal obj As OptionsPageBase) Implements IOptionsPage.LoadOptions
 
         Dim options As HtmlSettings = obj
         host = options.Host
         ' The page has no control for DestinationSubfolder, so this value is kept here and
-        ' GetObjects writes it back unchanged.
-        originalOptPath = options.DestinationSubfolder
+        ' SaveOptions writes it back unchanged.
+        originalDestinationSubfolder = options.DestinationSubfolder
 
         Me.OptionsEditor.Bind(obj.Host, "HTMLDocumentationGeneration")
 
@@ -39,7 +39,7 @@ Friend Class XslDocumentationOptionsPage
     End Sub
 
     ''' <summary>
-    ''' SetText reads host, so it must run after SetObjects has assigned host.
+    ''' SetText reads host, so it must run after LoadOptions has assigned host.
     ''' </summary>
     Private Sub SetText()
         Me.FileGroupBox.Text = host.GetString("TextXSLFile")
@@ -53,38 +53,38 @@ Friend Class XslDocumentationOptionsPage
     ''' <summary>
     ''' error and message are never set here, so this page never rejects its input.
     ''' </summary>
-    Private Sub IOptionsPage_GetObjects(ByVal obj As OptionsPageBase, ByRef [error] As Boolean, ByRef [message] As String) Implements IOptionsPage.SaveOptions
-        Dim priv As Boolean
+    Private Sub SaveOptions(ByVal obj As OptionsPageBase, ByRef [error] As Boolean, ByRef [message] As String) Implements IOptionsPage.SaveOptions
+        Dim generateOnBuild As Boolean
         Dim options As HtmlSettings = obj
 
         options.XslFilePath = Me.FileTextBox.Text
-        options.DestinationSubfolder = originalOptPath
+        options.DestinationSubfolder = originalDestinationSubfolder
 
-        Dim bookmarkPath As String
-        ' The editor fills priv with the generate-on-build flag and bookmarkPath with the
+        Dim location As String
+        ' The editor fills generateOnBuild with the generate-on-build flag and location with the
         ' location.
-        Me.OptionsEditor.SaveSettings(priv, bookmarkPath)
-        options.GenerateOnBuild = priv
-        options.Location = bookmarkPath
+        Me.OptionsEditor.SaveSettings(generateOnBuild, location)
+        options.GenerateOnBuild = generateOnBuild
+        options.Location = location
     End Sub
 
-    Private Sub IOptionsPage_GetDefaultSettings(ByVal defaultSettings As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
+    Private Sub SetPageHosts(ByVal pages As System.Collections.Generic.Dictionary(Of String, PageHost)) Implements IOptionsPage.SetPageHosts
     End Sub
 
-    Private Sub IOptionsPage_OnApply(ByVal o As Object) Implements IOptionsPage.Navigate
+    Private Sub Navigate(ByVal target As Object) Implements IOptionsPage.Navigate
     End Sub
 
-    Private Sub IOptionsPage_Close() Implements IOptionsPage.DisposePage
+    Private Sub DisposePage() Implements IOptionsPage.DisposePage
         Me.OptionsEditor.UpdateHelper()
     End Sub
 
-    Private ReadOnly Property PageType(ByVal modelService As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
+    Private ReadOnly Property IconIndex(ByVal request As PageKindRequest) As Definitions.ConditionTypes Implements IOptionsPage.IconIndex
         Get
             Return Definitions.ConditionTypes.HtmlDocumentationGeneration
         End Get
     End Property
 
-    Private ReadOnly Property PageOptionKey() As String Implements IOptionsPage.HelpKeyword
+    Private ReadOnly Property HelpKeyword() As String Implements IOptionsPage.HelpKeyword
         Get
             Return "HTML_Documentation_Options"
         End Get
@@ -92,7 +92,7 @@ Friend Class XslDocumentationOptionsPage
 
     Private ReadOnly Property Description() As String Implements IOptionsPage.Description
         Get
-            ' Reads host, so this is valid only after SetObjects has run.
+            ' Reads host, so this is valid only after LoadOptions has run.
             Return host.GetString("TextHTMLDocumentationGenerationExplanation")
         End Get
     End Property
