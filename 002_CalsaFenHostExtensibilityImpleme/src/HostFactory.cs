@@ -12,8 +12,7 @@ namespace CalsaFen.HostExtensibility.Implementations
         /// </summary>
         public static IAddInHost Create(IOperatingSystem operatingSystem, VBE vbe, AddIn addIn)
         {
-            var o = new VbeAddInHost(operatingSystem, vbe, addIn);
-            return o;
+            return new VbeAddInHost(operatingSystem, vbe, addIn);
         }
     }
 }

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 13: MethodCallers lists the callers of the member at the caret in its results window,
+''' MethodCallers lists the callers of the member at the caret in its results window,
 ''' a double-click on one goes to it, NextResult/PreviousResult step through the results;
 ''' FindText lists the lines with a text and its replace panel changes them with a composed line.
 ''' </summary>
@@ -54,7 +54,7 @@ Public Class CallersAndFindTextTests
         Assert.DoesNotContain("Deposit(", start.ReadFile("VbSample/CustomerForm.vb"))
     End Sub
 
-    ''' <summary>Issue 51: with "Show code elements" checked, each caller is listed under its class and member.</summary>
+    ''' <summary>With "Show code elements" checked, each caller is listed under its class and member.</summary>
     <Fact>
     Public Sub CallersAreListedUnderTheirCodeElementsWhenTheOptionIsChecked()
         Dim start As New Start()

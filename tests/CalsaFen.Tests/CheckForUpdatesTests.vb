@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 24: "Check for updates now" on the options page, and the check at start, read the latest
+''' "Check for updates now" on the options page, and the check at start, read the latest
 ''' version through the page's custom proxy: the update server's stand-in (stubs/UpdateServer).
 ''' </summary>
 Public Class CheckForUpdatesTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 22: CollapseSolutionProjects collapses Solution Explorer from the third level down and
+''' CollapseSolutionProjects collapses Solution Explorer from the third level down and
 ''' selects the solution; ReloadActiveDocumentFromDisk (after its confirmation) closes the active
 ''' document and reopens it from disk; Help asks for CalsaFen7.chm in the add-in's folder, whose
 ''' absence gives the code's message.

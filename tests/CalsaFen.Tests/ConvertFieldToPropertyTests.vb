@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 19: ConvertFieldToProperty turns the run of selected fields into properties through the
+''' ConvertFieldToProperty turns the run of selected fields into properties through the
 ''' refactoring dialog, the fields renamed by the new method assistant options; NewMethodAssistant
 ''' adds a member named after the selected text to the type at the caret. Both need the caret in a
 ''' class, module or structure.

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 62: the dead code review finds the uses of a generic class's members in the IL of the
+''' The dead code review finds the uses of a generic class's members in the IL of the
 ''' projects that use it, where the type is written ['VbSample']'VbSample'.'Box`1'&lt;int32&gt;,
 ''' from the type parameters of the members' full names.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 65: the tab index assistant's Move up takes a control past a container's whole branch
+''' The tab index assistant's Move up takes a control past a container's whole branch
 ''' (CustomerForm's CloseButton above OptionsGroupBox and its VipCheckBox), and each level's tab
 ''' indexes stay unique.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issues 55 and 59: each code element is taken for its own kind by the sort rules, the review's
+''' Each code element is taken for its own kind by the sort rules, the review's
 ''' rules and the header templates (C# indexers and conversion operators, module and structure
 ''' fields, Sub delegates, Declare statements).
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 10: ExpandKeyword replaces the word before the caret by the code template (or active
+''' ExpandKeyword replaces the word before the caret by the code template (or active
 ''' exception handler) of the options whose expansion keyword it is, in the document's language.
 ''' </summary>
 Public Class ExpandKeywordTests
@@ -61,7 +61,7 @@ Public Class ExpandKeywordTests
         Assert.Contains("            done" & vbCrLf, start.ReadFile("CsSample/Account.cs"))
     End Sub
 
-    ''' <summary>Issue 28: a code template added on the options' code library page expands in the next run.</summary>
+    ''' <summary>A code template added on the options' code library page expands in the next run.</summary>
     <Fact>
     Public Sub ACodeTemplateAddedOnTheOptionsPageExpandsInTheNextRun()
         Dim start As Start = StartWith("done", {"deposit"})
@@ -70,7 +70,7 @@ Public Class ExpandKeywordTests
         Assert.Contains("            Deposit(1);" & vbCrLf & "            _movements.Add(amount);", start.ReadFile("CsSample/Account.cs"))
     End Sub
 
-    ''' <summary>Issue 38: templates exported from the code library page come back through Import's "..." (the Open dialog) and expand.</summary>
+    ''' <summary>Templates exported from the code library page come back through Import's "..." (the Open dialog) and expand.</summary>
     <Fact>
     Public Sub TemplatesExportedFromTheCodeLibraryPageAreImportedThroughTheOpenDialogAndExpand()
         Dim start As Start = StartWith("done", {"done"})
@@ -85,7 +85,7 @@ Public Class ExpandKeywordTests
         Assert.Contains("        MessageBox.Show(""Done"")" & vbCrLf, start.ReadFile("VbSample/Program.vb"))
     End Sub
 
-    ''' <summary>Issue 37: the template's user variable is asked for; Cancel leaves the keyword.</summary>
+    ''' <summary>The template's user variable is asked for; Cancel leaves the keyword.</summary>
     <Fact>
     Public Sub AUserVariableIsAskedForAndCancelLeavesTheKeyword()
         Dim start As Start = StartWith("done", {"say", "say"})

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 60: the XML export gives each parameter the modifiers it is declared with. Issue 63:
+''' The XML export gives each parameter the modifiers it is declared with.
 ''' SortCodeElements keeps a file's Option statements, imports and attributes at its head.
 ''' </summary>
 Public Class ExportAndSortHeadTests

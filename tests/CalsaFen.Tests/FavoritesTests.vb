@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 17: favorite solutions and favorite code elements are kept in the options file, listed by
+''' Favorite solutions and favorite code elements are kept in the options file, listed by
 ''' their tool windows after a restart; loading a favorite solution opens it, going to a favorite
 ''' element puts the caret on it.
 ''' </summary>
@@ -54,7 +54,7 @@ Public Class FavoritesTests
         Assert.Contains("caret 1,1", output)
     End Sub
 
-    ''' <summary>Issue 50: "Open solution folder" opens the favorite's folder with its solution selected.</summary>
+    ''' <summary>"Open solution folder" opens the favorite's folder with its solution selected.</summary>
     <Fact>
     Public Sub OpenSolutionFolderSelectsTheSolutionInItsFolder()
         Dim start As New Start()

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 20: the form designer assistants on the form open in the stand-in's designer (its
+''' The form designer assistants on the form open in the stand-in's designer (its
 ''' components' Name | Text | TabIndex and changed properties are printed on /exit): the tab index
 ''' assistant, the control name assistant, ApplyDefaultProperties and the control explorer.
 ''' </summary>
@@ -85,7 +85,7 @@ Public Class FormDesignerAssistantsTests
         Assert.Contains("  SaveButton | &Save | 2" & vbLf & "  CloseButton | &Close | 4" & vbLf, start.Output)
     End Sub
 
-    ''' <summary>Issue 44: a tag added on the Control tags page, after the name as its check box says, names the next proposal.</summary>
+    ''' <summary>A tag added on the Control tags page, after the name as its check box says, names the next proposal.</summary>
     <Fact>
     Public Sub AControlTagAddedOnItsPageIsUsedByTheNextNameProposal()
         Dim start As New Start()

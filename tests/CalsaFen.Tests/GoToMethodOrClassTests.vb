@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 6: GoToBeginningOfMethod, GoToEndOfMethod, GoToBeginningOfClass and GoToEndOfClass move
+''' GoToBeginningOfMethod, GoToEndOfMethod, GoToBeginningOfClass and GoToEndOfClass move
 ''' the caret to the start or end of the body of the enclosing method or type.
 ''' </summary>
 Public Class GoToMethodOrClassTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issues 80, 84, 85: the code elements order review meets region lines between members; a file
+''' The code elements order review meets region lines between members; a file
 ''' starting with Imports gets the file header; a method whose body starts with a comment gets its
 ''' header.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 9: InsertCodeElementHeader inserts the header template of the element at the caret (a
+''' InsertCodeElementHeader inserts the header template of the element at the caret (a
 ''' choice among several through SelectionDialog, the code's message and the options when there is
 ''' none); InsertCodeElementHeaders adds one to every element of the scope that has none.
 ''' </summary>
@@ -88,7 +88,7 @@ Public Class InsertCodeElementHeaderTests
     End Sub
 
     ''' <summary>
-    ''' Issue 28: with no template the options open on the header templates page; a template added
+    ''' With no template the options open on the header templates page; a template added
     ''' there is used by the same run and kept for the next.
     ''' </summary>
     <Fact>
@@ -102,7 +102,7 @@ Public Class InsertCodeElementHeaderTests
     End Sub
 
     ''' <summary>
-    ''' Issue 37: the templates keep their order through each OK of the options and a Move up, so the
+    ''' The templates keep their order through each OK of the options and a Move up, so the
     ''' first C# method template is the selection's default.
     ''' </summary>
     <Fact>

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 11: AddLineNumbers, RemoveLineNumbers, CombineLines and SplitLines run from the start over
+''' AddLineNumbers, RemoveLineNumbers, CombineLines and SplitLines run from the start over
 ''' the scope picked on the parameter dialog's scope page.
 ''' </summary>
 Public Class LineNumbersTests

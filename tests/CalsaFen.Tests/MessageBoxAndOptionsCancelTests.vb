@@ -1,6 +1,6 @@
 ''' <summary>
-''' Issue 75: the MessageBox assistant writes typographic quotes in a VB text as ChrW calls. Issue 87:
-''' after the options dialog refused OK, Cancel leaves the values of the other pages as they were.
+''' The MessageBox assistant writes typographic quotes in a VB text as ChrW calls.
+''' After the options dialog refused OK, Cancel leaves the values of the other pages as they were.
 ''' </summary>
 Public Class MessageBoxAndOptionsCancelTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 21: MessageBoxAssistant opens MessageBoxDialog; on OK the MessageBox.Show call composed
+''' MessageBoxAssistant opens MessageBoxDialog; on OK the MessageBox.Show call composed
 ''' from the choices goes in at the caret in the document's language, on Cancel nothing changes.
 ''' </summary>
 Public Class MessageBoxAssistantTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 61: the callers of a C# method that implements an interface (declared in another file)
+''' The callers of a C# method that implements an interface (declared in another file)
 ''' are the calls through a parameter of the class and through one of the interface.
 ''' </summary>
 Public Class MethodCallersInterfaceTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issues 69, 73 and 79: the external declaration kind has its name, a member's two override
+''' The external declaration kind has its name, a member's two override
 ''' words are both read, and a method's own declaration is not reviewed as one of its locals.
 ''' </summary>
 Public Class ModifiersAndKindsTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 43: the new method / property assistant page's example shows the properties that the
+''' The new method / property assistant page's example shows the properties that the
 ''' assistant writes with the nomenclatures typed on the page.
 ''' </summary>
 Public Class NewMethodAssistantOptionsTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 48: the insert button beside a nomenclature rule's prefix offers its menu and lists the
+''' The insert button beside a nomenclature rule's prefix offers its menu and lists the
 ''' variables the review expands; the one chosen goes into the rule, and the review follows it.
 ''' </summary>
 Public Class NomenclatureRuleTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 18: OpenFolderOnDisk opens the folder of the selected item with it selected, and
+''' OpenFolderOnDisk opens the folder of the selected item with it selected, and
 ''' OpenBuildOutputFolder a project's build output folder, in Explorer's stand-in (stubs/Explorer,
 ''' which prints what it was asked to show); a project never built gives the code's message.
 ''' </summary>
@@ -41,7 +41,7 @@ Public Class OpenFolderTests
         Assert.Contains("explorer: > CsSample.csproj", start.Output)
     End Sub
 
-    ''' <summary>Issue 27: the solution node gives the solution as the selected item: its folder, with the .sln selected.</summary>
+    ''' <summary>The solution node gives the solution as the selected item: its folder, with the .sln selected.</summary>
     <Fact>
     Public Sub TheSelectedSolutionShowsItsFolderWithTheSolutionFileSelected()
         Dim start As Start = NewStart()

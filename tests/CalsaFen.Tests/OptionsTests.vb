@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 23: the options dialog (Options command) shows every page; values changed there are in the
+''' The options dialog (Options command) shows every page; values changed there are in the
 ''' options file at the next start and change what their jobs do; out-of-range numbers are held to
 ''' the page's bounds; old options are imported at the first start.
 ''' </summary>
@@ -78,7 +78,7 @@ Public Class OptionsTests
     End Sub
 
     ''' <summary>
-    ''' Issue 38: the last box of the type tag and control default property dialogs is typed in and
+    ''' The last box of the type tag and control default property dialogs is typed in and
     ''' stored whole; a step that matches nothing is printed as not found.
     ''' </summary>
     <Fact>

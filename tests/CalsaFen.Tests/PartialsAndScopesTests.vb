@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issues 72 and 89: the stand-in's code model takes the parts of a partial class together (their
+''' The stand-in's code model takes the parts of a partial class together (their
 ''' access, their overloads, CodeClass2.Parts), and the parameter dialog's scopes keep to the files
 ''' of the operation.
 ''' </summary>

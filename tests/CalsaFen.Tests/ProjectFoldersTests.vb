@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issues 54 and 57: the folders of a project. Statistics counts no folder as a file and, in its
+''' The folders of a project. Statistics counts no folder as a file and, in its
 ''' mode with folders, gives each folder a row with the totals of the files under it; the quality
 ''' review checks file rules on every file, code or not, and folder rules on the folders.
 ''' </summary>

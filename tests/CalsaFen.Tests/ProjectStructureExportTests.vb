@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 12: XMLGenerationDocumentation and HTMLDocumentationGeneration export the solution's
+''' XMLGenerationDocumentation and HTMLDocumentationGeneration export the solution's
 ''' projects, files and code elements with their documentation comments, as XML and as HTML through
 ''' an XSL file of the test's own; with "generate on build" set, a build writes them again.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 58: a property's Get and Set are its children in the code model, so MethodCallers finds
+''' A property's Get and Set are its children in the code model, so MethodCallers finds
 ''' the calls made inside them.
 ''' </summary>
 Public Class PropertyAccessorsTests

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 15: ReviewQuality builds the solution first, runs the reviews checked in its dialog and
+''' ReviewQuality builds the solution first, runs the reviews checked in its dialog and
 ''' lists the violations in its results window; going to a violation shows it. The sample's
 ''' VbSample/OrderBook.vb (a local named x, a method before a field) and OrderForm (two access keys
 ''' O, a text box and a button swapped in the tab order) are its input.

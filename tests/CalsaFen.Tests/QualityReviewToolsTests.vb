@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 16: the reviews that drive outside programs. Dead code disassembles each built assembly
+''' The reviews that drive outside programs. Dead code disassembles each built assembly
 ''' with ildasm (its stand-in, stubs/Ildasm, hands on to Mono's monodis) and reports members its IL
 ''' never uses; the spell checker drives Word by its ProgId (stand-in stubs/Word, checking against
 ''' Debian's word list) over message box texts, control texts and descriptions.

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issues 76, 77, 78, 92, 93, 96: the refactoring dialog keeps a converted field's declaration (but
+''' The refactoring dialog keeps a converted field's declaration (but
 ''' ReadOnly), renames its uses in code only and only where they name the field, and names the new
 ''' method assistant's result variable by its nomenclature.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issues 74, 81 and 83: rules made through the review dialogs reach structure fields, forms'
+''' Rules made through the review dialogs reach structure fields, forms'
 ''' controls and control tags.
 ''' </summary>
 Public Class RulesOnFormsAndKindsTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 7: SortSelectedLines sorts the selected lines ignoring case; SwitchAssignment swaps the
+''' SortSelectedLines sorts the selected lines ignoring case; SwitchAssignment swaps the
 ''' two sides of the first = on each selected line, keeping a trailing comment and the terminator.
 ''' </summary>
 Public Class SelectedLinesTests

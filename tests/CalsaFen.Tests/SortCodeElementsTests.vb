@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 8: SortCodeElements rewrites the active VB or C# file in the order of the per-language
+''' SortCodeElements rewrites the active VB or C# file in the order of the per-language
 ''' sort options (by name when there are none), with the region of each rule, and refuses a
 ''' preprocessor #If outside a method and duplicated imports with the code's messages.
 ''' </summary>
@@ -60,7 +60,7 @@ Public Class SortCodeElementsTests
         Assert.Equal(sorted, start.ReadFile("CsSample/Shapes.cs"))
     End Sub
 
-    ''' <summary>Issue 46: the kind box of the rule dialog offers fields, as the sorter knows them.</summary>
+    ''' <summary>The kind box of the rule dialog offers fields, as the sorter knows them.</summary>
     <Fact>
     Public Sub AFieldRuleAddedOnThePagePutsTheFieldsFirstInTheNextSort()
         Dim start As Start = StartWith(Nothing)

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issues 71, 82 and 68: programming rules read the stand-in's elements and solution by reflection,
+''' Programming rules read the stand-in's elements and solution by reflection,
 ''' whatever interface the add-in used them as before, and an accessor has its property's parameters.
 ''' </summary>
 Public Class StandInReflectionTests

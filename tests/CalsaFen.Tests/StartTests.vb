@@ -21,7 +21,7 @@ Public Class StartTests
     End Sub
 
     ''' <summary>
-    ''' Issue 27: a tool bar button follows the add-in's QueryStatus: with no document, Sort selected
+    ''' A tool bar button follows the add-in's QueryStatus: with no document, Sort selected
     ''' lines is greyed and not clicked, and the start goes on and disconnects.
     ''' </summary>
     <Fact>

@@ -2,7 +2,7 @@ Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Issue 14: Statistics counts lines and code elements per file into its results pane, with
+''' Statistics counts lines and code elements per file into its results pane, with
 ''' totals per project and for the solution.
 ''' </summary>
 Public Class StatisticsTests

@@ -1,11 +1,11 @@
 ''' <summary>
-''' Issues 70, 86 and 88: the variables ($P[...]) of code templates, code element headers and the
+''' The variables ($P[...]) of code templates, code element headers and the
 ''' documentation folder location are filled when they are used.
 ''' </summary>
 Public Class TemplateVariablesTests
 
     ''' <summary>
-    ''' Issue 70: every variable is picked by its description in the code template dialog's insert
+    ''' Every variable is picked by its description in the code template dialog's insert
     ''' dialog (one it does not list leaves its first row picked); the template expands with none left.
     ''' </summary>
     <Fact>
@@ -22,7 +22,7 @@ Public Class TemplateVariablesTests
         Assert.DoesNotContain("$P[", text)
     End Sub
 
-    ''' <summary>Issue 86: the method body variable alone makes the header look up the method, whose body it wraps.</summary>
+    ''' <summary>The method body variable alone makes the header look up the method, whose body it wraps.</summary>
     <Fact>
     Public Sub AHeaderTemplateHoldingOnlyTheMethodBodyWrapsTheBody()
         Dim start As New Start()
@@ -36,7 +36,7 @@ Public Class TemplateVariablesTests
         Assert.Contains("        _balance += amount" & vbCrLf & vbCrLf & "        Trace.WriteLine(""out"")" & vbCrLf & "    End Sub", text)
     End Sub
 
-    ''' <summary>Issue 88: the XML documentation's folder location on build takes the solution's name.</summary>
+    ''' <summary>The XML documentation's folder location on build takes the solution's name.</summary>
     <Fact>
     Public Sub TheXmlExportOnBuildWritesIntoTheFolderNamedAfterTheSolution()
         Dim start As New Start()

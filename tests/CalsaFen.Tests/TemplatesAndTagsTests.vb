@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 56: a type tag in the field nomenclature names the field of a converted field; issue 64:
+''' A type tag in the field nomenclature names the field of a converted field;
 ''' a code template expanded in a method fills the class, member and parameter variables.
 ''' </summary>
 Public Class TemplatesAndTagsTests
