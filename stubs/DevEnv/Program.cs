@@ -117,10 +117,10 @@ static class Program
     {
         for (var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); dir != null; dir = dir.Parent)
         {
-            var path = Path.Combine(dir.FullName, "001_CalsaFen", "src", "bin", "Debug", "CalsaFen.dll");
+            var path = Path.Combine(dir.FullName, "CalsaFen", "src", "bin", "Debug", "CalsaFen.dll");
             if (File.Exists(path)) return path;
         }
-        return "001_CalsaFen/src/bin/Debug/CalsaFen.dll";
+        return "CalsaFen/src/bin/Debug/CalsaFen.dll";
     }
 
     /// <summary>Creates the add-in from its ProgId as Visual Studio would and connects it after start-up.</summary>
