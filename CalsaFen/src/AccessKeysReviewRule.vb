@@ -86,7 +86,7 @@ Friend Class AccessKeysReviewRule
                                     description = Me.Host.GetString("MsgControlWithoutAccessKey", New String() {controlText})
                                     ' When AddIssue returns False, cancel is set and the whole
                                     ' review stops.
-                                    cancel = Not Me.Operation.GetState.AddControlResult(Me.Name, item, control, description, Nothing)
+                                    cancel = Not Me.Operation.ResultsTree.AddControlResult(Me.Name, item, control, description, Nothing)
                                 End If
                             End If
                         ElseIf context.CheckDuplicatedAccessKeys Then
@@ -98,7 +98,7 @@ Friend Class AccessKeysReviewRule
                             If controlWithSameAccessKey IsNot Nothing Then
                                 controlWithSameAccessKeyName = controlWithSameAccessKey.Name
                                 description = Me.Host.GetString("MsgControlWithAccessKeyDuplicated", New String() {accessKey, controlWithSameAccessKeyName})
-                                cancel = Not Me.Operation.GetState.AddControlResult(Me.Name, item, control, description, Nothing)
+                                cancel = Not Me.Operation.ResultsTree.AddControlResult(Me.Name, item, control, description, Nothing)
                             End If
                         End If
                     End If

@@ -58,7 +58,7 @@ Friend Class AddCurrentCodeElementCommand
                             ' The caret line's text is kept to verify the line when jumping
                             ' back.
                             lineText = EditHelper.GetLineText(application, document, point.Line)
-                            model = New FavoriteItem(application, project.UniqueName, containerUniqueName, element.FullName, element.Name(AddInSupport.AttributeNameKind.ShortName), relativeLine, lineText, element.GetSignatureText(), element.GetTypeInfo(), element.GetDeclarationText(AddInSupport.DeclarationKind.Complete))
+                            model = New FavoriteItem(application, project.UniqueName, containerUniqueName, element.FullName, element.Name(AddInSupport.AttributeNameKind.ShortName), relativeLine, lineText, element.GetDeclarationKeyword(), element.GetGlyph(), element.GetDeclarationText(AddInSupport.DeclarationKind.Complete))
                             options = application.OptionsManager.GetPage(Of FavoriteCodeElementsOptions)()
                             options.EnsureLoaded()
                             ' A duplicate key adds no second entry and saves nothing, but

@@ -94,11 +94,11 @@ Partial Class AddInHost
     ''' A yes/no choice made in an assistant window, kept between sessions under the add-in's
     ''' registry key; defaultValue when it was never made.
     ''' </summary>
-    Friend Function GetUserChoice(ByVal choice As Definitions.e2, ByVal defaultValue As Boolean) As Boolean
+    Friend Function GetUserChoice(ByVal choice As Definitions.UserChoice, ByVal defaultValue As Boolean) As Boolean
         Return RegistryHelper.ReadBooleanValue(Me, Microsoft.Win32.RegistryHive.CurrentUser, AppConstants.SettingsRegistryPath, choice.ToString(), defaultValue)
     End Function
 
-    Friend Sub SetUserChoice(ByVal choice As Definitions.e2, ByVal value As Boolean)
+    Friend Sub SetUserChoice(ByVal choice As Definitions.UserChoice, ByVal value As Boolean)
         RegistryHelper.WriteBooleanValue(Me, Microsoft.Win32.RegistryHive.CurrentUser, AppConstants.SettingsRegistryPath, choice.ToString(), value)
     End Sub
 

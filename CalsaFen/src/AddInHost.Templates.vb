@@ -96,24 +96,24 @@ Partial Class AddInHost
     End Function
 
     ''' <summary>
-    ''' Expands the variables of a naming rule from the names of the reviewed item: Part1 the
-    ''' control name, Part2 its type name, Part3 the tags, Part4 the type name, Part5 the base type
-    ''' name, Part6 the name of the parent.
+    ''' Expands the variables of a naming rule from the names of the reviewed item: ControlName the
+    ''' control name, ControlTypeName its type name, Prefix the tags, TypeName the type name, BaseTypeName the base type
+    ''' name, ClassName the name of the parent.
     ''' </summary>
     Friend Function ExpandVariables(ByVal text As String, ByVal record As ParsedRecord, ByVal escape As AddInSupport.EscapeMode) As String
         Dim result As String = text
         If result Is Nothing OrElse record Is Nothing Then Return result
         Dim values As New Dictionary(Of Definitions.ExpressionItemId, String)
-        values.Add(Definitions.ExpressionItemId.ControlName, record.Part1)
-        values.Add(Definitions.ExpressionItemId.ControlTypeName, record.Part2)
-        values.Add(Definitions.ExpressionItemId.ControlPrefix, record.Part3)
-        values.Add(Definitions.ExpressionItemId.TypePrefix, record.Part3)
-        values.Add(Definitions.ExpressionItemId.VariablePrefix, record.Part3)
-        values.Add(Definitions.ExpressionItemId.TypeName, record.Part4)
-        values.Add(Definitions.ExpressionItemId.TypeNameCamelCase, LowerFirst(record.Part4))
-        values.Add(Definitions.ExpressionItemId.BaseTypeName, record.Part5)
-        values.Add(Definitions.ExpressionItemId.InterfaceName, record.Part5)
-        values.Add(Definitions.ExpressionItemId.ClassName, record.Part6)
+        values.Add(Definitions.ExpressionItemId.ControlName, record.ControlName)
+        values.Add(Definitions.ExpressionItemId.ControlTypeName, record.ControlTypeName)
+        values.Add(Definitions.ExpressionItemId.ControlPrefix, record.Prefix)
+        values.Add(Definitions.ExpressionItemId.TypePrefix, record.Prefix)
+        values.Add(Definitions.ExpressionItemId.VariablePrefix, record.Prefix)
+        values.Add(Definitions.ExpressionItemId.TypeName, record.TypeName)
+        values.Add(Definitions.ExpressionItemId.TypeNameCamelCase, LowerFirst(record.TypeName))
+        values.Add(Definitions.ExpressionItemId.BaseTypeName, record.BaseTypeName)
+        values.Add(Definitions.ExpressionItemId.InterfaceName, record.BaseTypeName)
+        values.Add(Definitions.ExpressionItemId.ClassName, record.ClassName)
         For Each pair As KeyValuePair(Of Definitions.ExpressionItemId, String) In values
             Dim value As String = If(pair.Value, "")
             Select Case escape

@@ -228,7 +228,7 @@ Friend NotInheritable Partial Class AddInHost
             _operations.Add(operation)
             Dim context As ContextualOperation = operation.ResolveElementSafely()
             If context IsNot Nothing Then
-                _operationContexts(operation.ElementFullName) = context
+                _operationContexts(operation.OperationName) = context
                 OptionsManager.Register(context)
             End If
             AddCommand(New SimpleElementCommand(operation))
@@ -660,7 +660,7 @@ Friend NotInheritable Partial Class AddInHost
     ''' The .NET types that have a keyword of their own, with that keyword for Visual Basic
     ''' (ExecutionFlags.Option2) and C# (Option4), e.g. System.Int32: Integer, int.
     ''' </summary>
-    Friend Function GetStringResourceTables() As StringResourceList
+    Friend Function GetTypeKeywordTables() As StringResourceList
         If _resourceTables Is Nothing Then
             _resourceTables = New StringResourceList()
             For Each entry As String() In New String()() { _
@@ -797,14 +797,14 @@ Friend NotInheritable Partial Class AddInHost
     ''' <summary>
     ''' Keeps an open dialog of the add-in, so that Disconnect closes it with the add-in.
     ''' </summary>
-    Friend Sub Form(ByVal dialog As System.Windows.Forms.Form)
+    Friend Sub RegisterOpenForm(ByVal dialog As System.Windows.Forms.Form)
         If Not _openForms.Contains(dialog) Then _openForms.Add(dialog)
     End Sub
 
     ''' <summary>
     ''' Forgets a dialog that was closed.
     ''' </summary>
-    Friend Sub Deactivate(ByVal dialog As System.Windows.Forms.Form)
+    Friend Sub UnregisterOpenForm(ByVal dialog As System.Windows.Forms.Form)
         _openForms.Remove(dialog)
     End Sub
 

@@ -12,7 +12,7 @@ Friend Class ApplyDefaultPropertiesCommand
         MyBase.New(addInHost, "ApplyDefaultProperties", 142, AddInSupport.CommandFlags2.FormDesigner Or AddInSupport.CommandFlags2.UserControlDesigner Or AddInSupport.CommandFlags2.ComponentDesigner Or AddInSupport.CommandFlags2.WebFormDesigner Or AddInSupport.CommandFlags2.WebUserControlDesigner, AddInSupport.CommandFlags2.DesignerContextMenu, SearchOptions.Option1, AddInSupport.CommandCategory.General)
     End Sub
 
-    Friend Shared Function BuildConfirmationText(ByVal addInHost As AddInHost, ByVal selectionCount As Integer) As String
+    Friend Shared Function BuildTransactionText(ByVal addInHost As AddInHost, ByVal selectionCount As Integer) As String
         Return StringHelpers.RemoveAccelerators(addInHost.GetString("TextCommandApplyDefaultProperties")) & " " & selectionCount & " " & addInHost.GetString("TextControls")
     End Function
 
@@ -36,7 +36,7 @@ Friend Class ApplyDefaultPropertiesCommand
                         Cursor.Current = Cursors.WaitCursor
                         ' The transaction description carries the count. With three selected
                         ' controls it reads the command text, then 3, then the controls text.
-                        Dim transactionText As String = BuildConfirmationText(Host, selectedComponents.Count)
+                        Dim transactionText As String = BuildTransactionText(Host, selectedComponents.Count)
                         transaction = context.CreateTransaction(transactionText)
 
                         ' The first component that fails ends the loop. Success is then False,

@@ -18,10 +18,10 @@ Friend MustInherit Class AssistantUserControlBase
     ''' </summary>
     Private m_IdleEnabled As Boolean = False
     ''' <summary>
-    ''' Holds the ImportFile result from the last FollowWindow that reached a designer document;
+    ''' Holds the IsReadOnlyFile result from the last FollowWindow that reached a designer document;
     ''' other FollowWindow paths leave it unchanged.
     ''' </summary>
-    Private m_ID As Boolean
+    Private m_IsReadOnly As Boolean
     Private m_DesignerContext As DesignerContext
     Private m_DesignerWindow As WindowWrapper
     Private m_ProjectItem As ProjectItemWrapper
@@ -32,7 +32,7 @@ Friend MustInherit Class AssistantUserControlBase
     Private m_IsDebugging As Boolean = False
     Private m_ToolWindow As WindowWrapper
     ''' <summary>
-    ''' While True, RunCommand, RunCommandList, RefreshRows and the SelectionChanged handler
+    ''' While True, SelectComponent, SelectComponents, RefreshRows and the SelectionChanged handler
     ''' do nothing, so a selection made from here is not echoed back into the rows.
     ''' </summary>
     Private m_Busy As Boolean = False
@@ -93,16 +93,16 @@ Friend MustInherit Class AssistantUserControlBase
     Protected Overridable Sub OnBusyEnded()
     End Sub
 
-    Protected ReadOnly Property IsWindowActive() As Boolean
+    Protected ReadOnly Property IsDocumentReadOnly() As Boolean
         Get
-            Return Me.m_ID
+            Return Me.m_IsReadOnly
         End Get
     End Property
 
     ''' <summary>
     ''' Select the given components in the designer.
     ''' </summary>
-    Protected Sub RunCommandList(ByVal aList As NamedItemList, ByVal ctrl As Control)
+    Protected Sub SelectComponents(ByVal aList As NamedItemList, ByVal ctrl As Control)
         ' Skipped while busy. SetBusy(False) runs OnBusyEnded once the selection is made.
         If Not m_Busy Then
             Me.SetBusy(True)
@@ -125,7 +125,7 @@ Friend MustInherit Class AssistantUserControlBase
     ''' <summary>
     ''' Select the given component in the designer, or clear the selection.
     ''' </summary>
-    Protected Sub RunCommand(ByVal aComponent As ControlWrapper, ByVal ctrl As Control)
+    Protected Sub SelectComponent(ByVal aComponent As ControlWrapper, ByVal ctrl As Control)
         If Not m_Busy Then
             Me.SetBusy(True)
             If m_DesignerContext IsNot Nothing Then
@@ -167,7 +167,7 @@ Friend MustInherit Class AssistantUserControlBase
         End Get
     End Property
 
-    Protected ReadOnly Property ViewHandler() As ProjectItemWrapper
+    Protected ReadOnly Property ProjectItem() As ProjectItemWrapper
         Get
             Return Me.m_ProjectItem
         End Get
@@ -366,7 +366,7 @@ Friend MustInherit Class AssistantUserControlBase
         Try
             If Not Me.m_Initializing Then
                 ' Cleared first so an unsupported or missing document leaves no stale context
-                ' for RunCommand or GetSelectedComponentNames.
+                ' for SelectComponent or GetSelectedComponentNames.
                 Me.m_DesignerContext = Nothing
                 Me.m_DesignerWindow = Nothing
                 Me.m_ProjectItem = Nothing
@@ -374,7 +374,7 @@ Friend MustInherit Class AssistantUserControlBase
                 'Only when the add-in's window is visible
                 If Me.m_ToolWindow.Visible Then
                     ' Stays as the no-document message unless the window is a designer; an
-                    ' empty text only when ComponentScope is WindowsForms.
+                    ' empty text only when DesignerKind is WindowsForms.
                     m_WarningText = m_Host.GetString("MsgNoActiveDocumentWindow")
 
                     'Test the kind of the active window
@@ -388,7 +388,7 @@ Friend MustInherit Class AssistantUserControlBase
                         If window.SupportsView(Definitions.DocumentFlag.Designer) Then
                             document = window.Document
                             If document IsNot Nothing Then
-                                m_ID = document.ImportFile(m_Host, Definitions.LookupOption.[Custom])
+                                m_IsReadOnly = document.IsReadOnlyFile(m_Host, Definitions.LookupOption.[Custom])
 
                                 'Save the referenced window
                                 Me.m_DesignerWindow = window
@@ -397,7 +397,7 @@ Friend MustInherit Class AssistantUserControlBase
                                 Me.m_DesignerContext = window.Context
                                 If Me.m_DesignerContext IsNot Nothing Then
                                     'Kind of the current designer
-                                    Dim t As Definitions.DesignerKind = Me.m_DesignerContext.ComponentScope
+                                    Dim t As Definitions.DesignerKind = Me.m_DesignerContext.DesignerKind
                                     If t = Definitions.DesignerKind.WindowsForms Then m_WarningText = ""
                                 End If
                             End If
@@ -522,7 +522,7 @@ Friend MustInherit Class AssistantUserControlBase
     Private Sub m_VBESelectionChanged() Handles m_Host.SelectionChanged
         If Me.m_ToolWindow.Visible AndAlso Not m_Busy AndAlso m_DesignerContext IsNot Nothing Then
             Try
-                ' Any RunCommand triggered while SelectRow changes the rows is skipped, so the
+                ' Any SelectComponent triggered while SelectRow changes the rows is skipped, so the
                 ' selection is not pushed back to the designer.
                 Me.SetBusy(True)
 

@@ -19,8 +19,8 @@ Friend MustInherit Class CodeOperationBase
     Private _scope As ExecutionFlags
     Private _actionFlags As ScopeFlags
     Private _targetSetting As AvailabilityKind
-    Private _elementFullName As String
-    Private _maxAttempts As Integer
+    Private _operationName As String
+    Private _imageId As Integer
     Private _requiredFlags As AddInSupport.CommandFlags2
     Private _targetFlags As AddInSupport.CommandFlags2
     Private _settings As SearchOptions
@@ -233,7 +233,7 @@ Friend MustInherit Class CodeOperationBase
     ''' </summary>
     Private Sub SetProgressTotal(ByVal count As Integer)
         If _progress IsNot Nothing Then
-            _progress.Height = count
+            _progress.Total = count
         End If
     End Sub
 
@@ -243,7 +243,7 @@ Friend MustInherit Class CodeOperationBase
     Private Sub ShowProgressOrAbort(ByRef abort As Boolean)
         If _progress IsNot Nothing Then
             With _progress
-                .Width = .Depth + 1
+                .Position = .Done + 1
             End With
         End If
         WaitAndUpdate(abort)
@@ -267,7 +267,7 @@ Friend MustInherit Class CodeOperationBase
                 Dim isWeb As Boolean
                 If project.IsEnabledFor(_scope) Then
                     isWeb = False
-                    isWeb = project.IsWebOrSilverlight
+                    isWeb = project.IsSolutionItemsOrMiscFiles
                     Try
                         ' Web and Silverlight projects get ExecuteChildItem only. Their items
                         ' are not walked and ProcessItem is not called, but their child
@@ -637,7 +637,7 @@ Friend MustInherit Class CodeOperationBase
                     End If
                     If Not abort AndAlso Not failed Then
                         If _progress IsNot Nothing Then
-                            abort = _progress.IsVisible
+                            abort = _progress.CancelRequested
                         End If
                         If Not abort Then
                             Dim endTime As DateTime
@@ -746,10 +746,10 @@ Friend MustInherit Class CodeOperationBase
         Dim text As String = Nothing
         If _progress IsNot Nothing Then
             ' The cancel hint is added only when Width is above 1.
-            If _progress.Width > 1 Then
+            If _progress.Position > 1 Then
                 text = " (" & _host.GetString("MsgPressEscToCancel") & ")"
             End If
-            text = text & " " & StringHelpers.BuildMessageItem(_host, item, _progress.Depth + 1, _progress.Width)
+            text = text & " " & StringHelpers.BuildMessageItem(_host, item, _progress.Done + 1, _progress.Position)
         End If
         ShowProgressText(text)
     End Sub
@@ -779,7 +779,7 @@ Friend MustInherit Class CodeOperationBase
     Private Function LoadContext() As ContextualOperation
         ' May return Nothing when no context has that name. Load is called only on a context
         ' that was found.
-        Dim context As ContextualOperation = _host.OperationContexts.GetByName(_elementFullName)
+        Dim context As ContextualOperation = _host.OperationContexts.GetByName(_operationName)
         If context IsNot Nothing Then
             context.EnsureLoaded()
         End If
@@ -856,7 +856,7 @@ Friend MustInherit Class CodeOperationBase
         Cursor.Current = Cursors.WaitCursor
         ' Without a progress display, abort is left as passed in.
         If _progress IsNot Nothing Then
-            abort = _progress.IsVisible
+            abort = _progress.CancelRequested
         End If
     End Sub
 
@@ -879,8 +879,8 @@ Friend MustInherit Class CodeOperationBase
         _scope = operationSettings.Scope
         _actionFlags = operationSettings.Kinds
         _targetSetting = operationSettings.Mode
-        _elementFullName = operationSettings.Pattern
-        _maxAttempts = operationSettings.Index
+        _operationName = operationSettings.Pattern
+        _imageId = operationSettings.Index
         _requiredFlags = operationSettings.Includes
         _targetFlags = operationSettings.Excludes
         _settings = operationSettings.MatchMode
@@ -907,10 +907,10 @@ Friend MustInherit Class CodeOperationBase
             found = False
             If projects IsNot Nothing Then
                 For Each project In projects
-                    ' A project matches when all its BuildTarget bits are in the scope. For
-                    ' example, scope 5 matches BuildTarget 4 (5 And 4 = 4) but not 2 (5 And 2
-                    ' = 0). A BuildTarget of 0 always matches.
-                    If (_scope And project.BuildTarget) = project.BuildTarget Then
+                    ' A project matches when all its Language bits are in the scope. For
+                    ' example, scope 5 matches Language 4 (5 And 4 = 4) but not 2 (5 And 2
+                    ' = 0). A Language of 0 always matches.
+                    If (_scope And project.Language) = project.Language Then
                         found = True
                         Exit For
                     End If
@@ -982,7 +982,7 @@ Friend MustInherit Class CodeOperationBase
 
     Friend Sub EndProgress()
         If _progress IsNot Nothing Then
-            _progress.Refresh()
+            _progress.EndProgress()
             ' Only a StatusBarProgress is disposed. Displays supplied through
             ' SetProgressDisplay are refreshed but not disposed here.
             If TypeOf _progress Is StatusBarProgress Then
@@ -1044,7 +1044,7 @@ Friend MustInherit Class CodeOperationBase
                         If dialog.ShowParameters(_host, Me, CType(context, OptionsPageBase), command, parameters, parametersControl) = DialogResult.OK Then
                             ' After OK the context is fetched again by name so the edited
                             ' options are used. This fetch does not call Load.
-                            context = _host.OperationContexts.GetByName(_elementFullName)
+                            context = _host.OperationContexts.GetByName(_operationName)
                         Else
                             ' Cancelling the dialog aborts without calling Inspect.
                             abort = True
@@ -1081,9 +1081,9 @@ Friend MustInherit Class CodeOperationBase
         End Set
     End Property
 
-    Friend ReadOnly Property ElementFullName As String
+    Friend ReadOnly Property OperationName As String
         Get
-            Return _elementFullName
+            Return _operationName
         End Get
     End Property
 
@@ -1093,9 +1093,9 @@ Friend MustInherit Class CodeOperationBase
         End Get
     End Property
 
-    Friend ReadOnly Property MaxAttempts As Integer
+    Friend ReadOnly Property ImageId As Integer
         Get
-            Return _maxAttempts
+            Return _imageId
         End Get
     End Property
 

@@ -76,7 +76,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         Dim previous As Boolean
 
         Try
-            EditHelper.OpenDocumentIfNeeded(Me.Host(), Me.Host().GetString("TextCommandSortCodeElements"), previous)
+            EditHelper.OpenUndoContextIfNeeded(Me.Host(), Me.Host().GetString("TextCommandSortCodeElements"), previous)
             ' Get info from codeDef
             Dim modInfo As ProjectItemWrapper = codeDef.GetProjectItem()
             If modInfo IsNot Nothing Then
@@ -122,7 +122,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
         Finally
             ' Runs in Finally, so the state recorded in previous is restored even after an
             ' exception.
-            EditHelper.CloseDocument(Me.Host(), previous)
+            EditHelper.CloseUndoContext(Me.Host(), previous)
             ' Every False outcome runs one Edit.Undo when that command is available, so a
             ' document already deleted gets its text back. A False outcome can come from an
             ' exception, a failed check or a failed edit.
@@ -370,7 +370,7 @@ Friend Class SortCodeElementsCommand : Inherits CommandBase
                 ' Only lines whose first non-blank text is the pattern are deleted.
                 If strOutsideLine.StartsWith(pattern) Then
                     ' Delete the region line
-                    x = EditHelper.TryDeleteRange(host, epNameStart)
+                    x = EditHelper.TryDeleteLine(host, epNameStart)
                 End If
             End If
 

@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 ''' </summary>
 Friend Class CheckedListViewHandler
     Dim _host As AddInHost
-    Dim _checkModeEnabled As Boolean = False
+    Dim _isReadOnly As Boolean = False
     Dim _updatingCheck As Boolean = False
     Dim _menuName As String
     WithEvents _listView As ListView
@@ -37,7 +37,7 @@ Friend Class CheckedListViewHandler
 
     Private Sub ReleaseContextMenu()
         If _commandBar IsNot Nothing Then
-            _commandBar.RefreshButtons()
+            _commandBar.Delete()
         End If
     End Sub
 
@@ -65,12 +65,12 @@ Friend Class CheckedListViewHandler
         UncheckAll()
     End Sub
 
-    Friend Function GetCheckModeEnabled() As Boolean
-        Return _checkModeEnabled
+    Friend Function IsReadOnly() As Boolean
+        Return _isReadOnly
     End Function
 
-    Friend Sub SetCheckModeEnabled(ByVal value As Boolean)
-        _checkModeEnabled = value
+    Friend Sub SetReadOnly(ByVal value As Boolean)
+        _isReadOnly = value
     End Sub
 
     Friend Sub CheckAll()
@@ -97,7 +97,7 @@ Friend Class CheckedListViewHandler
         ' toggling the item back.
         If Not _updatingCheck Then
             _updatingCheck = True
-            If _checkModeEnabled Then
+            If _isReadOnly Then
                 ' toggle item.checked
                 e.Item.Checked = Not e.Item.Checked
             End If
@@ -107,8 +107,8 @@ Friend Class CheckedListViewHandler
 
     Private Sub ListView_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles _listView.MouseUp
         Try
-            ' No context menu is shown in check mode.
-            If _checkModeEnabled Then Exit Sub
+            ' No context menu is shown while read-only.
+            If _isReadOnly Then Exit Sub
 
             If e.Button = MouseButtons.Right Then
                 Dim point As New Point(e.X, e.Y)

@@ -177,7 +177,7 @@ Friend Class ChildrenOrderControl
             cib = DirectCast(ParentKindComboBox.Items(e.Index), NameValuePair)
             itemText = cib.Name
             codeElementKind = CType(cib.Value, AddInSupport.DeclarationKind)
-            image = CInt(LanguageSyntax.ResolveModifier(mApplication, ExecutionFlags.Option4, codeElementKind, AddInSupport.AccessLevel.PublicAccess, AddInSupport.MemberRole.Method))
+            image = CInt(LanguageSyntax.GetGlyph(mApplication, ExecutionFlags.Option4, codeElementKind, AddInSupport.AccessLevel.PublicAccess, AddInSupport.MemberRole.Method))
         End If
         mApplication.ThemeManager.DrawListItem(e, itemText, image)
     End Sub
@@ -200,7 +200,7 @@ Friend Class ChildrenOrderControl
 
 #Region "Collection editor with toolbar for children code elements"
 
-    Private Sub ChildrenEditor_BeforeAdd(ByVal sender As System.Object, ByVal e As Definitions.PropertySpecEventArgs, ByRef obj As Object) Handles ChildrenEditor.ItemAction
+    Private Sub ChildrenEditor_BeforeAdd(ByVal sender As System.Object, ByVal e As Definitions.ItemActionKind, ByRef obj As Object) Handles ChildrenEditor.ItemAction
         Dim cib As NameValuePair = DirectCast(ParentKindComboBox.Items(ParentKindComboBox.SelectedIndex), NameValuePair)
         Dim parentCodeElementKind As AddInSupport.DeclarationKind = CType(cib.Value, AddInSupport.DeclarationKind)
         ' New children are given the currently selected parent kind through obj.

@@ -28,7 +28,7 @@ Friend MustInherit Class ClassNavigationCommand
         ' tp starts as Nothing, so a mode other than Beginning or Ending returns False without
         ' moving.
         tp = Nothing
-        If EditHelper.TryLocateMethod(Host, ExecutionFlags.Option2 Or ExecutionFlags.Option4, Definitions.ErrorPolicy.ShowMessage, txt, item) Then
+        If EditHelper.TryGetTypeAt(Host, ExecutionFlags.Option2 Or ExecutionFlags.Option4, Definitions.ErrorPolicy.ShowMessage, txt, item) Then
             If Not txt Is Nothing Then
                 Select Case mode
                     Case AddInSupport.NavigationPoint.Beginning

@@ -127,7 +127,7 @@ Friend Class CodeElementContextMenu
         _accessList.Items.Clear()
         For Each access As AddInSupport.AccessLevel In [Enum].GetValues(GetType(AddInSupport.AccessLevel))
             If access <> AddInSupport.AccessLevel.NotSet AndAlso (allowedAccesses And access) = access Then
-                Dim text As String = LanguageSyntax.ResolveContainerPrefix(access, _language)
+                Dim text As String = LanguageSyntax.GetAccessModifier(access, _language)
                 If access = AddInSupport.AccessLevel.NoModifier Then
                     text = _host.GetString("TextChildCodeElementAccessAny")
                 End If

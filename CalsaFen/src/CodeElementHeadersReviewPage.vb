@@ -68,7 +68,7 @@ Partial Friend Class CodeElementHeadersReviewPage
 
     Private Sub SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
         If m_helper IsNot Nothing Then
-            m_helper.SetCheckModeEnabled(isReadOnly)
+            m_helper.SetReadOnly(isReadOnly)
         End If
         If m_lang IsNot Nothing Then
             m_lang.ThemeManager.SetControlsEnabled(Controls, Not isReadOnly)

@@ -62,7 +62,7 @@ Friend Class CodeElementsOrderRule
             ElseIf TypeOf expected.Source Is CodeElementRange Then
                 message = message & " " & Me.Host.GetString("MsgCodeRegionExpected", expected.SortName)
             End If
-            result = Me.Operation.GetState.AddCodeElementResult(Me.Name, item, element, message, Nothing)
+            result = Me.Operation.ResultsTree.AddCodeElementResult(Me.Name, item, element, message, Nothing)
         ElseIf TypeOf found.Source Is CodeElementRange Then
             region = CType(found.Source, CodeElementRange)
             message = Me.Host.GetString("MsgUnexpectedCodeRegion", region.Name)
@@ -74,7 +74,7 @@ Friend Class CodeElementsOrderRule
             End If
             ' Highlights the region's start line from column 1 to 1 plus the length of
             ' region.Text; for example, 20 characters end at column 21.
-            result = Me.Operation.GetState.AddTextResult(Me.Name, item, Nothing, message, Definitions.CommandVisibility.Visible, region.Text, region.StartLine, 1, region.StartLine, 1 + region.Text.Length, Nothing, Nothing)
+            result = Me.Operation.ResultsTree.AddTextResult(Me.Name, item, Nothing, message, Definitions.CommandVisibility.Visible, region.Text, region.StartLine, 1, region.StartLine, 1 + region.Text.Length, Nothing, Nothing)
         End If
         Return result
     End Function

@@ -350,7 +350,7 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' The display glyph of the element.
     ''' </summary>
-    Friend Function GetTypeInfo() As AddInSupport.GlyphKind
+    Friend Function GetGlyph() As AddInSupport.GlyphKind
         Return LanguageSyntax.GetImageIndex(_host, Me)
     End Function
 
@@ -500,7 +500,7 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' The names of the member's Implements clause ("IRunner.Run"), none without one.
     ''' </summary>
-    Friend Function GetParameterNames() As List(Of String)
+    Friend Function GetImplementsClauseNames() As List(Of String)
         Dim result As New List(Of String)
         Dim clause As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(Me.GetDeclarationText(AddInSupport.DeclarationKind.Complete), "\sImplements\s+(.+)$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         If clause.Success Then
@@ -589,7 +589,7 @@ Friend Class CodeModelItem
     ''' The interfaces a class or structure implements (an interface: the interfaces it
     ''' inherits); with BaseTypes the base classes come first.
     ''' </summary>
-    Friend Function GetInterfaceMembers(ByVal query As Definitions.ChildQuery) As List(Of CodeModelItem)
+    Friend Function GetImplementedInterfaces(ByVal query As Definitions.ChildQuery) As List(Of CodeModelItem)
         Dim result As New List(Of CodeModelItem)
         If query = Definitions.ChildQuery.BaseTypes AndAlso Not TypeOf _element Is CodeInterface Then
             result.AddRange(Me.GetBaseTypes(query))
@@ -681,9 +681,9 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' The first indexer (default property) among the members, Nothing when there is none.
     ''' </summary>
-    Friend Function FindFirstMatchingMember() As Object
+    Friend Function FindFirstIndexer() As Object
         For Each child As CodeModelItem In Me.DirectChildren()
-            If child.GetKind() = AddInSupport.DeclarationKind.Property AndAlso child.IsNamedLikeParentType() Then
+            If child.GetKind() = AddInSupport.DeclarationKind.Property AndAlso child.IsIndexer() Then
                 Return child
             End If
         Next
@@ -871,7 +871,7 @@ Friend Class CodeModelItem
     ''' The kind of method as written in the declaration ("Sub", "Function", "Property"...); an
     ''' external declaration is a method declared with "Declare Function" or "Declare Sub".
     ''' </summary>
-    Friend Function GetSignatureText() As String
+    Friend Function GetDeclarationKeyword() As String
         Dim kind As AddInSupport.DeclarationKind = Me.GetKind()
         If kind = AddInSupport.DeclarationKind.ExternalDeclaration Then kind = AddInSupport.DeclarationKind.Method
         Return LanguageSyntax.DeclarationKeyword(Me.GetLanguage(), kind, Me.GetMemberKind())
@@ -1017,10 +1017,10 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' The modifiers of the declaration, as written before its keyword.
     ''' </summary>
-    Friend ReadOnly Property Tag() As String
+    Friend ReadOnly Property Modifiers() As String
         Get
             Dim text As String = Me.GetDeclarationText(AddInSupport.DeclarationKind.Complete)
-            Dim keyword As String = Me.GetSignatureText()
+            Dim keyword As String = Me.GetDeclarationKeyword()
             If TypeOf _element Is CodeParameter Then
                 ' A parameter's modifiers stand before its name, and in C# before its type.
                 text = System.Text.RegularExpressions.Regex.Match(text, "^(.*?)\b" & Me.Name() & "\b").Groups(1).Value.Trim()
@@ -1126,7 +1126,7 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' NotOverridable / sealed members and NotInheritable classes.
     ''' </summary>
-    Friend Function HasImplementationModifier() As Boolean
+    Friend Function IsNotOverridable() As Boolean
         Return (Me.GetOverrideKind() And vsCMOverrideKind.vsCMOverrideKindSealed) <> 0 OrElse (Me.GetInheritanceKind() And vsCMInheritanceKind.vsCMInheritanceKindSealed) <> 0
     End Function
 
@@ -1140,7 +1140,7 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' Overrides / override members (the override kind the options list as 4).
     ''' </summary>
-    Friend Function HasAttributeModifier() As Boolean
+    Friend Function IsOverrides() As Boolean
         Return (Me.GetOverrideKind() And vsCMOverrideKind.vsCMOverrideKindOverride) <> 0
     End Function
 
@@ -1184,17 +1184,17 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' Default properties (VB) and volatile fields (C#).
     ''' </summary>
-    Friend Function HasSpecifierKeyword() As Boolean
+    Friend Function HasDefaultOrVolatileModifier() As Boolean
         If TypeOf _element Is CodeVariable Then
             Return Me.DeclarationHasWord("volatile")
         End If
-        Return Me.HasPrimaryModifier()
+        Return Me.IsDefaultProperty()
     End Function
 
     ''' <summary>
     ''' Default properties (VB).
     ''' </summary>
-    Friend Function HasPrimaryModifier() As Boolean
+    Friend Function IsDefaultProperty() As Boolean
         If TypeOf _element Is CodeProperty2 Then
             Try
                 Return DirectCast(_element, CodeProperty2).IsDefault
@@ -1208,14 +1208,14 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' WithEvents fields (VB).
     ''' </summary>
-    Friend Function IsEditableMember() As Boolean
+    Friend Function IsWithEventsField() As Boolean
         Return TypeOf _element Is CodeVariable AndAlso Me.DeclarationHasWord("WithEvents")
     End Function
 
     ''' <summary>
     ''' Shadows / new members and types (the override kind the options list as 8).
     ''' </summary>
-    Friend Function HasMatchingAttribute() As Boolean
+    Friend Function IsShadows() As Boolean
         Return Me.HasNewModifier()
     End Function
 
@@ -1246,7 +1246,7 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' Properties declared without accessor bodies (auto-implemented).
     ''' </summary>
-    Friend Function IsPropertyElement() As Boolean
+    Friend Function IsAutoProperty() As Boolean
         If TypeOf _element Is CodeProperty Then
             Dim body As String = Me.GetPartText(AddInSupport.ElementPart.Whole)
             If LanguageSyntax.IsCSharpLanguage(Me.GetLanguage()) Then
@@ -1292,9 +1292,9 @@ Friend Class CodeModelItem
     ''' <summary>
     ''' True for an indexer: a C# this[] property, or a property with parameters.
     ''' </summary>
-    Friend Function IsNamedLikeParentType() As Boolean
+    Friend Function IsIndexer() As Boolean
         If TypeOf _element Is CodeProperty Then
-            Return Me.Name() = "this" OrElse Me.HasPrimaryModifier() OrElse If(Me.Parameters(), New List(Of CodeModelItem)).Count > 0
+            Return Me.Name() = "this" OrElse Me.IsDefaultProperty() OrElse If(Me.Parameters(), New List(Of CodeModelItem)).Count > 0
         End If
         Return False
     End Function
@@ -1386,7 +1386,7 @@ Friend Class CodeModelItem
     ''' as a symbol, resolved in its enclosing type with the resolver of its project taken from
     ''' resolvers (made and kept there when missing).
     ''' </summary>
-    Friend Function GetOrCreateMember(ByVal resolvers As Dictionary(Of String, SymbolResolver), ByVal role As Definitions.DeclarationRole) As ResolvedSymbol
+    Friend Function ResolveTypeSymbol(ByVal resolvers As Dictionary(Of String, SymbolResolver), ByVal role As Definitions.DeclarationRole) As ResolvedSymbol
         If _isLocal Then
             If role = Definitions.DeclarationRole.Property_Get AndAlso _getSymbol IsNot Nothing Then Return _getSymbol
             If role = Definitions.DeclarationRole.Property_Set AndAlso _setSymbol IsNot Nothing Then Return _setSymbol
@@ -1410,7 +1410,7 @@ Friend Class CodeModelItem
     ''' The local variables and constants declared in a method's body, with their types
     ''' resolved through the resolver of the method's project.
     ''' </summary>
-    Friend Function GetNestedMembers(ByVal state As AddInSupport.ReviewState, ByVal resolvers As Dictionary(Of String, SymbolResolver), ByVal role As Definitions.DeclarationRole) As List(Of CodeModelItem)
+    Friend Function GetLocalDeclarations(ByVal state As AddInSupport.ReviewState, ByVal resolvers As Dictionary(Of String, SymbolResolver), ByVal role As Definitions.DeclarationRole) As List(Of CodeModelItem)
         Dim resolver As SymbolResolver = Nothing
         Dim context As ProjectItemWrapper = Me.GetContext()
         If context IsNot Nothing Then

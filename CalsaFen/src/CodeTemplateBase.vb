@@ -198,7 +198,7 @@ Friend MustInherit Class CodeTemplateBase
             ' body and replaces it. Without it, the text goes in at the insert point unchanged.
             If text.IndexOf(Host.Placeholders()(Definitions.ExpressionItemId.MethodBody).Name) >= 0 Then
                 ' Wrapping needs a method element. ApplyToCode sets element only when its
-                ' HasUnsavedDocuments check returns True, so otherwise a template with the marker
+                ' UsesCodeElementVariables check returns True, so otherwise a template with the marker
                 ' ends at this message.
                 If element Is Nothing OrElse element.GetKind() <> AddInSupport.DeclarationKind.Method Then
                     Host.ShowMessage(Host.GetString("MsgLineDoesNotBelongToMethod"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -244,7 +244,7 @@ Friend MustInherit Class CodeTemplateBase
                     Dim text As String = template.Text()
                     ' Without this check, element stays Nothing both for the expansion and for
                     ' InsertCode.
-                    found = EditHelper.HasUnsavedDocuments(Host, text)
+                    found = EditHelper.UsesCodeElementVariables(Host, text)
                     If found Then
                         element = method.FindActiveCodeElement()
                     End If

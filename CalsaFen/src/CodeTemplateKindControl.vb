@@ -46,7 +46,7 @@ Partial Friend Class CodeTemplateKindControl
         LoadData()
     End Sub
 
-    Private Function GetName() As String Implements ICommandRunner.GetName
+    Private Function GetFileName() As String Implements ICommandRunner.GetFileName
         Return ""
     End Function
 

@@ -9,8 +9,7 @@ Friend Class CollectionCountRule
 
     Private Const XmlNodeName As String = "CollectionCountCondition"
     ''' <summary>
-    ''' Exposed through a Shadows property. Through a variable of a base type, the base member
-    ''' is used instead.
+    ''' Exposed through the Condition property.
     ''' </summary>
     Private _condition As ItemCondition
 
@@ -19,7 +18,7 @@ Friend Class CollectionCountRule
     ''' <summary>
     ''' Gets the condition on the number of items.
     ''' </summary>
-    Friend Shadows ReadOnly Property IsEnabled() As ItemCondition
+    Friend ReadOnly Property Condition() As ItemCondition
         Get
             Return _condition
         End Get
@@ -94,15 +93,15 @@ Friend Class CollectionCountRule
     ''' <summary>
     ''' Reads the condition from its child element; the name is the one WriteTo writes.
     ''' </summary>
-    Protected Overrides Sub WriteNode(ByVal node As XmlNode)
+    Protected Overrides Sub ReadNode(ByVal node As XmlNode)
         Dim subNode As XmlNode = node.SelectSingleNode(XmlNodeName)
-        IsEnabled.LoadFromXml(subNode)
+        Condition.LoadFromXml(subNode)
     End Sub
 
     Protected Overrides Sub WriteTo(ByVal writer As XmlTextWriter)
         ' "2" is the value CreateFromXml maps to this class.
-        OptionsPageBase.WriteValue(writer, TypeAttributeName, KindTwoValue)
-        IsEnabled.SaveToXml(writer, XmlNodeName)
+        OptionsPageBase.WriteValue(writer, TypeAttributeName, CollectionCountRuleType)
+        Condition.SaveToXml(writer, XmlNodeName)
     End Sub
 
 #End Region

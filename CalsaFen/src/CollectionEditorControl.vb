@@ -28,9 +28,9 @@ Friend Class CollectionEditorControl
     Private m_EditorStyle As Definitions.EditorStyle
     ''' <summary>
     ''' True by default, so items open as editable and the export/import buttons are enabled until
-    ''' ShowNewSimpleItemDialog(False).
+    ''' SetEditable(False).
     ''' </summary>
-    Private m_ShowNewSimpleItemDialog As Boolean = True
+    Private m_IsEditable As Boolean = True
     Private WithEvents m_Toolbar As ToolbarManager
     Private WithEvents m_Grid As GridView
 
@@ -97,7 +97,7 @@ Friend Class CollectionEditorControl
             ' Fill the list
             FillCollectionTreeview(items)
 
-            Me.m_Grid.ShowNewSimpleItemDialog(True)
+            Me.m_Grid.SetEditable(True)
         Catch ex As Exception
             m_Host.ShowException(ex, "")
         End Try
@@ -172,7 +172,7 @@ Friend Class CollectionEditorControl
 
     Friend Sub ClearTree()
         If Me.m_Grid IsNot Nothing Then
-            Me.m_Grid.ResetTreeSelection()
+            Me.m_Grid.ClearItems()
         End If
     End Sub
 
@@ -181,7 +181,7 @@ Friend Class CollectionEditorControl
         Try
             ' Handlers may set argumentToSend through the ByRef parameter. It must be raised
             ' before the dialog, which receives that argument.
-            RaiseEvent ItemAction(newItemReference, Definitions.PropertySpecEventArgs.Add, argumentToSend)
+            RaiseEvent ItemAction(newItemReference, Definitions.ItemActionKind.Add, argumentToSend)
 
             Dim parent As Object = Me.GetParentFromNewItemReference(newItemReference)
             ' Four arguments select the overload that shows ItemDialog. This is not a recursive
@@ -202,9 +202,9 @@ Friend Class CollectionEditorControl
         Dim mode As Definitions.EditMode
         Dim argumentToSend As Object = Nothing
         Try
-            RaiseEvent ItemAction(itemReference, Definitions.PropertySpecEventArgs.Edit, argumentToSend)
+            RaiseEvent ItemAction(itemReference, Definitions.ItemActionKind.Edit, argumentToSend)
 
-            If Me.m_ShowNewSimpleItemDialog Then
+            If Me.m_IsEditable Then
                 mode = Definitions.EditMode.Editable
             Else
                 mode = Definitions.EditMode.ViewOnly
@@ -255,11 +255,11 @@ Friend Class CollectionEditorControl
         Me.m_Grid.AddItem(collectionItem, Definitions.ItemPlacement.Append)
     End Sub
 
-    Friend Sub ShowNewSimpleItemDialog(ByVal value As Boolean)
+    Friend Sub SetEditable(ByVal editable As Boolean)
         ' Stored even without a grid, because EditItem and ItemStateQuery read the field.
-        Me.m_ShowNewSimpleItemDialog = value
+        Me.m_IsEditable = editable
         If Me.m_Grid IsNot Nothing Then
-            Me.m_Grid.ShowNewSimpleItemDialog(value)
+            Me.m_Grid.SetEditable(editable)
         End If
     End Sub
 
@@ -368,14 +368,14 @@ Friend Class CollectionEditorControl
             If itemReference IsNot Nothing Then
                 currentItem = itemReference.Current
                 If currentItem IsNot Nothing Then
-                    insertLocation = itemReference.Parent
+                    insertLocation = itemReference.InsertLocation
                     ' The dialog gets the CloneViaXml result, not currentItem. The list entry is
                     ' replaced only when the dialog returns an item.
                     modelClone = FilterHelper.CloneViaXml(m_Host, currentItem, m_ExecutionFlags)
                     Using dialog As New ItemDialog()
                         collectionItem = dialog.ShowItemDialog(m_Host, Me.FindForm(), Me.m_OptionsPage, Me.m_ContextName, Me.m_ItemName, Me.m_ItemsName, Me.m_ConditionTypes, Me.m_ImplementationType, argumentToSend, modelClone, mode)
                         If collectionItem IsNot Nothing Then
-                            parent = itemReference.Value
+                            parent = itemReference.ParentNode
                             index = itemReference.Index
                             ' Parent and index are read before Remove so the replacement goes back
                             ' into the same slot. If the dialog returns Nothing, none of this runs
@@ -397,9 +397,9 @@ Friend Class CollectionEditorControl
                 Case CommandTextExport
                     ' Export and Import follow the same flag that makes EditItem open items as
                     ' editable or view-only.
-                    enabled = Me.m_ShowNewSimpleItemDialog
+                    enabled = Me.m_IsEditable
                 Case CommandTextImport
-                    enabled = Me.m_ShowNewSimpleItemDialog
+                    enabled = Me.m_IsEditable
             End Select
         Catch ex As Exception
             m_Host.ShowException(ex, "")
@@ -427,7 +427,7 @@ Friend Class CollectionEditorControl
     ''' <summary>
     ''' argument is ByRef so a handler can return a value that is passed to ItemDialog.
     ''' </summary>
-    Friend Delegate Sub ItemActionHandler(ByVal item As Object, ByVal action As Definitions.PropertySpecEventArgs, ByRef argument As Object)
+    Friend Delegate Sub ItemActionHandler(ByVal item As Object, ByVal action As Definitions.ItemActionKind, ByRef argument As Object)
     Friend Delegate Function NodeItemFactory(ByVal host As AddInHost, ByVal flags As ExecutionFlags, ByVal node As System.Xml.XmlNode) As IExportable
 
 End Class

@@ -38,7 +38,7 @@ Friend Class CollectionItemRule
         End Set
     End Property
 
-    Friend Shadows ReadOnly Property Level() As List(Of ItemCondition)
+    Friend ReadOnly Property Conditions() As List(Of ItemCondition)
         Get
             Return _conditions
         End Get
@@ -112,22 +112,22 @@ Friend Class CollectionItemRule
         Return success
     End Function
 
-    Protected Overrides Sub WriteNode(ByVal node As XmlNode)
+    Protected Overrides Sub ReadNode(ByVal node As XmlNode)
         Dim operatorText As String = OptionsPageBase.ReadValue(node, XmlElementOperator, "")
         ItemsOperator = ParseConditionsOperator(operatorText)
 
-        ' Conditions are loaded into the list that Level returns.
-        FilterHelper.LoadChildItems(GetHost(), ExecutionFlags.Option1, node, Level, XmlElementConditions, AddressOf ItemCondition.Create)
+        ' Conditions are loaded into the list that Conditions returns.
+        FilterHelper.LoadChildItems(GetHost(), ExecutionFlags.Option1, node, Conditions, XmlElementConditions, AddressOf ItemCondition.Create)
     End Sub
 
     Protected Overrides Sub WriteTo(ByVal writer As XmlTextWriter)
         ' "3" is the value CreateFromXml maps to this class.
-        OptionsPageBase.WriteValue(writer, TypeAttributeName, KindThreeValue)
+        OptionsPageBase.WriteValue(writer, TypeAttributeName, CollectionItemRuleType)
 
-        ' Written by name; WriteNode reads it back through ParseConditionsOperator.
+        ' Written by name; ReadNode reads it back through ParseConditionsOperator.
         Dim operatorText As String = ConditionsOperatorName(IsEnabled)
         OptionsPageBase.WriteValue(writer, XmlElementOperator, operatorText)
-        FilterHelper.WriteItems(writer, Level, XmlElementConditions)
+        FilterHelper.WriteItems(writer, Conditions, XmlElementConditions)
     End Sub
 
 #End Region

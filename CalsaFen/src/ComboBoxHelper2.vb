@@ -20,7 +20,7 @@ Friend Class ComboBoxHelper2
     ''' <summary>
     ''' Adds All, Any and None in that order, each carrying its ConditionsOperator, and selects All.
     ''' </summary>
-    Friend Shared Sub FillGenderOptions(ByVal application As AddInHost, ByVal combo As ComboBox, _
+    Friend Shared Sub FillConditionsOperatorOptions(ByVal application As AddInHost, ByVal combo As ComboBox, _
         ByVal caseStyle As AddInSupport.CaseMode)
 
         combo.Items.Clear()

@@ -28,10 +28,10 @@ Friend Class CommandBarManager
         End If
     End Sub
 
-    Friend Sub RefreshButtons()
+    Friend Sub Delete()
         Dim button As ToolbarButton
         For Each button In mButtons.Values
-            button.Refresh()
+            button.Unbind()
         Next
         mHost.VerifyState()
         ' Each button's click binding is released before the bar is deleted.

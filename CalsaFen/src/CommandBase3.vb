@@ -30,7 +30,7 @@ Friend MustInherit Class CommandBase3
     ''' True when the match between startPoint and endPoint is listed; message is its text and
     ''' visibility how it shows.
     ''' </summary>
-    Protected MustOverride Function TryResolveExpression(ByVal context As ContextualOperation, ByVal result As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal pattern As String, ByVal flags As AddInSupport.FindOption, ByVal scanStep As AddInSupport.CommentHandling, ByVal scanMode As AddInSupport.ContentFilter, ByVal matchedText As String, ByVal replacementText As String, ByVal element As CodeModelItem, ByRef message As String, ByRef visibility As Definitions.CommandVisibility) As Boolean
+    Protected MustOverride Function TryResolveExpression(ByVal context As ContextualOperation, ByVal result As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal pattern As String, ByVal flags As AddInSupport.FindOption, ByVal commentHandling As AddInSupport.CommentHandling, ByVal contentFilter As AddInSupport.ContentFilter, ByVal matchedText As String, ByVal replacementText As String, ByVal element As CodeModelItem, ByRef message As String, ByRef visibility As Definitions.CommandVisibility) As Boolean
 
     Protected NotOverridable Overrides Sub ConfigureOperation(ByVal operationSettings As OperationSettings)
         DefineCommand(operationSettings)
@@ -55,9 +55,9 @@ Friend MustInherit Class CommandBase3
     ''' the matches it accepts are listed in the results window. Returns False when the search
     ''' failed or the user cancelled.
     ''' </summary>
-    Protected Function RunSearch(ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal item As ProjectItemWrapper, ByVal context As ContextualOperation, ByVal result As CodeCommand, ByVal pattern As String, ByVal flags As AddInSupport.FindOption, ByVal scanStep As AddInSupport.CommentHandling, ByVal scanMode As AddInSupport.ContentFilter) As Boolean
+    Protected Function RunSearch(ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal item As ProjectItemWrapper, ByVal context As ContextualOperation, ByVal result As CodeCommand, ByVal pattern As String, ByVal flags As AddInSupport.FindOption, ByVal commentHandling As AddInSupport.CommentHandling, ByVal contentFilter As AddInSupport.ContentFilter) As Boolean
         _solutionName = Me.Host.SolutionManager.GetSolutionName()
-        Return EditHelper.ForEachMatch(Me.Host, startPoint, endPoint, item, context, result, pattern, flags, scanStep, scanMode, DirectCast(result, ConfigurableCommandBase).InsertMode, AddressOf ListMatch)
+        Return EditHelper.ForEachMatch(Me.Host, startPoint, endPoint, item, context, result, pattern, flags, commentHandling, contentFilter, DirectCast(result, ConfigurableCommandBase).InsertMode, AddressOf ListMatch)
     End Function
 
     ''' <summary>
@@ -68,11 +68,11 @@ Friend MustInherit Class CommandBase3
         message &= text
     End Sub
 
-    Private Function ListMatch(ByVal scope As OptionsPageBase, ByVal result As CodeCommand, ByVal item As ProjectItemWrapper, ByVal matchStart As EditPoint, ByVal matchEnd As EditPoint, ByVal pattern As String, ByVal flags As AddInSupport.FindOption, ByVal scanStep As AddInSupport.CommentHandling, ByVal scanMode As AddInSupport.ContentFilter, ByVal matchedText As String, ByVal ranges As TextRanges, ByVal line As String, ByVal element As CodeModelItem, ByVal extra As String, ByVal visibility As Definitions.CommandVisibility) As Boolean
+    Private Function ListMatch(ByVal scope As OptionsPageBase, ByVal result As CodeCommand, ByVal item As ProjectItemWrapper, ByVal matchStart As EditPoint, ByVal matchEnd As EditPoint, ByVal pattern As String, ByVal flags As AddInSupport.FindOption, ByVal commentHandling As AddInSupport.CommentHandling, ByVal contentFilter As AddInSupport.ContentFilter, ByVal matchedText As String, ByVal ranges As TextRanges, ByVal line As String, ByVal element As CodeModelItem, ByVal extra As String, ByVal visibility As Definitions.CommandVisibility) As Boolean
         Dim abort As Boolean = False
         Dim message As String = ""
-        If TryResolveExpression(DirectCast(scope, ContextualOperation), result, item, matchStart, matchEnd, pattern, flags, scanStep, scanMode, matchedText, line.Trim(), element, message, visibility) Then
-            Dim window As ResultsTreeViewNoTabs = Me.GetState
+        If TryResolveExpression(DirectCast(scope, ContextualOperation), result, item, matchStart, matchEnd, pattern, flags, commentHandling, contentFilter, matchedText, line.Trim(), element, message, visibility) Then
+            Dim window As ResultsTreeViewNoTabs = Me.ResultsTree
             If window IsNot Nothing Then
                 window.AddTextResult(_solutionName, item, element, message, visibility, matchedText, matchStart.Line, matchStart.LineCharOffset, matchEnd.Line, matchEnd.LineCharOffset, ranges, Nothing)
             End If

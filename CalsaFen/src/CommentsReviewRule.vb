@@ -32,7 +32,7 @@ Friend Class CommentsReviewRule
             Dim headerLines As List(Of String) = element.GetTextLines(Definitions.ElementQuery.Standard)
             If headerLines Is Nothing OrElse headerLines.Count = 0 Then
                 Dim message As String = Me.Host.GetString("MsgCodeElementWithoutHeader", InsertCodeElementHeaderCommand.GetKindName(Me.Host, kind), element.FullName())
-                cancel = Not Me.Operation.GetState.AddCodeElementResult(Me.Name, item, element, message, Nothing)
+                cancel = Not Me.Operation.ResultsTree.AddCodeElementResult(Me.Name, item, element, message, Nothing)
             End If
         End If
     End Sub

@@ -59,7 +59,7 @@ Friend Class ComponentDefaultPropertiesPropertyPage
         If m_host IsNot Nothing Then
             m_host.ThemeManager.SetControlEnabled(Me.ExplanationLabel, Not locked)
             m_host.ThemeManager.SetControlEnabled(Me.ApplyComboBox, Not locked)
-            Me.PropertyEditor.ShowNewSimpleItemDialog(Not locked)
+            Me.PropertyEditor.SetEditable(Not locked)
 
             m_host.ThemeManager.SetControlEnabled(Me.ApplyCheckBox, Not locked)
             m_host.ThemeManager.SetControlEnabled(Me.ModifierComboBox, Not locked)
@@ -140,10 +140,10 @@ Friend Class ComponentDefaultPropertiesPropertyPage
     ''' <param name="action"></param>
     ''' <param name="arg"></param>
     ''' <remarks></remarks>
-    Private Sub PropertyEditor_ItemAction(ByVal sender As Object, ByVal action As Definitions.PropertySpecEventArgs, ByRef arg As Object) Handles PropertyEditor.ItemAction
+    Private Sub PropertyEditor_ItemAction(ByVal sender As Object, ByVal action As Definitions.ItemActionKind, ByRef arg As Object) Handles PropertyEditor.ItemAction
         ' For an edit, a child node is resolved to its parent. The parent's tag must be a
         ' ComponentEditorArgs, and it is handed back through arg.
-        If action = Definitions.PropertySpecEventArgs.Edit Then
+        If action = Definitions.ItemActionKind.Edit Then
             If TypeOf sender Is IReviewChild Then
                 sender = DirectCast(sender, IReviewChild).Parent
             End If

@@ -130,7 +130,7 @@ Friend Class ConditionEditorControl
 
         ' m_listViewHandler is created in LoadProperty, so LoadProperty must run before
         ' ApplyCondition.
-        m_listViewHandler.SetCheckModeEnabled(setFocus)
+        m_listViewHandler.SetReadOnly(setFocus)
         If setFocus Then
             m_addin.ThemeManager.SetControlsEnabled(Me.Controls, False)
         End If
@@ -339,7 +339,7 @@ Friend Class ConditionEditorControl
                         ' This must match the column setup in
                         ' ComboBoxPropertyName_SelectedIndexChanged: "TextNone" gives one column
                         ' and no subitem.
-                        If item.Flags <> "TextNone" Then
+                        If item.ValuesHeaderKey <> "TextNone" Then
                             listItem.SubItems.Add(listItem.GetNameValue().Value.ToString)
                         End If
                     Next
@@ -812,13 +812,13 @@ Friend Class ConditionEditorControl
             End If
 
             ' Columns are rebuilt before SetControlFromPropertyKind adds items. That method adds
-            ' the second subitem only when Flags is not "TextNone", which matches the two columns
+            ' the second subitem only when ValuesHeaderKey is not "TextNone", which matches the two columns
             ' made here.
             Me.ListViewValues.Columns.Clear()
-            If selectedProperty.Flags <> "TextNone" Then
+            If selectedProperty.ValuesHeaderKey <> "TextNone" Then
                 Me.ListViewValues.HeaderStyle = ColumnHeaderStyle.Nonclickable
                 Me.ListViewValues.Columns.Add(Me.m_addin.GetString("TextDescription"))
-                Me.ListViewValues.Columns.Add(Me.m_addin.GetString(selectedProperty.Flags))
+                Me.ListViewValues.Columns.Add(Me.m_addin.GetString(selectedProperty.ValuesHeaderKey))
 
                 Me.m_addin.ThemeManager.ApplyNativeListViewTheme(Me.ListViewValues)
             Else

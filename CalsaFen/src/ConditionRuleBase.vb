@@ -40,7 +40,7 @@ Friend MustInherit Class ConditionRuleBase
 
     ''' <summary>
     ''' CollectionItemRule keeps state across these three entry points. It reports correctly
-    ''' only when they run in the order CheckItems, ApplyItems2 for each item, then
+    ''' only when they run in the order CheckItems, ApplyItem for each item, then
     ''' CheckOperator.
     ''' </summary>
     Friend Function CheckItems(ByVal check As ProgrammingRulesReviewCheck, ByVal kind As Definitions.RuleKind, ByVal items As IEnumerable, _
@@ -49,7 +49,7 @@ Friend MustInherit Class ConditionRuleBase
         Return EvaluateItems(check, kind, items, solution, project, projectItem, scope, designer, control, codeItem)
     End Function
 
-    Friend Sub ApplyItems2(ByVal check As ProgrammingRulesReviewCheck, ByVal kind As Definitions.RuleKind, ByVal itemKind As Definitions.RuleKind, _
+    Friend Sub ApplyItem(ByVal check As ProgrammingRulesReviewCheck, ByVal kind As Definitions.RuleKind, ByVal itemKind As Definitions.RuleKind, _
                            ByVal solution As SolutionManager, ByVal expression As String, ByVal item As String, ByVal project As ProjectInfo, _
                            ByVal condition As String, ByVal subCondition As String, ByVal config As Configuration, ByVal reference As ReferenceInfo, _
                            ByVal projectItem As ProjectItemWrapper, ByVal designer As DesignerContext, ByVal control As ControlWrapper, ByVal codeItem As CodeModelItem)

@@ -221,7 +221,7 @@ Friend Class SolutionManager
 
     ''' <summary>
     ''' Looks only at top-level projects, without going into subprojects, and keeps those where
-    ''' IsWebOrSilverlight is true. Every exception is swallowed here, fatal ones included, and the
+    ''' IsSolutionItemsOrMiscFiles is true. Every exception is swallowed here, fatal ones included, and the
     ''' result is never Nothing.
     ''' </summary>
     Friend Function GetLoadedProjects() As List(Of ProjectInfo)
@@ -237,7 +237,7 @@ Friend Class SolutionManager
                     For index = 1 To solutionProjects.Count
                         dteProject = solutionProjects.Item(index)
                         info = New ProjectInfo(host, dteProject, Nothing)
-                        If info.IsWebOrSilverlight() Then
+                        If info.IsSolutionItemsOrMiscFiles() Then
                             result.Add(info)
                         End If
                     Next
@@ -615,9 +615,9 @@ Friend MustInherit Class TextEditorSettings
         Dim result As TextEditorSettings
         Select Case language
             Case ExecutionFlags.Option2
-                result = New EditorSettingsForKindC(addIn)
+                result = New VbEditorSettings(addIn)
             Case ExecutionFlags.Option4
-                result = New EditorSettingsForKindD(addIn)
+                result = New CSharpEditorSettings(addIn)
             Case ExecutionFlags.Option65536
                 result = New EditorSettingsForKindR(addIn)
             Case Else
@@ -643,7 +643,7 @@ Friend Class GenericEditorSettings
     End Sub
 End Class
 
-Friend Class EditorSettingsForKindC
+Friend Class VbEditorSettings
     Inherits TextEditorSettings
 
     Friend Sub New(ByVal addIn As AddInHost)
@@ -651,7 +651,7 @@ Friend Class EditorSettingsForKindC
     End Sub
 End Class
 
-Friend Class EditorSettingsForKindD
+Friend Class CSharpEditorSettings
     Inherits TextEditorSettings
 
     Friend Sub New(ByVal addIn As AddInHost)

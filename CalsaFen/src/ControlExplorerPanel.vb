@@ -356,7 +356,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             End If
         Next node
 
-        Me.RunCommandList(componentList, Me.ControlTree)
+        Me.SelectComponents(componentList, Me.ControlTree)
 
     End Sub
 
@@ -440,7 +440,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
 
     Private Sub ViewCode()
 
-        Dim item As ProjectItemWrapper = Me.ViewHandler
+        Dim item As ProjectItemWrapper = Me.ProjectItem
         If item IsNot Nothing Then
             Dim window As WindowWrapper = item.GetWindow(ScopeFlags.Scope4, Definitions.ErrorPolicy.ShowMessage, Definitions.LookupMode.a)
             If window IsNot Nothing Then
@@ -577,7 +577,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             Try
                 System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
                 Dim wrapper As ControlWrapper
-                Dim description As String = ApplyDefaultPropertiesCommand.BuildConfirmationText(Me.HostProperty, selected.Count)
+                Dim description As String = ApplyDefaultPropertiesCommand.BuildTransactionText(Me.HostProperty, selected.Count)
                 transaction = Me.Session.CreateTransaction(description)
                 For Each wrapper In selected
                     succeeded = ApplyDefaultPropertiesCommand.ApplyToComponent(Me.HostProperty, Me.Session, wrapper, AddInSupport.ApplyTarget.a)
@@ -818,26 +818,26 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                 Case BringToFrontId, SendToBackId
 
                     ' Reorder, edit, paste and default-property commands are evaluated only when
-                    ' IsWindowActive is False. Otherwise the flag keeps the caller's value.
-                    If Me.IsWindowActive = False Then
+                    ' IsDocumentReadOnly is False. Otherwise the flag keeps the caller's value.
+                    If Me.IsDocumentReadOnly = False Then
                         isEnabled = Me.CanReorderSelection()
                     End If
 
                 Case CutId, CopyId, CopyWithCodeId, DeleteId
 
-                    If Me.IsWindowActive = False Then
+                    If Me.IsDocumentReadOnly = False Then
                         isEnabled = Me.CanEditSelection()
                     End If
 
                 Case PasteId, PasteWithCodeId
 
-                    If Me.IsWindowActive = False Then
+                    If Me.IsDocumentReadOnly = False Then
                         isEnabled = Me.HasSelection()
                     End If
 
                 Case ApplyDefaultPropertiesId
 
-                    If Me.IsWindowActive = False Then
+                    If Me.IsDocumentReadOnly = False Then
                         isEnabled = Me.HasSelection()
                     End If
 
@@ -857,7 +857,7 @@ Partial Friend NotInheritable Class ControlExplorerPanel
                 Case ExpandNodeId
                     Me.ControlTree.ExpandSelectedNodes()
                 Case ExpandAllNodesId
-                    Me.ControlTree.RefreshNodeStyles()
+                    Me.ControlTree.ExpandAllSelectedNodes()
                 Case CollapseNodeId
                     Me.ControlTree.CollapseSelectedNodes()
                 Case ViewCodeId

@@ -60,12 +60,12 @@ Friend NotInheritable Class ControlNameAssistantForm
     End Sub
 
     ''' <summary>
-    ''' Every change of the checkbox is stored under e2.a, and LoadOptions reads it back with True
+    ''' Every change of the checkbox is stored under UserChoice.a, and LoadOptions reads it back with True
     ''' as the default.
     ''' </summary>
     Private Sub GenerateNameCheckBox_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles GenerateNameCheckBox.CheckedChanged
         If Me.HostProperty IsNot Nothing Then
-            Me.HostProperty.SetUserChoice(Definitions.e2.a, Me.GenerateNameCheckBox.Checked)
+            Me.HostProperty.SetUserChoice(Definitions.UserChoice.a, Me.GenerateNameCheckBox.Checked)
         End If
     End Sub
 
@@ -89,7 +89,7 @@ Friend NotInheritable Class ControlNameAssistantForm
         End If
 
         ' Generated name
-        Dim aName As String = item.GetNameOrDefault(Me.Session.Context, moduleType, Me.HostProperty.OptionsManager.GetPage(Of ComponentTagsEditor)())
+        Dim aName As String = item.GetNameOrDefault(Me.Session.Language, moduleType, Me.HostProperty.OptionsManager.GetPage(Of ComponentTagsEditor)())
 
         ' Draw control text
         Dim textbox1 As NavigationTextBox = Me._DrawTextBox(Me.ContentSplitter.Panel1, positionY)
@@ -133,7 +133,7 @@ Friend NotInheritable Class ControlNameAssistantForm
             ' The form's tab order is not used; moving between boxes goes through
             ' NavigationKeyPressed and the rows' handlers.
             box.TabStop = False
-            If Me.IsWindowActive() Then
+            If Me.IsDocumentReadOnly() Then
                 box.ReadOnly = True
             End If
 
@@ -247,7 +247,7 @@ Friend NotInheritable Class ControlNameAssistantForm
         ' The splitter stays collapsed until PopulateRows sets its height from the drawn rows.
         Me.ContentSplitter.Height = 0
         Me._Centerlabel()
-        Me.GenerateNameCheckBox.Checked = Me.HostProperty.GetUserChoice(Definitions.e2.a, True)
+        Me.GenerateNameCheckBox.Checked = Me.HostProperty.GetUserChoice(Definitions.UserChoice.a, True)
     End Sub
 
     ''' <summary>
@@ -412,7 +412,7 @@ Friend NotInheritable Class ControlNameAssistantForm
     End Sub
 
     Friend Sub AddItem(ByVal item As ControlWrapper)
-        Me.RunCommand(item, Me.ActiveControl)
+        Me.SelectComponent(item, Me.ActiveControl)
     End Sub
 
 #End Region
@@ -882,7 +882,7 @@ Friend Class CatalogGroup
 
 #Region "Members"
     Private _sKey As String
-    Private _items As List(Of h1)
+    Private _items As List(Of CatalogEntry)
 #End Region
 
 #Region "Constructor"
@@ -895,7 +895,7 @@ Friend Class CatalogGroup
 
     Friend Sub New(ByVal sKey As String)
         Me._sKey = sKey
-        Me._items = New List(Of h1)
+        Me._items = New List(Of CatalogEntry)
     End Sub
 #End Region
 
@@ -907,7 +907,7 @@ Friend Class CatalogGroup
 
     End Property
 
-    Friend ReadOnly Property Items() As List(Of h1)
+    Friend ReadOnly Property Items() As List(Of CatalogEntry)
         Get
             Return Me._items
         End Get

@@ -1510,7 +1510,7 @@ Friend Class ControlWrapper
         Dim eDesignerKind As Definitions.DesignerKind = Definitions.DesignerKind.Unknown
 
         If Not _designerContext Is Nothing Then
-            eDesignerKind = _designerContext.ComponentScope
+            eDesignerKind = _designerContext.DesignerKind
         End If
         If Not _component Is Nothing Then
             Try
@@ -1644,7 +1644,7 @@ Friend Class ControlWrapper
             Dim sName As String = Name()
             If sName <> "" Then
                 If Not _designerContext Is Nothing Then
-                    eLanguage = _designerContext.Context
+                    eLanguage = _designerContext.Language
                 End If
                 sTypeName = GetTypeName(eLanguage, Definitions.AccessKind.Default)
                 If sTypeName <> "" Then

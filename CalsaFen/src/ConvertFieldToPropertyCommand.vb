@@ -144,7 +144,7 @@ Friend Class ConvertFieldToPropertyCommand
         Dim options As NewMethodAssistantOptionsBase
         Dim tags As TypeTagsEditor = Host.OptionsManager.GetPage(Of TypeTagsEditor)()
 
-        options = ResolveTypeInfo(Host, language)
+        options = GetLanguageOptions(Host, language)
         Dim initializer As String
         Dim property_name As String
         ' Prefix pattern for the language. It may contain name and type placeholders.
@@ -269,7 +269,7 @@ Friend Class ConvertFieldToPropertyCommand
         Else
             Dim marker As String = Host.Placeholders()(Definitions.ExpressionItemId.TypePrefix).Name
             If prefix.Contains(marker) Then
-                symbol = field.GetOrCreateMember(ResolverCache(), Definitions.DeclarationRole.Type)
+                symbol = field.ResolveTypeSymbol(ResolverCache(), Definitions.DeclarationRole.Type)
                 If symbol IsNot Nothing Then
                     nameSource = symbol.Kind
                     typeName = symbol.FullName
@@ -288,7 +288,7 @@ Friend Class ConvertFieldToPropertyCommand
         If field.IsSharedMember() Then
             res = res Or Definitions.AccessFlags.Shared
         End If
-        If field.HasMatchingAttribute() Then
+        If field.IsShadows() Then
             res = res Or Definitions.AccessFlags.WithAttribute
         End If
 

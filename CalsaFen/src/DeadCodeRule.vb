@@ -424,7 +424,7 @@ Friend Class DeadCodeRule
 		Dim bResult As Boolean = False
 
 		If Not oCodeElement Is Nothing AndAlso Not oCodeContainer Is Nothing Then
-			If Not oCodeElement.HasAttributeModifier() _
+			If Not oCodeElement.IsOverrides() _
 			AndAlso Not oCodeElement.CanBeModified(Definitions.RefactorMode.Standard) _
 			AndAlso Not ImplementsBaseMember(oCodeElement, oCodeContainer) Then
 				bResult = True
@@ -441,7 +441,7 @@ Friend Class DeadCodeRule
 		If bResult AndAlso Not oCodeElement Is Nothing AndAlso Not oCodeContainer Is Nothing Then
 			If Not IsInReviewScope(oCodeElement, bReviewPublicMembers) Then
 				bResult = False
-			ElseIf oCodeElement.HasAttributeModifier() Then
+			ElseIf oCodeElement.IsOverrides() Then
 				bResult = False
 			ElseIf oCodeElement.CanBeModified(Definitions.RefactorMode.Standard) Then
 				bResult = False
@@ -538,7 +538,7 @@ Friend Class DeadCodeRule
 						' reviewed on their own.
 						If oCodeElement.GetParent().GetKind() <> AddInSupport.DeclarationKind.Interface AndAlso Not oCodeContainer Is Nothing AndAlso oCodeContainer.GetKind() <> AddInSupport.DeclarationKind.Property Then
 							If Not IsEventHandler(oFile, oCodeElement, sFullName, eLanguage) _
-							AndAlso Not oCodeElement.HasAttributeModifier() _
+							AndAlso Not oCodeElement.IsOverrides() _
 							AndAlso Not oCodeElement.CanBeModified(Definitions.RefactorMode.Standard) _
 							AndAlso Not oCodeElement.ImplementsMemberOf(m_oCurrentTypeBaseTypes) _
 							AndAlso Not IsComRegistrationMethod(oCodeElement, eKind) _
@@ -873,7 +873,7 @@ Friend Class DeadCodeRule
 			' Both caches are filled together for a key, so indexing either one after this check
 			' finds the entry.
 			If Not m_oReferencingProjectsCache.ContainsKey(sKey) Then
-				colReferencingProjects = oProject.FindChildProjects(ExecutionFlags.Option1)
+				colReferencingProjects = oProject.FindReferencingProjects(ExecutionFlags.Option1)
 				If colReferencingProjects Is Nothing Then
 					' A Nothing result is an error rather than an empty list, so that a failed
 					' lookup does not wrongly make Friend or public members look unused.
@@ -1105,7 +1105,7 @@ Friend Class DeadCodeRule
 				sMsg = Me.Host.GetString(sResourceKey, New String() {oCodeElement.Name(AddInSupport.AttributeNameKind.DisplayName)})
 
 				' Add warning
-				bResult = Me.Operation.GetState.AddCodeElementResult(Me.Name, oFile, oCodeElement, sMsg, Nothing)
+				bResult = Me.Operation.ResultsTree.AddCodeElementResult(Me.Name, oFile, oCodeElement, sMsg, Nothing)
 			End If
 		End If
 
@@ -1149,7 +1149,7 @@ Friend Class DeadCodeRule
 
 		Try
 			If Not oType Is Nothing Then
-				colBaseTypes = oType.GetInterfaceMembers(Definitions.ChildQuery.BaseTypes)
+				colBaseTypes = oType.GetImplementedInterfaces(Definitions.ChildQuery.BaseTypes)
 				If Not colBaseTypes Is Nothing Then
 					oStartPoint = oType.FindDeclarationStart(Definitions.ElementKind.Header)
 
@@ -1296,7 +1296,7 @@ Friend Class DeadCodeRule
 		Dim sText As String = EditHelper.GetTextMoved(Me.Host, oPoint, AddInSupport.EditAction.EndOfLine)
 
 		If sText <> "" Then
-			sSeparator = LanguageSyntax.DeclarationSeparator(eLanguage)
+			sSeparator = LanguageSyntax.NamedArgumentSeparator(eLanguage)
 			If sSeparator <> "" Then
 				sPrefix = sName & sSeparator
 				If sText.Length >= sPrefix.Length Then

@@ -121,19 +121,19 @@ Partial Friend Class DefaultPropertyItem
     ''' Fills this item from the node's attributes. An attribute that is absent becomes an empty
     ''' string.
     ''' </summary>
-    Friend Sub WriteNode(ByVal node As System.Xml.XmlNode)
+    Friend Sub ReadNode(ByVal node As System.Xml.XmlNode)
         Assembly = OptionsPageBase.ReadValue(node, cstrXmlAttributAssemblyName, "")
         ComponentType = OptionsPageBase.ReadValue(node, cstrXmlAttributComponentTypeFullName, "")
         ItemName = OptionsPageBase.ReadValue(node, strXmlAttributName, "")
         ItemValue = OptionsPageBase.ReadValue(node, strXmlAttributValue, "")
     End Sub
 
-    Private Sub IExportable_WriteNode(ByVal node As System.Xml.XmlNode) Implements IExportable.WriteNode
-        WriteNode(node)
+    Private Sub IExportable_ReadNode(ByVal node As System.Xml.XmlNode) Implements IExportable.ReadNode
+        ReadNode(node)
     End Sub
 
     ''' <summary>
-    ''' Writes one Property element whose attribute names match those WriteNode reads back.
+    ''' Writes one Property element whose attribute names match those ReadNode reads back.
     ''' </summary>
     Friend Sub WriteTo(ByVal writer As System.Xml.XmlTextWriter)
         writer.WriteStartElement(strXmlProperty)

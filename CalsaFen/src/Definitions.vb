@@ -391,7 +391,7 @@ Namespace Global.Definitions
         DesignView = 2
     End Enum
 
-    Friend Enum e2 As Integer
+    Friend Enum UserChoice As Integer
         a = 0
     End Enum
 
@@ -924,7 +924,7 @@ Namespace Global.Definitions
         XnaZune = 35
     End Enum
 
-    Friend Enum ProjectKind2 As Integer
+    Friend Enum OnOffSetting As Integer
         [Default] = 0
         FalseValue = 1
         TrueValue = 2
@@ -946,7 +946,7 @@ Namespace Global.Definitions
         ExcludeInherited = 1
     End Enum
 
-    Friend Enum PropertySpecEventArgs As Integer
+    Friend Enum ItemActionKind As Integer
         a = 0
         Add = 1
         Edit = 2

@@ -92,7 +92,7 @@ Friend Class DesignerContext
     ' ********************************************************************************
     '  Kind of designer
     ' --------------------------------------------------------------------------------
-    Friend ReadOnly Property ComponentScope() As Definitions.DesignerKind
+    Friend ReadOnly Property DesignerKind() As Definitions.DesignerKind
         Get
             Return m_DesignerKind
         End Get
@@ -101,7 +101,7 @@ Friend Class DesignerContext
     ' ********************************************************************************
     '  Current language
     ' --------------------------------------------------------------------------------
-    Friend ReadOnly Property Context() As ExecutionFlags
+    Friend ReadOnly Property Language() As ExecutionFlags
         Get
             Return m_Language
         End Get

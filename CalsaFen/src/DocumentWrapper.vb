@@ -184,14 +184,14 @@ Friend Class DocumentWrapper
     End Property
 
     ''' <summary>
-    ''' Imports through the host passed in, not the stored one. Returns False when the document
+    ''' Checks through the host passed in, not the stored one. Returns False when the document
     ''' has no path.
     ''' </summary>
-    Friend Function ImportFile(ByVal host As AddInHost, ByVal lookup As Definitions.LookupOption) As Boolean
+    Friend Function IsReadOnlyFile(ByVal host As AddInHost, ByVal lookup As Definitions.LookupOption) As Boolean
         Dim result As Boolean = False
         Dim fullName As String = Me.GetFullName
         If fullName <> "" Then
-            result = FileHelper.Import(host, fullName, Definitions.FileOptions.None, lookup)
+            result = FileHelper.IsReadOnlyFile(host, fullName, Definitions.FileOptions.None, lookup)
         End If
         Return result
     End Function

@@ -279,13 +279,13 @@ Friend Class EditHelper
     ''' Same contract as TryGetMethodAt, but the element is looked up with
     ''' CodeModelItem.FindElementAt and kinds d, i, f and g.
     ''' </summary>
-    Friend Shared Function TryLocateMethod(ByVal fm As AddInHost, ByVal oLang As ExecutionFlags, ByVal ePolicy As Definitions.ErrorPolicy, ByRef oFile As DocumentWrapper, ByRef oMethod As CodeModelItem) As Boolean
+    Friend Shared Function TryGetTypeAt(ByVal fm As AddInHost, ByVal oLang As ExecutionFlags, ByVal ePolicy As Definitions.ErrorPolicy, ByRef oFile As DocumentWrapper, ByRef oType As CodeModelItem) As Boolean
         Dim bOk As Boolean = False
-        oMethod = CodeModelItem.FindElementAt(fm, oLang, ePolicy, Definitions.ElementKind.a, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Module, AddInSupport.DeclarationKind.Structure, AddInSupport.DeclarationKind.Interface})
-        If oMethod IsNot Nothing Then
+        oType = CodeModelItem.FindElementAt(fm, oLang, ePolicy, Definitions.ElementKind.a, AddInSupport.SearchScope.b, New AddInSupport.DeclarationKind() {AddInSupport.DeclarationKind.Class, AddInSupport.DeclarationKind.Module, AddInSupport.DeclarationKind.Structure, AddInSupport.DeclarationKind.Interface})
+        If oType IsNot Nothing Then
             oFile = DocumentFactory.GetDocument(fm, Definitions.ElementSource.ActiveCodeDocument, oLang, ePolicy)
             If oFile Is Nothing Then
-                oMethod = Nothing
+                oType = Nothing
             Else
                 bOk = True
             End If
@@ -549,7 +549,7 @@ Friend Class EditHelper
     ''' <summary>
     ''' Deletes the whole line of an EditPoint
     ''' </summary>
-    Friend Shared Function TryDeleteRange(ByVal fm As AddInHost, ByVal ep As EditPoint) As Boolean
+    Friend Shared Function TryDeleteLine(ByVal fm As AddInHost, ByVal ep As EditPoint) As Boolean
         ' Deletes from the start of ep's line to the start of the next line, removing the line
         ' with its line break. On the last line only its text goes, and the break before it
         ' remains, leaving an empty last line.
@@ -578,11 +578,11 @@ Friend Class EditHelper
 
     ''' <summary>
     ''' Inserting then deleting a space leaves the text as it was; False means the insert threw.
-    ''' When the FileHelper.Import check fails nothing is tried and True is returned.
+    ''' When the FileHelper.IsReadOnlyFile check fails nothing is tried and True is returned.
     ''' </summary>
     Friend Shared Function TryInsertSpace(ByVal fm As AddInHost, ByVal oFile As DocumentWrapper) As Boolean
         Dim bOk As Boolean = True
-        If FileHelper.Import(fm, oFile.GetFullName(), Definitions.FileOptions.b, Definitions.LookupOption.a) Then
+        If FileHelper.IsReadOnlyFile(fm, oFile.GetFullName(), Definitions.FileOptions.b, Definitions.LookupOption.a) Then
             Dim ep As EditPoint = CreateStartEditPoint(fm, oFile.GetTextDocument())
             Try
                 ep.Insert(" ")
@@ -600,7 +600,7 @@ Friend Class EditHelper
     End Function
 
     ''' <summary>
-    ''' The report is suppressed when the document passes the FileHelper.Import check with
+    ''' The report is suppressed when the document passes the FileHelper.IsReadOnlyFile check with
     ''' FileOptions.a. Without an edit point, text document or document, the error is always
     ''' reported.
     ''' </summary>
@@ -611,7 +611,7 @@ Friend Class EditHelper
             Dim oTextDoc As TextDocument = ep.Parent
             If oTextDoc IsNot Nothing Then
                 oDocument = oTextDoc.Parent
-                If oDocument IsNot Nothing AndAlso FileHelper.Import(fm, oDocument.FullName, Definitions.FileOptions.a, Definitions.LookupOption.a) Then
+                If oDocument IsNot Nothing AndAlso FileHelper.IsReadOnlyFile(fm, oDocument.FullName, Definitions.FileOptions.a, Definitions.LookupOption.a) Then
                     bReport = False
                 End If
             End If
@@ -814,7 +814,7 @@ Friend Class EditHelper
     ''' With Placement.b nothing is inserted unless the cursor lies in an element of kind l; no
     ''' message is shown. Non-fatal errors are swallowed.
     ''' </summary>
-    Friend Shared Sub ApplyTemplate(ByVal fm As AddInHost, ByVal sCode As String, ByVal eSource As Definitions.ElementSource, ByVal oLang As ExecutionFlags, ByVal ePlacement As Definitions.Placement, ByVal sFileToOpen As String)
+    Friend Shared Sub ApplyTemplate(ByVal fm As AddInHost, ByVal sCode As String, ByVal eSource As Definitions.ElementSource, ByVal oLang As ExecutionFlags, ByVal ePlacement As Definitions.Placement, ByVal sUndoName As String)
         Dim bOk As Boolean
         Dim ep As EditPoint
         Dim oFile As DocumentWrapper
@@ -830,7 +830,7 @@ Friend Class EditHelper
                         End If
                     End If
                     If bOk Then
-                        InsertCodeAtSelection(fm, oFile, ep, sCode, AddInSupport.InsertPlacement.a, sFileToOpen)
+                        InsertCodeAtSelection(fm, oFile, ep, sCode, AddInSupport.InsertPlacement.a, sUndoName)
                     End If
                 End If
             End If
@@ -856,7 +856,7 @@ Friend Class EditHelper
         Return sLine
     End Function
 
-    Friend Shared Function InsertCodeAtSelection(ByVal fm As AddInHost, ByVal oFile As DocumentWrapper, ByVal oEp As EditPoint, ByVal sCode As String, ByVal ePlacement As AddInSupport.InsertPlacement, ByVal sFileToOpen As String) As Boolean
+    Friend Shared Function InsertCodeAtSelection(ByVal fm As AddInHost, ByVal oFile As DocumentWrapper, ByVal oEp As EditPoint, ByVal sCode As String, ByVal ePlacement As AddInSupport.InsertPlacement, ByVal sUndoName As String) As Boolean
         ' Returns True without changes when sCode is empty. A non-empty selection is deleted
         ' first and its text handed to the expansion; if that deletion fails nothing is
         ' inserted and False is returned.
@@ -879,10 +879,10 @@ Friend Class EditHelper
         If sCode = "" Then
             bResult = True
         ElseIf oFile IsNot Nothing Then
-            ' A document opened here is closed at the end; one that was already open stays
+            ' An undo context opened here is closed at the end; one that was already open stays
             ' open.
-            If sFileToOpen <> "" Then
-                OpenDocumentIfNeeded(fm, sFileToOpen, bWasOpen)
+            If sUndoName <> "" Then
+                OpenUndoContextIfNeeded(fm, sUndoName, bWasOpen)
             End If
             oSelection = oFile.GetTextSelection()
             ' InsertPlacement.b keeps the top of the selection as captured before the insert;
@@ -944,29 +944,29 @@ Friend Class EditHelper
                     fm.ShowException(ex, "")
                 End Try
             End If
-            If sFileToOpen <> "" Then
-                CloseDocument(fm, bWasOpen)
+            If sUndoName <> "" Then
+                CloseUndoContext(fm, bWasOpen)
             End If
         End If
         Return bResult
     End Function
 
     ''' <summary>
-    ''' bWasOpen reports the state before the call and must be passed to CloseDocument, which
+    ''' bWasOpen reports the state before the call and must be passed to CloseUndoContext, which
     ''' only closes what this call opened.
     ''' </summary>
-    Friend Shared Sub OpenDocumentIfNeeded(ByVal fm As AddInHost, ByVal sPath As String, ByRef bWasOpen As Boolean)
+    Friend Shared Sub OpenUndoContextIfNeeded(ByVal fm As AddInHost, ByVal sUndoName As String, ByRef bWasOpen As Boolean)
         Try
             bWasOpen = fm.Ide.UndoContext.IsOpen
-            If sPath <> "" AndAlso Not bWasOpen Then
-                fm.Ide.UndoContext.Open(sPath, False)
+            If sUndoName <> "" AndAlso Not bWasOpen Then
+                fm.Ide.UndoContext.Open(sUndoName, False)
             End If
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
         End Try
     End Sub
 
-    Friend Shared Sub CloseDocument(ByVal fm As AddInHost, ByVal bWasOpen As Boolean)
+    Friend Shared Sub CloseUndoContext(ByVal fm As AddInHost, ByVal bWasOpen As Boolean)
         Try
             If Not bWasOpen Then
                 fm.Ide.UndoContext.Close()
@@ -1543,7 +1543,7 @@ Friend Class EditHelper
     ''' True when sText contains the text of any fm.Placeholders() entry whose kind is e, f or g; stops at
     ''' the first hit. An empty sText gives False.
     ''' </summary>
-    Friend Shared Function HasUnsavedDocuments(ByVal fm As AddInHost, ByVal sText As String) As Boolean
+    Friend Shared Function UsesCodeElementVariables(ByVal fm As AddInHost, ByVal sText As String) As Boolean
         Dim bFound As Boolean
         Dim eKind As Definitions.DeclarationKind2
         Dim aKinds As Definitions.DeclarationKind2()

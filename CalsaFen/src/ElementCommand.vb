@@ -9,7 +9,7 @@ Friend Class ElementCommand
     Friend Sub New(ByVal operation As CodeOperationBase, ByVal placement As AddInSupport.CommandFlags2, ByVal context As AddInSupport.CommandFlags2)
         ' operation must not be Nothing, because its members are read here before mOperation is
         ' set.
-        MyBase.New(operation.Host, operation.ElementFullName, operation.MaxAttempts, placement, context, operation.Settings, AddInSupport.CommandCategory.General)
+        MyBase.New(operation.Host, operation.OperationName, operation.ImageId, placement, context, operation.Settings, AddInSupport.CommandCategory.General)
         mOperation = operation
     End Sub
 

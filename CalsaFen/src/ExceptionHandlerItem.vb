@@ -19,7 +19,7 @@ Friend Class ExceptionHandlerItem
 
     Friend Sub New(ByVal applicationObject As AddInHost)
         MyBase.New(applicationObject)
-        ' New items start enabled, which matches the default WriteNode uses when Active is absent.
+        ' New items start enabled, which matches the default ReadNode uses when Active is absent.
         IsEnabled = True
     End Sub
 
@@ -43,7 +43,7 @@ Friend Class ExceptionHandlerItem
         End Get
     End Property
 
-    Friend Sub WriteNode(ByVal node As XmlNode) Implements IExportable.WriteNode
+    Friend Sub ReadNode(ByVal node As XmlNode) Implements IExportable.ReadNode
         MyBase.Load(node)
 
         ' Active is optional
@@ -76,7 +76,7 @@ Friend Class ExceptionHandlerItem
 
 #End Region
 
-    Private Function GetItems() As Object() Implements IItemProvider.IsEnabled
+    Private Function GetItems() As Object() Implements IItemProvider.GetColumnValues
         Dim result(3) As Object
         result(0) = Me.Name
         result(1) = Me.LanguageName
@@ -86,7 +86,7 @@ Friend Class ExceptionHandlerItem
     End Function
 
     Friend Shared Function CreateFromXml(ByVal applicationObject As AddInHost, ByVal flags As ExecutionFlags, ByVal node As XmlNode) As IExportable
-        ' flags and node are not read here. The content is filled in later through WriteNode.
+        ' flags and node are not read here. The content is filled in later through ReadNode.
         Return New ExceptionHandlerItem(applicationObject)
     End Function
 

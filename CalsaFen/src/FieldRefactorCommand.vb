@@ -76,20 +76,20 @@ Friend MustInherit Class FieldRefactorCommand
     End Function
 
     ''' <summary>
-    ''' The name of the field behind property arg1 from the field nomenclature key: its PropertyName
-    ''' (or PropertyNameLower) placeholder takes the property name; without one, key is a prefix. A
-    ''' TypePrefix or VariablePrefix placeholder takes the type tag arg2.
+    ''' The name of the field behind property propertyName from the field nomenclature pattern: its PropertyName
+    ''' (or PropertyNameLower) placeholder takes the property name; without one, pattern is a prefix. A
+    ''' TypePrefix or VariablePrefix placeholder takes the type tag typeTag.
     ''' </summary>
-    Friend Shared Function Localize(ByVal addIn As AddInHost, ByVal key As String, ByVal arg1 As String, ByVal arg2 As String) As String
+    Friend Shared Function BuildFieldName(ByVal addIn As AddInHost, ByVal pattern As String, ByVal propertyName As String, ByVal typeTag As String) As String
         Dim nameMarker As String = addIn.Placeholders()(Definitions.ExpressionItemId.PropertyName).Name
-        If Not key.Contains(nameMarker) AndAlso Not key.Contains(addIn.Placeholders()(Definitions.ExpressionItemId.PropertyNameLower).Name) Then
-            key &= nameMarker
+        If Not pattern.Contains(nameMarker) AndAlso Not pattern.Contains(addIn.Placeholders()(Definitions.ExpressionItemId.PropertyNameLower).Name) Then
+            pattern &= nameMarker
         End If
-        Dim res As String = addIn.ApplyParameterNomenclature(key, arg1, arg2)
+        Dim res As String = addIn.ApplyParameterNomenclature(pattern, propertyName, typeTag)
         Return res
     End Function
 
-    Friend Shared Function ResolveTypeInfo(ByVal addIn As AddInHost, ByVal language As ExecutionFlags) As NewMethodAssistantOptionsBase
+    Friend Shared Function GetLanguageOptions(ByVal addIn As AddInHost, ByVal language As ExecutionFlags) As NewMethodAssistantOptionsBase
         Dim res As NewMethodAssistantOptionsBase
         Dim page As NewMethodAssistantPage = addIn.OptionsManager.GetPage(Of NewMethodAssistantPage)()
         ' Options are kept per language, so the prefix pattern depends on the project kind passed

@@ -54,7 +54,7 @@ Friend Class FileFilterControl
     ''' <summary>
     ''' The chosen file.
     ''' </summary>
-    Private Function GetName() As String Implements ICommandRunner.GetName
+    Private Function GetFileName() As String Implements ICommandRunner.GetFileName
         Return _fileTextBox.Text
     End Function
 

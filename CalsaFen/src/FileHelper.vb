@@ -79,7 +79,7 @@ Friend NotInheritable Class FileHelper
     ''' True when the file is on disk and read-only, so that editing it needs a check-out from
     ''' source control first.
     ''' </summary>
-    Friend Shared Function Import(ByVal host As AddInHost, ByVal path As String, ByVal options As Definitions.FileOptions, ByVal lookup As Definitions.LookupOption) As Boolean
+    Friend Shared Function IsReadOnlyFile(ByVal host As AddInHost, ByVal path As String, ByVal options As Definitions.FileOptions, ByVal lookup As Definitions.LookupOption) As Boolean
         Dim result As Boolean = False
         Try
             If path <> "" AndAlso File.Exists(path) Then

@@ -88,7 +88,7 @@ Friend Class FilterHelper
         Dim itemNode As XmlNode = xml.SelectSingleNode("Item")
         ' The new object reads the element its source wrote, which must be the first child of
         ' Item.
-        newObject.WriteNode(itemNode.FirstChild)
+        newObject.ReadNode(itemNode.FirstChild)
         Return newObject
 
     End Function
@@ -170,7 +170,7 @@ Friend Class FilterHelper
                         ' return is then given its own element.
                         Dim obj As IExportable = readingMethod(addinObject, flags, itemNode)
                         If obj IsNot Nothing Then
-                            obj.WriteNode(itemNode)
+                            obj.ReadNode(itemNode)
                             items.Add(obj)
                         End If
                     Next

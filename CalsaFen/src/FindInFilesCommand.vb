@@ -84,7 +84,7 @@ Friend NotInheritable Class FindInFilesCommand
     ''' <summary>
     ''' Every match is listed, with the trimmed text of its line.
     ''' </summary>
-    Protected Overrides Function TryResolveExpression(ByVal context As ContextualOperation, ByVal result As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal pattern As String, ByVal flags As AddInSupport.FindOption, ByVal scanStep As AddInSupport.CommentHandling, ByVal scanMode As AddInSupport.ContentFilter, ByVal matchedText As String, ByVal replacementText As String, ByVal element As CodeModelItem, ByRef message As String, ByRef visibility As Definitions.CommandVisibility) As Boolean
+    Protected Overrides Function TryResolveExpression(ByVal context As ContextualOperation, ByVal result As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal pattern As String, ByVal flags As AddInSupport.FindOption, ByVal commentHandling As AddInSupport.CommentHandling, ByVal contentFilter As AddInSupport.ContentFilter, ByVal matchedText As String, ByVal replacementText As String, ByVal element As CodeModelItem, ByRef message As String, ByRef visibility As Definitions.CommandVisibility) As Boolean
         message = replacementText
         visibility = Definitions.CommandVisibility.Normal
         Return True

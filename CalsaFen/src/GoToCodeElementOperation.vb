@@ -164,7 +164,7 @@ Friend Class GoToCodeElementOperation
                         If mParentFullName <> "" And mParentDeclaration <> "" Then
                             parent = CodeModelItem.FindByNameAndType(elements, mParentFullName, mParentDeclaration)
                             If parent IsNot Nothing Then
-                                element = CodeModelItem.FindByNameAndType(parent.GetNestedMembers(AddInSupport.ReviewState.Default, New Dictionary(Of String, SymbolResolver), Definitions.DeclarationRole.Any), mFullName, mDeclaration)
+                                element = CodeModelItem.FindByNameAndType(parent.GetLocalDeclarations(AddInSupport.ReviewState.Default, New Dictionary(Of String, SymbolResolver), Definitions.DeclarationRole.Any), mFullName, mDeclaration)
                             End If
                         End If
 

@@ -57,7 +57,7 @@ Friend Class GridEditorView
         Return New ItemCursor(row)
     End Function
 
-    Friend Overrides Sub ResetTreeSelection()
+    Friend Overrides Sub ClearItems()
         _list.Items.Clear()
     End Sub
 

@@ -73,7 +73,7 @@ Friend MustInherit Class GridView
     ''' </summary>
     Protected Shared Function GetItemTexts(ByVal item As IExportable) As String()
         If TypeOf item Is IItemProvider Then
-            Dim values As Object() = DirectCast(item, IItemProvider).IsEnabled()
+            Dim values As Object() = DirectCast(item, IItemProvider).GetColumnValues()
             If values IsNot Nothing Then
                 Dim texts(values.Length - 1) As String
                 For i As Integer = 0 To values.Length - 1
@@ -106,7 +106,7 @@ Friend MustInherit Class GridView
     ''' <summary>
     ''' Removes every item.
     ''' </summary>
-    Friend MustOverride Sub ResetTreeSelection()
+    Friend MustOverride Sub ClearItems()
 
     ''' <summary>
     ''' Adds the items, in the order shown, to children. Check boxes are written back into
@@ -130,11 +130,11 @@ Friend MustInherit Class GridView
     Protected MustOverride Sub MoveSelectedItem(ByVal offset As Integer)
 
     Friend Sub Clear()
-        ResetTreeSelection()
+        ClearItems()
         _toolbar = Nothing
     End Sub
 
-    Friend Sub ShowNewSimpleItemDialog(ByVal editable As Boolean)
+    Friend Sub SetEditable(ByVal editable As Boolean)
         _editable = editable
         SetActiveCommands()
     End Sub
@@ -235,7 +235,7 @@ Friend MustInherit Class GridView
         ''' <summary>
         ''' A replaced item goes back at its own index, so the location only matters for a new one.
         ''' </summary>
-        Private ReadOnly Property Parent() As AddInSupport.ItemHandle Implements IListCursor.Parent
+        Private ReadOnly Property InsertLocation() As AddInSupport.ItemHandle Implements IListCursor.InsertLocation
             Get
                 Return AddInSupport.ItemHandle.il_AtBottom
             End Get
@@ -244,7 +244,7 @@ Friend MustInherit Class GridView
         ''' <summary>
         ''' The parent node of a tree item; Nothing for a list item or a top-level node.
         ''' </summary>
-        Private ReadOnly Property Value() As Object Implements IListCursor.Value, IReviewChild.Parent
+        Private ReadOnly Property ParentNode() As Object Implements IListCursor.ParentNode, IReviewChild.Parent
             Get
                 If TypeOf _entry Is TreeNode Then
                     Return DirectCast(_entry, TreeNode).Parent

@@ -180,7 +180,7 @@ Friend Class HostForm
                 Return
             End If
             _loadedHosts.Add(pageHost.OptionName, pageHost)
-            pageHost.SetVisible(_isReadOnly)
+            pageHost.SetReadOnly(_isReadOnly)
             CType(pageHost.PageControl, IOptionsPage).SetPageHosts(_loadedHosts)
             pageHost.PageControl.Dock = DockStyle.Fill
             _tabPage.SecondPanel.Controls.Add(pageHost.PageControl)
@@ -207,7 +207,7 @@ Friend Class HostForm
         _isReadOnly = _host.OptionsManager.IsReadOnly
         _tabPage.SetReadOnlyChecked(_isReadOnly)
         For Each pageHost As PageHost In _loadedHosts.Values
-            pageHost.SetVisible(_isReadOnly)
+            pageHost.SetReadOnly(_isReadOnly)
         Next
     End Sub
 
@@ -242,7 +242,7 @@ Friend Class HostForm
     Protected Overrides Sub OnHelpRequested(ByVal hevent As HelpEventArgs)
         Dim helpKeyword As String = ""
         If _currentHost IsNot Nothing Then
-            helpKeyword = _currentHost.GetText
+            helpKeyword = _currentHost.HelpKeyword
         End If
         HelpService.HandleHelpRequested(_host, helpKeyword, hevent)
     End Sub

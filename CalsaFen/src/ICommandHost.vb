@@ -5,8 +5,8 @@ Imports System.Drawing
 Partial Friend Interface ICommandHost
     ReadOnly Property Caption As String
     ReadOnly Property Icon As Image
-    ReadOnly Property Tooltip As String
-    Sub Initialize()
+    ReadOnly Property HelpKeyword As String
+    Sub Release()
     Sub Connect(operation As CodeOperationBase, page As OptionsPageBase, result As CodeCommand)
     Sub Disconnect(operation As CodeOperationBase, page As OptionsPageBase, result As CodeCommand)
 End Interface

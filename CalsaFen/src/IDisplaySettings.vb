@@ -1,12 +1,12 @@
 ''' <summary>
-''' Width can be read and written, Height only written, Depth only read.
+''' Position can be read and written, Total only written, Done only read.
 ''' </summary>
 Friend Interface IDisplaySettings
-    ReadOnly Property IsVisible As Boolean
-    Property Width As Integer
-    WriteOnly Property Height As Integer
-    ReadOnly Property Depth As Integer
+    ReadOnly Property CancelRequested As Boolean
+    Property Position As Integer
+    WriteOnly Property Total As Integer
+    ReadOnly Property Done As Integer
     Sub Title(text As String)
     Sub Caption(text As String)
-    Sub Refresh()
+    Sub EndProgress()
 End Interface

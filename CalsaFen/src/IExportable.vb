@@ -6,7 +6,7 @@ Imports System.Xml
 Friend Interface IExportable
 
     Sub WriteTo(writer As XmlTextWriter)
-    Sub WriteNode(node As XmlNode)
+    Sub ReadNode(node As XmlNode)
 
     ReadOnly Property Level As Integer
     Function Matches(other As IExportable) As Boolean

@@ -1,6 +1,6 @@
 Friend Interface IItemProvider : Inherits IExportable
     ''' <summary>
-    ''' Returns an Object array, not a Boolean, despite the name.
+    ''' Returns the values the item shows in its columns.
     ''' </summary>
-    Function IsEnabled() As Object()
+    Function GetColumnValues() As Object()
 End Interface

@@ -7,9 +7,9 @@ Friend Interface IListCursor
 
     ReadOnly Property Current As IExportable
 
-    ReadOnly Property Parent As AddInSupport.ItemHandle
+    ReadOnly Property InsertLocation As AddInSupport.ItemHandle
 
-    ReadOnly Property Value As Object
+    ReadOnly Property ParentNode As Object
 
     Sub Remove()
 

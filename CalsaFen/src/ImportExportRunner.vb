@@ -77,7 +77,7 @@ Friend Class ImportExportRunner
         If isExport Then
             Dim fileName As String = ""
             If runnerControl IsNot Nothing Then
-                fileName = DirectCast(runnerControl, ICommandRunner).GetName()
+                fileName = DirectCast(runnerControl, ICommandRunner).GetFileName()
             End If
             If fileName = "" Then
                 Return

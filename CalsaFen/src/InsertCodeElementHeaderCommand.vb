@@ -299,7 +299,7 @@ Friend Class InsertCodeElementHeaderCommand
                     result = HeaderKinds.Field
 
                 Case DeclarationKind.Property
-                    If activeCodeElement.IsNamedLikeParentType() Then
+                    If activeCodeElement.IsIndexer() Then
                         If activeCodeElement.IsWriteOnlyProperty() Then
                             result = HeaderKinds.WriteOnlyIndexer
                         ElseIf activeCodeElement.IsReadWriteProperty() Then

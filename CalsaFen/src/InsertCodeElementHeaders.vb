@@ -66,9 +66,9 @@ Friend Class InsertHeadersCommand
             options = DirectCast(command, InsertHeadersOptions)
             commandCaption = StringHelpers.RemoveAccelerators(Me.GetToolName())
 
-            ' The flag records whether the document was already open and is passed back to
-            ' CloseDocument at the end.
-            EditHelper.OpenDocumentIfNeeded(Me.Host, commandCaption, fileCodeModelWasOpen)
+            ' The flag records whether the undo context was already open and is passed back to
+            ' CloseUndoContext at the end.
+            EditHelper.OpenUndoContextIfNeeded(Me.Host, commandCaption, fileCodeModelWasOpen)
 
             ' Get current doc. header
             If (options.HeaderKinds And AddInSupport.HeaderKinds.Kind1) <> 0 Then
@@ -94,7 +94,7 @@ Friend Class InsertHeadersCommand
                 End If
             End If
 
-            EditHelper.CloseDocument(Me.Host, fileCodeModelWasOpen)
+            EditHelper.CloseUndoContext(Me.Host, fileCodeModelWasOpen)
 
         Catch myEx As Exception
             ' Any exception ends the operation as handled and is reported through the host

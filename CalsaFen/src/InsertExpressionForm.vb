@@ -90,8 +90,8 @@ Friend Class InsertExpressionForm
     End Sub
 
     Private Sub FormInsertExpression_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
-        _Connect.ThemeManager.ResetPositionAndSize(ExpressionList)
-        _Connect.ThemeManager.ResetPositionAndSize(Me)
+        _Connect.ThemeManager.ResetDialogFont(ExpressionList)
+        _Connect.ThemeManager.ResetDialogFont(Me)
     End Sub
 
     Private Sub FormInsertExpression_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -113,7 +113,7 @@ Friend Class InsertExpressionForm
 
             VariableNameBox.Text = ""
 
-            _Connect.Form(Me)
+            _Connect.RegisterOpenForm(Me)
 
             ' Replay closes the dialog from Load by clicking OK. For a user-defined variable,
             ' _Section is the raw name, which OK wraps in $U[...]. For the other kinds, _Section
@@ -149,7 +149,7 @@ Friend Class InsertExpressionForm
         ' Clearing the WithEvents field also unhooks the ItemActivated handler from the
         ' controller.
         _PreviousUserDefinedVariablesManager = Nothing
-        _Connect.Deactivate(Me)
+        _Connect.UnregisterOpenForm(Me)
     End Sub
 
     Private Sub Prepare_(ByVal expressionType As Definitions.ExpressionKind)

@@ -91,13 +91,13 @@ Partial Friend Class InsertHeadersPage
         End If
     End Sub
 
-    Private Sub Kill() Implements ICommandHost.Initialize
+    Private Sub Kill() Implements ICommandHost.Release
         If (Me.sortableListView IsNot Nothing) Then
             sortableListView.Release()
         End If
     End Sub
 
-    Private ReadOnly Property HelpKeyword() As String Implements ICommandHost.Tooltip
+    Private ReadOnly Property HelpKeyword() As String Implements ICommandHost.HelpKeyword
         Get
             ' A fixed identifier, unlike the other texts, which come from localized resources.
             Return ("Insert_Code_Element_Headers")

@@ -132,7 +132,7 @@ Friend Class ItemCondition
         Return New ItemCondition(host)
     End Function
 
-    Private Sub ReadElement(ByVal node As XmlNode) Implements IExportable.WriteNode
+    Private Sub ReadElement(ByVal node As XmlNode) Implements IExportable.ReadNode
         LoadFromXml(node)
     End Sub
 

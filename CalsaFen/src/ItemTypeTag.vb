@@ -1,7 +1,7 @@
 Imports System.Xml
 
 ''' <summary>
-''' These two keys are in the same order as the values returned by IsEnabled.
+''' These two keys are in the same order as the values returned by GetColumnValues.
 ''' </summary>
 <CategoryNames(New String() {"TextTypeName", "TextTag"})> _
 Partial Friend Class ItemTypeTag
@@ -70,16 +70,16 @@ Partial Friend Class ItemTypeTag
     End Function
 
     ''' <summary>
-    ''' Despite the name, this reads the node into the properties. Missing elements become "".
+    ''' Reads the node into the properties. Missing elements become "".
     ''' </summary>
-    Friend Sub WriteNode(ByVal node As XmlNode)
+    Friend Sub ReadNode(ByVal node As XmlNode)
         Me.AssemblyName = OptionsPageBase.ReadValue(node, AssemblyNameElement, "")
         TypeName = OptionsPageBase.ReadValue(node, TypeNameElement, "")
         Me.Tag = OptionsPageBase.ReadValue(node, TagElement, "")
     End Sub
 
-    Private Sub IExportable_WriteNode(ByVal node As XmlNode) Implements IExportable.WriteNode
-        Me.WriteNode(node)
+    Private Sub IExportable_ReadNode(ByVal node As XmlNode) Implements IExportable.ReadNode
+        Me.ReadNode(node)
     End Sub
 
     Friend Sub WriteTo(ByVal writer As XmlTextWriter)
@@ -97,7 +97,7 @@ Partial Friend Class ItemTypeTag
     ''' <summary>
     ''' Returns the values in CategoryNames order: type name, then tag.
     ''' </summary>
-    Private Function IsEnabled() As Object() Implements IItemProvider.IsEnabled
+    Private Function GetColumnValues() As Object() Implements IItemProvider.GetColumnValues
         Dim values(1) As Object
         values(0) = Me.TypeName
         values(1) = Me.Tag
@@ -105,7 +105,7 @@ Partial Friend Class ItemTypeTag
     End Function
 
     Friend Shared Function Create(ByVal host As AddInHost, ByVal flags As ExecutionFlags, ByVal node As XmlNode) As IExportable
-        ' The arguments are ignored, and the properties stay Nothing until WriteNode fills them.
+        ' The arguments are ignored, and the properties stay Nothing until ReadNode fills them.
         Return New ItemTypeTag()
     End Function
 

@@ -345,17 +345,17 @@ Partial Friend Class LanguageSyntax
     End Function
 
 
-    Friend Shared Function GetSelfKeyword2(lang As ExecutionFlags) As String
-        GetSelfKeyword2 = ""
+    Friend Shared Function GetSelfKeyword(lang As ExecutionFlags) As String
+        GetSelfKeyword = ""
         Select Case lang
             Case ExecutionFlags.Option2
-                GetSelfKeyword2 = "Me"
+                GetSelfKeyword = "Me"
             Case ExecutionFlags.Option4
-                GetSelfKeyword2 = "this"
+                GetSelfKeyword = "this"
             Case ExecutionFlags.Option8
-                GetSelfKeyword2 = "this"
+                GetSelfKeyword = "this"
             Case ExecutionFlags.Option32, ExecutionFlags.Option16
-                GetSelfKeyword2 = "this"
+                GetSelfKeyword = "this"
         End Select
     End Function
 

@@ -53,7 +53,7 @@ Partial Friend Class LanguageSyntax
     ''' member kind. Kinds not listed below return GlyphKind.None. Within each kind, an access value
     ''' not matched explicitly falls back to that kind's private glyph.
     ''' </summary>
-    Friend Shared Function ResolveModifier(ByVal Host As AddInHost, ByVal eLanguage As ExecutionFlags, _
+    Friend Shared Function GetGlyph(ByVal Host As AddInHost, ByVal eLanguage As ExecutionFlags, _
                                            ByVal eKind As AddInSupport.DeclarationKind, _
                                            ByVal eAccess As AddInSupport.AccessLevel, _
                                            ByVal eMemberKind As AddInSupport.MemberRole) As AddInSupport.GlyphKind
@@ -313,7 +313,7 @@ Partial Friend Class LanguageSyntax
 
     ''' <summary>
     ''' Returns the RootNamespace project property. It returns "" when Project is Nothing, when
-    ''' BuildTarget is not Option2, or when the project kind is MiscellaneousFiles, so callers get
+    ''' Language is not Option2, or when the project kind is MiscellaneousFiles, so callers get
     ''' "" rather than Nothing in those cases.
     ''' </summary>
     Friend Shared Function GetRootNamespace(ByVal Project As ProjectInfo) As String
@@ -323,7 +323,7 @@ Partial Friend Class LanguageSyntax
 
         If Project IsNot Nothing Then
             eKind = Project.ProjectKind
-            eLanguage = Project.BuildTarget
+            eLanguage = Project.Language
             ' Both checks come before GetProjectPropertyValue, so a MiscellaneousFiles project is
             ' never asked for the property.
             If eLanguage = ExecutionFlags.Option2 AndAlso eKind <> Definitions.ProjectKind.MiscellaneousFiles Then

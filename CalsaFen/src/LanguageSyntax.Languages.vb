@@ -408,7 +408,7 @@ Partial Friend Class LanguageSyntax
         Return result
     End Function
 
-    Friend Shared Function GetSelfKeyword(ByVal language As ExecutionFlags) As String
+    Friend Shared Function GetCSharpSelfKeyword(ByVal language As ExecutionFlags) As String
         ' Only Option4 has a self keyword here; Option2 returns "".
         Dim result As String = ""
 

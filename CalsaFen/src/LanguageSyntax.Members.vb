@@ -202,7 +202,7 @@ Partial Friend Class LanguageSyntax
     ''' method. For any other style lineEnd stays Nothing, and nothing is written where the line end
     ''' belongs.
     ''' </summary>
-    Private Shared Function BuildVbPropertyAccessor(ByVal host As AddInHost, ByVal settings As EditorSettingsForKindC, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
+    Private Shared Function BuildVbPropertyAccessor(ByVal host As AddInHost, ByVal settings As VbEditorSettings, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
         Dim builder As New StringBuilder(2000)
         Dim endKeyword As String, keyword As String
         Select Case kind
@@ -230,7 +230,7 @@ Partial Friend Class LanguageSyntax
             ' Unspecified writes no modifier, so the accessor takes the access of the property
             ' itself.
             If access <> AddInSupport.AccessLevel.NotSet Then
-                builder.Append(ResolveContainerPrefix(access, ExecutionFlags.Option2))
+                builder.Append(GetAccessModifier(access, ExecutionFlags.Option2))
                 builder.Append(" ")
             End If
             builder.Append(keyword)
@@ -291,7 +291,7 @@ Partial Friend Class LanguageSyntax
     ''' "get; " with any access modifier in front, e.g. "private set; ", so the accessors share one
     ''' line inside the braces written by BuildCsPropertyHeader.
     ''' </summary>
-    Private Shared Function BuildCsPropertyAccessor(ByVal host As AddInHost, ByVal settings As EditorSettingsForKindD, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
+    Private Shared Function BuildCsPropertyAccessor(ByVal host As AddInHost, ByVal settings As CSharpEditorSettings, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
         Dim keyword As String, indent As String, separator As String
         Dim builder As New StringBuilder(2000)
         Select Case kind
@@ -336,7 +336,7 @@ Partial Friend Class LanguageSyntax
         Else
             builder.Append(indent)
             If access <> AddInSupport.AccessLevel.NotSet Then
-                builder.Append(ResolveContainerPrefix(access, ExecutionFlags.Option4))
+                builder.Append(GetAccessModifier(access, ExecutionFlags.Option4))
                 builder.Append(" ")
             End If
             builder.Append(keyword)
@@ -407,19 +407,19 @@ Partial Friend Class LanguageSyntax
 
     ''' <summary>
     ''' The settings object is cast to the editor-settings type of the branch:
-    ''' EditorSettingsForKindC for Option2 and EditorSettingsForKindD for Option4. Passing the other
+    ''' VbEditorSettings for Option2 and CSharpEditorSettings for Option4. Passing the other
     ''' type throws InvalidCastException. Other languages give "". The getter and setter stay
     ''' Nothing when the property cannot be read or written, and the header builders treat Nothing
     ''' like "" and skip them.
     ''' </summary>
     Friend Shared Function BuildPropertyText(ByVal host As AddInHost, ByVal settings As TextEditorSettings, ByVal language As ExecutionFlags, ByVal name As String, ByVal access As AddInSupport.AccessLevel, ByVal getAccess As AddInSupport.AccessLevel, ByVal setAccess As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal typeName As String, ByVal fieldName As String, ByVal initialValue As String, ByVal parameters As String, ByVal canRead As Boolean, ByVal canWrite As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
-        Dim csSettings As EditorSettingsForKindD
-        Dim vbSettings As EditorSettingsForKindC
+        Dim csSettings As CSharpEditorSettings
+        Dim vbSettings As VbEditorSettings
         Dim indexName As String, getter As String, typeClause As String, keyword As String, setter As String
         Dim result As String = ""
         Select Case language
             Case ExecutionFlags.Option2
-                vbSettings = CType(settings, EditorSettingsForKindC)
+                vbSettings = CType(settings, VbEditorSettings)
                 ' keyword starts as Nothing, which &= treats as "", so a write-only property
                 ' yields "WriteOnly Property".
                 If Not canRead Then
@@ -448,7 +448,7 @@ Partial Friend Class LanguageSyntax
                 End Select
                 result = BuildVbPropertyHeader(host, access, modifiers, isAbstract, style, keyword, name, parameters, typeClause, getter, setter)
             Case ExecutionFlags.Option4
-                csSettings = CType(settings, EditorSettingsForKindD)
+                csSettings = CType(settings, CSharpEditorSettings)
                 ' C# puts the type before the name, so the type goes into the keyword slot.
                 ' typeClause stays Nothing, and BuildCsPropertyHeader writes no type clause because
                 ' Visual Basic compares Nothing as equal to "".
@@ -534,7 +534,7 @@ Partial Friend Class LanguageSyntax
     ''' </summary>
     Private Shared Function BuildVbPropertyHeader(ByVal host As AddInHost, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
         Dim builder As New StringBuilder(2000)
-        builder.Append(ResolveContainerPrefix(access, ExecutionFlags.Option2))
+        builder.Append(GetAccessModifier(access, ExecutionFlags.Option2))
         If modifiers <> "" Then
             builder.Append(" ")
             builder.Append(modifiers)
@@ -583,7 +583,7 @@ Partial Friend Class LanguageSyntax
     ''' </summary>
     Private Shared Function BuildCsPropertyHeader(ByVal host As AddInHost, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
         Dim builder As New StringBuilder(2000)
-        builder.Append(ResolveContainerPrefix(access, ExecutionFlags.Option4))
+        builder.Append(GetAccessModifier(access, ExecutionFlags.Option4))
         If modifiers <> "" Then
             builder.Append(" ")
             builder.Append(modifiers)
@@ -656,7 +656,7 @@ Partial Friend Class LanguageSyntax
         blockStart = OpenBrace(language)
         blockFinish = CloseBrace(language)
         Dim indent As String = GetIndentText(host, settings)
-        builder.Append(ResolveContainerPrefix(access, language))
+        builder.Append(GetAccessModifier(access, language))
         If modifiers <> "" Then
             builder.Append(" ")
             builder.Append(modifiers)

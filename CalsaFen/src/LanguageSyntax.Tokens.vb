@@ -181,7 +181,7 @@ Partial Friend Class LanguageSyntax
     ''' <param name="nLanguage">The language</param>
     ''' <returns>The string</returns>
     ''' -----------------------------------------------------------------------------
-    Friend Shared Function DeclarationSeparator(ByVal nLanguage As ExecutionFlags) As String
+    Friend Shared Function NamedArgumentSeparator(ByVal nLanguage As ExecutionFlags) As String
 
         ' Returns the text placed between a parameter name and its value: ":=" for Option2, and ":
         ' " with a trailing space for Option4. Every other language gets "", so a separator cannot
@@ -1383,7 +1383,7 @@ Partial Friend Class LanguageSyntax
     ''' <param name="nLanguage">The language</param>
     ''' <returns>The string</returns>
     ''' -----------------------------------------------------------------------------
-    Friend Shared Function ResolveContainerPrefix(ByVal nAccess As AddInSupport.AccessLevel, ByVal nLanguage As ExecutionFlags) As String
+    Friend Shared Function GetAccessModifier(ByVal nAccess As AddInSupport.AccessLevel, ByVal nLanguage As ExecutionFlags) As String
 
         ' Each access level is handed to the matching modifier getter with OutputStyle.Standard.
         ' Any other ContainerKind yields "".

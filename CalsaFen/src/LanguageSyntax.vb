@@ -792,7 +792,7 @@ Partial Friend Class LanguageSyntax
 #Region " Get text "
 
    ''' <summary> Returns the exception type of a catch variable, searching upwards from endPoint. </summary>
-   Friend Shared Function FindDeclarationNameByScan(ByVal host As AddInHost, ByVal language As ExecutionFlags, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal valueCS As String) As String
+   Friend Shared Function FindCatchVariableType(ByVal host As AddInHost, ByVal language As ExecutionFlags, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal valueCS As String) As String
       Dim found As Boolean
       Dim matchEnd As EditPoint = Nothing, matchStart As EditPoint = Nothing
       Dim variableName As String = Nothing, typeName As String = Nothing
@@ -870,7 +870,7 @@ Partial Friend Class LanguageSyntax
    End Function
 
    ''' <summary> Returns the type of a loop variable of a For Each statement, searching upwards from endPoint. </summary>
-   Friend Shared Function FindDeclarationNameByPattern(ByVal host As AddInHost, ByVal language As ExecutionFlags, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal valueCS As String) As String
+   Friend Shared Function FindForEachVariableType(ByVal host As AddInHost, ByVal language As ExecutionFlags, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal valueCS As String) As String
       Dim found As Boolean
       Dim matchEnd As EditPoint = Nothing, matchStart As EditPoint = Nothing
       Dim variableName As String = Nothing, typeName As String = Nothing

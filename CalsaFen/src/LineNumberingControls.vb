@@ -87,8 +87,8 @@ Friend MustInherit Class LineNumberingCommandBase
 
 
     ''' <summary>
-    ''' Opens the document only if it is not already open, and CloseDocument uses wasOpen so it
-    ''' leaves open a document the user already had open.
+    ''' Opens the undo context only if it is not already open, and CloseUndoContext uses wasOpen so it
+    ''' leaves open an undo context that was already open.
     ''' </summary>
     Protected Overrides Sub ExecuteOnRange(ByVal operation As ContextualOperation, ByVal command As CodeCommand, ByVal item As ProjectItemWrapper, ByVal startPoint As EditPoint, ByVal endPoint As EditPoint, ByVal designerHost As IDesignerHost, ByRef cancel As Boolean)
 
@@ -99,9 +99,9 @@ Friend MustInherit Class LineNumberingCommandBase
             Dim elements As List(Of CodeModelItem) = item.CodeElements
 
             If elements IsNot Nothing Then
-                EditHelper.OpenDocumentIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.GetToolName()), wasOpen)
+                EditHelper.OpenUndoContextIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.GetToolName()), wasOpen)
                 cancel = Not ProcessItems(operation, command, elements)
-                EditHelper.CloseDocument(Me.Host, wasOpen)
+                EditHelper.CloseUndoContext(Me.Host, wasOpen)
             End If
 
         End If
@@ -129,9 +129,9 @@ Friend MustInherit Class LineNumberingCommandBase
                 SetNextLineNumber = state.Increment
             End If
 
-            EditHelper.OpenDocumentIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.GetToolName()), wasOpen)
+            EditHelper.OpenUndoContextIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.GetToolName()), wasOpen)
             result = ProcessElement(operation, command, element)
-            EditHelper.CloseDocument(Me.Host, wasOpen)
+            EditHelper.CloseUndoContext(Me.Host, wasOpen)
 
         End If
 
@@ -702,9 +702,9 @@ Friend MustInherit Class LineJoiningCommandBase
 
             If result Then
                 Dim settings As TextEditorSettings = TextEditorSettings.Create(Me.Host, item.Language)
-                EditHelper.OpenDocumentIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.GetToolName()), wasOpen)
+                EditHelper.OpenUndoContextIfNeeded(Me.Host, StringHelpers.RemoveAccelerators(Me.GetToolName()), wasOpen)
                 result = JoinRange(startPoint, endPoint, operation, item.Language, settings)
-                EditHelper.CloseDocument(Me.Host, wasOpen)
+                EditHelper.CloseUndoContext(Me.Host, wasOpen)
             End If
 
             ' Interactive runs select the joined range again afterwards.

@@ -106,8 +106,8 @@ Friend NotInheritable Class MethodCallersCommand
             ByVal endPoint As EditPoint, _
             ByVal pattern As String, _
             ByVal flags As AddInSupport.FindOption, _
-            ByVal scanStep As AddInSupport.CommentHandling, _
-            ByVal scanMode As AddInSupport.ContentFilter, _
+            ByVal commentHandling As AddInSupport.CommentHandling, _
+            ByVal contentFilter As AddInSupport.ContentFilter, _
             ByVal matchedText As String, _
             ByVal replacementText As String, _
             ByVal element As CodeModelItem, _
@@ -259,11 +259,11 @@ Friend NotInheritable Class MethodCallersCommand
                     If callers.Count > 0 Then
                         scope = GetCallerScope(typeElement, memberElement, callers)
                         Select Case scope
-                            ' Searches the current project and the projects FindChildProjects
+                            ' Searches the current project and the projects FindReferencingProjects
                             ' returns for the same flags as the command scope.
                             Case CallerScope.Direct
                                 kind = Definitions.CommandKind.Projects
-                                projects = project.FindChildProjects(ExecutionFlags.Option2 Or ExecutionFlags.Option4)
+                                projects = project.FindReferencingProjects(ExecutionFlags.Option2 Or ExecutionFlags.Option4)
                                 projects.Add(project)
                             Case CallerScope.Implementations
                                 kind = Definitions.CommandKind.Projects
@@ -360,10 +360,10 @@ Friend NotInheritable Class MethodCallersCommand
             Case AddInSupport.MemberRole.Property
                 ' Indexers and default properties are rejected with a message, so the list
                 ' stays empty.
-                If itemLanguage = ExecutionFlags.Option4 AndAlso memberElement.IsNamedLikeParentType() Then
+                If itemLanguage = ExecutionFlags.Option4 AndAlso memberElement.IsIndexer() Then
                     Me.Host.ShowMessage(Me.Host.GetString("MsgMethodKindNotValidForMethodCallers", New String() {"Indexer"}), _
                         MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                ElseIf itemLanguage = ExecutionFlags.Option2 AndAlso memberElement.HasSpecifierKeyword() Then
+                ElseIf itemLanguage = ExecutionFlags.Option2 AndAlso memberElement.HasDefaultOrVolatileModifier() Then
                     Me.Host.ShowMessage(Me.Host.GetString("MsgMethodKindNotValidForMethodCallers", New String() {"Default Property"}), _
                         MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Else
@@ -410,7 +410,7 @@ Friend NotInheritable Class MethodCallersCommand
         ' the search text "Run". Interface names that do not resolve are skipped without a
         ' message.
         If LanguageSyntax.IsBasicOnly(itemLanguage) Then
-            implementedNames = memberElement.GetParameterNames()
+            implementedNames = memberElement.GetImplementsClauseNames()
             If implementedNames IsNot Nothing Then
                 declarationPoint = memberElement.FindDeclarationStart(Definitions.ElementKind.Whole)
                 For Each implementedName In implementedNames
@@ -426,7 +426,7 @@ Friend NotInheritable Class MethodCallersCommand
             End If
         Else
             ' Only the type's immediate interfaces are examined.
-            interfaces = typeElement.GetInterfaceMembers(Definitions.ChildQuery.Immediate)
+            interfaces = typeElement.GetImplementedInterfaces(Definitions.ChildQuery.Immediate)
             If interfaces IsNot Nothing Then
                 For Each interfaceElement In interfaces
                     ' An explicit implementation is named after its interface. "IRunner.Run"

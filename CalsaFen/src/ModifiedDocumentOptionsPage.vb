@@ -46,10 +46,10 @@ Partial Friend Class ModifiedDocumentOptionsPage
         End If
     End Sub
 
-    Private Sub Initialize() Implements ICommandHost.Initialize
+    Private Sub Release() Implements ICommandHost.Release
     End Sub
 
-    Private ReadOnly Property Tooltip() As String Implements ICommandHost.Tooltip
+    Private ReadOnly Property HelpKeyword() As String Implements ICommandHost.HelpKeyword
         Get
             Return mTooltip
         End Get

@@ -431,7 +431,7 @@ Friend Class MultiSelectTreeView
     ''' développe récursivement tous les noeuds sélectionnés
     ''' en masquant les actualisations
     ''' </summary>
-    Friend Sub RefreshNodeStyles()
+    Friend Sub ExpandAllSelectedNodes()
         Try
             ' Expands every selected node's whole subtree. With no Catch, an error propagates
             ' after EndUpdate.

@@ -200,7 +200,7 @@ Friend Class MultiValueEditor
         If (Not checked) Then
             Me.CollectionEditorWithToolbarMultipleValues.ClearTree()
         End If
-        Me.CollectionEditorWithToolbarMultipleValues.ShowNewSimpleItemDialog(checked)
+        Me.CollectionEditorWithToolbarMultipleValues.SetEditable(checked)
 
     End Sub
 
@@ -216,7 +216,7 @@ Friend Class MultiValueEditor
     ''' The builder is handed back through the ByRef argument. Both stored flag sets are applied to
     ''' every new builder.
     ''' </summary>
-    Private Sub CollectionEditorWithToolbarMultipleValues_CollectionEditorNeeded(ByVal Sender As Object, ByVal e As Definitions.PropertySpecEventArgs, ByRef builder As Object) Handles CollectionEditorWithToolbarMultipleValues.ItemAction
+    Private Sub CollectionEditorWithToolbarMultipleValues_CollectionEditorNeeded(ByVal Sender As Object, ByVal e As Definitions.ItemActionKind, ByRef builder As Object) Handles CollectionEditorWithToolbarMultipleValues.ItemAction
         Dim newBuilder As DocumentationBinder.DocumentationBuilder = New DocumentationBinder.DocumentationBuilder
         newBuilder.Add(pLinkControlVisibility)
         newBuilder.Add(pValueType)

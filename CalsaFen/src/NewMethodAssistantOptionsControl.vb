@@ -265,7 +265,7 @@ Friend Class NewMethodAssistantOptionsControl
             End If
 
             'Variable type
-            Dim int32Keyword As String = theApplication.GetStringResourceTables().FindByFullName("System.Int32").GetValue(theLanguage)
+            Dim int32Keyword As String = theApplication.GetTypeKeywordTables().FindByFullName("System.Int32").GetValue(theLanguage)
             ' The Int32 tag is passed in so that a template using type tags resolves in the
             ' preview.
             Dim int32Tag As String = tagsEditor.GetTypeTag("System.Int32", Definitions.NameSource.TypeName, Nothing)
@@ -300,7 +300,7 @@ Friend Class NewMethodAssistantOptionsControl
             End If
 
             'Variable type
-            Dim int32Keyword As String = theApplication.GetStringResourceTables().FindByFullName("System.Int32").GetValue(theLanguage)
+            Dim int32Keyword As String = theApplication.GetTypeKeywordTables().FindByFullName("System.Int32").GetValue(theLanguage)
             Dim int32Tag As String = tagsEditor.GetTypeTag("System.Int32", Definitions.NameSource.TypeName, Nothing)
 
             'Parameter names
@@ -308,8 +308,8 @@ Friend Class NewMethodAssistantOptionsControl
             Dim parameterNameWithLastName As String = theApplication.ApplyParameterNomenclature(Me.ValueParameterTextBox.Text, "LastName", int32Tag)
 
             'Field names
-            Dim fieldNameWithFirstName As String = FieldRefactorCommand.Localize(theApplication, Me.FieldNomenclatureTextBox.Text, "FirstName", int32Tag)
-            Dim fieldNameWithLastName As String = FieldRefactorCommand.Localize(theApplication, Me.FieldNomenclatureTextBox.Text, "LastName", int32Tag)
+            Dim fieldNameWithFirstName As String = FieldRefactorCommand.BuildFieldName(theApplication, Me.FieldNomenclatureTextBox.Text, "FirstName", int32Tag)
+            Dim fieldNameWithLastName As String = FieldRefactorCommand.BuildFieldName(theApplication, Me.FieldNomenclatureTextBox.Text, "LastName", int32Tag)
 
             ' Field declarations
             Dim fieldDeclarationFirstName As String = LanguageSyntax.BuildDeclarationLine(theLanguage, fieldNameWithFirstName, "", int32Keyword, False)

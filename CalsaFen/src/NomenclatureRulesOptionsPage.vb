@@ -80,7 +80,7 @@ Friend Class NomenclatureRulesOptionsPage
 
         _host.ThemeManager.SetControlEnabled(NomenclatureGroup, Not IsReadOnly)
 
-        RulesEditor.ShowNewSimpleItemDialog(Not IsReadOnly)
+        RulesEditor.SetEditable(Not IsReadOnly)
 
         _host.ThemeManager.SetControlEnabled(AllowedAcronymsLabel, Not IsReadOnly)
         _host.ThemeManager.SetControlEnabled(AllowedAcronymsBox, Not IsReadOnly)

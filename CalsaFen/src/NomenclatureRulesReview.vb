@@ -57,8 +57,8 @@ Friend MustInherit Class NomenclatureRule
 
     ''' <summary>
     ''' Collects the values that variables in affixes and conditions are expanded from. For a
-    ''' control, Part1 is its name and Part2 its type name. For a code element, Part6 is its
-    ''' parent's name. For either, Part3 holds the tags, Part4 the symbol's name and Part5 its
+    ''' control, ControlName is its name and ControlTypeName its type name. For a code element, ClassName is its
+    ''' parent's name. For either, Prefix holds the tags, TypeName the symbol's name and BaseTypeName its
     ''' base type name. Names pass through RemoveQualifierBefore with the project language.
     ''' Items that are neither a control nor a code element give an empty record. projectItem
     ''' must not be Nothing whenever control or codeItem is given, because its Language and
@@ -79,25 +79,25 @@ Friend MustInherit Class NomenclatureRule
             Else
                 access = Definitions.AccessKind.Member
             End If
-            record.Part1 = control.GetNameOrDefault(projectItem.Language, access, componentTags)
-            record.Part2 = control.GetTypeName(projectItem.Language, access)
+            record.ControlName = control.GetNameOrDefault(projectItem.Language, access, componentTags)
+            record.ControlTypeName = control.GetTypeName(projectItem.Language, access)
             symbol = New ResolvedSymbol(control.ComponentType)
         ElseIf codeItem IsNot Nothing Then
-            symbol = codeItem.GetOrCreateMember(review.Operation.ElementCache, Definitions.DeclarationRole.Declaration)
+            symbol = codeItem.ResolveTypeSymbol(review.Operation.ElementCache, Definitions.DeclarationRole.Declaration)
             parent = codeItem.GetParent()
             If parent IsNot Nothing Then
-                record.Part6 = StringHelpers.RemoveQualifierBefore(parent.FullName, projectItem.Language)
+                record.ClassName = StringHelpers.RemoveQualifierBefore(parent.FullName, projectItem.Language)
             End If
         End If
 
         If symbol IsNot Nothing Then
-            record.Part3 = typeTags.GetTags(symbol, componentTags, projectItem.Project, review.Operation.ElementCache, control IsNot Nothing)
-            record.Part4 = StringHelpers.RemoveQualifierBefore(symbol.FullName, projectItem.Language)
+            record.Prefix = typeTags.GetTags(symbol, componentTags, projectItem.Project, review.Operation.ElementCache, control IsNot Nothing)
+            record.TypeName = StringHelpers.RemoveQualifierBefore(symbol.FullName, projectItem.Language)
             If symbol.SymbolType IsNot Nothing Then
                 baseType = symbol.SymbolType.BaseType
-                ' Part5 stays unset when the type has no base type, as for Object.
+                ' BaseTypeName stays unset when the type has no base type, as for Object.
                 If baseType IsNot Nothing Then
-                    record.Part5 = StringHelpers.RemoveQualifierBefore(baseType.FullName, projectItem.Language)
+                    record.BaseTypeName = StringHelpers.RemoveQualifierBefore(baseType.FullName, projectItem.Language)
                 End If
             End If
         End If
@@ -165,7 +165,7 @@ Friend Class NameLengthRule
     ''' Loads the condition from its child node. WriteTo saves it under the same node name, so
     ''' reading and writing stay paired.
     ''' </summary>
-    Protected Overrides Sub WriteNode(ByVal node As XmlNode)
+    Protected Overrides Sub ReadNode(ByVal node As XmlNode)
         Dim conditionNode As XmlNode = node.SelectSingleNode(ConditionNodeName)
         Me.Condition.LoadFromXml(conditionNode)
     End Sub
@@ -349,7 +349,7 @@ Friend Class AffixCaseRule
         Return result
     End Function
 
-    Protected Overrides Sub WriteNode(ByVal node As XmlNode)
+    Protected Overrides Sub ReadNode(ByVal node As XmlNode)
         ' Missing values default to "". ContainsVariables and InternalCheck call string methods on the
         ' affixes and rely on this.
         Me.Prefix1 = OptionsPageBase.ReadValue(node, Prefix1Key, "")

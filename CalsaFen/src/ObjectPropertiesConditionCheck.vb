@@ -8,17 +8,16 @@ Friend Class ObjectPropertiesConditionCheck
 
 #Region "Private variables"
     Private Const ConditionNodeName As String = "ObjectPropertiesCondition"
-    Private condition As ItemCondition
+    Private _condition As ItemCondition
 #End Region
 
 #Region "Properties"
     ''' <summary>
-    ''' Returns the condition record, not a Boolean. Shadows hides the base member by name, so code
-    ''' holding a ProgrammingRuleBase reference does not reach this property.
+    ''' The condition record that Evaluate checks.
     ''' </summary>
-    Friend Shadows ReadOnly Property IsEnabled() As ItemCondition
+    Friend ReadOnly Property Condition() As ItemCondition
         Get
-            Return condition
+            Return _condition
         End Get
     End Property
 #End Region
@@ -27,7 +26,7 @@ Friend Class ObjectPropertiesConditionCheck
     Friend Sub New(ByVal host As AddInHost)
         MyBase.New(host)
 
-        Me.condition = New ItemCondition(host)
+        Me._condition = New ItemCondition(host)
     End Sub
 #End Region
 
@@ -51,7 +50,7 @@ Friend Class ObjectPropertiesConditionCheck
             projectPlatformName, configuration, reference, item, designer, control, element) Then
 
             evaluation.IsValid = EvaluateNode(kind, _
-                Me.condition, solution, solutionConfigurationName, _
+                Me._condition, solution, solutionConfigurationName, _
                 solutionPlatformName, project, projectConfigurationName, projectPlatformName, configuration, reference, item, _
                 designer, control, element)
 
@@ -72,16 +71,16 @@ Friend Class ObjectPropertiesConditionCheck
 #End Region
 
 #Region "Protected methods"
-    Protected Overrides Sub WriteNode(ByVal node As System.Xml.XmlNode)
+    Protected Overrides Sub ReadNode(ByVal node As System.Xml.XmlNode)
         ' Reads the element that WriteTo writes, so ConditionNodeName must stay the same on both
         ' sides. If the element is missing, Nothing is passed on.
         Dim selectedNode As System.Xml.XmlNode = node.SelectSingleNode(ConditionNodeName)
-        Me.IsEnabled.LoadFromXml(selectedNode)
+        Me.Condition.LoadFromXml(selectedNode)
     End Sub
 
     Protected Overrides Sub WriteTo(ByVal xml As System.Xml.XmlTextWriter)
-        OptionsPageBase.WriteValue(xml, ProgrammingRuleBase.TypeAttributeName, ProgrammingRuleBase.KindOneValue)
-        Me.IsEnabled.SaveToXml(xml, ConditionNodeName)
+        OptionsPageBase.WriteValue(xml, ProgrammingRuleBase.TypeAttributeName, ProgrammingRuleBase.ObjectPropertiesRuleType)
+        Me.Condition.SaveToXml(xml, ConditionNodeName)
     End Sub
 #End Region
 

@@ -401,7 +401,7 @@ Partial Class OperationScopeSelector
         End If
     End Sub
 
-    Friend Sub Initialize() Implements ICommandHost.Initialize
+    Friend Sub Release() Implements ICommandHost.Release
     End Sub
 
     Private Sub ApplyOptions(ByVal options As OptionFlags)
@@ -446,7 +446,7 @@ Partial Class OperationScopeSelector
         End If
     End Sub
 
-    Private ReadOnly Property Tooltip() As String Implements ICommandHost.Tooltip
+    Private ReadOnly Property HelpKeyword() As String Implements ICommandHost.HelpKeyword
         Get
             Return ""
         End Get

@@ -434,7 +434,7 @@ Friend Class OptionsUpgrade
             ' Name markers
             nomenclatureOptions.EnumTypeTag = Me.ReadLanguageText(xmlNode, "Enum")
             ' Keywords
-            For Each resourceTable As StringResourceTable In Me._host.GetStringResourceTables()
+            For Each resourceTable As StringResourceTable In Me._host.GetTypeKeywordTables()
                 Me.AddTypeTag(xmlNode, nomenclatureOptions, resourceTable.FullName)
             Next
         End If
@@ -1274,18 +1274,18 @@ Friend Class OptionsUpgrade
         Dim findOptions As FindOption
         Dim matchOperator As CountOperatorKind
 
-        rule.IsEnabled.DisplayName = "Code"
-        rule.IsEnabled.PropertyName = "Code"
+        rule.Condition.DisplayName = "Code"
+        rule.Condition.PropertyName = "Code"
 
         ' Contains text
-        rule.IsEnabled.PropertyKind = PropertyKind.Text
+        rule.Condition.PropertyKind = PropertyKind.Text
 
         ' Options
         findOptions = Me.ReadFindOptions(xmlNode)
 
         ' Rule
         matchOperator = Me.GetTextOperator(xmlNode, reviewKind, findOptions)
-        rule.IsEnabled.ComparisonOperator = matchOperator
+        rule.Condition.ComparisonOperator = matchOperator
 
         ' Text
         Dim text As String
@@ -1294,15 +1294,15 @@ Friend Class OptionsUpgrade
         ' the renaming cannot disturb the converted pattern.
         text = Me.ConvertWildcards(text, findOptions)
         text = Me.ReplaceOldTokens(text)
-        rule.IsEnabled.Values.SingleValue.Value = text
-        rule.IsEnabled.Values.SingleValue.Text = text
+        rule.Condition.Values.SingleValue.Value = text
+        rule.Condition.Values.SingleValue.Text = text
     End Sub
 
     Private Sub AddTextReviewRule(ByVal choices As List(Of ProgrammingRuleBase), ByVal xmlNode As XmlNode, ByVal level As Definitions.RuleKind, ByVal reviewKind As TextReviewKind)
         Dim rule As ObjectPropertiesConditionCheck
         rule = New ObjectPropertiesConditionCheck(Me._host)
 
-        DirectCast(rule, RuleNode).IsEnabled(Me.ReadBoolean(xmlNode, "Active"))
+        DirectCast(rule, RuleNode).SetActive(Me.ReadBoolean(xmlNode, "Active"))
 
         rule.SetId("")
 
@@ -1590,7 +1590,7 @@ Friend Class OptionsUpgrade
             End Select
         End If
 
-        rule.Order().Add(condition)
+        rule.GetConditions().Add(condition)
     End Sub
 #End Region
 

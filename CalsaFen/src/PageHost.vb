@@ -13,7 +13,7 @@ Friend Class PageHost
         _category = page.Category
         _optionName = pageName
         ' If the control cannot be created, the error is logged and _userControl stays Nothing.
-        ' The icon is then skipped, TryLoad returns False and SetVisible does nothing.
+        ' The icon is then skipped, TryLoad returns False and SetReadOnly does nothing.
         Try
             ' Create an instance of the UserControl
             Me._userControl = page.Control
@@ -56,10 +56,10 @@ Friend Class PageHost
     End Function
 
     ' Pass the flag to the UserControl
-    Friend Sub SetVisible(ByVal visible As Boolean)
+    Friend Sub SetReadOnly(ByVal isReadOnly As Boolean)
         If TypeOf Me._userControl Is IOptionsPage Then
             Dim userControl = CType(Me._userControl, IOptionsPage)
-            userControl.SetReadOnly(visible)
+            userControl.SetReadOnly(isReadOnly)
         End If
     End Sub
 
@@ -102,7 +102,7 @@ Friend Class PageHost
         End Get
     End Property
 
-    Friend ReadOnly Property GetText() As String
+    Friend ReadOnly Property HelpKeyword() As String
         Get
             ' The control must implement IOptionsPage, because this cast is outside the Try. Any
             ' error reading the name returns Nothing.

@@ -44,7 +44,7 @@ Friend Class ParameterDialog
         Finally
             For Each page As ICommandHost In _pages
                 page.Disconnect(_operation, _options, _command)
-                page.Initialize()
+                page.Release()
             Next
         End Try
         Return result
@@ -157,7 +157,7 @@ Friend Class ParameterDialog
 
     Private Sub ParameterDialog_HelpRequested(ByVal sender As Object, ByVal hlpevent As HelpEventArgs) Handles Me.HelpRequested
         If _tabs.SelectedIndex >= 0 AndAlso _tabs.SelectedIndex < _pages.Count Then
-            Dim topic As String = _pages(_tabs.SelectedIndex).Tooltip
+            Dim topic As String = _pages(_tabs.SelectedIndex).HelpKeyword
             ' A page without a topic of its own uses the run's (CommandButtonBase).
             If topic = "" AndAlso TypeOf _command Is CommandButtonBase Then
                 topic = DirectCast(_command, CommandButtonBase).HelpKeyword

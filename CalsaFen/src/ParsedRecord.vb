@@ -3,12 +3,12 @@
 ''' </summary>
 Friend Class ParsedRecord
 
-    Friend Part1 As String
-    Friend Part2 As String
-    Friend Part3 As String
-    Friend Part4 As String
-    Friend Part5 As String
-    Friend Part6 As String
+    Friend ControlName As String
+    Friend ControlTypeName As String
+    Friend Prefix As String
+    Friend TypeName As String
+    Friend BaseTypeName As String
+    Friend ClassName As String
 
     Public Sub New()
     End Sub

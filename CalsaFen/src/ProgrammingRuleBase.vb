@@ -12,9 +12,9 @@ Friend MustInherit Class ProgrammingRuleBase
     ''' Type attribute values that select the subclass. Each subclass's WriteTo must write the
     ''' same value that CreateFromXml maps to it.
     ''' </summary>
-    Protected Const KindOneValue As String = "1"
-    Protected Const KindTwoValue As String = "2"
-    Protected Const KindThreeValue As String = "3"
+    Protected Const ObjectPropertiesRuleType As String = "1"
+    Protected Const CollectionCountRuleType As String = "2"
+    Protected Const CollectionItemRuleType As String = "3"
 
 #Region "Constructor"
 
@@ -43,13 +43,13 @@ Friend MustInherit Class ProgrammingRuleBase
         ' is read from the node separately.
         Dim ruleType As String = OptionsPageBase.ReadValue(node, TypeAttributeName, "")
         Select Case ruleType
-            Case KindOneValue
+            Case ObjectPropertiesRuleType
                 Return New ObjectPropertiesConditionCheck(host)
 
-            Case KindTwoValue
+            Case CollectionCountRuleType
                 Return New CollectionCountRule(host)
 
-            Case KindThreeValue
+            Case CollectionItemRuleType
                 Return New CollectionItemRule(host)
         End Select
 

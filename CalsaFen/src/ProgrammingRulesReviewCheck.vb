@@ -461,7 +461,7 @@ Friend Class ProgrammingRulesReviewCheck
             For Each rule As ProgrammingRuleBase In Me.AutomationCriteria
                 Dim currautomcond As ConditionRuleBase = DirectCast(rule, ConditionRuleBase)
 
-                currautomcond.ApplyItems2(Me, ruletype, propertiesType, Me.solution, _
+                currautomcond.ApplyItem(Me, ruletype, propertiesType, Me.solution, _
                                 elementToBeAnalysedName, elementFolderName, targetProject, _
                                 projectConfigurationName, projectPlatformName, _
                                 config, reference, _
@@ -500,42 +500,42 @@ Friend Class ProgrammingRulesReviewCheck
                     Select Case objectType
                         Case RuleKind.e
                             For Each projectItemFullName As String In items
-                                currautomcond.ApplyItems2(Me, RuleKind.e, RuleKind.f, Me.solution, _
+                                currautomcond.ApplyItem(Me, RuleKind.e, RuleKind.f, Me.solution, _
                                                    projectItemFullName, "", Nothing, "", "", _
                                                    Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.g
                             For Each folderFullName As String In items
-                                currautomcond.ApplyItems2(Me, RuleKind.g, RuleKind.h, Me.solution, _
+                                currautomcond.ApplyItem(Me, RuleKind.g, RuleKind.h, Me.solution, _
                                                                     "", folderFullName, Nothing, "", "", _
                                                                     Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.i
                             For Each projectFile As ProjectInfo In items
-                                currautomcond.ApplyItems2(Me, RuleKind.i, RuleKind.j, Me.solution, _
+                                currautomcond.ApplyItem(Me, RuleKind.i, RuleKind.j, Me.solution, _
                                                                "", "", projectFile, "", "", _
                                                                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.m
                             For Each projectSubFolderFullName As String In items
-                                currautomcond.ApplyItems2(Me, RuleKind.m, RuleKind.n, Me.solution, _
+                                currautomcond.ApplyItem(Me, RuleKind.m, RuleKind.n, Me.solution, _
                                                              "", "", targetProject, projectSubFolderFullName, "", _
                                                              Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.o
                             For Each projectFileFullName As String In items
-                                currautomcond.ApplyItems2(Me, RuleKind.o, RuleKind.p, Me.solution, _
+                                currautomcond.ApplyItem(Me, RuleKind.o, RuleKind.p, Me.solution, _
                                                                "", "", targetProject, "", projectFileFullName, _
                                                                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
 
                         Case RuleKind.q
                             For Each config As Configuration In items
-                                currautomcond.ApplyItems2(Me, RuleKind.q, RuleKind.r, Me.solution, _
+                                currautomcond.ApplyItem(Me, RuleKind.q, RuleKind.r, Me.solution, _
                                                                 "", "", targetProject, config.ConfigurationName, config.PlatformName, _
                                                                 config, Nothing, Nothing, Nothing, Nothing, Nothing)
                             Next
@@ -544,7 +544,7 @@ Friend Class ProgrammingRulesReviewCheck
                             For Each procedure As CodeModelItem In items
                                 ' The procedure is passed as the region, and the tree item as the
                                 ' code element.
-                                currautomcond.ApplyItems2(Me, RuleKind.aw, RuleKind.ax, Me.solution, _
+                                currautomcond.ApplyItem(Me, RuleKind.aw, RuleKind.ax, Me.solution, _
                                                                 "", "", targetProject, "", "", _
                                                                 Nothing, Nothing, item, Nothing, Nothing, procedure)
                             Next

@@ -90,11 +90,11 @@ Partial Friend Class ProgrammingRulesReviewOptionsControl
 #End Region
 
 #Region "Private methods"
-    Private Sub CollectionEditor_CollectionPropertyGetter(ByVal obj As Object, ByVal p As PropertySpecEventArgs, ByRef value As Object) Handles CollectionEditor.ItemAction
+    Private Sub CollectionEditor_CollectionPropertyGetter(ByVal obj As Object, ByVal p As ItemActionKind, ByRef value As Object) Handles CollectionEditor.ItemAction
         ' Only this property is answered; for any other, value stays as passed in. A child item
         ' resolves to its parent first, so the node's tag supplies the rule kind. CType throws if
         ' the tag does not convert to RuleKind.
-        If p = PropertySpecEventArgs.a Then
+        If p = ItemActionKind.a Then
             If TypeOf obj Is IReviewChild Then
                 obj = DirectCast(obj, IReviewChild).Parent
             End If

@@ -34,10 +34,10 @@ Friend Class ProjectInfo
             Dim isSpecialY As Boolean
             Dim result As Integer = 0
 
-            isSpecialX = x.IsWebOrSilverlight
-            isSpecialY = y.IsWebOrSilverlight
+            isSpecialX = x.IsSolutionItemsOrMiscFiles
+            isSpecialY = y.IsSolutionItemsOrMiscFiles
 
-            ' Projects for which IsWebOrSilverlight is True sort ahead of all others. Within
+            ' Projects for which IsSolutionItemsOrMiscFiles is True sort ahead of all others. Within
             ' each group, projects are ordered by String.Compare on ProjectName, which is
             ' culture-sensitive and case-sensitive.
             If isSpecialX And Not isSpecialY Then
@@ -69,7 +69,7 @@ Friend Class ProjectInfo
         m_project = dteProject
         m_parent = parent
         ' The language is worked out once, from the code model, when the object is built.
-        ' BuildTarget keeps that value for the life of the object.
+        ' Language keeps that value for the life of the object.
         m_language = LanguageSyntax.GetLanguageFromGuid(Me.CodeLanguage)
     End Sub
 
@@ -287,10 +287,10 @@ Friend Class ProjectInfo
         Return result
     End Function
 
-    Friend ReadOnly Property IsWebOrSilverlight() As Boolean
+    Friend ReadOnly Property IsSolutionItemsOrMiscFiles() As Boolean
         Get
             Dim result As Boolean
-            ' Despite the property name, this is True only for the SolutionItems and
+            ' True only for the SolutionItems and
             ' Miscellaneous kinds. The sort order, parent counting and target codes all depend
             ' on that exact set of kinds.
             Select Case Me.ProjectKind
@@ -497,7 +497,7 @@ Friend Class ProjectInfo
         End Get
     End Property
 
-    Friend ReadOnly Property BuildTarget() As ExecutionFlags
+    Friend ReadOnly Property Language() As ExecutionFlags
         Get
             Return m_language
         End Get
@@ -688,7 +688,7 @@ Friend Class ProjectInfo
 
     ''' <summary>
     ''' The count walks up the chain of containing projects through parent project items.
-    ''' Parents for which IsWebOrSilverlight is True are counted only in IncludeAll mode, but
+    ''' Parents for which IsSolutionItemsOrMiscFiles is True are counted only in IncludeAll mode, but
     ''' the walk continues past them either way. A project with no parent returns 0.
     ''' </summary>
     Friend Function CountParents(ByVal mode As Definitions.CountMode) As Integer
@@ -696,7 +696,7 @@ Friend Class ProjectInfo
         Dim result As Integer
         Dim parentInfo As ProjectInfo = Me.GetParentProject()
         If parentInfo IsNot Nothing Then
-            If Not parentInfo.IsWebOrSilverlight Then
+            If Not parentInfo.IsSolutionItemsOrMiscFiles Then
                 count = 1
             ElseIf mode = Definitions.CountMode.IncludeAll Then
                 count = 1
@@ -711,7 +711,7 @@ Friend Class ProjectInfo
     ''' under it. Each candidate is added at most once. If a non-fatal error occurs part-way,
     ''' the projects found before it are still returned.
     ''' </summary>
-    Friend Function FindChildProjects(ByVal languages As ExecutionFlags) As List(Of ProjectInfo)
+    Friend Function FindReferencingProjects(ByVal languages As ExecutionFlags) As List(Of ProjectInfo)
         Dim found As Boolean
         Dim projects As List(Of ProjectInfo)
         Dim references As List(Of ReferenceInfo)
@@ -837,7 +837,7 @@ Friend Class ProjectInfo
                         result = True
                     End If
                 Case Else
-                    language = Me.BuildTarget
+                    language = Me.Language
                     If language = ExecutionFlags.None Then
                         Select Case kind
                             Case Definitions.ProjectKind.WebSite
@@ -857,7 +857,7 @@ Friend Class ProjectInfo
 
         ' This is nonzero only for the SolutionItems and Miscellaneous kinds. Every other kind
         ' returns 0.
-        If Me.IsWebOrSilverlight Then
+        If Me.IsSolutionItemsOrMiscFiles Then
             Select Case Me.ProjectKind
                 Case Definitions.ProjectKind.SolutionItems
                     Select Case target
@@ -886,7 +886,7 @@ Friend Class ProjectInfo
 
         ' This returns 0 for the Other kind and for any language that is not listed under a
         ' kind. Office 2007 and 2010 variants share a code.
-        language = Me.BuildTarget
+        language = Me.Language
         kind = Me.ProjectKind
         Select Case kind
             Case Definitions.ProjectKind.Other
@@ -1051,7 +1051,7 @@ Friend Class ProjectInfo
         found = False
         ' Imports are compared without regard to case unless the project uses a C-style
         ' language.
-        ignoreCase = Not LanguageSyntax.IsCStyleLanguage(Me.BuildTarget)
+        ignoreCase = Not LanguageSyntax.IsCStyleLanguage(Me.Language)
         projectImports = Me.[Imports]
         If projectImports IsNot Nothing Then
             For Each item As String In projectImports
@@ -1181,7 +1181,7 @@ Friend Class ProjectInfo
         ' The item is located by name, without regard to case, and the search goes through
         ' every folder. An AssemblyInfo file inside a subfolder is found. If several files
         ' have that name, the first one in depth-first order is used.
-        Dim moduleName As String = "assemblyinfo" & LanguageSyntax.GetFileExtension(Me.BuildTarget)
+        Dim moduleName As String = "assemblyinfo" & LanguageSyntax.GetFileExtension(Me.Language)
         result = Me.FindProjectItem(moduleName, Definitions.ItemOptions.ByName, Definitions.FileOptions.None)
         Return result
     End Function

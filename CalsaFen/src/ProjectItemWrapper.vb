@@ -443,10 +443,10 @@ Friend Class ProjectItemWrapper
         End Get
     End Property
 
-    Friend Function IsWebOrSilverlight() As Boolean
+    Friend Function IsSolutionItemsOrMiscFiles() As Boolean
         Dim result As Boolean = False
         If Me.SubProject IsNot Nothing Then
-            result = New ProjectInfo(_host, Me.SubProject, Me.Project).IsWebOrSilverlight
+            result = New ProjectInfo(_host, Me.SubProject, Me.Project).IsSolutionItemsOrMiscFiles
         End If
         Return result
     End Function

@@ -523,7 +523,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         Me.WriteValue("LanguageGUID", project.CodeLanguage)
         ' These literal names are repeated in the exclusion list passed to WriteProperties
         ' below. Rename them together, or the option will be written twice.
-        Me.WriteValue("LanguageDescription", LanguageNameMap.GetDisplayName(Me.Host, project.BuildTarget, AddInSupport.DisplayScope.a))
+        Me.WriteValue("LanguageDescription", LanguageNameMap.GetDisplayName(Me.Host, project.Language, AddInSupport.DisplayScope.a))
 
         ' If the read fails, outputType keeps its default of 0. The Select below then treats
         ' it like any other value, so a failed read cannot be told apart from a project whose
@@ -1103,10 +1103,10 @@ Friend MustInherit Class ProjectStructureXmlWriter
                     Case AddInSupport.DeclarationKind.Class
                         ' Classes
                         baseTypes = element.GetBaseTypes(Definitions.ChildQuery.a)
-                        interfaces = element.GetInterfaceMembers(Definitions.ChildQuery.a)
+                        interfaces = element.GetImplementedInterfaces(Definitions.ChildQuery.a)
                     Case AddInSupport.DeclarationKind.Structure
                         ' Structures
-                        interfaces = element.GetInterfaceMembers(Definitions.ChildQuery.a)
+                        interfaces = element.GetImplementedInterfaces(Definitions.ChildQuery.a)
                     Case AddInSupport.DeclarationKind.Interface
                         ' Interfaces
                         baseTypes = element.GetBaseTypes(Definitions.ChildQuery.a)
@@ -1158,7 +1158,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
     Private Sub WriteMethod(ByVal element As CodeModelItem, ByVal scope As OverloadScope)
         If Not (element Is Nothing) Then
             ' The signature text becomes the MethodKind value.
-            Dim methodKind As String = element.GetSignatureText
+            Dim methodKind As String = element.GetDeclarationKeyword
             Me.WriteMember(element, methodKind, ParametersOption.Include, scope)
         End If
     End Sub
@@ -1216,7 +1216,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
             Me._writer.WriteEndElement()
 
             ' Image
-            Me.WriteImage(element.GetTypeInfo)
+            Me.WriteImage(element.GetGlyph)
 
         End If
     End Sub
@@ -1250,7 +1250,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
         ' Properties
         Me.WriteCommonProperties(element)
-        Me.WriteValue(IsShadowsProperty, element.HasMatchingAttribute.ToString)
+        Me.WriteValue(IsShadowsProperty, element.IsShadows.ToString)
         Me.WriteValue(NamespaceProperty, element.FullNamespaceName)
 
         ' MethodKind
@@ -1278,7 +1278,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         Me._writer.WriteEndElement()
 
         ' Image
-        Me.WriteImage(element.GetTypeInfo)
+        Me.WriteImage(element.GetGlyph)
 
     End Sub
 
@@ -1307,13 +1307,13 @@ Friend MustInherit Class ProjectStructureXmlWriter
         Me.WriteValue(InitExpressionProperty, element.GetInitializerText)
         Me.WriteValue(IsConstantProperty, element.IsConstantVariable.ToString)
         Me.WriteValue(IsStaticProperty, element.IsSharedMember.ToString)
-        Me.WriteValue(IsShadowsProperty, element.HasMatchingAttribute.ToString)
+        Me.WriteValue(IsShadowsProperty, element.IsShadows.ToString)
 
         ' End properties tag
         Me._writer.WriteEndElement()
 
         ' Image
-        Me.WriteImage(element.GetTypeInfo)
+        Me.WriteImage(element.GetGlyph)
 
     End Sub
 
@@ -1322,11 +1322,11 @@ Friend MustInherit Class ProjectStructureXmlWriter
         If Not (element Is Nothing) Then
 
             Me.WriteValue(IsStaticProperty, element.IsSharedMember.ToString)
-            Me.WriteValue(IsShadowsProperty, element.HasMatchingAttribute.ToString)
+            Me.WriteValue(IsShadowsProperty, element.IsShadows.ToString)
             Me.WriteValue(IsOverridableProperty, element.CanBeModified(Definitions.RefactorMode.a).ToString)
             Me.WriteValue(IsAbstractProperty, element.IsAbstractMember.ToString)
-            Me.WriteValue(IsOverridesProperty, element.HasAttributeModifier.ToString)
-            Me.WriteValue(IsNotOverridableProperty, element.HasImplementationModifier.ToString)
+            Me.WriteValue(IsOverridesProperty, element.IsOverrides.ToString)
+            Me.WriteValue(IsNotOverridableProperty, element.IsNotOverridable.ToString)
 
         End If
     End Sub
@@ -1390,7 +1390,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
         Me._writer.WriteEndElement()
 
         ' Image
-        Me.WriteImage(element.GetTypeInfo)
+        Me.WriteImage(element.GetGlyph)
 
     End Sub
 
@@ -1401,7 +1401,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
 
         ' Properties
         Me.WriteCommonProperties(element)
-        Me.WriteValue(ModifiersProperty, element.Tag)
+        Me.WriteValue(ModifiersProperty, element.Modifiers)
 
         ' End properties tag
         Me._writer.WriteEndElement()
@@ -1577,7 +1577,7 @@ Friend MustInherit Class ProjectStructureXmlWriter
     Private Sub WriteAccess(ByVal propertyName As String, ByVal access As AddInSupport.AccessLevel, ByVal language As ExecutionFlags)
         ' AccessLevel.a writes nothing.
         If access <> AddInSupport.AccessLevel.NotSet Then
-            Dim accessText As String = LanguageSyntax.ResolveContainerPrefix(access, language)
+            Dim accessText As String = LanguageSyntax.GetAccessModifier(access, language)
             Me.WriteValue(propertyName, accessText)
         End If
     End Sub

@@ -10,7 +10,7 @@ Friend Class PropertyItem
     Private ReadOnly _propertyKind As AddInSupport.PropertyKind
     Private ReadOnly _values As List(Of NameValuePair)
     Private ReadOnly _allowedValueKind As Definitions.ItemAccess
-    Private ReadOnly _flags As String
+    Private ReadOnly _valuesHeaderKey As String
 
     ''' <param name="noneText">Resource key of the header of the values' descriptions, or
     ''' "TextNone" when the values have no description.</param>
@@ -21,7 +21,7 @@ Friend Class PropertyItem
         _propertyKind = kind
         _values = values
         _allowedValueKind = access
-        _flags = noneText
+        _valuesHeaderKey = noneText
     End Sub
 
     Friend ReadOnly Property Name() As String
@@ -63,9 +63,9 @@ Friend Class PropertyItem
         End Get
     End Property
 
-    Friend ReadOnly Property Flags() As String
+    Friend ReadOnly Property ValuesHeaderKey() As String
         Get
-            Return _flags
+            Return _valuesHeaderKey
         End Get
     End Property
 

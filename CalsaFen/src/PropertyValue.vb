@@ -105,7 +105,7 @@ Friend Class PropertyValue
         Return New PropertyValue(host)
     End Function
 
-    Private Sub ReadElement(ByVal node As XmlNode) Implements IExportable.WriteNode
+    Private Sub ReadElement(ByVal node As XmlNode) Implements IExportable.ReadNode
         Load(node)
     End Sub
 

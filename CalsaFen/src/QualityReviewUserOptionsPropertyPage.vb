@@ -72,7 +72,7 @@ Partial Friend Class QualityReviewOptionsPage
     ''' Releases the list handler created by an earlier Connect, if any, before the page is set up
     ''' again.
     ''' </summary>
-    Private Sub ReleaseList() Implements ICommandHost.Initialize
+    Private Sub ReleaseList() Implements ICommandHost.Release
         If mList IsNot Nothing Then
             mList.Release()
         End If
@@ -109,7 +109,7 @@ Partial Friend Class QualityReviewOptionsPage
         ListViewHelper.AutoSizeColumns(Me.ReviewsListView)
     End Sub
 
-    Private ReadOnly Property HelpKeyword() As String Implements ICommandHost.Tooltip
+    Private ReadOnly Property HelpKeyword() As String Implements ICommandHost.HelpKeyword
         Get
             Return "Review_Quality"
         End Get

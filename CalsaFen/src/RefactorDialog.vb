@@ -53,7 +53,7 @@ Friend Class RefactorDialog
         _settings = settings
         _editorSettings = editorSettings
         _language = settings._document.GetProjectKind()
-        _options = FieldRefactorCommand.ResolveTypeInfo(host, _language)
+        _options = FieldRefactorCommand.GetLanguageOptions(host, _language)
         _convertField = settings._targetRange IsNot Nothing
 
         BuildControls(caption)
@@ -247,10 +247,10 @@ Friend Class RefactorDialog
 
     ''' <summary>
     ''' The name of the field behind a property, from the field naming option (see
-    ''' FieldRefactorCommand.Localize) and the type tag of the type.
+    ''' FieldRefactorCommand.BuildFieldName) and the type tag of the type.
     ''' </summary>
     Private Function ComposeFieldName(ByVal propertyName As String) As String
-        Return FieldRefactorCommand.Localize(_host, _options.PropertyFieldPrefix, propertyName, TypeTag())
+        Return FieldRefactorCommand.BuildFieldName(_host, _options.PropertyFieldPrefix, propertyName, TypeTag())
     End Function
 
     ''' <summary>

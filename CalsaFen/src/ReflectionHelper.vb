@@ -170,7 +170,7 @@ Friend Class ReflectionHelper
         ' Clear the combo
         comboItems.Clear()
 
-        For Each cls In host.GetStringResourceTables()
+        For Each cls In host.GetTypeKeywordTables()
             ' With ExecutionFlags.None every table is listed by full name. Otherwise the chosen
             ' value is listed, and tables whose value is empty are skipped.
             If elementToShow = ExecutionFlags.None Then

@@ -211,7 +211,7 @@ Partial Friend Class RegistryReviewRule
     ''' </summary>
     ''' <param name="xmlNode"></param>
     ''' <remarks></remarks>
-    Friend Sub WriteNode(ByVal xmlNode As XmlNode) Implements IExportable.WriteNode
+    Friend Sub ReadNode(ByVal xmlNode As XmlNode) Implements IExportable.ReadNode
         ' Reads the rule's fields from xmlNode. Missing elements fall back to an empty string, and
         ' Active falls back to True.
         Dim hiveName As String
@@ -271,7 +271,7 @@ Partial Friend Class RegistryReviewRule
     ''' condition is a fixed text; otherwise it reads as name, operator label and expected value.
     ''' The hive text stays Nothing for an unknown hive.
     ''' </summary>
-    Private Function GetItems() As Object() Implements IItemProvider.IsEnabled
+    Private Function GetItems() As Object() Implements IItemProvider.GetColumnValues
         Dim condition As String
         Dim registryHiveStr As String = Nothing
 

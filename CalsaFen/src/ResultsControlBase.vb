@@ -399,7 +399,7 @@ Friend MustInherit Class ResultsControlBase
     ''' <summary>
     ''' True once the user asked to cancel the run.
     ''' </summary>
-    Private ReadOnly Property CancelRequested As Boolean Implements IDisplaySettings.IsVisible
+    Private ReadOnly Property CancelRequested As Boolean Implements IDisplaySettings.CancelRequested
         Get
             Return _cancelRequested
         End Get
@@ -408,7 +408,7 @@ Friend MustInherit Class ResultsControlBase
     ''' <summary>
     ''' The position reached.
     ''' </summary>
-    Private Property ProgressPosition As Integer Implements IDisplaySettings.Width
+    Private Property ProgressPosition As Integer Implements IDisplaySettings.Position
         Get
             Return _progressValue
         End Get
@@ -421,7 +421,7 @@ Friend MustInherit Class ResultsControlBase
     ''' <summary>
     ''' The number of steps of the run.
     ''' </summary>
-    Private WriteOnly Property ProgressTotal As Integer Implements IDisplaySettings.Height
+    Private WriteOnly Property ProgressTotal As Integer Implements IDisplaySettings.Total
         Set(ByVal value As Integer)
             ProgressBar1.Maximum = Math.Max(1, value)
         End Set
@@ -430,7 +430,7 @@ Friend MustInherit Class ResultsControlBase
     ''' <summary>
     ''' The steps done so far.
     ''' </summary>
-    Private ReadOnly Property ProgressDone As Integer Implements IDisplaySettings.Depth
+    Private ReadOnly Property ProgressDone As Integer Implements IDisplaySettings.Done
         Get
             Return _progressValue
         End Get
@@ -447,7 +447,7 @@ Friend MustInherit Class ResultsControlBase
     ''' <summary>
     ''' The run ended.
     ''' </summary>
-    Private Sub EndProgress() Implements IDisplaySettings.Refresh
+    Private Sub EndProgress() Implements IDisplaySettings.EndProgress
         If _busy Then EndResults()
     End Sub
 

@@ -238,7 +238,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         If Not treeView Is Nothing AndAlso treeView.Nodes.Count > 0 Then
 
             ' select the node
-            ExpandNode(treeView.Nodes(0))
+            SelectAndShowNode(treeView.Nodes(0))
 
             ' puts focus on node
             treeView.Focus()
@@ -369,7 +369,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             RemoveResult(treeView, rootNode)
 
             If Not nextNode Is Nothing Then
-                ExpandNode(nextNode)
+                SelectAndShowNode(nextNode)
             End If
 
             Me.ResultsWindow().UpdateCommandStates()
@@ -380,7 +380,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
     End Sub
 
-    Protected Sub ExpandNode(ByVal treeNode As TreeNode)
+    Protected Sub SelectAndShowNode(ByVal treeNode As TreeNode)
 
         TreeViewHelper.SelectNodeAndShow(treeNode.TreeView, treeNode, Definitions.InsertScope.Refresh)
 
@@ -733,7 +733,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
         If Not treeNode Is Nothing Then
 
-            ExpandNode(treeNode)
+            SelectAndShowNode(treeNode)
 
             ' Locate result in the source code
             LocateResult(treeNode, NodeAction.Select)
@@ -811,7 +811,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
                         Else
 
-                            Dim treeNode As SymbolTreeNode = TreeViewHelper.AddNode(Me.Connect(), treeView, treeNodes, solutionName, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, reference, projectItem, codeElement, component, Definitions.ProjectKind2.Default, Definitions.InsertScope.Refresh, text, visibility, builder, tag)
+                            Dim treeNode As SymbolTreeNode = TreeViewHelper.AddNode(Me.Connect(), treeView, treeNodes, solutionName, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, reference, projectItem, codeElement, component, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh, text, visibility, builder, tag)
 
                             If Not treeNode Is Nothing Then
 
@@ -936,7 +936,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             ' is project item
         ElseIf Not projectItem Is Nothing Then
 
-            parentNode = TreeViewHelper.BuildItemNodeTree(Me.Connect(), treeView, projectItem, Definitions.ProjectKind2.Default, Definitions.InsertScope.Refresh, Me.CurrentOperation().ActionFlags(), Nothing, Nothing, Nothing, Nothing)
+            parentNode = TreeViewHelper.BuildItemNodeTree(Me.Connect(), treeView, projectItem, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh, Me.CurrentOperation().ActionFlags(), Nothing, Nothing, Nothing, Nothing)
             If parentNode Is Nothing Then
                 Me.Connect().ShowException(New ApplicationException("Could not add node for project item " & projectItem.Name()), "")
             End If
@@ -966,7 +966,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
                     Me.Connect().ShowException(New ApplicationException("Could not add node for references folder for project " & project.ProjectName()), "")
                 End If
             Else
-                parentNode = TreeViewHelper.BuildNodeTree(Me.Connect(), treeView, project, Definitions.ProjectKind2.Default, Definitions.InsertScope.Refresh)
+                parentNode = TreeViewHelper.BuildNodeTree(Me.Connect(), treeView, project, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
                     Me.Connect().ShowException(New ApplicationException("Could not add node for project " & project.ProjectName()), "")
                 End If
@@ -987,7 +987,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
         Else
 
-            parentNode = TreeViewHelper.BuildSolutionTree(Me.Connect(), treeView, Definitions.ProjectKind2.Default, Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildSolutionTree(Me.Connect(), treeView, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
                 Me.Connect().ShowException(New ApplicationException("Could not add node for solution"), "")
             End If

@@ -55,7 +55,7 @@ Friend Class ReviewDialog
 
         _list.Items.Clear()
         For Each review As RegistryReviewRule In failedReviews
-            Dim cells As Object() = DirectCast(review, IItemProvider).IsEnabled()
+            Dim cells As Object() = DirectCast(review, IItemProvider).GetColumnValues()
             Dim row As New ListViewItem(Convert.ToString(cells(0)))
             For i As Integer = 1 To cells.Length - 1
                 row.SubItems.Add(Convert.ToString(cells(i)))

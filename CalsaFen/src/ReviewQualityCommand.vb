@@ -628,7 +628,7 @@ Friend NotInheritable Class ReviewQualityCommand
                         Select Case kind
                             Case AddInSupport.DeclarationKind.Method
                                 MyBase.SetStatusText(Host.GetString("TextReviewing", New String() {methodContentsText, elementName}))
-                                children = element.GetNestedMembers(state, ElementCache, Definitions.DeclarationRole.Any)
+                                children = element.GetLocalDeclarations(state, ElementCache, Definitions.DeclarationRole.Any)
                                 If children IsNot Nothing AndAlso children.Count <> 0 Then
                                     ' Method contents are gathered with the current review
                                     ' state and ElementCache. They are reviewed with a 0,0
@@ -735,11 +735,11 @@ Friend NotInheritable Class ReviewQualityCommand
 
         If projects IsNot Nothing Then
             For Each project In projects
-                ' Web and Silverlight projects are left out of the project-level passes.
-                If Not project.IsWebOrSilverlight Then
+                ' Solution items and miscellaneous files are left out of the project-level passes.
+                If Not project.IsSolutionItemsOrMiscFiles Then
                     result.Add(project)
                 End If
-                ' Child projects are always visited, even under an excluded web or Silverlight
+                ' Child projects are always visited, even under an excluded
                 ' project. Parents come before their children, depth first.
                 CollectProjects(project.ChildProjects, result)
             Next

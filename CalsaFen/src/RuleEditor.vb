@@ -138,7 +138,7 @@ Friend Class RuleEditor
         If Not Manager.IsLoaded(rule) Then Return Nothing
         rule.SetId(_idBox.Text)
         rule.SetDescription(_descriptionBox.Text)
-        rule.IsEnabled(_activeBox.Checked)
+        rule.SetActive(_activeBox.Checked)
         Return rule
     End Function
 

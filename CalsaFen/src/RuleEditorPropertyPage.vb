@@ -34,7 +34,7 @@ Partial Friend Class RuleEditorPropertyPage
             Definitions.ConditionFlags.PropertyEditor Or Definitions.ConditionFlags.OperatorEditor Or Definitions.ConditionFlags.Value _
             Or Definitions.ConditionFlags.[Not] Or Definitions.ConditionFlags.[And] Or Definitions.ConditionFlags.[Or] _
             Or Definitions.ConditionFlags.Parentheses)
-        ComboBoxHelper2.FillGenderOptions(_extension, CollectionItemOperator, AddInSupport.CaseMode.Lower)
+        ComboBoxHelper2.FillConditionsOperatorOptions(_extension, CollectionItemOperator, AddInSupport.CaseMode.Lower)
         ComboBoxHelper2.FillByCategory(_extension, CollectionCountOperator, AddInSupport.PropertyKind.Number)
 
         Return success
@@ -69,7 +69,7 @@ Partial Friend Class RuleEditorPropertyPage
             ' Object properties
 
             programmingRule = DirectCast(item, ObjectPropertiesConditionCheck)
-            success = ObjectConditionEditor.ApplyCondition(programmingRule.IsEnabled, isNew, Nothing)
+            success = ObjectConditionEditor.ApplyCondition(programmingRule.Condition, isNew, Nothing)
 
         ElseIf TypeOf item Is CollectionCountRule Then
             ' Collection count
@@ -78,11 +78,11 @@ Partial Friend Class RuleEditorPropertyPage
 
             condition = DirectCast(item, CollectionCountRule)
             success = ComboBoxHelper2.SelectByObjectValue(_extension, CollectionCountOperator, CollectionCountRadio.Text, _
-                condition.IsEnabled.ComparisonOperator, Definitions.CommandBarLookupError.ShowMessage)
+                condition.Condition.ComparisonOperator, Definitions.CommandBarLookupError.ShowMessage)
             ' The stored count must lie within the box's Minimum and Maximum. The designer leaves
             ' these at the NumericUpDown defaults of 0 and 100, and assigning a value outside that
             ' range throws.
-            CollectionCountBox.Value = CInt(condition.IsEnabled.Values.SingleValue.Value)
+            CollectionCountBox.Value = CInt(condition.Condition.Values.SingleValue.Value)
 
         ElseIf TypeOf item Is CollectionItemRule Then
             ' Collection item conditions
@@ -90,7 +90,7 @@ Partial Friend Class RuleEditorPropertyPage
             CollectionItemRadio.Checked = True
 
             collectionItemCondition = DirectCast(item, CollectionItemRule)
-            CollectionEditor.FillCollectionTreeview(collectionItemCondition.Level)
+            CollectionEditor.FillCollectionTreeview(collectionItemCondition.Conditions)
 
             success = ComboBoxHelper2.SelectByObjectValue(_extension, CollectionItemOperator, _
                 CollectionItemRadio.Text, collectionItemCondition.IsEnabled, Definitions.CommandBarLookupError.ShowMessage)
@@ -107,7 +107,7 @@ Partial Friend Class RuleEditorPropertyPage
             _extension.ThemeManager.SetControlEnabled(CollectionItemOperator, False)
             _extension.ThemeManager.SetControlEnabled(CollectionItemLabel, False)
 
-            CollectionEditor.ShowNewSimpleItemDialog(False)
+            CollectionEditor.SetEditable(False)
         End If
 
         Return success
@@ -146,7 +146,7 @@ Partial Friend Class RuleEditorPropertyPage
             ' Object properties
 
             Dim condition As ObjectPropertiesConditionCheck = DirectCast(item, ObjectPropertiesConditionCheck)
-            success = ObjectConditionEditor.CommitCondition(condition.IsEnabled)
+            success = ObjectConditionEditor.CommitCondition(condition.Condition)
 
         ElseIf TypeOf item Is CollectionCountRule Then
             ' Collection count
@@ -155,10 +155,10 @@ Partial Friend Class RuleEditorPropertyPage
             ' An operator must be selected; with none, operatorItem is Nothing and reading its
             ' Value throws.
             Dim operatorItem As NameValuePair = CType(CollectionCountOperator.SelectedItem, NameValuePair)
-            condition.IsEnabled.ComparisonOperator = CType(CInt(operatorItem.Value), AddInSupport.CountOperatorKind)
+            condition.Condition.ComparisonOperator = CType(CInt(operatorItem.Value), AddInSupport.CountOperatorKind)
             ' Data and Text are kept in step: a box value of 5 stores Data 5 and Text "5".
-            condition.IsEnabled.Values.SingleValue.Value = Convert.ToInt32(CollectionCountBox.Value)
-            condition.IsEnabled.Values.SingleValue.Text = condition.IsEnabled.Values.SingleValue.Value.ToString()
+            condition.Condition.Values.SingleValue.Value = Convert.ToInt32(CollectionCountBox.Value)
+            condition.Condition.Values.SingleValue.Text = condition.Condition.Values.SingleValue.Value.ToString()
 
             success = True
 
@@ -168,7 +168,7 @@ Partial Friend Class RuleEditorPropertyPage
             Dim condition As CollectionItemRule = DirectCast(item, CollectionItemRule)
             Dim operatorItem As NameValuePair = CType(CollectionItemOperator.SelectedItem, NameValuePair)
             condition.ItemsOperator = CType(CInt(operatorItem.Value), AddInSupport.ConditionsOperator)
-            CollectionEditor.FilterCollectionItems(condition.Level, Definitions.ItemRemoval.None)
+            CollectionEditor.FilterCollectionItems(condition.Conditions, Definitions.ItemRemoval.None)
 
             success = True
         End If
@@ -332,7 +332,7 @@ Partial Friend Class RuleEditorPropertyPage
             CollectionEditor.ClearTree()
         End If
 
-        CollectionEditor.ShowNewSimpleItemDialog(value)
+        CollectionEditor.SetEditable(value)
     End Sub
 
     ''' <summary>
@@ -360,7 +360,7 @@ Partial Friend Class RuleEditorPropertyPage
         Return nextKind
     End Function
 
-    Private Sub CollectionEditor_PropertiesRequired(ByVal sender As Object, ByVal e As Definitions.PropertySpecEventArgs, ByRef properties As Object) Handles CollectionEditor.ItemAction
+    Private Sub CollectionEditor_PropertiesRequired(ByVal sender As Object, ByVal e As Definitions.ItemActionKind, ByRef properties As Object) Handles CollectionEditor.ItemAction
         ' Item conditions list the properties of the item kind, e.g. Project for Projects.
         Dim propertyType As Definitions.RuleKind = GetItemKind(_type)
         properties = RuleNode.GetRuleProperties(_extension, propertyType, "", "")

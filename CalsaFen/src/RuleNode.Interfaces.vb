@@ -9,7 +9,7 @@ Partial Friend MustInherit Class RuleNode
             Return GetActive()
         End Get
         Set(ByVal value As Boolean)
-            IsEnabled(value)
+            SetActive(value)
         End Set
     End Property
 

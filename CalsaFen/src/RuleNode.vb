@@ -180,7 +180,7 @@ Partial Friend MustInherit Class RuleNode
 
     ' Methods
     Protected MustOverride Function Value() As Integer
-    Protected MustOverride Sub WriteNode(ByVal node As XmlNode)
+    Protected MustOverride Sub ReadNode(ByVal node As XmlNode)
     Protected MustOverride Sub WriteTo(ByVal writer As XmlTextWriter)
 
     Protected Sub New(ByVal host As AddInHost, ByVal xmlName As String)
@@ -196,7 +196,7 @@ Partial Friend MustInherit Class RuleNode
         Return m_Active
     End Function
 
-    Friend Sub IsEnabled(ByVal value As Boolean)
+    Friend Sub SetActive(ByVal value As Boolean)
         m_Active = value
     End Sub
 
@@ -251,7 +251,7 @@ Partial Friend MustInherit Class RuleNode
     ''' <summary>
     ''' Returns the rule's own list, so callers that add or remove conditions change this rule.
     ''' </summary>
-    Friend Function Order() As List(Of WhenCondition)
+    Friend Function GetConditions() As List(Of WhenCondition)
         Return m_Conditions
     End Function
 
@@ -318,10 +318,10 @@ Partial Friend MustInherit Class RuleNode
         Return result
     End Function
 
-    Friend Sub ReadProperties(ByVal node As XmlNode) Implements IExportable.WriteNode
+    Friend Sub ReadProperties(ByVal node As XmlNode) Implements IExportable.ReadNode
 
         ' A missing Active attribute means the rule is active. Missing text attributes become "".
-        Me.IsEnabled(OptionsPageBase.ReadValue(node, cActiveProperty, True))
+        Me.SetActive(OptionsPageBase.ReadValue(node, cActiveProperty, True))
         Me.SetId(OptionsPageBase.ReadValue(node, cRuleIdProperty, ""))
         Me.SetDescription(OptionsPageBase.ReadValue(node, cDescriptionProperty, ""))
 
@@ -338,11 +338,11 @@ Partial Friend MustInherit Class RuleNode
         ' An unknown operator string becomes Unknown, and EvaluateAll then fails for any rule that
         ' has conditions.
         Me.SetConditionsOperator(Me.ParseConditionsOperator(conditionsOperator))
-        FilterHelper.LoadChildItems(m_Host, ExecutionFlags.Option1, node, Me.Order(), cWhenConditionsProperty, New CollectionEditorControl.NodeItemFactory(AddressOf WhenCondition.Create))
+        FilterHelper.LoadChildItems(m_Host, ExecutionFlags.Option1, node, Me.GetConditions(), cWhenConditionsProperty, New CollectionEditorControl.NodeItemFactory(AddressOf WhenCondition.Create))
 
-        ' The derived class's WriteNode gets the node last, after the shared fields and conditions
+        ' The derived class's ReadNode gets the node last, after the shared fields and conditions
         ' are set.
-        Me.WriteNode(node)
+        Me.ReadNode(node)
     End Sub
 
     Friend Sub WriteProperties(ByVal writer As XmlTextWriter) Implements IExportable.WriteTo
@@ -364,7 +364,7 @@ Partial Friend MustInherit Class RuleNode
         Dim conditionsOperator As String = Me.ConditionsOperatorName(Me.GetConditionsOperator())
         OptionsPageBase.WriteValue(writer, cWhenConditionsOperatorProperty, conditionsOperator)
 
-        FilterHelper.WriteItems(writer, Me.Order(), cWhenConditionsProperty)
+        FilterHelper.WriteItems(writer, Me.GetConditions(), cWhenConditionsProperty)
 
         OptionsPageBase.WriteValue(writer, cExplanationProperty, Me.GetExplanation())
         OptionsPageBase.WriteValue(writer, cHowToFixProperty, Me.GetHowToFix())
@@ -856,7 +856,7 @@ Partial Friend MustInherit Class RuleNode
         If element IsNot Nothing Then
             Select Case name
                 Case cElementIsDefaultProperty
-                    result = element.HasSpecifierKeyword()
+                    result = element.HasDefaultOrVolatileModifier()
 
                 Case cElementOverrideKindProperty
                     ' The checks run in this order and the first true one wins. An element that
@@ -865,13 +865,13 @@ Partial Friend MustInherit Class RuleNode
                     ' EnvDTE80.vsCMOverrideKind, so they have to follow that enum's numbering.
                     If element.IsAbstractMember() Then
                         result = 1
-                    ElseIf element.HasMatchingAttribute() Then
+                    ElseIf element.IsShadows() Then
                         result = 8
-                    ElseIf element.HasAttributeModifier() Then
+                    ElseIf element.IsOverrides() Then
                         result = 4
                     ElseIf element.CanBeModified(Definitions.RefactorMode.None) Then
                         result = 2
-                    ElseIf element.HasImplementationModifier() Then
+                    ElseIf element.IsNotOverridable() Then
                         result = 16
                     Else
                         result = 0
@@ -1406,49 +1406,49 @@ Partial Friend MustInherit Class RuleNode
         ' attach to their project.
         Select Case kind
             Case Definitions.RuleKind.VisualStudioProperties, Definitions.RuleKind.SolutionProperties, Definitions.RuleKind.SolutionFolderCollection, Definitions.RuleKind.ProjectCollection
-                result = review.Operation.GetState.AddSolutionNode(review.Name, message, Me)
+                result = review.Operation.ResultsTree.AddSolutionNode(review.Name, message, Me)
 
             Case Definitions.RuleKind.SolutionFolderProperties
-                result = review.Operation.GetState.AddProjectNode(review.Name, project, message, Me)
+                result = review.Operation.ResultsTree.AddProjectNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.SolutionBuildConfigurationNameCollection
-                result = review.Operation.GetState.AddSolutionConfigurationsNode(review.Name, message, Me)
+                result = review.Operation.ResultsTree.AddSolutionConfigurationsNode(review.Name, message, Me)
 
             Case Definitions.RuleKind.SolutionBuildConfigurationName
-                result = review.Operation.GetState.AddSolutionConfigurationNode(review.Name, solutionConfigurationName, message, Me)
+                result = review.Operation.ResultsTree.AddSolutionConfigurationNode(review.Name, solutionConfigurationName, message, Me)
 
             Case Definitions.RuleKind.SolutionBuildPlatformNameCollection
-                result = review.Operation.GetState.AddSolutionPlatformsNode(review.Name, message, Me)
+                result = review.Operation.ResultsTree.AddSolutionPlatformsNode(review.Name, message, Me)
 
             Case Definitions.RuleKind.SolutionBuildPlatformName
-                result = review.Operation.GetState.AddSolutionPlatformNode(review.Name, solutionPlatformName, message, Me)
+                result = review.Operation.ResultsTree.AddSolutionPlatformNode(review.Name, solutionPlatformName, message, Me)
 
             Case Definitions.RuleKind.ProjectProperties, Definitions.RuleKind.ProjectFolderCollection, Definitions.RuleKind.FileCollection
-                result = review.Operation.GetState.AddProjectNode(review.Name, project, message, Me)
+                result = review.Operation.ResultsTree.AddProjectNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildConfigurationNameCollection
-                result = review.Operation.GetState.AddProjectConfigurationsNode(review.Name, project, message, Me)
+                result = review.Operation.ResultsTree.AddProjectConfigurationsNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildConfigurationName
-                result = review.Operation.GetState.AddProjectConfigurationNode(review.Name, project, projectConfigurationName, message, Me)
+                result = review.Operation.ResultsTree.AddProjectConfigurationNode(review.Name, project, projectConfigurationName, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildPlatformNameCollection
-                result = review.Operation.GetState.AddProjectPlatformsNode(review.Name, project, message, Me)
+                result = review.Operation.ResultsTree.AddProjectPlatformsNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildPlatformName
-                result = review.Operation.GetState.AddProjectPlatformNode(review.Name, project, projectPlatformName, message, Me)
+                result = review.Operation.ResultsTree.AddProjectPlatformNode(review.Name, project, projectPlatformName, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildConfigurationCollection
-                result = review.Operation.GetState.AddConfigurationRowsNode(review.Name, project, message, Me)
+                result = review.Operation.ResultsTree.AddConfigurationRowsNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.ProjectBuildConfigurationProperties
-                result = review.Operation.GetState.AddConfigurationRowNode(review.Name, project, projectConfigurationName, projectPlatformName, message, Me)
+                result = review.Operation.ResultsTree.AddConfigurationRowNode(review.Name, project, projectConfigurationName, projectPlatformName, message, Me)
 
             Case Definitions.RuleKind.ReferenceCollection
-                result = review.Operation.GetState.AddReferencesNode(review.Name, project, message, Me)
+                result = review.Operation.ResultsTree.AddReferencesNode(review.Name, project, message, Me)
 
             Case Definitions.RuleKind.ReferenceProperties
-                result = review.Operation.GetState.AddReferenceResult(review.Name, project, reference, message, Me)
+                result = review.Operation.ResultsTree.AddReferenceResult(review.Name, project, reference, message, Me)
 
             Case Definitions.RuleKind.FileProperties
                 ' With matched text, the node points at the match inside the file. Without it, the
@@ -1465,22 +1465,22 @@ Partial Friend MustInherit Class RuleNode
                         ' the selection runs from 11 to 16.
                         startPoint.MoveToAbsoluteOffset(startPoint.AbsoluteCharOffset + matchOffset)
                         endPoint.MoveToAbsoluteOffset(startPoint.AbsoluteCharOffset + matchedText.Length)
-                        result = review.Operation.GetState.AddTextResult(review.Name, item, element, message, Definitions.CommandVisibility.Default, matchedText, startPoint.Line, startPoint.LineCharOffset, endPoint.Line, endPoint.LineCharOffset, Nothing, Me)
+                        result = review.Operation.ResultsTree.AddTextResult(review.Name, item, element, message, Definitions.CommandVisibility.Default, matchedText, startPoint.Line, startPoint.LineCharOffset, endPoint.Line, endPoint.LineCharOffset, Nothing, Me)
                     End If
                 Else
-                    result = review.Operation.GetState.AddProjectItemResult(review.Name, item, scope, message, Me)
+                    result = review.Operation.ResultsTree.AddProjectItemResult(review.Name, item, scope, message, Me)
                 End If
 
             Case Definitions.RuleKind.ProjectFolderProperties
-                result = review.Operation.GetState.AddProjectItemResult(review.Name, item, scope, message, Me)
+                result = review.Operation.ResultsTree.AddProjectItemResult(review.Name, item, scope, message, Me)
 
             Case Definitions.RuleKind.FormProperties, Definitions.RuleKind.ControlCollection
                 ' A designer is required here. FormProperties and ControlCollection results point
                 ' at its root component.
-                result = review.Operation.GetState.AddControlResult(review.Name, item, designer.RootComponent(), message, Me)
+                result = review.Operation.ResultsTree.AddControlResult(review.Name, item, designer.RootComponent(), message, Me)
 
             Case Definitions.RuleKind.ControlProperties, Definitions.RuleKind.SpecificControlProperties
-                result = review.Operation.GetState.AddControlResult(review.Name, item, control, message, Me)
+                result = review.Operation.ResultsTree.AddControlResult(review.Name, item, control, message, Me)
 
             Case Definitions.RuleKind.CodeElementProperties, Definitions.RuleKind.NamespaceProperties, Definitions.RuleKind.ClassProperties,
                  Definitions.RuleKind.ClassConstantProperties, Definitions.RuleKind.ClassFieldProperties, Definitions.RuleKind.ModuleProperties,
@@ -1490,7 +1490,7 @@ Partial Friend MustInherit Class RuleNode
                  Definitions.RuleKind.EventProperties, Definitions.RuleKind.PropertyProperties, Definitions.RuleKind.MethodProperties,
                  Definitions.RuleKind.MethodConstantProperties, Definitions.RuleKind.MethodVariableProperties, Definitions.RuleKind.ParameterCollection,
                  Definitions.RuleKind.ParameterProperties, Definitions.RuleKind.AttributeProperties
-                result = review.Operation.GetState.AddCodeElementResult(review.Name, item, element, message, Me)
+                result = review.Operation.ResultsTree.AddCodeElementResult(review.Name, item, element, message, Me)
 
             Case Else
                 ' Every kind not handled above throws, including None, AnyItemProperties and the

@@ -45,7 +45,7 @@ Friend Class SelectionDialog
         For Each item As T In items
             Dim values() As Object
             If TypeOf item Is IItemProvider Then
-                values = DirectCast(item, IItemProvider).IsEnabled()
+                values = DirectCast(item, IItemProvider).GetColumnValues()
             Else
                 values = New Object() {item}
             End If

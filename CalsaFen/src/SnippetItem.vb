@@ -56,7 +56,7 @@ Friend Class SnippetItem
         End Get
     End Property
 
-    Private Sub WriteNode(ByVal node As XmlNode) Implements IExportable.WriteNode
+    Private Sub ReadNode(ByVal node As XmlNode) Implements IExportable.ReadNode
         MyBase.Load(node)
         _folder = ReadString(node, _nodeFolder, _folder)
     End Sub
@@ -76,7 +76,7 @@ Friend Class SnippetItem
         Return other IsNot Nothing AndAlso other.Name = Me.Name AndAlso other.Language = Me.Language AndAlso String.Compare(other._folder, Me._folder, StringComparison.OrdinalIgnoreCase) = 0
     End Function
 
-    Private Function GetItems() As Object() Implements IItemProvider.IsEnabled
+    Private Function GetItems() As Object() Implements IItemProvider.GetColumnValues
         Return New Object() {Me.Name, Me.LanguageName, Me.CommandName, Me.ExpansionKeyword}
     End Function
 

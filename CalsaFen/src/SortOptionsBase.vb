@@ -141,14 +141,14 @@ Friend MustInherit Class SortOptionsBase
             Case AddInSupport.ChildContextKind.ccfNotReadOnly : Res = Not Var.HasConstModifier
             Case AddInSupport.ChildContextKind.ccfVirtual : Res = Var.HasInheritanceModifier
             Case AddInSupport.ChildContextKind.ccfNotVirtual : Res = Not Var.HasInheritanceModifier
-            Case AddInSupport.ChildContextKind.ccfVolatile : Res = Var.HasSpecifierKeyword
-            Case AddInSupport.ChildContextKind.ccfNotVolatile : Res = Not Var.HasSpecifierKeyword
+            Case AddInSupport.ChildContextKind.ccfVolatile : Res = Var.HasDefaultOrVolatileModifier
+            Case AddInSupport.ChildContextKind.ccfNotVolatile : Res = Not Var.HasDefaultOrVolatileModifier
             Case AddInSupport.ChildContextKind.ccfPropertyWithGetAndSet : Res = Var.IsReadWriteProperty
             Case AddInSupport.ChildContextKind.ccfPropertyWithOnlySet : Res = Var.IsWriteOnlyProperty
             ' False when the member is write-only or read-write.
             Case AddInSupport.ChildContextKind.ccfPropertyWithOnlyGet : Res = Not (Var.IsWriteOnlyProperty OrElse Var.IsReadWriteProperty)
-            Case AddInSupport.ChildContextKind.ccfWithEvents : Res = Var.IsEditableMember
-            Case AddInSupport.ChildContextKind.ccfNotWithEvents : Res = Not Var.IsEditableMember
+            Case AddInSupport.ChildContextKind.ccfWithEvents : Res = Var.IsWithEventsField
+            Case AddInSupport.ChildContextKind.ccfNotWithEvents : Res = Not Var.IsWithEventsField
             ' True only for the three returning member kinds; any other member kind leaves Res
             ' False.
             Case AddInSupport.ChildContextKind.ccfMethodWithReturnType
@@ -161,8 +161,8 @@ Friend MustInherit Class SortOptionsBase
                     Case AddInSupport.MemberRole.Sub, AddInSupport.MemberRole.DelegateSub, AddInSupport.MemberRole.DeclareSub
                         Res = True
                 End Select
-            Case AddInSupport.ChildContextKind.ccfPartial : Res = Var.HasMatchingAttribute
-            Case AddInSupport.ChildContextKind.ccfNotPartial : Res = Not Var.HasMatchingAttribute
+            Case AddInSupport.ChildContextKind.ccfPartial : Res = Var.IsShadows
+            Case AddInSupport.ChildContextKind.ccfNotPartial : Res = Not Var.IsShadows
             Case AddInSupport.ChildContextKind.ccfEventHandler : Res = Var.IsEventHandler
             Case AddInSupport.ChildContextKind.ccfNotEventHandler : Res = Not Var.IsEventHandler
             Case AddInSupport.ChildContextKind.ccfGeneric : Res = Var.IsGenericElement
@@ -171,22 +171,22 @@ Friend MustInherit Class SortOptionsBase
             Case AddInSupport.ChildContextKind.ccfNotOverloaded : Res = Not Var.IsOverloadedMember
             Case AddInSupport.ChildContextKind.ccfExtern : Res = Var.HasDllImportAttribute
             Case AddInSupport.ChildContextKind.ccfNotExtern : Res = Not Var.HasDllImportAttribute
-            Case AddInSupport.ChildContextKind.ccfAutoProperty : Res = Var.IsPropertyElement
-            Case AddInSupport.ChildContextKind.ccfNotAutoProperty : Res = Not Var.IsPropertyElement
+            Case AddInSupport.ChildContextKind.ccfAutoProperty : Res = Var.IsAutoProperty
+            Case AddInSupport.ChildContextKind.ccfNotAutoProperty : Res = Not Var.IsAutoProperty
             Case AddInSupport.ChildContextKind.ccfShadows : Res = Var.HasNewModifier
             Case AddInSupport.ChildContextKind.ccfNotShadows : Res = Not Var.HasNewModifier
             Case AddInSupport.ChildContextKind.ccfAbstract : Res = Var.IsAbstractMember
             Case AddInSupport.ChildContextKind.ccfNotAbstract : Res = Not Var.IsAbstractMember
-            Case AddInSupport.ChildContextKind.ccfDefault : Res = Var.HasPrimaryModifier
-            Case AddInSupport.ChildContextKind.ccfNotDefault : Res = Not Var.HasPrimaryModifier
+            Case AddInSupport.ChildContextKind.ccfDefault : Res = Var.IsDefaultProperty
+            Case AddInSupport.ChildContextKind.ccfNotDefault : Res = Not Var.IsDefaultProperty
             Case AddInSupport.ChildContextKind.ccfAbstractClass : Res = Var.IsAbstractMember
             Case AddInSupport.ChildContextKind.ccfNotAbstractClass : Res = Not Var.IsAbstractMember
             Case AddInSupport.ChildContextKind.ccfFinal : Res = Var.CanBeModified(Definitions.RefactorMode.IsByVal)
             Case AddInSupport.ChildContextKind.ccfNotFinal : Res = Not Var.CanBeModified(Definitions.RefactorMode.IsByVal)
-            Case AddInSupport.ChildContextKind.ccfDeclare : Res = Var.HasAttributeModifier
-            Case AddInSupport.ChildContextKind.ccfNotDeclare : Res = Not Var.HasAttributeModifier
-            Case AddInSupport.ChildContextKind.ccfSealed : Res = Var.HasImplementationModifier
-            Case AddInSupport.ChildContextKind.ccfNotSealed : Res = Not Var.HasImplementationModifier
+            Case AddInSupport.ChildContextKind.ccfDeclare : Res = Var.IsOverrides
+            Case AddInSupport.ChildContextKind.ccfNotDeclare : Res = Not Var.IsOverrides
+            Case AddInSupport.ChildContextKind.ccfSealed : Res = Var.IsNotOverridable
+            Case AddInSupport.ChildContextKind.ccfNotSealed : Res = Not Var.IsNotOverridable
         End Select
 
         Return Res
@@ -210,7 +210,7 @@ Friend MustInherit Class SortOptionsBase
             Case AddInSupport.DeclarationKind.Property
                 ' A property named like its parent type counts as DefaultProperty, so it can be
                 ' ordered apart from other properties.
-                If Var.IsNamedLikeParentType Then
+                If Var.IsIndexer Then
                     Res = AddInSupport.CodeElementKind.DefaultProperty
                 Else
                     Res = AddInSupport.CodeElementKind.Property

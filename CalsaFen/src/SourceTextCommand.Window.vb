@@ -5,7 +5,7 @@ Partial Friend MustInherit Class TextCommandBase
     ''' </summary>
     Friend Sub Show(ByVal activation As Definitions.WindowActivation)
         If EnsureInitialized() Then
-            Me.Host.ShowToolWindow(Me.GetCommand)
+            Me.Host.ShowToolWindow(Me.ResultsControl)
         End If
     End Sub
 
@@ -15,7 +15,7 @@ Partial Friend MustInherit Class TextCommandBase
     ''' </summary>
     Protected Sub SetProgressStyle(ByVal style As Definitions.ProgressStyle)
         If style = Definitions.ProgressStyle.Detailed AndAlso EnsureInitialized() Then
-            SetProgressDisplay(DirectCast(Me.GetCommand, IDisplaySettings))
+            SetProgressDisplay(DirectCast(Me.ResultsControl, IDisplaySettings))
         End If
     End Sub
 

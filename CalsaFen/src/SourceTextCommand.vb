@@ -70,7 +70,7 @@ Partial Friend MustInherit Class TextCommandBase
     ''' Disposes the current command control.
     ''' </summary>
     Protected Overrides Sub OnCleanup()
-        ' The control is set to Nothing after disposal, so GetCommand returns Nothing from
+        ' The control is set to Nothing after disposal, so ResultsControl returns Nothing from
         ' then on.
         If _commandControl IsNot Nothing Then
             _commandControl.Dispose()
@@ -141,7 +141,7 @@ Partial Friend MustInherit Class TextCommandBase
     ''' <summary>
     ''' Gets the results control of the command.
     ''' </summary>
-    Friend ReadOnly Property GetCommand() As ResultsControlBase
+    Friend ReadOnly Property ResultsControl() As ResultsControlBase
         Get
             Return _commandControl
         End Get
@@ -359,7 +359,7 @@ Partial Friend MustInherit Class TextCommandBase
             argsString = Me.Host.GetString("TextCommandShowWindow", New String() {StringHelpers.RemoveAccelerators(captionString)})
             ' The control is also cast to UserControl here and to IDisplaySettings below, so
             ' the target type must implement both.
-            If Me.Host.CreateToolWindow(DirectCast(_commandControl, System.Windows.Forms.UserControl), _commandName, argsString, Me.MaxAttempts, Definitions.ToolWindowKind.b) Then
+            If Me.Host.CreateToolWindow(DirectCast(_commandControl, System.Windows.Forms.UserControl), _commandName, argsString, Me.ImageId, Definitions.ToolWindowKind.b) Then
                 SetProgressDisplay(DirectCast(_commandControl, IDisplaySettings))
 
                 ' This is set only after the host accepts the window, so a refused window is
@@ -389,7 +389,7 @@ Friend MustInherit Class GuardedTextCommand
     Protected Overrides Sub ExecuteCommand(ByVal context As ContextualOperation, ByVal command As CodeCommand, ByVal reason As Definitions.ActivationReason, ByRef cancel As Boolean)
         ' This only caches the results tree and does no other work. If the control is not a
         ' ResultsTreeViewNoTabs, the cast throws, and RunCommand logs it and cancels.
-        _window = DirectCast(Me.GetCommand, ResultsTreeViewNoTabs)
+        _window = DirectCast(Me.ResultsControl, ResultsTreeViewNoTabs)
     End Sub
 
     ''' <summary>
@@ -415,7 +415,7 @@ Friend MustInherit Class GuardedTextCommand
     ''' <summary>
     ''' This returns Nothing until ExecuteCommand has run once.
     ''' </summary>
-    Friend ReadOnly Property GetState() As ResultsTreeViewNoTabs
+    Friend ReadOnly Property ResultsTree() As ResultsTreeViewNoTabs
         Get
             Return _window
         End Get

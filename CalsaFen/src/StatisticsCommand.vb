@@ -89,7 +89,7 @@ Friend NotInheritable Class StatisticsCommand
         If item IsNot Nothing Then
             counts = New StatisticsCounts
             Dim node As ProjectNode = DirectCast(result, ProjectNode)
-            counts.Mode = 1
+            counts.FileCount = 1
 
             'Count the number of lines, blank lines and comments
             If startPoint IsNot Nothing And endPoint IsNot Nothing Then
@@ -164,7 +164,7 @@ Friend NotInheritable Class StatisticsCommand
     Protected Overrides Sub ExecuteCommand(ByVal operation As ContextualOperation, ByVal result As CodeCommand, ByVal reason As Definitions.ActivationReason, ByRef cancel As Boolean)
         ' The pane is fetched on every run. While it is Nothing, every Add* helper returns
         ' Nothing, so cancel is set.
-        m_frmCodeStatistics = DirectCast(Me.GetCommand(), StatisticsResultPane)
+        m_frmCodeStatistics = DirectCast(Me.ResultsControl(), StatisticsResultPane)
         If AddSolutionItem(Me.Host.SolutionManager()) Is Nothing Then
             cancel = True
         End If
@@ -250,25 +250,25 @@ Friend NotInheritable Class StatisticsCommand
                     Case AddInSupport.DeclarationKind.[Namespace]
                         hasChildren = True
                     Case AddInSupport.DeclarationKind.[Class]
-                        counts.ErrorCount += 1
+                        counts.ClassCount += 1
                         hasChildren = True
                     Case AddInSupport.DeclarationKind.[Structure]
-                        counts.MessageCount += 1
+                        counts.StructureCount += 1
                         hasChildren = True
                     Case AddInSupport.DeclarationKind.[Interface]
-                        counts.TaskCount += 1
+                        counts.InterfaceCount += 1
                         hasChildren = True
                     Case AddInSupport.DeclarationKind.Method, AddInSupport.DeclarationKind.ExternalDeclaration
-                        counts.HintCount += 1
+                        counts.MethodCount += 1
                     Case AddInSupport.DeclarationKind.[Property]
-                        counts.NoteCount += 1
+                        counts.PropertyCount += 1
                     Case AddInSupport.DeclarationKind.[Module]
-                        counts.WarningCount += 1
+                        counts.ModuleCount += 1
                         hasChildren = True
                     Case AddInSupport.DeclarationKind.[Enum]
-                        counts.OtherCount += 1
+                        counts.EnumCount += 1
                     Case AddInSupport.DeclarationKind.[Delegate]
-                        counts.UnknownCount += 1
+                        counts.DelegateCount += 1
                 End Select
                 If hasChildren Then
                     ' Direct children only; the recursion reaches deeper levels.

@@ -268,7 +268,7 @@ Friend NotInheritable Class StatisticsResultPane
             Try
                 ' Web and Silverlight projects are shown as folders with an image from their
                 ' target code. Other projects use the framework code as image index.
-                If project.IsWebOrSilverlight Then
+                If project.IsSolutionItemsOrMiscFiles Then
                     itemId = project.GetTargetCode(Definitions.TargetCodeKind.ImageIndex)
                     fileType = Definitions.ReferenceMessageKind.Folder
                     text = Connect().GetString("TextFolder")
@@ -361,7 +361,7 @@ Friend NotInheritable Class StatisticsResultPane
                     If listViewItem IsNot Nothing Then
                         ' Calculate the percentages and add the counts
                         AdjustPercentages(counts.CodeLines, counts.CommentLines, counts.BlankLines, counts.TotalLines, codePercentage, commentsPercentage, blankPercentage)
-                        AddSubitems(listViewItem, level, If(item.IsFolder, Connect().GetString("TextFolder"), LanguageNameMap.GetDisplayName(Connect(), item.Language, AddInSupport.DisplayScope.FullName)), StringHelpers.FormatThousands(counts.Mode), StringHelpers.FormatThousands(counts.TotalLines), StringHelpers.FormatThousands(counts.CodeLines), StringHelpers.FormatThousands(counts.CommentLines), StringHelpers.FormatThousands(counts.BlankLines), StringHelpers.PercentText(codePercentage), StringHelpers.PercentText(commentsPercentage), StringHelpers.PercentText(blankPercentage), StringHelpers.FormatThousands(counts.ErrorCount), StringHelpers.FormatThousands(counts.WarningCount), StringHelpers.FormatThousands(counts.HintCount), StringHelpers.FormatThousands(counts.NoteCount), StringHelpers.FormatThousands(counts.TaskCount), StringHelpers.FormatThousands(counts.MessageCount), StringHelpers.FormatThousands(counts.OtherCount), StringHelpers.FormatThousands(counts.UnknownCount))
+                        AddSubitems(listViewItem, level, If(item.IsFolder, Connect().GetString("TextFolder"), LanguageNameMap.GetDisplayName(Connect(), item.Language, AddInSupport.DisplayScope.FullName)), StringHelpers.FormatThousands(counts.FileCount), StringHelpers.FormatThousands(counts.TotalLines), StringHelpers.FormatThousands(counts.CodeLines), StringHelpers.FormatThousands(counts.CommentLines), StringHelpers.FormatThousands(counts.BlankLines), StringHelpers.PercentText(codePercentage), StringHelpers.PercentText(commentsPercentage), StringHelpers.PercentText(blankPercentage), StringHelpers.FormatThousands(counts.ClassCount), StringHelpers.FormatThousands(counts.ModuleCount), StringHelpers.FormatThousands(counts.MethodCount), StringHelpers.FormatThousands(counts.PropertyCount), StringHelpers.FormatThousands(counts.InterfaceCount), StringHelpers.FormatThousands(counts.StructureCount), StringHelpers.FormatThousands(counts.EnumCount), StringHelpers.FormatThousands(counts.DelegateCount))
                     End If
                 End If
             Catch ex As Exception
@@ -422,19 +422,19 @@ Friend NotInheritable Class StatisticsResultPane
                     delegatesCount = StringToInt(.SubItems(COLUMN_DELEGATES_COUNT).Text)
 
                     ' Calculate new values 
-                    fileCount += counts.Mode
+                    fileCount += counts.FileCount
                     code += counts.CodeLines
                     comments += counts.CommentLines
                     blank += counts.BlankLines
                     lineCount += counts.TotalLines
-                    classesCount += counts.ErrorCount
-                    modulesCount += counts.WarningCount
-                    methodsCount += counts.HintCount
-                    propertiesCount += counts.NoteCount
-                    interfacesCount += counts.TaskCount
-                    structuresCount += counts.MessageCount
-                    enumsCount += counts.OtherCount
-                    delegatesCount += counts.UnknownCount
+                    classesCount += counts.ClassCount
+                    modulesCount += counts.ModuleCount
+                    methodsCount += counts.MethodCount
+                    propertiesCount += counts.PropertyCount
+                    interfacesCount += counts.InterfaceCount
+                    structuresCount += counts.StructureCount
+                    enumsCount += counts.EnumCount
+                    delegatesCount += counts.DelegateCount
 
                     ' Get the counts as strings. Only calculate the
                     ' percentages if there are lines.

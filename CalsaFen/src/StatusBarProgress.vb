@@ -28,13 +28,13 @@ Friend NotInheritable Class StatusBarProgress
         End If
     End Sub
 
-    Private ReadOnly Property CancelRequested() As Boolean Implements IDisplaySettings.IsVisible
+    Private ReadOnly Property CancelRequested() As Boolean Implements IDisplaySettings.CancelRequested
         Get
             Return False
         End Get
     End Property
 
-    Private Property Position() As Integer Implements IDisplaySettings.Width
+    Private Property Position() As Integer Implements IDisplaySettings.Position
         Get
             Return _done
         End Get
@@ -44,14 +44,14 @@ Friend NotInheritable Class StatusBarProgress
         End Set
     End Property
 
-    Private WriteOnly Property Total() As Integer Implements IDisplaySettings.Height
+    Private WriteOnly Property Total() As Integer Implements IDisplaySettings.Total
         Set(ByVal value As Integer)
             _total = value
             Update()
         End Set
     End Property
 
-    Private ReadOnly Property Done() As Integer Implements IDisplaySettings.Depth
+    Private ReadOnly Property Done() As Integer Implements IDisplaySettings.Done
         Get
             Return _done
         End Get
@@ -66,7 +66,7 @@ Friend NotInheritable Class StatusBarProgress
         If _statusBar IsNot Nothing Then _statusBar.Text = text
     End Sub
 
-    Private Sub EndProgress() Implements IDisplaySettings.Refresh
+    Private Sub EndProgress() Implements IDisplaySettings.EndProgress
         If _statusBar IsNot Nothing AndAlso _total > 0 Then
             _statusBar.Progress(True, _label, _total, _total)
         End If

@@ -136,7 +136,7 @@ Partial Class SymbolResolver
                         If parameters IsNot Nothing Then
                             parameterCount = parameters.Count
                         End If
-                        indexerType = item.GetOrCreateMember(Providers(), Definitions.DeclarationRole.Declared)
+                        indexerType = item.ResolveTypeSymbol(Providers(), Definitions.DeclarationRole.Declared)
                     End If
                 End If
             End If
@@ -147,7 +147,7 @@ Partial Class SymbolResolver
         Dim indexer As Object = Nothing
 
         If item IsNot Nothing Then
-            indexer = item.FindFirstMatchingMember()
+            indexer = item.FindFirstIndexer()
             If indexer Is Nothing Then
                 '' try the base type
                 Dim baseSymbol As ResolvedSymbol = ResolveFirstBaseType(item)
@@ -298,7 +298,7 @@ Partial Class SymbolResolver
                 End If
             End If
 
-            symbol = element.GetOrCreateMember(Providers(), Definitions.DeclarationRole.Declared)
+            symbol = element.ResolveTypeSymbol(Providers(), Definitions.DeclarationRole.Declared)
             If remainder <> "" Then
                 symbol = ResolveRemainder(symbol, typeName, Definitions.ResolutionSource.Variable, remainder, language)
             End If

@@ -386,7 +386,7 @@ Friend Class SymbolResolver
                 If parameters IsNot Nothing Then
                     For Each parameter In parameters
                         If parameter.Name(AddInSupport.AttributeNameKind.Simple) = name Then
-                            symbol = parameter.GetOrCreateMember(Providers(), Definitions.DeclarationRole.Declared)
+                            symbol = parameter.ResolveTypeSymbol(Providers(), Definitions.DeclarationRole.Declared)
                             Exit For
                         End If
                     Next
@@ -421,7 +421,7 @@ Friend Class SymbolResolver
                 If startPoint IsNot Nothing Then
                     endPoint = EditHelper.CreateEditPoint(Host(), point)
                     If endPoint IsNot Nothing Then
-                        Dim typeName As String = LanguageSyntax.FindDeclarationNameByScan(Host(), language, startPoint, endPoint, name)
+                        Dim typeName As String = LanguageSyntax.FindCatchVariableType(Host(), language, startPoint, endPoint, name)
                         If typeName <> "" Then
                             symbol = ResolveType(typeName, Definitions.DeclarationRole.Declared, projectItem, activeMember, startPoint, Definitions.ErrorPolicy.Silent)
                         End If
@@ -457,7 +457,7 @@ Friend Class SymbolResolver
                 If startPoint IsNot Nothing Then
                     endPoint = EditHelper.CreateEditPoint(Host(), point)
                     If endPoint IsNot Nothing Then
-                        Dim typeName As String = LanguageSyntax.FindDeclarationNameByPattern(Host(), language, startPoint, endPoint, name)
+                        Dim typeName As String = LanguageSyntax.FindForEachVariableType(Host(), language, startPoint, endPoint, name)
                         If typeName <> "" Then
                             symbol = ResolveType(typeName, Definitions.DeclarationRole.Declared, projectItem, activeMember, startPoint, Definitions.ErrorPolicy.Silent)
                         End If
@@ -486,7 +486,7 @@ Friend Class SymbolResolver
             Dim name As String = GetBaseName(head)
             child = member.ResolveChild(AddInSupport.ReviewState.Recursive, name, Me, Definitions.DeclarationRole.Declared, Nothing)
             If child IsNot Nothing Then
-                symbol = child.GetOrCreateMember(Providers(), Definitions.DeclarationRole.Declared)
+                symbol = child.ResolveTypeSymbol(Providers(), Definitions.DeclarationRole.Declared)
             End If
         End If
 
@@ -505,7 +505,7 @@ Friend Class SymbolResolver
             ByVal language As ExecutionFlags) As ResolvedSymbol
 
         Dim symbol As ResolvedSymbol = Nothing
-        Dim keyword As String = LanguageSyntax.GetSelfKeyword2(language)
+        Dim keyword As String = LanguageSyntax.GetSelfKeyword(language)
 
         If baseName = keyword AndAlso member IsNot Nothing Then
             symbol = New ResolvedSymbol(member)
@@ -598,7 +598,7 @@ Friend Class SymbolResolver
         If item IsNot Nothing AndAlso name <> "" Then
             If item.Name(AddInSupport.AttributeNameKind.Simple) = name Then
                 matches = True
-            ElseIf item.IsNamedLikeParentType() Then
+            ElseIf item.IsIndexer() Then
                 '' indexer: default name or the one given by the IndexerName attribute
                 indexerName = "Item"
                 attributes = item.GetAttributes()
@@ -646,10 +646,10 @@ Friend Class SymbolResolver
                     For Each child In children
                         If child IsNot Nothing AndAlso IsMemberNamed(child, name) Then
                             If Not child.IsOverloadedMember() Then
-                                symbol = child.GetOrCreateMember(Providers(), Definitions.DeclarationRole.Declared)
+                                symbol = child.ResolveTypeSymbol(Providers(), Definitions.DeclarationRole.Declared)
                             Else
                                 '' overloaded: the next member must be resolved by the type
-                                symbol = child.GetOrCreateMember(Providers(), Definitions.DeclarationRole.Declared)
+                                symbol = child.ResolveTypeSymbol(Providers(), Definitions.DeclarationRole.Declared)
                                 If nextMember <> "" AndAlso symbol IsNot Nothing Then
                                     If symbol.SymbolType IsNot Nothing Then
                                         If FindMemberType(symbol.SymbolType, nextMember, rest) Is Nothing Then

@@ -129,9 +129,9 @@ Partial Friend NotInheritable Class TabIndexAssistantView
         Dim commit As Boolean = False
 
         Try
-            ' This runs only with a session, a non-empty list and IsWindowActive False.
+            ' This runs only with a session, a non-empty list and IsDocumentReadOnly False.
             ' EnableButtons keeps the button enabled under the same conditions.
-            If Not Session Is Nothing AndAlso Not IsWindowActive AndAlso TabIndexList.Items.Count > 0 Then
+            If Not Session Is Nothing AndAlso Not IsDocumentReadOnly AndAlso TabIndexList.Items.Count > 0 Then
                 Dim rootControl As ControlWrapper = Session.RootComponent
                 If Not rootControl Is Nothing Then
                     Try
@@ -251,19 +251,19 @@ Partial Friend NotInheritable Class TabIndexAssistantView
     End Sub
 
     Private Sub EnableButtons()
-        Dim windowActive As Boolean = IsWindowActive
+        Dim isReadOnly As Boolean = IsDocumentReadOnly
 
         ' Automatic button
         If TabIndexList.Items.Count > 0 Then
-            HostProperty.ThemeManager.SetControlEnabled(AutomaticButton, Not windowActive)
+            HostProperty.ThemeManager.SetControlEnabled(AutomaticButton, Not isReadOnly)
         Else
             HostProperty.ThemeManager.SetControlEnabled(AutomaticButton, False)
         End If
 
         If Not _itemMover Is Nothing Then
             ' The mover is suspended whenever the Automatic button could be disabled by
-            ' IsWindowActive.
-            _itemMover.IsSuspended = windowActive
+            ' IsDocumentReadOnly.
+            _itemMover.IsSuspended = isReadOnly
         End If
     End Sub
 
@@ -280,7 +280,7 @@ Partial Friend NotInheritable Class TabIndexAssistantView
             ' MultiSelect is False, so the first selected item is the only one.
             Dim selectedLvi As TabIndexListItem = CType(selectedItems.Item(0), TabIndexListItem), ce As ControlWrapper = selectedLvi.GetControl
 
-            RunCommand(ce, TabIndexList)
+            SelectComponent(ce, TabIndexList)
         End If
     End Sub
 

@@ -45,7 +45,7 @@ Friend Class TabIndexReviewRule
             Dim errorText As String = Me.Host.GetString("MsgControlWithWrongTabIndex", New String() {control.Position.ToString(), control.SortKey.ToString()})
             ' cancel is written only when a control is reported. Otherwise the incoming value is
             ' kept.
-            cancel = Not Me.Operation.GetState.AddControlResult(Me.Name, item, control, errorText, Nothing)
+            cancel = Not Me.Operation.ResultsTree.AddControlResult(Me.Name, item, control, errorText, Nothing)
         End If
     End Sub
 

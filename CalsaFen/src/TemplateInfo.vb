@@ -39,7 +39,7 @@ Partial Friend Class TemplateInfo
         _appliesTo = value
     End Sub
 
-    Friend Sub LoadFromXml(ByVal node As XmlNode) Implements IExportable.WriteNode
+    Friend Sub LoadFromXml(ByVal node As XmlNode) Implements IExportable.ReadNode
         MyBase.Load(node)
         ' A missing Active node defaults to True and a missing AppliesTo to 0.
         Me.SetActive(OptionsPageBase.ReadValue(node, _nodeActive, True))
@@ -75,7 +75,7 @@ Partial Friend Class TemplateInfo
         Return result
     End Function
 
-    Private Function ToStringBinding() As Object() Implements IItemProvider.IsEnabled
+    Private Function ToStringBinding() As Object() Implements IItemProvider.GetColumnValues
         Dim result(1) As Object
         result(0) = Me.Name()
         result(1) = Me.LanguageName

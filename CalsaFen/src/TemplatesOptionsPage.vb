@@ -60,7 +60,7 @@ Friend Class TemplatesOptionsPage
     End Sub
 
     Private Sub SetReadOnly(ByVal isReadOnly As Boolean) Implements IOptionsPage.SetReadOnly
-        _collectionEditor.ShowNewSimpleItemDialog(Not isReadOnly)
+        _collectionEditor.SetEditable(Not isReadOnly)
     End Sub
 
     Private Sub SaveOptions(ByVal options As OptionsPageBase, ByRef cancel As Boolean, ByRef errorMessage As String) Implements IOptionsPage.SaveOptions

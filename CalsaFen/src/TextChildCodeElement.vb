@@ -146,7 +146,7 @@ Friend Class TextChildCodeElement
         End Get
     End Property
 
-    Private Sub ReadXml(ByVal node As XmlNode) Implements IExportable.WriteNode
+    Private Sub ReadXml(ByVal node As XmlNode) Implements IExportable.ReadNode
         ' Read the settings from the Xml node and assign them to the member data
         Dim accessValue As Integer
         Dim contextValue As Long
@@ -222,7 +222,7 @@ Friend Class TextChildCodeElement
 #End Region
 
 #Region "Properties"
-    Private Function GetDisplayableSettings() As Object() Implements IItemProvider.IsEnabled
+    Private Function GetDisplayableSettings() As Object() Implements IItemProvider.GetColumnValues
         Dim kindText As String = ""
         Dim nameText As String
         Dim accessText As String = ""
@@ -239,11 +239,11 @@ Friend Class TextChildCodeElement
             ' Each mask is paired with the label of its access level, and labels are appended in
             ' this order: public, friend, private, protected, protected friend. Example: Accesses
             ' = 20 (16 + 4) yields the public label followed by the private one.
-            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.PublicAccess, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.PublicAccess, _language))
-            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.FriendAccess, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.FriendAccess, _language))
-            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.PrivateAccess, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.PrivateAccess, _language))
-            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.ProtectedAccess, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.ProtectedAccess, _language))
-            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.ProtectedFriendAccess, LanguageSyntax.ResolveContainerPrefix(AddInSupport.AccessLevel.ProtectedFriendAccess, _language))
+            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.PublicAccess, LanguageSyntax.GetAccessModifier(AddInSupport.AccessLevel.PublicAccess, _language))
+            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.FriendAccess, LanguageSyntax.GetAccessModifier(AddInSupport.AccessLevel.FriendAccess, _language))
+            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.PrivateAccess, LanguageSyntax.GetAccessModifier(AddInSupport.AccessLevel.PrivateAccess, _language))
+            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.ProtectedAccess, LanguageSyntax.GetAccessModifier(AddInSupport.AccessLevel.ProtectedAccess, _language))
+            accessText = LanguageSyntax.AppendWhenFlagSet(accessText, CInt(Me.Accesses), AddInSupport.AccessLevel.ProtectedFriendAccess, LanguageSyntax.GetAccessModifier(AddInSupport.AccessLevel.ProtectedFriendAccess, _language))
         End If
 
         ' Context

@@ -337,7 +337,7 @@ Friend Class TextFindResultPane
                         RememberComposedText(s)
                         ' Computed once from the composed text and passed to every node, so code
                         ' elements are looked up only when that text needs them.
-                        needsCodeElement = EditHelper.HasUnsavedDocuments(Connect, m_NewText)
+                        needsCodeElement = EditHelper.UsesCodeElementVariables(Connect, m_NewText)
                         ' An unchecked box closes the modified documents in compact mode. A
                         ' checked one keeps the default display.
                         If KeepOpenCheckBox.Checked Then
@@ -457,7 +457,7 @@ Friend Class TextFindResultPane
                                 ' and the function returns False, which stops a replace-all.
                                 If startLine = 0 Then
                                     window.Activate()
-                                    ExpandNode(node)
+                                    SelectAndShowNode(node)
 
                                     ' notify user
                                     Connect.ShowMessage(Connect.GetString("MsgLineWithTextNotFound", New String() {startLineFound.Trim()}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -3,7 +3,7 @@ Partial Friend Class ThemeManager
     ''' <summary>
     ''' Gives a control back the font of its parent, undoing the dialog font ThemeForm set on it.
     ''' </summary>
-    Friend Sub ResetPositionAndSize(ByVal ctl As Control)
+    Friend Sub ResetDialogFont(ByVal ctl As Control)
         ctl.ResetFont()
     End Sub
 

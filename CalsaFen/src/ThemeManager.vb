@@ -522,7 +522,7 @@ Partial Friend Class ThemeManager
             ' A collection editor handles its own children, so it is not recursed into.
             If TypeOf child Is CollectionEditorControl Then
                 Dim collectionEditor As CollectionEditorControl = CType(child, CollectionEditorControl)
-                collectionEditor.ShowNewSimpleItemDialog(enabled)
+                collectionEditor.SetEditable(enabled)
             ElseIf TypeOf child Is UserControl Then
                 SetControlsEnabled(child.Controls, enabled)
             Else

@@ -27,7 +27,7 @@ Friend Class ToolbarButton
     ''' Only detaches the click binding. Nothing rebinds it afterwards, so clicks no longer
     ''' reach the manager.
     ''' </summary>
-    Friend Sub Refresh()
+    Friend Sub Unbind()
         mBinder.Unbind()
     End Sub
 

@@ -285,14 +285,14 @@ Friend Class ToolbarManager
 
     Private Sub DestroyPopupWithSelectedItem()
         If m_popupWithSelectedItem IsNot Nothing Then
-            m_popupWithSelectedItem.RefreshButtons()
+            m_popupWithSelectedItem.Delete()
             m_popupWithSelectedItem = Nothing
         End If
     End Sub
 
     Private Sub DestroyPopupWithoutSelectedItem()
         If m_popupWithoutSelectedItem IsNot Nothing Then
-            m_popupWithoutSelectedItem.RefreshButtons()
+            m_popupWithoutSelectedItem.Delete()
             m_popupWithoutSelectedItem = Nothing
         End If
     End Sub

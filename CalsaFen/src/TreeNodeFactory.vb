@@ -60,7 +60,7 @@ Friend Class TreeNodeFactory
         Return New ItemCursor(node)
     End Function
 
-    Friend Overrides Sub ResetTreeSelection()
+    Friend Overrides Sub ClearItems()
         _tree.Nodes.Clear()
     End Sub
 

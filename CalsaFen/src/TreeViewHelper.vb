@@ -162,7 +162,7 @@ Friend Class TreeViewHelper
     ''' </summary>
     Friend Shared Function BuildSolutionTree(ByVal host As AddInHost, _
                                              ByVal tree As TreeView, _
-                                             ByVal selectNode As Definitions.ProjectKind2, _
+                                             ByVal selectNode As Definitions.OnOffSetting, _
                                              ByVal updateUI As Definitions.InsertScope) As SymbolTreeNode
         If tree IsNot Nothing Then
             ' Add the solution node
@@ -194,7 +194,7 @@ Friend Class TreeViewHelper
                 builder = New ReferenceLookupOperation(host, proj, reference)
                 BuildProjectConfigurationTree = AddNode(host, tree, referencesNode.Nodes, "", "", "", _
                                                         proj, "", "", reference, Nothing, Nothing, Nothing, _
-                                                        Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                                        Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                                         Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -218,7 +218,7 @@ Friend Class TreeViewHelper
             Dim parentNode As SymbolTreeNode = Nothing
 
             ' Add the item node
-            itemNode = BuildItemNodeTree(host, tree, item, Definitions.ProjectKind2.TrueValue, updateUI, scope, _
+            itemNode = BuildItemNodeTree(host, tree, item, Definitions.OnOffSetting.TrueValue, updateUI, scope, _
                                          Nothing, Nothing, parentObject, parentNode)
             If itemNode IsNot Nothing AndAlso ctrl IsNot Nothing Then
                 ' Add the control node
@@ -253,7 +253,7 @@ Friend Class TreeViewHelper
                 builder = New FindItemOperation(host, proj, item, ctrl)
                 BuildControlNode = AddNode(host, tree, parentNode.Nodes, "", "", "", _
                                            proj, "", "", Nothing, item, Nothing, ctrl, _
-                                           Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                           Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                            Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -277,7 +277,7 @@ Friend Class TreeViewHelper
             Dim parentNode As SymbolTreeNode = Nothing
 
             ' Add the item node
-            itemNode = BuildItemNodeTree(host, tree, item, Definitions.ProjectKind2.TrueValue, updateUI, scope, _
+            itemNode = BuildItemNodeTree(host, tree, item, Definitions.OnOffSetting.TrueValue, updateUI, scope, _
                                          Nothing, Nothing, parentObject, parentNode)
             If itemNode IsNot Nothing AndAlso element IsNot Nothing Then
                 ' Add the code element node
@@ -311,7 +311,7 @@ Friend Class TreeViewHelper
                 builder = New GoToCodeElementOperation(host, proj, item, element)
                 BuildCodeElementNode = AddNode(host, tree, parentNode.Nodes, "", "", "", _
                                                proj, "", "", Nothing, item, element, Nothing, _
-                                               Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                               Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                                Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -330,12 +330,12 @@ Friend Class TreeViewHelper
 
         If tree IsNot Nothing Then
             ' Start with adding the solution node
-            solutionNode = BuildSolutionTree(host, tree, Definitions.ProjectKind2.TrueValue, updateUI)
+            solutionNode = BuildSolutionTree(host, tree, Definitions.OnOffSetting.TrueValue, updateUI)
             If solutionNode IsNot Nothing Then
                 Dim builder As New ReferencesNodeBuilder(host)
                 BuildSolutionRoot = AddNode(host, tree, solutionNode.Nodes, "", "", "", _
                                             Nothing, "", "", Nothing, Nothing, Nothing, Nothing, _
-                                            Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                            Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                             Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -357,7 +357,7 @@ Friend Class TreeViewHelper
                 Dim builder As New SearchNodeBuilder(host, configurationName)
                 BuildSearchTree = AddNode(host, tree, rootNode.Nodes, "", configurationName, "", _
                                           Nothing, "", "", Nothing, Nothing, Nothing, Nothing, _
-                                          Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                          Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                           Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -373,12 +373,12 @@ Friend Class TreeViewHelper
 
         If tree IsNot Nothing Then
             ' Start with adding the solution node
-            solutionNode = BuildSolutionTree(host, tree, Definitions.ProjectKind2.TrueValue, updateUI)
+            solutionNode = BuildSolutionTree(host, tree, Definitions.OnOffSetting.TrueValue, updateUI)
             If solutionNode IsNot Nothing Then
                 Dim builder As New ProjectsNodeBuilder(host)
                 BuildProjectsTree = AddNode(host, tree, solutionNode.Nodes, "", "", "", _
                                             Nothing, "", "", Nothing, Nothing, Nothing, Nothing, _
-                                            Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                            Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                             Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -400,7 +400,7 @@ Friend Class TreeViewHelper
                 Dim builder As New FilteredNodeBuilder(host, platformName)
                 BuildFilteredTree = AddNode(host, tree, rootNode.Nodes, "", "", platformName, _
                                             Nothing, "", "", Nothing, Nothing, Nothing, Nothing, _
-                                            Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                            Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                             Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -418,12 +418,12 @@ Friend Class TreeViewHelper
 
         If tree IsNot Nothing AndAlso proj IsNot Nothing Then
             ' Start with adding the project node
-            projectNode = BuildNodeTree(host, tree, proj, Definitions.ProjectKind2.TrueValue, updateUI)
+            projectNode = BuildNodeTree(host, tree, proj, Definitions.OnOffSetting.TrueValue, updateUI)
             If projectNode IsNot Nothing Then
                 builder = New ProjectFolderBuilder(host, proj)
                 BuildProjectFolderTree = AddNode(host, tree, projectNode.Nodes, "", "", "", _
                                                  proj, "", "", Nothing, Nothing, Nothing, Nothing, _
-                                                 Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                                 Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                                  Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -445,7 +445,7 @@ Friend Class TreeViewHelper
                 builder = New NamedProjectBuilder(host, proj, configurationName)
                 BuildNamedProjectTree = AddNode(host, tree, folderNode.Nodes, "", "", "", _
                                                 proj, configurationName, "", Nothing, Nothing, Nothing, Nothing, _
-                                                Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                                Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                                 Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -463,12 +463,12 @@ Friend Class TreeViewHelper
 
         If tree IsNot Nothing AndAlso proj IsNot Nothing Then
             ' Start with adding the project node
-            projectNode = BuildNodeTree(host, tree, proj, Definitions.ProjectKind2.TrueValue, updateUI)
+            projectNode = BuildNodeTree(host, tree, proj, Definitions.OnOffSetting.TrueValue, updateUI)
             If projectNode IsNot Nothing Then
                 builder = New ProjectFilesBuilder(host, proj)
                 BuildProjectFilesTree = AddNode(host, tree, projectNode.Nodes, "", "", "", _
                                                 proj, "", "", Nothing, Nothing, Nothing, Nothing, _
-                                                Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                                Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                                 Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -490,7 +490,7 @@ Friend Class TreeViewHelper
                 builder = New ProjectNamedBuilder(host, proj, platformName)
                 BuildProjectNamedTree = AddNode(host, tree, filesNode.Nodes, "", "", "", _
                                                 proj, "", platformName, Nothing, Nothing, Nothing, Nothing, _
-                                                Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                                Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                                 Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -508,12 +508,12 @@ Friend Class TreeViewHelper
 
         If tree IsNot Nothing AndAlso proj IsNot Nothing Then
             ' Start with adding the project node
-            projectNode = BuildNodeTree(host, tree, proj, Definitions.ProjectKind2.TrueValue, updateUI)
+            projectNode = BuildNodeTree(host, tree, proj, Definitions.OnOffSetting.TrueValue, updateUI)
             If projectNode IsNot Nothing Then
                 builder = New ProjectRootBuilder(host, proj)
                 BuildProjectRootTree = AddNode(host, tree, projectNode.Nodes, "", "", "", _
                                                proj, "", "", Nothing, Nothing, Nothing, Nothing, _
-                                               Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                               Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                                Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -535,7 +535,7 @@ Friend Class TreeViewHelper
                 builder = New ProjectPairBuilder(host, proj, configurationName, platformName)
                 BuildProjectPairTree = AddNode(host, tree, rootNode.Nodes, "", "", "", _
                                                proj, configurationName, platformName, Nothing, Nothing, Nothing, Nothing, _
-                                               Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                               Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                                Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -553,13 +553,13 @@ Friend Class TreeViewHelper
 
         If tree IsNot Nothing AndAlso proj IsNot Nothing Then
             ' Start with adding the project node
-            projectNode = BuildNodeTree(host, tree, proj, Definitions.ProjectKind2.TrueValue, updateUI)
+            projectNode = BuildNodeTree(host, tree, proj, Definitions.OnOffSetting.TrueValue, updateUI)
             If projectNode IsNot Nothing Then
                 ' Add the references node
                 builder = New FindReferencesOperation(host, proj)
                 BuildProjectConfigTree = AddNode(host, tree, projectNode.Nodes, "", "", "", _
                                                  proj, "", "", Nothing, Nothing, Nothing, Nothing, _
-                                                 Definitions.ProjectKind2.TrueValue, updateUI, "", _
+                                                 Definitions.OnOffSetting.TrueValue, updateUI, "", _
                                                  Definitions.CommandVisibility.Default, builder, Nothing)
             End If
         End If
@@ -574,7 +574,7 @@ Friend Class TreeViewHelper
     Friend Shared Function BuildNodeTree(ByVal host As AddInHost, _
                                          ByVal tree As TreeView, _
                                          ByVal proj As ProjectInfo, _
-                                         ByVal selectNode As Definitions.ProjectKind2, _
+                                         ByVal selectNode As Definitions.OnOffSetting, _
                                          ByVal updateUI As Definitions.InsertScope) As SymbolTreeNode
         Dim nodes As TreeNodeCollection = Nothing
         Dim parentProject As ProjectInfo
@@ -625,7 +625,7 @@ Friend Class TreeViewHelper
     Friend Shared Function BuildItemNodeTree(ByVal host As AddInHost, _
                                              ByVal tree As TreeView, _
                                              ByVal item As ProjectItemWrapper, _
-                                             ByVal selectNode As Definitions.ProjectKind2, _
+                                             ByVal selectNode As Definitions.OnOffSetting, _
                                              ByVal updateUI As Definitions.InsertScope, _
                                              ByVal scope As ScopeFlags, _
                                              ByVal cachedParent As Object, _
@@ -716,7 +716,7 @@ Friend Class TreeViewHelper
                 kind = Definitions.NodeKind.BuildPlatform
             ElseIf TypeOf builder Is ProjectNodeBuilder Then
                 If proj IsNot Nothing Then
-                    If proj.IsWebOrSilverlight() Then
+                    If proj.IsSolutionItemsOrMiscFiles() Then
                         kind = Definitions.NodeKind.WebProjectOrItem
                     Else
                         kind = Definitions.NodeKind.Project
@@ -740,7 +740,7 @@ Friend Class TreeViewHelper
                 kind = Definitions.NodeKind.Reference
             ElseIf TypeOf builder Is SelectOperation Then
                 If item IsNot Nothing Then
-                    If item.IsWebOrSilverlight() Then
+                    If item.IsSolutionItemsOrMiscFiles() Then
                         kind = Definitions.NodeKind.WebProjectOrItem
                     Else
                         kind = Definitions.NodeKind.ProjectItem
@@ -775,7 +775,7 @@ Friend Class TreeViewHelper
                                    ByVal item As ProjectItemWrapper, _
                                    ByVal element As CodeModelItem, _
                                    ByVal ctrl As ControlWrapper, _
-                                   ByVal selectNode As Definitions.ProjectKind2, _
+                                   ByVal selectNode As Definitions.OnOffSetting, _
                                    ByVal updateUI As Definitions.InsertScope, _
                                    ByVal text As String, _
                                    ByVal visibility As Definitions.CommandVisibility, _
@@ -855,7 +855,7 @@ Friend Class TreeViewHelper
                 ' BeginUpdate here and EndUpdate below both depend on updateUI and selectNode
                 ' being TrueValue, so they stay paired. Changing the condition on one without the
                 ' other unbalances the pair.
-                If updateUI = Definitions.InsertScope.TrueValue AndAlso selectNode = Definitions.ProjectKind2.TrueValue Then
+                If updateUI = Definitions.InsertScope.TrueValue AndAlso selectNode = Definitions.OnOffSetting.TrueValue Then
                     tree.BeginUpdate()
                 End If
 
@@ -871,7 +871,7 @@ Friend Class TreeViewHelper
                 ' AddNode never sets SelectedNode. selectNode only expands the new node's parent
                 ' and scrolls. The scroll target is tree.Nodes(0), the first root node, not the
                 ' new node.
-                If selectNode = Definitions.ProjectKind2.TrueValue Then
+                If selectNode = Definitions.OnOffSetting.TrueValue Then
                     parentNode = newNode.GetParentItem()
                     If parentNode IsNot Nothing Then
                         If Not parentNode.IsExpanded Then
@@ -1211,7 +1211,7 @@ Friend Class TreeViewHelper
             key = element.FullName() & nodeText
             existingNode = FindChildByKey(nodes, key)
             If existingNode Is Nothing Then
-                imageIndex = CInt(element.GetTypeInfo())
+                imageIndex = CInt(element.GetGlyph())
                 selectedImageIndex = imageIndex
             End If
         End If
@@ -1399,7 +1399,7 @@ Friend Class TreeViewHelper
 
                 ' Always expand mode. The FalseValue collapse path of ExpandOrCollapseNode is
                 ' never reached from this class.
-                ExpandOrCollapseNode(host, node, Definitions.ProjectKind2.TrueValue, maxDepth, 0)
+                ExpandOrCollapseNode(host, node, Definitions.OnOffSetting.TrueValue, maxDepth, 0)
                 EnsureNodeVisible(tree, node)
             Catch ex As Exception
                 host.ShowException(ex, "")
@@ -1420,13 +1420,13 @@ Friend Class TreeViewHelper
     ''' </summary>
     Private Shared Sub ExpandOrCollapseNode(ByVal host As AddInHost, _
                                             ByVal node As TreeNode, _
-                                            ByVal mode As Definitions.ProjectKind2, _
+                                            ByVal mode As Definitions.OnOffSetting, _
                                             ByVal maxDepth As Integer, _
                                             ByVal depth As Integer)
         Dim child As TreeNode
 
         Try
-            If mode = Definitions.ProjectKind2.FalseValue Then
+            If mode = Definitions.OnOffSetting.FalseValue Then
                 node.Collapse()
             End If
 
@@ -1439,7 +1439,7 @@ Friend Class TreeViewHelper
                 Next
             End If
 
-            If mode = Definitions.ProjectKind2.TrueValue Then
+            If mode = Definitions.OnOffSetting.TrueValue Then
                 node.Expand()
             End If
         Catch ex As Exception

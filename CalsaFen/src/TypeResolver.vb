@@ -438,8 +438,8 @@ Friend MustInherit Class TypeResolver
         Dim moduleItem As CodeModelItem
 
         ' Module full names become import targets, so module members can be named without the
-        ' module. This applies only when BuildTarget is ExecutionFlags.Option2.
-        If project IsNot Nothing AndAlso project.BuildTarget = ExecutionFlags.Option2 Then
+        ' module. This applies only when Language is ExecutionFlags.Option2.
+        If project IsNot Nothing AndAlso project.Language = ExecutionFlags.Option2 Then
             modules = GetProjectModules(project)
             If modules IsNot Nothing Then
                 For Each moduleItem In modules

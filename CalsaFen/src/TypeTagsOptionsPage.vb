@@ -137,8 +137,8 @@ Friend Class TypeTagsOptionsPage
     ''' Answers a GetValue request with the assembly name of the current ItemTypeTag. For other
     ''' actions, other senders or other item types, result is left as it was passed in.
     ''' </summary>
-    Private Sub CollectionEditor_ItemAction(ByVal sender As Object, ByVal action As Definitions.PropertySpecEventArgs, ByRef result As Object) Handles CollectionEditor.ItemAction
-        If action = Definitions.PropertySpecEventArgs.GetValue AndAlso TypeOf sender Is IListCursor Then
+    Private Sub CollectionEditor_ItemAction(ByVal sender As Object, ByVal action As Definitions.ItemActionKind, ByRef result As Object) Handles CollectionEditor.ItemAction
+        If action = Definitions.ItemActionKind.GetValue AndAlso TypeOf sender Is IListCursor Then
             Dim cursor As IListCursor = DirectCast(sender, IListCursor)
             If TypeOf cursor.Current Is ItemTypeTag Then
                 Dim tag As ItemTypeTag = DirectCast(cursor.Current, ItemTypeTag)

@@ -3,9 +3,9 @@ Friend Class VbNetSortOptions
 
     Private Const Key As String = "VBNETSortCodeElementsAdminOptions"
 
-    Friend Sub New(ByVal Admin As AddInHost, ByVal VsCompletion As Definitions.ResourceProvider)
+    Friend Sub New(ByVal host As AddInHost, ByVal resources As Definitions.ResourceProvider)
         ' Option2 is the flag that makes the base class add a Module rule group.
-        MyBase.New(Admin, VsCompletion, ExecutionFlags.Option2, Key, 67)
+        MyBase.New(host, resources, ExecutionFlags.Option2, Key, 67)
     End Sub
 
 End Class

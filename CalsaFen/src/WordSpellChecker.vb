@@ -189,7 +189,7 @@ Friend Class WordSpellChecker
                     Dim languageName As String
                     languageName = SpellingDictionaries(languageId)
                     message = Me.Host.GetString("MsgTextWithSpellingErrors", New String() {text, languageName})
-                    Cancel = Not Me.Operation.GetState.AddControlResult(Me.Name, item, control, message, languageId)
+                    Cancel = Not Me.Operation.ResultsTree.AddControlResult(Me.Name, item, control, message, languageId)
                 End If
             End If
 
@@ -230,7 +230,7 @@ Friend Class WordSpellChecker
                                         Dim languageName As String
                                         languageName = SpellingDictionaries(languageId)
                                         message = Me.Host.GetString("MsgTextWithSpellingErrors", New String() {text, languageName})
-                                        Cancel = Not Me.Operation.GetState.AddTextResult(Me.Name, item, element, message, Definitions.CommandVisibility.Normal, rangeText, editPointStart.Line, editPointStart.LineCharOffset, editPointEnd.Line, editPointEnd.LineCharOffset, Nothing, languageId)
+                                        Cancel = Not Me.Operation.ResultsTree.AddTextResult(Me.Name, item, element, message, Definitions.CommandVisibility.Normal, rangeText, editPointStart.Line, editPointStart.LineCharOffset, editPointEnd.Line, editPointEnd.LineCharOffset, Nothing, languageId)
                                     End If
                                 End If
                             End If
@@ -262,7 +262,7 @@ Friend Class WordSpellChecker
                     Try
                         ' Replace Text
                         control.SetTextValue(value, Definitions.UpdateMode.Transaction)
-                        Me.Operation.GetState.Refresh()
+                        Me.Operation.ResultsTree.Refresh()
                     Catch
                         ' Ignore
                     End Try
@@ -284,7 +284,7 @@ Friend Class WordSpellChecker
                 Try
                     ' The replacement is undoable. The results refresh only when it succeeds.
                     If EditHelper.ReplaceInRange(Me.Host, Document, startLine, startColumn, endLine, endColumn, value, Definitions.ReplaceFlags.Undoable) Then
-                        Me.Operation.GetState.Refresh()
+                        Me.Operation.ResultsTree.Refresh()
                     End If
                 Catch
                     ' Nothing to do
@@ -458,7 +458,7 @@ Friend Class WordSpellChecker
 
                             ' A False result stops the ForEachMatch scan, and CheckMessageBoxCalls
                             ' then sets Cancel.
-                            Result = Me.Operation.GetState.AddTextResult(Me.Name, item, element, message, Definitions.CommandVisibility.Normal, literal, StartLine, StartColumn, EndLine, EndColumn, Nothing, languageId)
+                            Result = Me.Operation.ResultsTree.AddTextResult(Me.Name, item, element, message, Definitions.CommandVisibility.Normal, literal, StartLine, StartColumn, EndLine, EndColumn, Nothing, languageId)
                         End If
                     End If
                 End If

@@ -68,7 +68,7 @@ Friend Class XmlOptionsControl
         CType(command, GeneratorOptionsBase).OutputFileName = _fileTextBox.Text.Trim()
     End Sub
 
-    Private Sub Initialize() Implements ICommandHost.Initialize
+    Private Sub Release() Implements ICommandHost.Release
     End Sub
 
     Private ReadOnly Property Caption() As String Implements ICommandHost.Caption
@@ -83,7 +83,7 @@ Friend Class XmlOptionsControl
         End Get
     End Property
 
-    Private ReadOnly Property Tooltip() As String Implements ICommandHost.Tooltip
+    Private ReadOnly Property HelpKeyword() As String Implements ICommandHost.HelpKeyword
         Get
             Return ""
         End Get

@@ -113,7 +113,7 @@ Public Class CallersAndFindTextTests
         ' A text given makes the node a listed match whatever its builder (CommandBase3 lists every match so).
         Dim tree As New System.Windows.Forms.TreeView()
         Dim node As SymbolTreeNode = TreeViewHelper.AddNode(Nothing, tree, tree.Nodes, "", "", "", Nothing, "", "", Nothing, Nothing, Nothing, Nothing,
-            Definitions.ProjectKind2.FalseValue, Definitions.InsertScope.FalseValue, "customer.Deposit(1)", Definitions.CommandVisibility.Normal,
+            Definitions.OnOffSetting.FalseValue, Definitions.InsertScope.FalseValue, "customer.Deposit(1)", Definitions.CommandVisibility.Normal,
             New SolutionNodeBuilder(Nothing), Nothing)
         Assert.Equal(Definitions.NodeKind.Result, node.GetKind())
     End Sub

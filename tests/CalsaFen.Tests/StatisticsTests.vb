@@ -68,7 +68,7 @@ Public Class StatisticsTests
         For i As Integer = 1 To 17
             row.SubItems.Add("0")
         Next
-        Dim counts As New StatisticsCounts With {.Mode = 1, .TotalLines = 3, .CodeLines = 1, .CommentLines = 1, .BlankLines = 1, .HintCount = 2, .UnknownCount = 1}
+        Dim counts As New StatisticsCounts With {.FileCount = 1, .TotalLines = 3, .CodeLines = 1, .CommentLines = 1, .BlankLines = 1, .MethodCount = 2, .DelegateCount = 1}
 
         Assert.True(pane.UpdateTotals(row, counts))
         Assert.True(pane.UpdateTotals(row, counts))

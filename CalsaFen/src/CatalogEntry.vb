@@ -1,5 +1,5 @@
 ''' <summary>
 ''' An entry of a catalog group of the control name assistant (CatalogGroup.Items).
 ''' </summary>
-Friend Class h1
+Friend Class CatalogEntry
 End Class
