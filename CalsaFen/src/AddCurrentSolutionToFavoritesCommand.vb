@@ -45,7 +45,6 @@ Friend Class AddCurrentSolutionToFavoritesCommand
         ' Store solutions
         Dim ret As Boolean = False
         Dim solutionsOptions As FavoriteSolutionsAdminOptions = addIn.OptionsManager.GetPage(Of FavoriteSolutionsAdminOptions)()
-        ' IsGlobal only picks the event scope. The value returned is ret.
         Dim isGlobal As Boolean = solutionsOptions.IsGlobal
         ' The key and the value are both the full path. A path already in the list counts as
         ' success and is not saved again or announced.
