@@ -228,19 +228,19 @@ Friend Class AnchorLayout
             Dim anchorValue As Integer
             Dim parent As ControlWrapper = control.Parent
             If parent IsNot Nothing AndAlso parent.IsForm() Then
-                ' The flags are adjusted by adding and subtracting their numeric values. At
-                ' the bottom edge, Top's value is taken away and Bottom's added, and likewise
-                ' Left for Right at the right edge.
+                ' The flags are adjusted by clearing and setting their bits. At the bottom
+                ' edge, Top is cleared and Bottom set, and likewise Left for Right at the
+                ' right edge.
                 anchorValue = CInt(control.Anchor)
                 atBottom = IsAtFarEdge(control, AnchorAxis.Vertical, parent, belowControls, verticalSpacing)
                 atRight = IsAtFarEdge(control, AnchorAxis.Horizontal, parent, rightControls, horizontalSpacing)
                 If atBottom Then
-                    anchorValue -= AnchorStyles.Top
-                    anchorValue += AnchorStyles.Bottom
+                    anchorValue = anchorValue And Not CInt(AnchorStyles.Top)
+                    anchorValue = anchorValue Or CInt(AnchorStyles.Bottom)
                 End If
                 If atRight Then
-                    anchorValue -= AnchorStyles.Left
-                    anchorValue += AnchorStyles.Right
+                    anchorValue = anchorValue And Not CInt(AnchorStyles.Left)
+                    anchorValue = anchorValue Or CInt(AnchorStyles.Right)
                 End If
                 control.Anchor = CType(anchorValue, AnchorStyles)
             End If
@@ -1096,7 +1096,7 @@ Friend Class AnchorLayout
             ElseIf size = 0 Then
                 start = nearBound + offset
                 finish = start + extent - offset - farMargin
-            ElseIf Not CanStretch(control, axis, neighbors) And nearMargin + control.Height + farMargin > extent \ 2 Then
+            ElseIf Not CanStretch(control, axis, neighbors) And nearMargin + (GetEdge(control, axis, AnchorEdge.Far) - GetEdge(control, axis, AnchorEdge.Near)) + farMargin > extent \ 2 Then
                 start = nearBound + offset
                 finish = start + extent - offset - farMargin
             Else
