@@ -586,7 +586,7 @@ Friend Module AppConstants
     Friend Const DoubleFullTypeName As String = "System.Double"
     Friend Const SingleFullTypeName As String = "System.Single"
     Friend Const DecimalFullTypeName As String = "System.Decimal"
-    Friend Const EnumerableTypeName As String = "System.IEnumerable"
+    Friend Const EnumerableTypeName As String = "System.Collections.IEnumerable"
     Friend Const EnumTypeName As String = "System.Enum"
     Friend Const ColorTypeName As String = "System.Drawing.Color"
     Friend Const FontTypeName As String = "System.Drawing.Font"
