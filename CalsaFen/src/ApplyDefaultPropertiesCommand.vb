@@ -52,6 +52,7 @@ Friend Class ApplyDefaultPropertiesCommand
                     Catch ex As StopRequestException
                         ' A stop request propagates unchanged, and the Finally block still
                         ' closes the transaction first.
+                        success = False
                         Throw
                     Catch ex As Exception
                         ' Any other exception counts as failure and cancels the transaction.
@@ -242,6 +243,7 @@ Friend Class ApplyDefaultPropertiesCommand
                 Next
 
             Catch ex As Exception
+                success = False
                 If FilterHelper.IsFatalException(ex) Then Throw
                 ' In testing run mode every exception propagates; otherwise only fatal ones
                 ' do.
