@@ -806,7 +806,7 @@ Friend Class AssemblyScanner
             If Not maProjects Is Nothing Then
                 For Each maProject As ProjectInfo In maProjects
                     Dim mwSubPath As String = maProject.GetOutputDirectory()
-                    If mwSubPath <> "" Then
+                    If mwSubPath <> "" AndAlso FileHelper.FolderExists(vApplication, mwSubPath, Definitions.FileOptions.None) Then
                         mmList.Add(mwSubPath)
                     End If
                 Next
