@@ -1063,9 +1063,11 @@ Friend Class SwitchAssignmentCommand : Inherits CommandBase
             For i As Integer = 0 To lines.Count - 1
                 Dim Line As String = lines(i)
                 Dim NewLine As String = SwitchLine(Line, Prefix, Suffix)
-                ' A line SwitchLine cannot split comes back as an empty string, and that empty
-                ' string replaces the line.
-                lines(i) = NewLine
+                ' A line SwitchLine cannot split comes back as an empty string, and such a
+                ' line is kept as it was.
+                If NewLine <> "" Then
+                    lines(i) = NewLine
+                End If
             Next
         End If
 

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' SortSelectedLines sorts the selected lines ignoring case; SwitchAssignment swaps the
-''' two sides of the first = on each selected line, keeping a trailing comment and the terminator.
+''' two sides of the first = on each selected line, keeping a trailing comment and the terminator; a line without one stays as it is.
 ''' </summary>
 Public Class SelectedLinesTests
 
@@ -27,8 +27,8 @@ Public Class SelectedLinesTests
 
         File.WriteAllText(Path.Combine(start.Folder, "CsSample", "Lines.cs"), String.Join(vbCrLf, {
             "class Lines", "{", "    void Run(int[] a, int b)", "    {", "        a[0] = b;  // first", "        b  =  a[1] ;", "    }", "}", ""}))
-        start.Run("/edit", "CsSample/Lines.cs", "/select", "5-6", "/command", "SwitchAssignment", "/saveall")
-        Assert.Contains("        b = a[0];  // first" & vbCrLf & "        a[1]  =  b ;" & vbCrLf, start.ReadFile("CsSample/Lines.cs"))
+        start.Run("/edit", "CsSample/Lines.cs", "/select", "5-7", "/command", "SwitchAssignment", "/saveall")
+        Assert.Contains("        b = a[0];  // first" & vbCrLf & "        a[1]  =  b ;" & vbCrLf & "    }" & vbCrLf, start.ReadFile("CsSample/Lines.cs"))
     End Sub
 
     <Fact>
