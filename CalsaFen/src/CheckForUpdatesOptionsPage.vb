@@ -153,20 +153,17 @@ Friend Class CheckForUpdatesOptionsPage
             End If
             ' The server is checked before the port, so only the first missing field is reported.
             ' Cancelling leaves the stored server and port unchanged.
+            Dim port As Integer
             If TextBoxProxyServer.Text = "" Then
                 errorMessage = _connect.GetString("MsgMandatoryField", StringHelpers.RemoveAccelerators(LabelProxyServer.Text))
                 cancel = True
-            ElseIf TextBoxProxyPort.Text = "" Then
+            ElseIf TextBoxProxyPort.Text = "" OrElse Not Integer.TryParse(TextBoxProxyPort.Text, port) Then
                 errorMessage = _connect.GetString("MsgMandatoryField", StringHelpers.RemoveAccelerators(LabelProxyPort.Text))
                 cancel = True
             Else
                 options.SetProxyServer(TextBoxProxyServer.Text)
-                ' A port that doesn't parse as an integer leaves the stored port as it was, and
-                ' the save still goes ahead.
-                Try
-                    options.SetProxyPort(Integer.Parse(TextBoxProxyPort.Text))
-                Catch
-                End Try
+                ' The port has already been parsed as an integer above.
+                options.SetProxyPort(port)
             End If
         End If
     End Sub
@@ -187,10 +184,10 @@ Friend Class CheckForUpdatesOptionsPage
 
             If RadioButtonCustomProxy.Checked Then
                 proxy = TextBoxProxyServer.Text
-                Try
-                    port = Integer.Parse(TextBoxProxyPort.Text)
-                Catch
-                End Try
+                If proxy <> "" AndAlso Not Integer.TryParse(TextBoxProxyPort.Text, port) Then
+                    MessageBox.Show(Me, _connect.GetString("MsgMandatoryField", StringHelpers.RemoveAccelerators(LabelProxyPort.Text)))
+                    Exit Sub
+                End If
                 user = TextBoxProxyUser.Text
                 password = TextBoxProxyPassword.Text
             End If
