@@ -265,7 +265,7 @@ Friend Class CheckedTreeView
     Protected Overrides Sub OnBeforeExpand(ByVal e As TreeViewCancelEventArgs)
         ' Prevent node expanding when user clicks on node icon
         Dim node As TreeNode = GetNodeAtScreenPoint(Control.MousePosition.X, Control.MousePosition.Y)
-        If node IsNot Nothing Then
+        If node IsNot Nothing AndAlso node Is e.Node Then
             e.Cancel = True
         Else
             MyBase.OnBeforeExpand(e)
@@ -275,7 +275,7 @@ Friend Class CheckedTreeView
     Protected Overrides Sub OnBeforeCollapse(ByVal e As TreeViewCancelEventArgs)
         ' Prevent node collapsing when user clicks on node icon
         Dim node As TreeNode = GetNodeAtScreenPoint(Control.MousePosition.X, Control.MousePosition.Y)
-        If node IsNot Nothing Then
+        If node IsNot Nothing AndAlso node Is e.Node Then
             e.Cancel = True
         Else
             MyBase.OnBeforeCollapse(e)
