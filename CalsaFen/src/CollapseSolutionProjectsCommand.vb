@@ -36,7 +36,9 @@ Friend Class CollapseSolutionProjectsCommand
             End If
             Host().ShowException(exc, "")
         Finally
-            hook.DetachHook()
+            If hook IsNot Nothing Then
+                hook.DetachHook()
+            End If
         End Try
         Return success
     End Function
@@ -67,6 +69,7 @@ Friend Class CollapseSolutionProjectsCommand
         ' Children are handled before this level, so deeper levels are collapsed before their
         ' ancestors are set expanded.
         For Each uihItem In uihItems
+            uihChildrens = Nothing
             Try
                 uihChildrens = uihItem.UIHierarchyItems
             Catch exc As Exception
