@@ -53,7 +53,7 @@ Friend Class ColorSelector
         End Select
 
         If Not handled Then
-            MyBase.ProcessDialogKey(keyData)
+            handled = MyBase.ProcessDialogKey(keyData)
         End If
 
         Return handled
