@@ -196,11 +196,12 @@ Friend Class ComboBoxHelper2
 
     Friend Shared Sub FillInstalledFonts(ByVal combo As ComboBox)
         combo.Items.Clear()
-        Dim fonts As New Drawing.Text.InstalledFontCollection
-        Dim f As Drawing.FontFamily
-        For Each f In fonts.Families
-            combo.Items.Add(f.Name)
-        Next
+        Using fonts As New Drawing.Text.InstalledFontCollection
+            Dim f As Drawing.FontFamily
+            For Each f In fonts.Families
+                combo.Items.Add(f.Name)
+            Next
+        End Using
         If combo.Items.Count > 0 Then
             combo.SelectedIndex = 0
         End If
