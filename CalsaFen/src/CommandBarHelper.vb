@@ -100,6 +100,7 @@ Friend Class CommandBarHelper
                 ' Set both the Picture and Mask properties
                 button.Picture = ImageUtilities.ToPictureDisp(bitmap)
                 button.Mask = ImageUtilities.ToPictureDisp(mask)
+                mask.Dispose()
             Case Else
                 ' Just set Picture properties
                 button.Picture = ImageUtilities.ToPictureDisp(bitmap)
@@ -1080,6 +1081,7 @@ Friend Class CommandBarHelper
             ' List DTE commands (beginning with the ProgId) and save them
             For Each command In context.Ide.Commands
                 ' Get command name
+                name = ""
                 Try
                     name = command.Name
                 Catch ex As Exception
