@@ -666,7 +666,7 @@ Friend Class ControlWrapper
             ' Only the first "&" counts. Example: "Save &As" gives "A", and text without "&" gives
             ' "".
             nMnemonicPos = sCaption.IndexOf("&")
-            If nMnemonicPos >= 0 Then
+            If nMnemonicPos >= 0 AndAlso nMnemonicPos < sCaption.Length - 1 Then
                 sMnemonic = sCaption.Substring(nMnemonicPos + 1, 1)
             End If
         End If
@@ -1296,6 +1296,7 @@ Friend Class ControlWrapper
         Dim valueBefore As Object = Nothing
         Dim errorDetail As String = Nothing
         Dim bResult As Boolean = False
+        Dim bChanging As Boolean = False
 
         ' IsValidComponent rejects an IComponent that has no site, so the Site lookup further down
         ' always has a site to ask for the change service. Components that are not IComponent get
@@ -1341,6 +1342,7 @@ Friend Class ControlWrapper
                     ' pair the designer does not see the change, for example for undo or for
                     ' marking the document modified.
                     cc.OnComponentChanging(_component, pd)
+                    bChanging = True
                     valueBefore = GetPropertyValue(pd, _component)
                 End If
 
@@ -1366,11 +1368,16 @@ Friend Class ControlWrapper
                 ' The after value is read again, so the designer is told what was actually stored.
                 If Not cc Is Nothing Then
                     valueAfter = GetPropertyValue(pd, _component)
+                    bChanging = False
                     cc.OnComponentChanged(_component, pd, valueBefore, valueAfter)
                 End If
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then
                     Throw
+                End If
+                If bChanging Then
+                    bChanging = False
+                    cc.OnComponentChanged(_component, pd, valueBefore, GetPropertyValue(pd, _component))
                 End If
                 ' The innermost exception's message is kept for the error dialog.
                 errorDetail = ex.GetBaseException.Message
@@ -1549,11 +1556,13 @@ Friend Class ControlWrapper
                                 changeService.OnComponentChanging(_component, oNameProperty)
                             End If
 
-                            oSite.Name = newName
-
-                            If Not changeService Is Nothing Then
-                                changeService.OnComponentChanged(_component, oNameProperty, oldName, oSite.Name)
-                            End If
+                            Try
+                                oSite.Name = newName
+                            Finally
+                                If Not changeService Is Nothing Then
+                                    changeService.OnComponentChanged(_component, oNameProperty, oldName, oSite.Name)
+                                End If
+                            End Try
                         End If
                 End Select
 
