@@ -74,7 +74,7 @@ Friend Class ConvertFieldToPropertyCommand
                     If listOfFields.Count > 1 Then text = text & " (" & ix.ToString & "/" & listOfFields.Count.ToString & ")"
 
                     ' Show the form
-                    If PromptName(prework, text, "") <> DialogResult.Cancel Then res = True
+                    If PromptName(prework, text, "") <> DialogResult.Cancel Then res = True Else Exit For
 
                     If Not res Then Exit For
                     ix += 1

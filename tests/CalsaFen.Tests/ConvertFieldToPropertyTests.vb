@@ -51,6 +51,15 @@ Public Class ConvertFieldToPropertyTests
     End Sub
 
     <Fact>
+    Public Sub CancelOnALaterFieldEndsTheRun()
+        Dim start As Start = StartWithWallet()
+        File.WriteAllText(Path.Combine(start.Folder, "VbSample", "Wallet.vb"), Wallet.Replace("    Private Const", "    Private _count As Integer" & vbCrLf & "    Private Const"))
+        start.Run("/edit", "VbSample/Wallet.vb", "/select", "5-7", "/command", "ConvertFieldToProperty", "/answer", "OK", "/answer", "Cancel", "/saveall")
+        Assert.Contains("dialog ""Convert field to property (2/3)""", start.Output)
+        Assert.DoesNotContain("(3/3)", start.Output)
+    End Sub
+
+    <Fact>
     Public Sub ACSharpFieldGetsItsPropertyBelowItWhenTheOptionsSaySo()
         Dim start As Start = StartWithWallet()
         start.Run("/edit", "CsSample/Account.cs", "/select", "14-14", "/command", "ConvertFieldToProperty", "/saveall")
