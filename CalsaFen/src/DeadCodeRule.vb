@@ -886,9 +886,9 @@ Friend Class DeadCodeRule
 				colFriendProjects = New List(Of ProjectInfo)
 				For Each oReferencingProject In colReferencingProjects
 					' Only referencing projects named in InternalsVisibleTo can use Friend
-					' members. The match is against the project name, exactly and
+					' members. The match is against the assembly name, exactly and
 					' case-sensitively.
-					If colFriendAssemblyNames.Contains(oReferencingProject.ProjectName()) Then
+					If colFriendAssemblyNames.Contains(oReferencingProject.GetAssemblyName()) Then
 						colFriendProjects.Add(oReferencingProject)
 					End If
 				Next
