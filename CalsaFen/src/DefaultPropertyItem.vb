@@ -162,10 +162,11 @@ Partial Friend Class DefaultPropertyItem
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         Dim result As Boolean = False
-        ' As in Matches, obj must be a DefaultPropertyItem.
-        Dim item As DefaultPropertyItem = CType(obj, DefaultPropertyItem)
+        ' Unlike Matches, Nothing or an object of another type gives False.
+        Dim item As DefaultPropertyItem = TryCast(obj, DefaultPropertyItem)
 
-        If item.Assembly = Assembly AndAlso _
+        If item IsNot Nothing AndAlso _
+           item.Assembly = Assembly AndAlso _
            item.ComponentType = ComponentType AndAlso _
            item.ItemName = ItemName AndAlso _
            item.ItemValue = ItemValue Then
