@@ -187,7 +187,7 @@ Partial Friend NotInheritable Class FavoriteSolutionsControl
                     line = reader.ReadLine()
                 Loop While line = "" AndAlso Not line Is Nothing
                 If Not line Is Nothing Then
-                    Dim version As String = line.Substring(line.LastIndexOf(" ")).Trim()
+                    Dim version As String = line.Substring(line.LastIndexOf(" ") + 1).Trim()
                     Select Case version
                         Case "9.00"
                             GetSolutionVersion = PageKindRequest.VS2005
