@@ -664,10 +664,9 @@ Friend Class FilterHelper
                     Dim bits As New BitArray(New Integer() {integerValue})
                     For i As Integer = 0 To bits.Length - 1
                         If bits.Get(i) = True Then
-                            ' Bit 31 is set only for negative values, and 2^31 is 2147483648,
-                            ' which does not fit in Integer, so CInt throws OverflowException for
-                            ' it.
-                            Dim newValue As Integer = CInt(Math.Pow(2, i))
+                            ' Bit 31 is set only for negative values; the shift gives
+                            ' Integer.MinValue for it, which holds that single bit.
+                            Dim newValue As Integer = 1 << i
                             integerValues.Add(newValue)
                         End If
                     Next
