@@ -334,7 +334,7 @@ Friend Class FormLayout
                ' by a field. On the other hand, if it is not a label,
                ' it must have an access key
 
-               If lPos = -1 Then
+               If lPos = -1 OrElse lPos = lText.Length - 1 Then
                   Dim lMandatory As Boolean
                   lMandatory = True
 
