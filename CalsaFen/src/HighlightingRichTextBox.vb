@@ -130,7 +130,8 @@ Friend Class HighlightingRichTextBox
     ''' </summary>
     Friend Sub RehighlightSuspended()
         ' With LockUpdate the control repaints once, after the Rtf has been replaced.
-        RenderText("", Nothing, "", Definitions.CursorMode.Normal, Definitions.InsertScope.LockUpdate)
+        Me.needsRender = True
+        Render("", Definitions.InsertScope.LockUpdate, Definitions.CursorMode.Normal)
     End Sub
 
     ''' <summary>
