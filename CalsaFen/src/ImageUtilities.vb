@@ -79,13 +79,14 @@ Friend Class ImageUtilities
 
         Dim vColorMaps() As ColorMap = {vColorMap}
 
-        Dim vIA As New ImageAttributes()
+        Using vIA As New ImageAttributes()
         ' The remap replaces only exact matches of pColorIn.
         vIA.SetRemapTable(vColorMaps, ColorAdjustType.Bitmap)
 
         Dim vRectangle As New Rectangle(0, 0, cWidth, cHeight)
         Using vGR As Graphics = Graphics.FromImage(vReturn)
             vGR.DrawImage(pBitmap, vRectangle, 0, 0, cWidth, cHeight, GraphicsUnit.Pixel, vIA)
+        End Using
         End Using
 
         Return vReturn
