@@ -121,6 +121,8 @@ Friend Class LanguageNameMap
                 Return ExecutionFlags.Option128
             Case HTML_DDI
                 Return ExecutionFlags.Option256
+            Case CSS_DDI
+                Return ExecutionFlags.Option512
             Case XAML_DDI
                 Return ExecutionFlags.Option2048
             Case XML_DDI
