@@ -81,16 +81,16 @@ Partial Friend Class LanguageSyntax
             nPos = sNewString.IndexOf(" " & sString & ",")
         End If
         If nPos < 0 Then
-            ' This form also matches when sString is only the start of a longer word, or when the
-            ' name ends the string. It comes after the comma forms so that their exact matches
-            ' win.
-            nPos = sNewString.IndexOf(" " & sString)
-        End If
-        If nPos < 0 Then
             nPos = sNewString.IndexOf(" " & sString & "(")
         End If
         If nPos < 0 Then
             nPos = sNewString.IndexOf(" " & sString & "[")
+        End If
+        If nPos < 0 Then
+            ' This form also matches when sString is only the start of a longer word, or when the
+            ' name ends the string. It comes after the comma forms so that their exact matches
+            ' win.
+            nPos = sNewString.IndexOf(" " & sString)
         End If
 
         ' If found
