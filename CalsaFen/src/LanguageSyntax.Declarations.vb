@@ -555,6 +555,7 @@ Partial Friend Class LanguageSyntax
                 'return the different variables, the commas between parentheses are not separators
                 items = SplitTopLevel(statement, ",", "(", ")")
                 If items IsNot Nothing Then
+                    Dim resultCountBefore As Integer = results.Count
                     ' Reverse order matters because a Visual Basic type clause follows the
                     ' last name of a group. Walking forward, "a" would be handled before any
                     ' type is known.
@@ -573,6 +574,8 @@ Partial Friend Class LanguageSyntax
                         'if the name contains a "(", it is an array
                         If itemName.IndexOf("(") >= 0 Then
                             arrayKind = Definitions.ArrayKind.Attributed
+                        Else
+                            arrayKind = Definitions.ArrayKind.Normal
                         End If
 
                         ' The array marker is set before the parentheses are stripped from the
@@ -594,13 +597,13 @@ Partial Friend Class LanguageSyntax
                         End If
 
                         ' Items are walked from last to first, so in "Dim a, b As Integer" the
-                        ' item "b As Integer" is handled first. Once it is the only result,
-                        ' its raw type string becomes the type that earlier items such as "a"
-                        ' inherit when they have no "As" clause. The check runs only after the
-                        ' last item, and only when the list holds exactly one result at that
-                        ' point.
-                        If itemIndex = items.Count - 1 AndAlso results.Count = 1 Then
-                            firstResult = results.Item(0)
+                        ' item "b As Integer" is handled first. Once it is the only result
+                        ' added by this line, its raw type string becomes the type that
+                        ' earlier items such as "a" inherit when they have no "As" clause.
+                        ' The check runs only after the last item, and only when that item
+                        ' added exactly one result.
+                        If itemIndex = items.Count - 1 AndAlso results.Count = resultCountBefore + 1 Then
+                            firstResult = results.Item(results.Count - 1)
                             typeName = firstResult.GetRawTypeString()
                         End If
                     Next
@@ -810,8 +813,9 @@ Partial Friend Class LanguageSyntax
 
     Private Shared Function IsCandidateStatement(ByVal text As String) As Boolean
         Dim result As Boolean = True
-        ' "const" is tested first, so it wins over every later prefix. All tests are plain
-        ' prefixes rather than whole words, and anything not listed counts as a candidate.
+        ' "const" is tested first, so it wins over every later prefix. All tests except the
+        ' one for "do" are plain prefixes rather than whole words, and anything not listed
+        ' counts as a candidate.
         If text.StartsWith("const") Then
             result = True
         ElseIf text.StartsWith("/*") Then
@@ -866,7 +870,7 @@ Partial Friend Class LanguageSyntax
             result = False
         ElseIf text.StartsWith(ContinueKeyword) Then
             result = False
-        ElseIf text.StartsWith(DoKeyword) Then
+        ElseIf text.StartsWith(DoKeyword) AndAlso (text.Length = DoKeyword.Length OrElse Not (Char.IsLetterOrDigit(text(DoKeyword.Length)) OrElse text(DoKeyword.Length) = "_"c)) Then
             result = False
         ElseIf text.StartsWith(WhileKeyword) Then
             result = False
