@@ -528,7 +528,7 @@ Partial Friend Class LanguageSyntax
                CSharpKeywords.Add(VolatileKeyword)
                CSharpKeywords.Add("where")
                CSharpKeywords.Add(WhileKeyword)
-               CSharpKeywords.Add("yield ")
+               CSharpKeywords.Add("yield")
             End If
             Return CSharpKeywords
 
