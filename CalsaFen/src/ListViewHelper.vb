@@ -462,9 +462,9 @@ Partial Friend Class ListViewHelper
                         column.Width += 18
                     End If
                 End If
-                If hasBoldItem AndAlso .Columns.Count > 1 Then
+                If hasBoldItem AndAlso .Columns.Count - 1 > 1 Then
                     ' Bold text widens the column by a quarter, but only when there is more than
-                    ' one column. 100 becomes 125.
+                    ' one column besides the filler. 100 becomes 125.
                     column.Width = CInt(column.Width * 1.25)
                 End If
                 ' Adds 3 pixels of padding, applied last so it is not scaled by the bold factor.
