@@ -402,6 +402,7 @@ Partial Friend Class MultiTreeResultPane
 
                 ' Remove the tab
                 ResultTabs.TabPages.Remove(tabPage)
+                tabPage.Dispose()
             End If
 
             ' Rename the tabs
