@@ -296,14 +296,14 @@ Partial Class OperationScopeSelector
                         If classParts.Count > 1 Then
                             kind = Definitions.CommandKind.Files
                             projectItems.Clear()
+                            For Each part In classParts
+                                partItem = part.GetContext()
+                                ' A part without a context contributes no file.
+                                If partItem IsNot Nothing Then
+                                    projectItems.Add(partItem)
+                                End If
+                            Next
                         End If
-                        For Each part In classParts
-                            partItem = part.GetContext()
-                            ' A part without a context contributes no file.
-                            If partItem IsNot Nothing Then
-                                projectItems.Add(partItem)
-                            End If
-                        Next
                     End If
                     ' The class element is passed on even when the kind became Files.
                     codeElement = classElement
