@@ -547,7 +547,7 @@ Friend Class ProjectInfo
                 ' a project returns "", because Path.GetFileName of a path ending in "\" is
                 ' empty.
                 If result.StartsWith("http") Then
-                    value = Me.GetProjectPropertyValue("FullPath").ToString()
+                    value = Me.GetProjectPropertyValue("FullPath")
                     If value IsNot Nothing Then
                         result = value.ToString()
                         If Not result.EndsWith("\") Then
