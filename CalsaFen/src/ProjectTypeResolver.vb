@@ -45,9 +45,14 @@ Friend Class ProjectTypeResolver
             lineText = EditHelper.GetLines(Point, 1)
             Dim message As String
             message = "Type '" & TypeName & "' could not be resolved." & vbCrLf
-            message = message & "File: " & File.FileName & vbCrLf
-            message = message & "Project: " & project.ProjectName & vbCrLf
+            If Not File Is Nothing Then
+                message = message & "File: " & File.FileName & vbCrLf
+            End If
+            If Not project Is Nothing Then
+                message = message & "Project: " & project.ProjectName & vbCrLf
+            End If
             message = message & "Line: " & lineText.Trim()
+            System.Console.Error.WriteLine(message)
         End If
 
         ResolveType = result
