@@ -355,7 +355,11 @@ Friend Class RegistryHelper
             objRegKey = objRegRoot.OpenSubKey(strRegKey, False)
 
             If Not (objRegKey Is Nothing) Then
-                arSubKeys = objRegKey.GetSubKeyNames()
+                Try
+                    arSubKeys = objRegKey.GetSubKeyNames()
+                Finally
+                    objRegKey.Close()
+                End Try
             End If
         End If
 
