@@ -346,6 +346,9 @@ Partial Friend MustInherit Class TextCommandBase
         ElseIf _commandType IsNot Nothing Then
             ' The target type must have a parameterless constructor and derive from
             ' ResultsControlBase, or this throws.
+            If _commandControl IsNot Nothing Then
+                _commandControl.Dispose()
+            End If
             _commandControl = DirectCast(Activator.CreateInstance(_commandType), ResultsControlBase)
             ' The control is kept before the host accepts it. If registration fails,
             ' _initialized stays False and the next call creates a new instance.
