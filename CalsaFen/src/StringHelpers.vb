@@ -243,6 +243,7 @@ Friend Class StringHelpers
 
         Dim specialChar As String
         Dim specialChars As String() = {".", _
+                                        "?", _
                                         "*", _
                                         "+", _
                                         "^", _
