@@ -144,9 +144,10 @@ Partial Friend NotInheritable Class TabIndexAssistantView
                         ' False, so Finally cancels the transaction instead of committing it.
                         commit = True
                     Catch ex As Exception
-                        ' Fatal exceptions are rethrown after Finally runs. All others are dropped
+                        ' Fatal exceptions are rethrown after Finally runs. All others are shown
                         ' here, and the cancelled transaction discards the partial changes.
                         If FilterHelper.IsFatalException(ex) Then Throw
+                        HostProperty.ShowException(ex, "")
                     Finally
                         If Not transaction Is Nothing Then
                             If commit Then
