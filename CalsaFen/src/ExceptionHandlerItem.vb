@@ -92,8 +92,8 @@ Friend Class ExceptionHandlerItem
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         Dim result As Boolean = False
-        Dim other As ExceptionHandlerItem = CType(obj, ExceptionHandlerItem)
-        If other.Name = Me.Name AndAlso other.Language = Me.Language AndAlso other.CommandName = Me.CommandName AndAlso other.Category = Me.Category AndAlso other.ExpansionKeyword = Me.ExpansionKeyword AndAlso other.IsEnabled = Me.IsEnabled AndAlso other.Text = Me.Text Then
+        Dim other As ExceptionHandlerItem = TryCast(obj, ExceptionHandlerItem)
+        If other IsNot Nothing AndAlso other.Name = Me.Name AndAlso other.Language = Me.Language AndAlso other.CommandName = Me.CommandName AndAlso other.Category = Me.Category AndAlso other.ExpansionKeyword = Me.ExpansionKeyword AndAlso other.IsEnabled = Me.IsEnabled AndAlso other.Text = Me.Text Then
             result = True
         End If
         Return result

@@ -189,9 +189,9 @@ Friend Class FavoriteItem
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         Dim res As Boolean = False
-        Dim other As FavoriteItem = CType(obj, FavoriteItem)
+        Dim other As FavoriteItem = TryCast(obj, FavoriteItem)
         ' All fields except the host are compared.
-        If other.ProjectUniqueName = Me.ProjectUniqueName AndAlso other.ProjectItemFileName = Me.ProjectItemFileName AndAlso other.FullName = Me.FullName AndAlso other.Name = Me.Name AndAlso other.RelativeLine = Me.RelativeLine AndAlso other.LineText = Me.LineText AndAlso other.KindDescription = Me.KindDescription AndAlso other.Declaration = Me.Declaration AndAlso other.ImageKind = Me.ImageKind Then
+        If other IsNot Nothing AndAlso other.ProjectUniqueName = Me.ProjectUniqueName AndAlso other.ProjectItemFileName = Me.ProjectItemFileName AndAlso other.FullName = Me.FullName AndAlso other.Name = Me.Name AndAlso other.RelativeLine = Me.RelativeLine AndAlso other.LineText = Me.LineText AndAlso other.KindDescription = Me.KindDescription AndAlso other.Declaration = Me.Declaration AndAlso other.ImageKind = Me.ImageKind Then
             res = True
         End If
         Return res

@@ -111,9 +111,8 @@ Partial Friend Class ItemTypeTag
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         Dim result As Boolean = False
-        ' DirectCast throws for another type, and Nothing fails on the first property access.
-        Dim other As ItemTypeTag = DirectCast(obj, ItemTypeTag)
-        If other.AssemblyName = Me.AssemblyName AndAlso other.TypeName = Me.TypeName AndAlso other.Tag = Me.Tag Then
+        Dim other As ItemTypeTag = TryCast(obj, ItemTypeTag)
+        If other IsNot Nothing AndAlso other.AssemblyName = Me.AssemblyName AndAlso other.TypeName = Me.TypeName AndAlso other.Tag = Me.Tag Then
             result = True
         End If
         Return result

@@ -97,9 +97,9 @@ Partial Friend Class TemplateInfo
         Dim result As Boolean = False
 
         ' AppliesTo and Description are not compared, so headers that differ only there are equal.
-        Dim ce As TemplateInfo = DirectCast(obj, TemplateInfo)
+        Dim ce As TemplateInfo = TryCast(obj, TemplateInfo)
 
-        If ce.Name() = Me.Name() AndAlso ce.Language() = Me.Language() AndAlso ce.Category() = Me.Category() AndAlso ce.IsActive() = Me.IsActive() AndAlso ce.Text() = Me.Text() Then
+        If ce IsNot Nothing AndAlso ce.Name() = Me.Name() AndAlso ce.Language() = Me.Language() AndAlso ce.Category() = Me.Category() AndAlso ce.IsActive() = Me.IsActive() AndAlso ce.Text() = Me.Text() Then
             result = True
         End If
 

@@ -651,8 +651,8 @@ Friend Class TextChildCodeElement
     Public Overrides Function Equals(ByVal element As Object) As Boolean
         Dim c As Boolean = False
         Dim e As TextChildCodeElement
-        e = CType(element, TextChildCodeElement)
-        If e.Kind = Me.Kind AndAlso e.Accesses = Me.Accesses AndAlso _
+        e = TryCast(element, TextChildCodeElement)
+        If e IsNot Nothing AndAlso e.Kind = Me.Kind AndAlso e.Accesses = Me.Accesses AndAlso _
             e.Contexts = Me.Contexts AndAlso e.Name = Me.Name AndAlso _
             e.SortingCriteria = Me.SortingCriteria Then
             c = True
