@@ -372,6 +372,7 @@ Partial Friend Class ThemeManager
             ' The image is centred vertically using integer division. For example, bounds of 20
             ' pixels and a 16-pixel image give a 2-pixel top offset.
             e.Graphics.DrawImage(itemImage, x_offset, e.Bounds.Y + (e.Bounds.Height - itemImage.Height) \ 2)
+            itemImage.Dispose()
 
             ' Draw the text
             e.Graphics.DrawString(text, e.Font, foregroundBrush, x_offset + padding + 3, e.Bounds.Y)
