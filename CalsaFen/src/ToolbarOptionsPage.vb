@@ -82,6 +82,8 @@ Friend Class ToolbarOptionsPage
 
         Catch ex As Exception
             _host.ShowException(ex, "")
+        Finally
+            _doNotHandleEvent = False
         End Try
     End Sub
 
