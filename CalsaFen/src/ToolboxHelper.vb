@@ -230,6 +230,8 @@ Friend Class ToolboxHelper
             lBmp = GetBitmap(pType)
             If lBmp Is Nothing Then
                 lVisible = False
+            Else
+                lBmp.Dispose()
             End If
         End If
 
@@ -678,7 +680,7 @@ Friend Class ToolboxHelper
                 lSuffix = GetBitmapSuffix()
                 If lSuffix <> "" Then
                     Dim lFileName As String
-                    lFileName = GetFileName(lFullName, lSuffix)
+                    lFileName = lFullName & lSuffix
                     lBmp = GetBitmap(lAssembly, lFileName)
                 End If
             ElseIf AssemblyScanner.HasCustomAttribute(lAssembly, "System.Drawing.BitmapSuffixInSatelliteAssemblyAttribute") Then
