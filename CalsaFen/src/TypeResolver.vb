@@ -144,7 +144,9 @@ Friend MustInherit Class TypeResolver
 
                     result = FindByRole(name, mode, language, role, project, projectItem, assemblyLookup, scopedLookup)
                     If result IsNot Nothing Then
-                        resolvedSymbols.Add(name, result)
+                        If resolvedSymbols.ContainsKey(name) = False Then
+                            resolvedSymbols.Add(name, result)
+                        End If
                         Exit For
                     End If
                 Next
