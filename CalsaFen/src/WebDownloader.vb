@@ -39,6 +39,7 @@ Friend Class WebDownloader
             ' When the response ends at a different address, compared ignoring case, the function
             ' returns Nothing instead of the page text.
             If [String].Compare(response.ResponseUri.AbsoluteUri, URL, True) <> 0 Then
+                response.Close()
                 Exit Function
             End If
 
@@ -143,9 +144,11 @@ Friend Class WebDownloader
                     offset += read
 
                     ' For example, 32000 of 128000 bytes gives 25.
-                    percentage = System.Convert.ToInt32(offset * 100 / maxValue)
+                    If maxValue > 0 Then
+                        percentage = System.Convert.ToInt32(offset * 100 / maxValue)
 
-                    progressBar.Value = percentage
+                        progressBar.Value = percentage
+                    End If
                     progressBar.Refresh()
 
                     ' Lets the window repaint and respond while the loop runs on the UI thread.
