@@ -347,7 +347,7 @@ Friend Class WordSpellChecker
     Private Function CheckSpelling(ByVal languageId As Integer, ByVal text As String) As String
         Dim params() As Object
         Dim result As Object
-        Dim CheckedText As String = ""
+        Dim CheckedText As String = text
 
         params = New Object(0) {}
         ' Every correction starts its own Word instance and quits it in the Finally block. Because
