@@ -46,6 +46,7 @@ Public Class CollapseReloadHelpTests
                   "/command", "ReloadActiveDocumentFromDisk", "/saveall")
         Assert.Contains("CalsaFen 7.0: Confirm reload.", start.Output)
         Assert.Contains("document " & Path.Combine(start.Folder, "VbSample", "CustomerForm.vb"), start.Output)
+        Assert.Contains("designer ""CustomerForm.vb [Design]""", start.Output)
         Assert.Equal(original, start.ReadFile("VbSample/CustomerForm.vb"))
     End Sub
 End Class
