@@ -131,10 +131,10 @@ Partial Friend Class MultiTreeResultPane
                 tab = New TabPage()
 
                 ' Add the new tab to the tab control
-                Connect().ThemeManager.AddThemedControl(ResultTabs, tab)
+                Host().ThemeManager.AddThemedControl(ResultTabs, tab)
 
                 ' Add the tree to the tab
-                Connect().ThemeManager.AddThemedControl(tab, tree)
+                Host().ThemeManager.AddThemedControl(tab, tree)
 
                 ' Display the tab
                 ResultTabs.SelectedTab = tab
@@ -350,7 +350,7 @@ Partial Friend Class MultiTreeResultPane
                 Next
             End If
         Catch ex As Exception
-            Connect().ShowException(ex, "")
+            Host().ShowException(ex, "")
         End Try
     End Function
 
@@ -414,7 +414,7 @@ Partial Friend Class MultiTreeResultPane
                 SetTabToolTipText(tabPage)
             Next
         Catch ex As Exception
-            Connect().ShowException(ex, "")
+            Host().ShowException(ex, "")
         End Try
     End Sub
 
@@ -425,7 +425,7 @@ Partial Friend Class MultiTreeResultPane
                 tabPage.Text = CStr(index)
             End If
         Catch ex As Exception
-            Connect().ShowException(ex, "")
+            Host().ShowException(ex, "")
         End Try
     End Sub
 
@@ -491,7 +491,7 @@ Partial Friend Class MultiTreeResultPane
 
     ' Draw the header of the control
     Private Sub ResultTabs_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles ResultTabs.DrawItem
-        Connect().ThemeManager.DrawTabItem(ResultTabs, e)
+        Host().ThemeManager.DrawTabItem(ResultTabs, e)
     End Sub
 
     Private Sub ResultTabs_MouseUp(ByVal sender As Object, ByVal ev As System.Windows.Forms.MouseEventArgs) Handles ResultTabs.MouseUp
@@ -514,7 +514,7 @@ Partial Friend Class MultiTreeResultPane
                 ResultsWindow().ShowContextMenu(ResultTabs.PointToScreen(pointClicked))
             End If
         Catch ex As Exception
-            Connect().ShowException(ex, "")
+            Host().ShowException(ex, "")
         End Try
     End Sub
 
@@ -559,7 +559,7 @@ Partial Friend Class MultiTreeResultPane
             ' tab is left.
             ResultsWindow().SetFocusOnMemberList()
         Catch ex As Exception
-            Connect().ShowException(ex, "")
+            Host().ShowException(ex, "")
         End Try
     End Sub
 
@@ -574,7 +574,7 @@ Partial Friend Class MultiTreeResultPane
                 tree.Focus()
             End If
         Catch ex As Exception
-            Connect().ShowException(ex, "")
+            Host().ShowException(ex, "")
         End Try
     End Sub
 

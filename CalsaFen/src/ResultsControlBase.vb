@@ -83,7 +83,7 @@ Friend MustInherit Class ResultsControlBase
         ResizeControls()
         MakeActiveResults()
         ' The window of the results is brought up as the run starts.
-        If Connect() IsNot Nothing Then Connect().ShowToolWindow(Me)
+        If Host() IsNot Nothing Then Host().ShowToolWindow(Me)
         OnCommandBegin(_runText)
         LoadTreeData(context, command, reason)
         _window.UpdateCommandStates()
@@ -118,7 +118,7 @@ Friend MustInherit Class ResultsControlBase
 
 #Region "Accessors"
 
-    Friend Function Connect() As AddInHost
+    Friend Function Host() As AddInHost
         If _operation Is Nothing Then Return Nothing
         Return _operation.Host
     End Function
@@ -336,7 +336,7 @@ Friend MustInherit Class ResultsControlBase
         RefreshSelection()
         _window.UpdateCommandStates()
         ' The panes enable again what they disabled while busy (the text find replace panel).
-        If Connect() IsNot Nothing Then Connect().NotifySearchPanelVisibilityChanged()
+        If Host() IsNot Nothing Then Host().NotifySearchPanelVisibilityChanged()
     End Sub
 
 #End Region
@@ -363,8 +363,8 @@ Friend MustInherit Class ResultsControlBase
     End Sub
 
     Private Sub MakeActiveResults()
-        If TypeOf Me Is ResultsTreeViewNoTabs AndAlso Connect() IsNot Nothing Then
-            Connect().SetActiveResults(DirectCast(Me, ResultsTreeViewNoTabs))
+        If TypeOf Me Is ResultsTreeViewNoTabs AndAlso Host() IsNot Nothing Then
+            Host().SetActiveResults(DirectCast(Me, ResultsTreeViewNoTabs))
         End If
     End Sub
 
@@ -566,13 +566,13 @@ Friend MustInherit Class ResultsControlBase
                 OrElse command.Group = Definitions.CommandGroup.ButtonAndMenu
 
             If onToolbar Then
-                Dim button As ToolStripItem = command.CreateToolbarItem(_owner.Connect())
+                Dim button As ToolStripItem = command.CreateToolbarItem(_owner.Host())
                 InsertItem(_toolbar.Items, button, command.Group)
                 _toolbar.Visible = True
             End If
             If inMenu Then
-                InsertItem(_itemMenu.Items, command.CreateMenuItem(_owner.Connect()), command.Group)
-                InsertItem(_menu.Items, command.CreateMenuItem(_owner.Connect()), command.Group)
+                InsertItem(_itemMenu.Items, command.CreateMenuItem(_owner.Host()), command.Group)
+                InsertItem(_menu.Items, command.CreateMenuItem(_owner.Host()), command.Group)
             End If
         End Sub
 
@@ -591,7 +591,7 @@ Friend MustInherit Class ResultsControlBase
                 End If
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then Throw
-                If _owner.Connect() IsNot Nothing Then _owner.Connect().ShowException(ex, "")
+                If _owner.Host() IsNot Nothing Then _owner.Host().ShowException(ex, "")
             End Try
             UpdateCommandStates()
         End Sub

@@ -194,11 +194,11 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
         Select Case commandName
             Case ExpandNodeId
-                TreeViewHelper.ExpandSelectedNode(Me.Connect(), treeView)
+                TreeViewHelper.ExpandSelectedNode(Me.Host(), treeView)
             Case ExpandAllNodesId
-                TreeViewHelper.ExpandNodeRecursive(Me.Connect(), treeView.SelectedNode, Definitions.InsertScope.Refresh, -1)
+                TreeViewHelper.ExpandNodeRecursive(Me.Host(), treeView.SelectedNode, Definitions.InsertScope.Refresh, -1)
             Case CollapseNodeId
-                TreeViewHelper.CollapseSelectedNode(Me.Connect(), treeView)
+                TreeViewHelper.CollapseSelectedNode(Me.Host(), treeView)
             Case LocateResultId
                 If Not treeView.SelectedNode Is Nothing Then LocateResult(treeView.SelectedNode, NodeAction.Select)
             Case RemoveResultId
@@ -252,7 +252,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         If Not treeView Is Nothing Then
             ' The message reads the localized MsgResults text, then ": " and the count
             ' formatted by FormatThousands.
-            SetMessageText(Definitions.FlagGroup.Results, Me.Connect().GetString("MsgResults") & ": " & StringHelpers.FormatThousands(treeView.ResultCount()))
+            SetMessageText(Definitions.FlagGroup.Results, Me.Host().GetString("MsgResults") & ": " & StringHelpers.FormatThousands(treeView.ResultCount()))
         End If
 
     End Sub
@@ -375,7 +375,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             Me.ResultsWindow().UpdateCommandStates()
 
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -388,7 +388,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
     Protected Function CreateTreeView() As ResultTreeView
 
-        Dim treeView As New ResultTreeView(Me.Connect())
+        Dim treeView As New ResultTreeView(Me.Host())
 
         If Not treeView Is Nothing Then
             With treeView
@@ -413,7 +413,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
     End Function
 
     Protected Sub ApplyImageList(ByVal treeView As ResultTreeView)
-        treeView.ImageList = Me.Connect().ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
+        treeView.ImageList = Me.Host().ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
     End Sub
 
 #End Region
@@ -438,7 +438,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
                 End If
 
             Catch ex As Exception
-                Me.Connect().ShowException(ex, "")
+                Me.Host().ShowException(ex, "")
             End Try
 
         End If
@@ -450,7 +450,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
     Friend Function AddSolutionNode(ByVal solutionName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
-        Dim builder As New SolutionNodeBuilder(Me.Connect())
+        Dim builder As New SolutionNodeBuilder(Me.Host())
         ' Every level field is empty here, so the builder type alone decides the parent. This
         ' builder falls to the plain solution node.
         result = AddResult(solutionName, "", "", Nothing, "", "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
@@ -461,7 +461,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
     Friend Function AddSolutionConfigurationsNode(ByVal solutionName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
-        Dim builder As New ReferencesNodeBuilder(Me.Connect())
+        Dim builder As New ReferencesNodeBuilder(Me.Host())
         result = AddResult(solutionName, "", "", Nothing, "", "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
 
         Return result
@@ -472,7 +472,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
         ' The configuration name goes in as a solution configuration name, so this node goes
         ' under the solution configuration tree.
-        Dim builder As New SearchNodeBuilder(Me.Connect(), configurationName)
+        Dim builder As New SearchNodeBuilder(Me.Host(), configurationName)
         result = AddResult(solutionName, configurationName, "", Nothing, "", "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
 
         Return result
@@ -481,7 +481,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
     Friend Function AddSolutionPlatformsNode(ByVal solutionName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
-        Dim builder As New ProjectsNodeBuilder(Me.Connect())
+        Dim builder As New ProjectsNodeBuilder(Me.Host())
         result = AddResult(solutionName, "", "", Nothing, "", "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
 
         Return result
@@ -490,7 +490,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
     Friend Function AddSolutionPlatformNode(ByVal solutionName As String, ByVal platformName As String, ByVal text As String, ByVal tag As Object) As Boolean
         Dim result As Boolean = False
 
-        Dim builder As New FilteredNodeBuilder(Me.Connect(), platformName)
+        Dim builder As New FilteredNodeBuilder(Me.Host(), platformName)
         ' The platform name goes in as a solution platform name.
         result = AddResult(solutionName, "", platformName, Nothing, "", "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
 
@@ -503,7 +503,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         ' Returns False without logging when project is Nothing. The project-level helpers
         ' below behave the same.
         If Not project Is Nothing Then
-            Dim builder As New ProjectFolderBuilder(Me.Connect(), project)
+            Dim builder As New ProjectFolderBuilder(Me.Host(), project)
             result = AddResult(solutionName, "", "", project, "", "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
         End If
 
@@ -514,7 +514,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
-            Dim builder As New NamedProjectBuilder(Me.Connect(), project, configurationName)
+            Dim builder As New NamedProjectBuilder(Me.Host(), project, configurationName)
             result = AddResult(solutionName, "", "", project, configurationName, "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
         End If
 
@@ -525,7 +525,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
-            Dim builder As New ProjectFilesBuilder(Me.Connect(), project)
+            Dim builder As New ProjectFilesBuilder(Me.Host(), project)
             result = AddResult(solutionName, "", "", project, "", "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
         End If
 
@@ -536,7 +536,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
-            Dim builder As New ProjectNamedBuilder(Me.Connect(), project, platformName)
+            Dim builder As New ProjectNamedBuilder(Me.Host(), project, platformName)
             result = AddResult(solutionName, "", "", project, "", platformName, Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
         End If
 
@@ -547,7 +547,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
-            Dim builder As New ProjectRootBuilder(Me.Connect(), project)
+            Dim builder As New ProjectRootBuilder(Me.Host(), project)
             result = AddResult(solutionName, "", "", project, "", "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
         End If
 
@@ -558,7 +558,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
-            Dim builder As New ProjectPairBuilder(Me.Connect(), project, configurationName, platformName)
+            Dim builder As New ProjectPairBuilder(Me.Host(), project, configurationName, platformName)
             ' Both names are set, so the parent is the project configuration and platform pair
             ' tree.
             result = AddResult(solutionName, "", "", project, configurationName, platformName, Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
@@ -572,7 +572,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
         If Not project Is Nothing Then
             ' This builder type sends the node into the project's references folder.
-            Dim builder As New FindReferencesOperation(Me.Connect(), project)
+            Dim builder As New FindReferencesOperation(Me.Host(), project)
             result = AddResult(solutionName, "", "", project, "", "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
         End If
 
@@ -583,7 +583,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Dim result As Boolean = False
 
         If Not project Is Nothing Then
-            Dim builder As New ProjectNodeBuilder(Me.Connect(), project)
+            Dim builder As New ProjectNodeBuilder(Me.Host(), project)
             result = AddResult(solutionName, "", "", project, "", "", Nothing, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, builder, tag)
         End If
 
@@ -596,7 +596,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         If Not projectItem Is Nothing Then
             Dim project As ProjectInfo = projectItem.Project()
             If Not project Is Nothing Then
-                Dim operation As New SelectOperation(Me.Connect(), project, projectItem, scope)
+                Dim operation As New SelectOperation(Me.Host(), project, projectItem, scope)
                 ' Only the project item is set, so the parent is that item's node.
                 result = AddResult(solutionName, "", "", project, "", "", Nothing, projectItem, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, operation, tag)
             End If
@@ -614,7 +614,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             Dim operation As GoToCodeElementOperation
             Dim project As ProjectInfo = projectItem.Project()
             If Not project Is Nothing Then
-                operation = New GoToCodeElementOperation(Me.Connect(), project, projectItem, codeElement)
+                operation = New GoToCodeElementOperation(Me.Host(), project, projectItem, codeElement)
                 result = AddResult(solutionName, "", "", project, "", "", Nothing, projectItem, codeElement, Nothing, text, Definitions.CommandVisibility.Visible, operation, tag)
             End If
         End If
@@ -626,7 +626,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Dim result As Boolean = False
 
         If Not project Is Nothing AndAlso Not reference Is Nothing Then
-            Dim operation As New ReferenceLookupOperation(Me.Connect(), project, reference)
+            Dim operation As New ReferenceLookupOperation(Me.Host(), project, reference)
             result = AddResult(solutionName, "", "", project, "", "", reference, Nothing, Nothing, Nothing, text, Definitions.CommandVisibility.Visible, operation, tag)
         End If
 
@@ -642,7 +642,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             ' Both the project and the component are required. If either is missing, the
             ' result is False.
             If Not project Is Nothing AndAlso Not component Is Nothing Then
-                operation = New FindItemOperation(Me.Connect(), project, projectItem, component)
+                operation = New FindItemOperation(Me.Host(), project, projectItem, component)
                 result = AddResult(solutionName, "", "", project, "", "", Nothing, projectItem, Nothing, component, text, Definitions.CommandVisibility.Visible, operation, tag)
             End If
         End If
@@ -670,7 +670,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             If Not project Is Nothing Then
                 ' codeElement may be Nothing. In that case the result goes directly under the
                 ' project item node and not under a code element.
-                operation = New TextRangeOperation(Me.Connect(), project, projectItem, codeElement, matchText, startLine, startColumn, endLine, endColumn, ranges)
+                operation = New TextRangeOperation(Me.Host(), project, projectItem, codeElement, matchText, startLine, startColumn, endLine, endColumn, ranges)
                 result = AddResult(solutionName, "", "", project, "", "", Nothing, projectItem, codeElement, Nothing, text, visibility, operation, tag)
             End If
         End If
@@ -798,7 +798,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
                            project, projectConfigurationName, projectPlatformName, reference, projectItem, codeElement, component, builder)
 
                     If parentNode Is Nothing Then
-                        Me.Connect().ShowException(New ApplicationException("Could not get target treenode collection."), "")
+                        Me.Host().ShowException(New ApplicationException("Could not get target treenode collection."), "")
                     Else
 
                         ' get target node collection
@@ -811,11 +811,11 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
                         Else
 
-                            Dim treeNode As SymbolTreeNode = TreeViewHelper.AddNode(Me.Connect(), treeView, treeNodes, solutionName, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, reference, projectItem, codeElement, component, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh, text, visibility, builder, tag)
+                            Dim treeNode As SymbolTreeNode = TreeViewHelper.AddNode(Me.Host(), treeView, treeNodes, solutionName, solutionConfigurationName, solutionPlatformName, project, projectConfigurationName, projectPlatformName, reference, projectItem, codeElement, component, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh, text, visibility, builder, tag)
 
                             If Not treeNode Is Nothing Then
 
-                                Me.Connect().ThemeManager.ThemeTreeNode(treeNode)
+                                Me.Host().ThemeManager.ThemeTreeNode(treeNode)
 
                                 ' update node count
                                 treeView.ResultCount = treeView.ResultCount + 1
@@ -845,7 +845,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
                 End If
 
             Catch ex As Exception
-                Me.Connect().ShowException(ex, "")
+                Me.Host().ShowException(ex, "")
             End Try
 
         End If
@@ -872,73 +872,73 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         ' is solution configuration node
         If Not solutionConfigurationName = "" Then
 
-            parentNode = TreeViewHelper.BuildSearchTree(Me.Connect(), treeView, solutionConfigurationName, Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildSearchTree(Me.Host(), treeView, solutionConfigurationName, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for solution configuration " & solutionConfigurationName), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for solution configuration " & solutionConfigurationName), "")
             End If
 
             ' is solution platform node
         ElseIf Not solutionPlatformName = "" Then
 
-            parentNode = TreeViewHelper.BuildFilteredTree(Me.Connect(), treeView, solutionPlatformName, Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildFilteredTree(Me.Host(), treeView, solutionPlatformName, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for solution platform " & solutionPlatformName), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for solution platform " & solutionPlatformName), "")
             End If
 
             ' is project configuration node
         ElseIf Not projectConfigurationName = "" And Not projectPlatformName = "" Then
 
-            parentNode = TreeViewHelper.BuildProjectPairTree(Me.Connect(), treeView, project, projectConfigurationName, projectPlatformName, Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildProjectPairTree(Me.Host(), treeView, project, projectConfigurationName, projectPlatformName, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for project configuration " & projectConfigurationName & "/" & projectPlatformName & " of project " & project.ProjectName()), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for project configuration " & projectConfigurationName & "/" & projectPlatformName & " of project " & project.ProjectName()), "")
             End If
 
             ' is project build configuration node
         ElseIf Not projectConfigurationName = "" Then
 
-            parentNode = TreeViewHelper.BuildNamedProjectTree(Me.Connect(), treeView, project, projectConfigurationName, Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildNamedProjectTree(Me.Host(), treeView, project, projectConfigurationName, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for project build configuration name " & projectConfigurationName & " of project " & project.ProjectName()), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for project build configuration name " & projectConfigurationName & " of project " & project.ProjectName()), "")
             End If
 
             ' is project build platform node
         ElseIf Not projectPlatformName = "" Then
 
-            parentNode = TreeViewHelper.BuildProjectNamedTree(Me.Connect(), treeView, project, projectPlatformName, Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildProjectNamedTree(Me.Host(), treeView, project, projectPlatformName, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for project build platform name " & projectPlatformName & " of project " & project.ProjectName()), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for project build platform name " & projectPlatformName & " of project " & project.ProjectName()), "")
             End If
 
             ' is reference node
         ElseIf Not reference Is Nothing Then
 
-            parentNode = TreeViewHelper.BuildProjectConfigurationTree(Me.Connect(), treeView, project, reference, Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildProjectConfigurationTree(Me.Host(), treeView, project, reference, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for reference " & component.Name()), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for reference " & component.Name()), "")
             End If
 
             ' is component node
         ElseIf Not component Is Nothing Then
 
-            parentNode = TreeViewHelper.BuildItemTree(Me.Connect(), treeView, project, projectItem, component, Me.CurrentOperation().ActionFlags(), Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildItemTree(Me.Host(), treeView, project, projectItem, component, Me.CurrentOperation().ActionFlags(), Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for component " & component.Name()), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for component " & component.Name()), "")
             End If
 
             ' is code element node
         ElseIf Not codeElement Is Nothing Then
 
-            parentNode = TreeViewHelper.BuildConfigurationItemTree(Me.Connect(), treeView, project, projectItem, codeElement, Me.CurrentOperation().ActionFlags(), Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildConfigurationItemTree(Me.Host(), treeView, project, projectItem, codeElement, Me.CurrentOperation().ActionFlags(), Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for code element " & codeElement.FullName()), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for code element " & codeElement.FullName()), "")
             End If
 
             ' is project item
         ElseIf Not projectItem Is Nothing Then
 
-            parentNode = TreeViewHelper.BuildItemNodeTree(Me.Connect(), treeView, projectItem, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh, Me.CurrentOperation().ActionFlags(), Nothing, Nothing, Nothing, Nothing)
+            parentNode = TreeViewHelper.BuildItemNodeTree(Me.Host(), treeView, projectItem, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh, Me.CurrentOperation().ActionFlags(), Nothing, Nothing, Nothing, Nothing)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for project item " & projectItem.Name()), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for project item " & projectItem.Name()), "")
             End If
 
             ' is project
@@ -946,50 +946,50 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
 
             ' is project build configuration names node
             If TypeOf builder Is ProjectFolderBuilder Then
-                parentNode = TreeViewHelper.BuildProjectFolderTree(Me.Connect(), treeView, project, Definitions.InsertScope.Refresh)
+                parentNode = TreeViewHelper.BuildProjectFolderTree(Me.Host(), treeView, project, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
-                    Me.Connect().ShowException(New ApplicationException("Could not add node for build configuration names of project " & project.ProjectName()), "")
+                    Me.Host().ShowException(New ApplicationException("Could not add node for build configuration names of project " & project.ProjectName()), "")
                 End If
             ElseIf TypeOf builder Is ProjectFilesBuilder Then
-                parentNode = TreeViewHelper.BuildProjectFilesTree(Me.Connect(), treeView, project, Definitions.InsertScope.Refresh)
+                parentNode = TreeViewHelper.BuildProjectFilesTree(Me.Host(), treeView, project, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
-                    Me.Connect().ShowException(New ApplicationException("Could not add node for build platform names of project " & project.ProjectName()), "")
+                    Me.Host().ShowException(New ApplicationException("Could not add node for build platform names of project " & project.ProjectName()), "")
                 End If
             ElseIf TypeOf builder Is ProjectRootBuilder Then
-                parentNode = TreeViewHelper.BuildProjectRootTree(Me.Connect(), treeView, project, Definitions.InsertScope.Refresh)
+                parentNode = TreeViewHelper.BuildProjectRootTree(Me.Host(), treeView, project, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
-                    Me.Connect().ShowException(New ApplicationException("Could not add node for build configurations of project " & project.ProjectName()), "")
+                    Me.Host().ShowException(New ApplicationException("Could not add node for build configurations of project " & project.ProjectName()), "")
                 End If
             ElseIf TypeOf builder Is FindReferencesOperation Then
-                parentNode = TreeViewHelper.BuildProjectConfigTree(Me.Connect(), treeView, project, Definitions.InsertScope.Refresh)
+                parentNode = TreeViewHelper.BuildProjectConfigTree(Me.Host(), treeView, project, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
-                    Me.Connect().ShowException(New ApplicationException("Could not add node for references folder for project " & project.ProjectName()), "")
+                    Me.Host().ShowException(New ApplicationException("Could not add node for references folder for project " & project.ProjectName()), "")
                 End If
             Else
-                parentNode = TreeViewHelper.BuildNodeTree(Me.Connect(), treeView, project, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh)
+                parentNode = TreeViewHelper.BuildNodeTree(Me.Host(), treeView, project, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh)
                 If parentNode Is Nothing Then
-                    Me.Connect().ShowException(New ApplicationException("Could not add node for project " & project.ProjectName()), "")
+                    Me.Host().ShowException(New ApplicationException("Could not add node for project " & project.ProjectName()), "")
                 End If
             End If
 
             ' is solution
         ElseIf TypeOf builder Is ReferencesNodeBuilder Then
-            parentNode = TreeViewHelper.BuildSolutionRoot(Me.Connect(), treeView, Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildSolutionRoot(Me.Host(), treeView, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for solution build configuration names"), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for solution build configuration names"), "")
             End If
 
         ElseIf TypeOf builder Is ProjectsNodeBuilder Then
-            parentNode = TreeViewHelper.BuildProjectsTree(Me.Connect(), treeView, Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildProjectsTree(Me.Host(), treeView, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for solution build platform names"), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for solution build platform names"), "")
             End If
 
         Else
 
-            parentNode = TreeViewHelper.BuildSolutionTree(Me.Connect(), treeView, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh)
+            parentNode = TreeViewHelper.BuildSolutionTree(Me.Host(), treeView, Definitions.OnOffSetting.Default, Definitions.InsertScope.Refresh)
             If parentNode Is Nothing Then
-                Me.Connect().ShowException(New ApplicationException("Could not add node for solution"), "")
+                Me.Host().ShowException(New ApplicationException("Could not add node for solution"), "")
             End If
 
         End If
@@ -1075,7 +1075,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
                 End If
 
             Catch ex As Exception
-                Me.Connect().ShowException(ex, "")
+                Me.Host().ShowException(ex, "")
             End Try
         End If
 
@@ -1176,7 +1176,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             End If
 
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1205,7 +1205,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             treeNode.Remove()
 
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1219,7 +1219,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Try
 
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1234,7 +1234,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             treeNode.ApplyImageIndex()
 
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1252,7 +1252,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             If Not node Is Nothing Then LocateResult(node, NodeAction.Select)
 
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1299,7 +1299,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             End Select
 
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1331,7 +1331,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             End If
 
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1343,7 +1343,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             ' command states.
             UpdateCommandStates()
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1353,7 +1353,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Try
 
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1366,7 +1366,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             treeNode.ApplyImageIndex()
 
         Catch ex As Exception
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub
@@ -1414,7 +1414,7 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
             ' Fatal exceptions are rethrown and not logged, so the process can fail instead of
             ' continuing in a broken state.
             If FilterHelper.IsFatalException(ex) Then Throw
-            Me.Connect().ShowException(ex, "")
+            Me.Host().ShowException(ex, "")
         End Try
 
     End Sub

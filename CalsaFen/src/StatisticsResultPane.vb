@@ -78,11 +78,11 @@ Friend NotInheritable Class StatisticsResultPane
     End Sub
 
     Protected Overrides Sub ApplyImageList()
-        ResultsList.SmallImageList = Connect().ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
+        ResultsList.SmallImageList = Host().ThemeManager.GetPrimaryImages(Definitions.ImageKind.General).ImageList
     End Sub
 
     Protected Overrides Sub ReleaseImageList()
-        Connect().ThemeManager.ReleaseListView(ResultsList)
+        Host().ThemeManager.ReleaseListView(ResultsList)
     End Sub
 
     Protected Overrides Sub ConfigureListView()
@@ -132,24 +132,24 @@ Friend NotInheritable Class StatisticsResultPane
         Dim columns As ListView.ColumnHeaderCollection
 
         columns = ResultsList.Columns
-        columns(COLUMN_HEADER).Text = Connect().GetString("TextFile")
-        columns(COLUMN_FILE_TYPE).Text = Connect().GetString("TextFileType")
-        columns(COLUMN_FILES_COUNT).Text = Connect().GetString("TextFiles")
-        columns(COLUMN_TOTAL_LINES_COUNT).Text = Connect().GetString("TextTotalLinesCount")
-        columns(COLUMN_CODE_LINES_COUNT).Text = Connect().GetString("TextCodeLinesCount")
-        columns(COLUMN_COMMENT_LINES_COUNT).Text = Connect().GetString("TextCommentLinesCount")
-        columns(COLUMN_BLANK_LINES_COUNT).Text = Connect().GetString("TextBlankLinesCount")
-        columns(COLUMN_CODE_LINES_PERCENTAGE).Text = "% " & Connect().GetString("TextCodeLinesCount")
-        columns(COLUMN_COMMENT_LINES_PERCENTAGE).Text = "% " & Connect().GetString("TextCommentLinesCount")
-        columns(COLUMN_BLANK_LINES_PERCENTAGE).Text = "% " & Connect().GetString("TextBlankLinesCount")
-        columns(COLUMN_CLASSES_COUNT).Text = Connect().GetString("TextClassesCount")
-        columns(COLUMN_MODULES_COUNT).Text = Connect().GetString("TextModulesCount")
-        columns(COLUMN_METHODS_COUNT).Text = Connect().GetString("TextMethodsCount")
-        columns(COLUMN_PROPERTIES_COUNT).Text = Connect().GetString("TextPropertiesCount")
-        columns(COLUMN_INTERFACES_COUNT).Text = Connect().GetString("TextInterfacesCount")
-        columns(COLUMN_STRUCTURES_COUNT).Text = Connect().GetString("TextStructuresCount")
-        columns(COLUMN_ENUMS_COUNT).Text = Connect().GetString("TextEnumsCount")
-        columns(COLUMN_DELEGATES_COUNT).Text = Connect().GetString("TextDelegatesCount")
+        columns(COLUMN_HEADER).Text = Host().GetString("TextFile")
+        columns(COLUMN_FILE_TYPE).Text = Host().GetString("TextFileType")
+        columns(COLUMN_FILES_COUNT).Text = Host().GetString("TextFiles")
+        columns(COLUMN_TOTAL_LINES_COUNT).Text = Host().GetString("TextTotalLinesCount")
+        columns(COLUMN_CODE_LINES_COUNT).Text = Host().GetString("TextCodeLinesCount")
+        columns(COLUMN_COMMENT_LINES_COUNT).Text = Host().GetString("TextCommentLinesCount")
+        columns(COLUMN_BLANK_LINES_COUNT).Text = Host().GetString("TextBlankLinesCount")
+        columns(COLUMN_CODE_LINES_PERCENTAGE).Text = "% " & Host().GetString("TextCodeLinesCount")
+        columns(COLUMN_COMMENT_LINES_PERCENTAGE).Text = "% " & Host().GetString("TextCommentLinesCount")
+        columns(COLUMN_BLANK_LINES_PERCENTAGE).Text = "% " & Host().GetString("TextBlankLinesCount")
+        columns(COLUMN_CLASSES_COUNT).Text = Host().GetString("TextClassesCount")
+        columns(COLUMN_MODULES_COUNT).Text = Host().GetString("TextModulesCount")
+        columns(COLUMN_METHODS_COUNT).Text = Host().GetString("TextMethodsCount")
+        columns(COLUMN_PROPERTIES_COUNT).Text = Host().GetString("TextPropertiesCount")
+        columns(COLUMN_INTERFACES_COUNT).Text = Host().GetString("TextInterfacesCount")
+        columns(COLUMN_STRUCTURES_COUNT).Text = Host().GetString("TextStructuresCount")
+        columns(COLUMN_ENUMS_COUNT).Text = Host().GetString("TextEnumsCount")
+        columns(COLUMN_DELEGATES_COUNT).Text = Host().GetString("TextDelegatesCount")
         columns = Nothing
 
         ' Resize the visible columns to fit to their contents
@@ -212,12 +212,12 @@ Friend NotInheritable Class StatisticsResultPane
             If solution IsNot Nothing Then
                 ' Initialize variables
                 itemName = solution.GetSolutionName()
-                solutionText = Connect().GetString("TextSolution")
+                solutionText = Host().GetString("TextSolution")
 
                 ' Avoid solutions without name
                 If itemName <> "" Then
                     ' Create a new StatisticsListItem with text itemName
-                    listViewItem = CreateListItem(itemName, Definitions.ReferenceMessageKind.Solution, New SolutionNodeBuilder(Connect()), solution.SolutionKindValue)
+                    listViewItem = CreateListItem(itemName, Definitions.ReferenceMessageKind.Solution, New SolutionNodeBuilder(Host()), solution.SolutionKindValue)
                     If listViewItem IsNot Nothing Then
                         listViewItem.Font = New Font(ResultsList.Font, FontStyle.Bold)
 
@@ -243,7 +243,7 @@ Friend NotInheritable Class StatisticsResultPane
                 Throw
             End If
 
-            Connect().ShowException(ex, "")
+            Host().ShowException(ex, "")
         End Try
 
         Return listViewItem
@@ -271,11 +271,11 @@ Friend NotInheritable Class StatisticsResultPane
                 If project.IsSolutionItemsOrMiscFiles Then
                     itemId = project.GetTargetCode(Definitions.TargetCodeKind.ImageIndex)
                     fileType = Definitions.ReferenceMessageKind.Folder
-                    text = Connect().GetString("TextFolder")
+                    text = Host().GetString("TextFolder")
                 Else
                     itemId = project.GetFrameworkCode()
                     fileType = Definitions.ReferenceMessageKind.Project
-                    text = Connect().GetString("TextProject")
+                    text = Host().GetString("TextProject")
                 End If
 
                 If mode = Definitions.StatisticsLevel.WithFolders Then
@@ -287,7 +287,7 @@ Friend NotInheritable Class StatisticsResultPane
                 End If
 
                 ' Create a new StatisticsListItem with the project name
-                listViewItem = CreateListItem(project.ProjectName, fileType, New ProjectNodeBuilder(Connect(), project), itemId)
+                listViewItem = CreateListItem(project.ProjectName, fileType, New ProjectNodeBuilder(Host(), project), itemId)
                 If listViewItem IsNot Nothing Then
                     listViewItem.Font = New Font(ResultsList.Font, FontStyle.Bold)
 
@@ -308,7 +308,7 @@ Friend NotInheritable Class StatisticsResultPane
                     Throw
                 End If
 
-                Connect().ShowException(ex, "")
+                Host().ShowException(ex, "")
             End Try
         End If
 
@@ -357,11 +357,11 @@ Friend NotInheritable Class StatisticsResultPane
                     End If
 
                     ' Create a new StatisticsListItem with text itemName
-                    listViewItem = CreateListItem(itemName, fileType, New SelectOperation(Connect(), project, item, ScopeFlags.Scope8), fileId)
+                    listViewItem = CreateListItem(itemName, fileType, New SelectOperation(Host(), project, item, ScopeFlags.Scope8), fileId)
                     If listViewItem IsNot Nothing Then
                         ' Calculate the percentages and add the counts
                         AdjustPercentages(counts.CodeLines, counts.CommentLines, counts.BlankLines, counts.TotalLines, codePercentage, commentsPercentage, blankPercentage)
-                        AddSubitems(listViewItem, level, If(item.IsFolder, Connect().GetString("TextFolder"), LanguageNameMap.GetDisplayName(Connect(), item.Language, AddInSupport.DisplayScope.FullName)), StringHelpers.FormatThousands(counts.FileCount), StringHelpers.FormatThousands(counts.TotalLines), StringHelpers.FormatThousands(counts.CodeLines), StringHelpers.FormatThousands(counts.CommentLines), StringHelpers.FormatThousands(counts.BlankLines), StringHelpers.PercentText(codePercentage), StringHelpers.PercentText(commentsPercentage), StringHelpers.PercentText(blankPercentage), StringHelpers.FormatThousands(counts.ClassCount), StringHelpers.FormatThousands(counts.ModuleCount), StringHelpers.FormatThousands(counts.MethodCount), StringHelpers.FormatThousands(counts.PropertyCount), StringHelpers.FormatThousands(counts.InterfaceCount), StringHelpers.FormatThousands(counts.StructureCount), StringHelpers.FormatThousands(counts.EnumCount), StringHelpers.FormatThousands(counts.DelegateCount))
+                        AddSubitems(listViewItem, level, If(item.IsFolder, Host().GetString("TextFolder"), LanguageNameMap.GetDisplayName(Host(), item.Language, AddInSupport.DisplayScope.FullName)), StringHelpers.FormatThousands(counts.FileCount), StringHelpers.FormatThousands(counts.TotalLines), StringHelpers.FormatThousands(counts.CodeLines), StringHelpers.FormatThousands(counts.CommentLines), StringHelpers.FormatThousands(counts.BlankLines), StringHelpers.PercentText(codePercentage), StringHelpers.PercentText(commentsPercentage), StringHelpers.PercentText(blankPercentage), StringHelpers.FormatThousands(counts.ClassCount), StringHelpers.FormatThousands(counts.ModuleCount), StringHelpers.FormatThousands(counts.MethodCount), StringHelpers.FormatThousands(counts.PropertyCount), StringHelpers.FormatThousands(counts.InterfaceCount), StringHelpers.FormatThousands(counts.StructureCount), StringHelpers.FormatThousands(counts.EnumCount), StringHelpers.FormatThousands(counts.DelegateCount))
                     End If
                 End If
             Catch ex As Exception
@@ -369,7 +369,7 @@ Friend NotInheritable Class StatisticsResultPane
                     Throw
                 End If
 
-                Connect().ShowException(ex, "")
+                Host().ShowException(ex, "")
             End Try
         End If
 
@@ -477,7 +477,7 @@ Friend NotInheritable Class StatisticsResultPane
                 Throw
             End If
 
-            Connect().ShowException(ex, "")
+            Host().ShowException(ex, "")
         End Try
 
         Return success
@@ -603,7 +603,7 @@ Friend NotInheritable Class StatisticsResultPane
                 Throw
             End If
 
-            Connect().ShowException(ex, "")
+            Host().ShowException(ex, "")
         Finally
             ResultsList.EndUpdate()
             Cursor.Current = Cursors.Default
@@ -662,7 +662,7 @@ Friend NotInheritable Class StatisticsResultPane
                     Throw
                 End If
 
-                Connect().ShowException(ex, "")
+                Host().ShowException(ex, "")
             End Try
         End If
 
@@ -693,7 +693,7 @@ Friend NotInheritable Class StatisticsResultPane
                 Throw
             End If
 
-            Connect().ShowException(ex, "")
+            Host().ShowException(ex, "")
         End Try
 
         Return result

@@ -69,7 +69,7 @@ Friend Class TextFindResultPane
 
     ' Called when theme has changed
     Protected Overrides Sub RefreshControl(ByVal refreshTheme As Boolean)
-        SetupTheme(refreshTheme, Connect.Theme)
+        SetupTheme(refreshTheme, Host.Theme)
     End Sub
 
     ' Called when the control is activated
@@ -79,11 +79,11 @@ Friend Class TextFindResultPane
         ' Assigning the WithEvents field hooks its events, so it must come before
         ' NotifySearchPanelVisibilityChanged for this pane to receive the event and apply its
         ' theme.
-        m_Host = Connect
-        m_WorkspaceSubKey = Connect.GetRegistryPath(Definitions.RegistryArea.Workspace, Connect.SolutionManager.GetSolutionName())
+        m_Host = Host
+        m_WorkspaceSubKey = Host.GetRegistryPath(Definitions.RegistryArea.Workspace, Host.SolutionManager.GetSolutionName())
 
         ' Visibility is stored per workspace under the current user and defaults to hidden.
-        If RegistryHelper.ReadBooleanValue(Connect, RegistryHive.CurrentUser, m_WorkspaceSubKey, "ReplacePanelVisible", False) Then
+        If RegistryHelper.ReadBooleanValue(Host, RegistryHive.CurrentUser, m_WorkspaceSubKey, "ReplacePanelVisible", False) Then
             Me.ResultsWindow().Commands.Item(ShowReplacePanelCommandId).Checked = True
             ReplacePanel.Visible = True
         Else
@@ -125,8 +125,8 @@ Friend Class TextFindResultPane
     ' Translate and lay out the controls
     Protected Overrides Sub UpdateStatus()
         MyBase.UpdateStatus()
-        FormLayout.SetLocalizedCaption(Connect, NewTextRadio, "TextReplaceWithNewText")
-        FormLayout.SetLocalizedCaption(Connect, NewLineRadio, "TextReplaceWithNewLine")
+        FormLayout.SetLocalizedCaption(Host, NewTextRadio, "TextReplaceWithNewText")
+        FormLayout.SetLocalizedCaption(Host, NewLineRadio, "TextReplaceWithNewLine")
 
         Dim lng As Integer
         ' The combo and the compose button start 10 pixels past the wider radio button. The
@@ -144,15 +144,15 @@ Friend Class TextFindResultPane
             If FilterHelper.IsFatalException(ex) Then Throw
         End Try
         ComposeButton.Left = lng
-        FormLayout.SetLocalizedCaption(Connect, ComposeButton, "TextComposeNewLine")
-        FormLayout.SetLocalizedCaption(Connect, ChangeSelectedButton, "TextChangeSelectedNode")
-        FormLayout.SetLocalizedCaption(Connect, ChangeAllButton, "TextChangeAllNodes")
+        FormLayout.SetLocalizedCaption(Host, ComposeButton, "TextComposeNewLine")
+        FormLayout.SetLocalizedCaption(Host, ChangeSelectedButton, "TextChangeSelectedNode")
+        FormLayout.SetLocalizedCaption(Host, ChangeAllButton, "TextChangeAllNodes")
 
         ' The buttons and the checkbox are chained left to right with 10-pixel gaps after their
         ' captions are set.
         ChangeAllButton.Left = ChangeSelectedButton.Right + 10
 
-        FormLayout.SetLocalizedCaption(Connect, KeepOpenCheckBox, "TextKeepModifiedDocumentOpen")
+        FormLayout.SetLocalizedCaption(Host, KeepOpenCheckBox, "TextKeepModifiedDocumentOpen")
         KeepOpenCheckBox.Left = ChangeAllButton.Right + 10
     End Sub
 
@@ -185,15 +185,15 @@ Friend Class TextFindResultPane
             ' text and context also pass through the template expansion. On a non-fatal error the
             ' partly replaced text is returned.
             If ReplaceWildCards <> "" Then
-                ReplaceWildCards = ReplaceWildCards.Replace(Connect.Placeholders(Definitions.ExpressionItemId.FoundText).Name, foundText)
-                ReplaceWildCards = ReplaceWildCards.Replace(Connect.Placeholders(Definitions.ExpressionItemId.FoundLines).Name, foundLines)
-                ReplaceWildCards = ReplaceWildCards.Replace(Connect.Placeholders(Definitions.ExpressionItemId.TextBeforeFound).Name, textBefore)
-                ReplaceWildCards = ReplaceWildCards.Replace(Connect.Placeholders(Definitions.ExpressionItemId.TextAfterFound).Name, textAfter)
-                ReplaceWildCards = EditHelper.ExpandTemplate(Connect, Definitions.TemplateSource.Default, "", ReplaceWildCards, projectItem, codeElement)
+                ReplaceWildCards = ReplaceWildCards.Replace(Host.Placeholders(Definitions.ExpressionItemId.FoundText).Name, foundText)
+                ReplaceWildCards = ReplaceWildCards.Replace(Host.Placeholders(Definitions.ExpressionItemId.FoundLines).Name, foundLines)
+                ReplaceWildCards = ReplaceWildCards.Replace(Host.Placeholders(Definitions.ExpressionItemId.TextBeforeFound).Name, textBefore)
+                ReplaceWildCards = ReplaceWildCards.Replace(Host.Placeholders(Definitions.ExpressionItemId.TextAfterFound).Name, textAfter)
+                ReplaceWildCards = EditHelper.ExpandTemplate(Host, Definitions.TemplateSource.Default, "", ReplaceWildCards, projectItem, codeElement)
             End If
         Catch ex As Exception
             If FilterHelper.IsFatalException(ex) Then Throw
-            Connect.ShowException(ex, "")
+            Host.ShowException(ex, "")
         End Try
     End Function
 
@@ -248,12 +248,12 @@ Friend Class TextFindResultPane
     Private Function RewriteDocumentText(ByVal iDocument As TextDocument) As Boolean
         Dim rc As Boolean = False
         If Not iDocument Is Nothing Then
-            Dim iEPStart As EditPoint = EditHelper.CreateStartEditPoint(Connect, iDocument)
+            Dim iEPStart As EditPoint = EditHelper.CreateStartEditPoint(Host, iDocument)
             If Not iEPStart Is Nothing Then
-                Dim iEPEnd As EditPoint = EditHelper.CreateStartEditPoint(Connect, iDocument)
-                If Not iEPEnd Is Nothing AndAlso EditHelper.MoveCursor(Connect, iEPEnd, AddInSupport.EditAction.EndOfDocument) Then
+                Dim iEPEnd As EditPoint = EditHelper.CreateStartEditPoint(Host, iDocument)
+                If Not iEPEnd Is Nothing AndAlso EditHelper.MoveCursor(Host, iEPEnd, AddInSupport.EditAction.EndOfDocument) Then
                     Try
-                        Dim s As String = EditHelper.GetTextRange(Connect, iEPStart, iEPEnd)
+                        Dim s As String = EditHelper.GetTextRange(Host, iEPStart, iEPEnd)
                         ' Replaces the whole document with its own text, keeping markers. A
                         ' failure is swallowed and leaves rc False.
                         iEPStart.ReplaceText(iEPEnd, s, CInt(vsEPReplaceTextOptions.vsEPReplaceTextKeepMarkers))
@@ -276,7 +276,7 @@ Friend Class TextFindResultPane
                 ' Persists the new state and syncs the toolbar check before the relayout, so all
                 ' three always agree.
                 ReplacePanel.Visible = Not ReplacePanel.Visible
-                RegistryHelper.WriteBooleanValue(Connect, RegistryHive.CurrentUser, m_WorkspaceSubKey, "ReplacePanelVisible", ReplacePanel.Visible)
+                RegistryHelper.WriteBooleanValue(Host, RegistryHive.CurrentUser, m_WorkspaceSubKey, "ReplacePanelVisible", ReplacePanel.Visible)
                 Me.ResultsWindow().Commands.Item(ShowReplacePanelCommandId).Checked = ReplacePanel.Visible
                 ResizeControls()
                 ' Focus is given only in new-text mode, because focusing the combo checks
@@ -285,7 +285,7 @@ Friend Class TextFindResultPane
                     ReplaceWithCombo.Focus()
                 End If
             Catch ex As Exception
-                Connect.ShowException(ex, "")
+                Host.ShowException(ex, "")
             End Try
         End If
     End Sub
@@ -294,9 +294,9 @@ Friend Class TextFindResultPane
     Private Sub ComposeButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComposeButton.Click
         Try
             If Not Me.IsBusy() Then
-                Dim tabSize As Integer = TextEditorSettings.GetTabSize(Connect)
+                Dim tabSize As Integer = TextEditorSettings.GetTabSize(Host)
                 Using frm As New ComposeLineForm
-                    If frm.Execute(Connect, Connect.GetString("TextFormComposeNewLine"), Connect.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images(10), Connect.GetString("TextNewLine"), Definitions.ConditionFlags.FoundText Or Definitions.ConditionFlags.FoundLines Or Definitions.ConditionFlags.TextBefore Or Definitions.ConditionFlags.TextAfter Or Definitions.ConditionFlags.FileName Or Definitions.ConditionFlags.ProjectName Or Definitions.ConditionFlags.SolutionName Or Definitions.ConditionFlags.CodeElement, Definitions.EditFlags.Declaration, tabSize, m_DefaultNewLineText, m_NewText) = System.Windows.Forms.DialogResult.OK Then
+                    If frm.Execute(Host, Host.GetString("TextFormComposeNewLine"), Host.ThemeManager.GetPrimaryImages(Definitions.ImageKind.ExplanationPanel).ImageList.Images(10), Host.GetString("TextNewLine"), Definitions.ConditionFlags.FoundText Or Definitions.ConditionFlags.FoundLines Or Definitions.ConditionFlags.TextBefore Or Definitions.ConditionFlags.TextAfter Or Definitions.ConditionFlags.FileName Or Definitions.ConditionFlags.ProjectName Or Definitions.ConditionFlags.SolutionName Or Definitions.ConditionFlags.CodeElement, Definitions.EditFlags.Declaration, tabSize, m_DefaultNewLineText, m_NewText) = System.Windows.Forms.DialogResult.OK Then
                         ' Only an OK result switches to new-line mode. A cancel leaves the current
                         ' mode.
                         NewLineRadio.Checked = True
@@ -304,7 +304,7 @@ Friend Class TextFindResultPane
                 End Using
             End If
         Catch ex As Exception
-            Connect.ShowException(ex, "")
+            Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -337,7 +337,7 @@ Friend Class TextFindResultPane
                         RememberComposedText(s)
                         ' Computed once from the composed text and passed to every node, so code
                         ' elements are looked up only when that text needs them.
-                        needsCodeElement = EditHelper.UsesCodeElementVariables(Connect, m_NewText)
+                        needsCodeElement = EditHelper.UsesCodeElementVariables(Host, m_NewText)
                         ' An unchecked box closes the modified documents in compact mode. A
                         ' checked one keeps the default display.
                         If KeepOpenCheckBox.Checked Then
@@ -372,7 +372,7 @@ Friend Class TextFindResultPane
                 End If
             End If
         Catch ex As Exception
-            Connect.ShowException(ex, "")
+            Host.ShowException(ex, "")
         End Try
     End Sub
 
@@ -386,9 +386,9 @@ Friend Class TextFindResultPane
                 If list.Nodes.Count > 0 Then
                     ' Background mode replaces without asking. An empty list or a declined prompt
                     ' returns False.
-                    If Connect.RunMode = Definitions.CommandDefinition.Background Then
+                    If Host.RunMode = Definitions.CommandDefinition.Background Then
                         AskForReplacement = True
-                    ElseIf Connect.ShowMessage(Connect.GetString("MsgConfirmReplacement"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
+                    ElseIf Host.ShowMessage(Host.GetString("MsgConfirmReplacement"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
                         AskForReplacement = True
                     End If
                 End If
@@ -445,9 +445,9 @@ Friend Class TextFindResultPane
                     If Not iDocument Is Nothing Then
 
                         ' start and end of document
-                        iEPStart = EditHelper.CreateStartEditPoint(Connect, iDocument)
+                        iEPStart = EditHelper.CreateStartEditPoint(Host, iDocument)
                         If Not iEPStart Is Nothing Then
-                            iEPEnd = EditHelper.CreateStartEditPoint(Connect, iDocument)
+                            iEPEnd = EditHelper.CreateStartEditPoint(Host, iDocument)
                             If Not iEPEnd Is Nothing Then
 
                                 operation.FindTextLocationIn(projectItem, window, Definitions.ComparisonMode.Exact, startLine, startCol, endLine, endCol, startLineFound)
@@ -460,10 +460,10 @@ Friend Class TextFindResultPane
                                     SelectAndShowNode(node)
 
                                     ' notify user
-                                    Connect.ShowMessage(Connect.GetString("MsgLineWithTextNotFound", New String() {startLineFound.Trim()}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                    Host.ShowMessage(Host.GetString("MsgLineWithTextNotFound", New String() {startLineFound.Trim()}), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                 ElseIf EditHelper.TryMoveTo(iEPStart, startLine, startCol) AndAlso EditHelper.TryMoveTo(iEPEnd, endLine, endCol) Then
 
-                                    foundText = EditHelper.GetTextRange(Connect, iEPStart, iEPEnd)
+                                    foundText = EditHelper.GetTextRange(Host, iEPStart, iEPEnd)
                                     foundLines = EditHelper.GetLines(iEPStart, iEPEnd.Line - iEPStart.Line + 1).Trim()
 
                                     ' text before the found text
@@ -484,7 +484,7 @@ Friend Class TextFindResultPane
                                             ' The enclosing code element is only looked up when
                                             ' the composed text needs it, since the lookup only
                                             ' feeds the template expansion.
-                                            codeElement = CodeModelItem.FindElementAtPoint(Connect, iEPStart, Definitions.ElementKind.Any, AddInSupport.SearchScope.Containing)
+                                            codeElement = CodeModelItem.FindElementAtPoint(Host, iEPStart, Definitions.ElementKind.Any, AddInSupport.SearchScope.Containing)
                                         End If
                                         ' In new-line mode the composed text replaces the combo
                                         ' text. The \n ranges are filled before the named
@@ -497,9 +497,9 @@ Friend Class TextFindResultPane
                                         text = ReplaceWildCards(text, foundText, foundLines, textBefore, textAfter, projectItem, codeElement)
 
                                         ' replace whole lines
-                                        If EditHelper.MoveCursor(Connect, iEPStart, AddInSupport.EditAction.StartOfLine) Then
-                                            If EditHelper.MoveCursor(Connect, iEPEnd, AddInSupport.EditAction.EndOfLine) Then
-                                                ReplaceInNode = EditHelper.ReplaceTextBetween(Connect, iEPStart, iEPEnd, text, Definitions.ReplaceFlags.PreserveEmptyLines)
+                                        If EditHelper.MoveCursor(Host, iEPStart, AddInSupport.EditAction.StartOfLine) Then
+                                            If EditHelper.MoveCursor(Host, iEPEnd, AddInSupport.EditAction.EndOfLine) Then
+                                                ReplaceInNode = EditHelper.ReplaceTextBetween(Host, iEPStart, iEPEnd, text, Definitions.ReplaceFlags.PreserveEmptyLines)
                                             End If
                                         End If
                                     Else
@@ -510,7 +510,7 @@ Friend Class TextFindResultPane
                                         text = ReplaceWildCards(text, operation.Ranges)
 
                                         ' replace text
-                                        ReplaceInNode = EditHelper.ReplaceTextBetween(Connect, iEPStart, iEPEnd, text, Definitions.ReplaceFlags.PreserveAll)
+                                        ReplaceInNode = EditHelper.ReplaceTextBetween(Host, iEPStart, iEPEnd, text, Definitions.ReplaceFlags.PreserveAll)
                                     End If
                                 End If
                             End If
@@ -521,7 +521,7 @@ Friend Class TextFindResultPane
         Catch ex As Exception
             ReplaceInNode = False
             If FilterHelper.IsFatalException(ex) Then Throw
-            Connect.ShowException(ex, "")
+            Host.ShowException(ex, "")
         End Try
     End Function
 
@@ -647,7 +647,7 @@ Friend Class TextFindResultPane
         Catch ex As Exception
             found = False
             If FilterHelper.IsFatalException(ex) Then Throw
-            Connect.ShowException(ex, "")
+            Host.ShowException(ex, "")
         End Try
         Return found
     End Function
@@ -661,7 +661,7 @@ Friend Class TextFindResultPane
     End Sub
 
     Private Sub m_Host_OnSearchPanelVisibilityChanged() Handles m_Host.OnSearchPanelVisibilityChanged
-        SetupTheme(Me.IsBusy(), Connect.Theme)
+        SetupTheme(Me.IsBusy(), Host.Theme)
     End Sub
 
     Private Enum ReplaceScope As Integer
