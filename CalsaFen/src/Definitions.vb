@@ -123,7 +123,7 @@ Namespace Global.Definitions
         Checked = 0
         eButtonPosition_Left = 1
         NotCheckable = 2
-        Toggle = 4 ' = Unchecked: the first commit's reuse button (Unchecked) is the one ToolbarManager flips (Toggle)
+        Toggle = 4 ' = Unchecked: the reuse button (Unchecked) is the one ToolbarManager flips (Toggle)
         Unchecked = 4
     End Enum
 
