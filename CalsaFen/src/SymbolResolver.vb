@@ -240,7 +240,7 @@ Friend Class SymbolResolver
         If result <> "" Then
             Do
                 result = result.Trim()
-                If Not (result.StartsWith("(") And result.EndsWith(")") AndAlso OpeningClosesAtEnd(result)) Then
+                If Not (result.StartsWith("(") And result.EndsWith(")") AndAlso EditHelper.IndexOfUnnested(result.Substring(1, result.Length - 2), Definitions.SearchDirection.Forward, ")"c) = -1) Then
                     Exit Do
                 End If
                 result = result.Substring(1, result.Length - 2).Trim()
@@ -248,23 +248,6 @@ Friend Class SymbolResolver
         End If
 
         Return result
-    End Function
-
-    Private Function OpeningClosesAtEnd(ByVal text As String) As Boolean
-        Dim depth As Integer = 0
-
-        For i As Integer = 0 To text.Length - 1
-            If text(i) = "("c Then
-                depth += 1
-            ElseIf text(i) = ")"c Then
-                depth -= 1
-                If depth = 0 Then
-                    Return i = text.Length - 1
-                End If
-            End If
-        Next
-
-        Return False
     End Function
 
     ''' <summary>
