@@ -52,7 +52,7 @@ Friend Class ProjectTypeResolver
                 message = message & "Project: " & project.ProjectName & vbCrLf
             End If
             message = message & "Line: " & lineText.Trim()
-            System.Console.Error.WriteLine(message)
+            MyBase.Host.ShowMessage(message, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
 
         ResolveType = result
