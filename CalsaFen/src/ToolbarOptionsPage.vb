@@ -78,8 +78,6 @@ Friend Class ToolbarOptionsPage
             ' Ensure that the first node is visible
             Me.OptionsTree.Nodes(0).EnsureVisible()
 
-            _doNotHandleEvent = False
-
         Catch ex As Exception
             _host.ShowException(ex, "")
         Finally
