@@ -607,27 +607,6 @@ Friend Class ToolboxHelper
     End Function
 
     ' -------------------------------------------------------------------------
-    '   Change FileName.txt to FileNameSuffix.txt
-    ' -------------------------------------------------------------------------
-
-    Private Shared Function GetFileName(ByVal pFileName As String, ByVal pSuffix As String) As String
-        Dim lFileName As String = pFileName
-
-        Try
-            ' The last dot segment is treated as the extension, and ChangeExtension adds a leading
-            ' dot. Example: "FileName.txt" with suffix "Suffix" becomes "FileName.Suffix.txt", and
-            ' the type name "Ns.MyCtl" becomes "Ns.Suffix.MyCtl". On failure the name is returned
-            ' unchanged.
-            lFileName = System.IO.Path.ChangeExtension(pFileName, pSuffix & System.IO.Path.GetExtension(pFileName))
-        Catch ex As Exception
-
-            ' Error
-        End Try
-
-        Return lFileName
-    End Function
-
-    ' -------------------------------------------------------------------------
     '   Get the satellite assembly containing the resources
     '   Satellite assembly  : Project name + suffix
     '   Same AssemblyVersion PublicKeyToken Key Culture 
