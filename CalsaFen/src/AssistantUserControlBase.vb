@@ -103,22 +103,26 @@ Friend MustInherit Class AssistantUserControlBase
     ''' Select the given components in the designer.
     ''' </summary>
     Protected Sub SelectComponents(ByVal aList As NamedItemList, ByVal ctrl As Control)
-        ' Skipped while busy. SetBusy(False) runs OnBusyEnded once the selection is made.
+        ' Skipped while busy. SetBusy(False) runs OnBusyEnded once the selection is made, or
+        ' after the designer has thrown.
         If Not m_Busy Then
             Me.SetBusy(True)
-            If m_DesignerContext IsNot Nothing Then
-                m_DesignerContext.SelectComponents(aList)
-                If ctrl IsNot Nothing Then
-                    Try
-                        ' A focus failure is ignored unless fatal; the designer selection is
-                        ' already made.
-                        ctrl.Focus()
-                    Catch ex As System.Exception
-                        If FilterHelper.IsFatalException(ex) Then Throw
-                    End Try
+            Try
+                If m_DesignerContext IsNot Nothing Then
+                    m_DesignerContext.SelectComponents(aList)
+                    If ctrl IsNot Nothing Then
+                        Try
+                            ' A focus failure is ignored unless fatal; the designer selection is
+                            ' already made.
+                            ctrl.Focus()
+                        Catch ex As System.Exception
+                            If FilterHelper.IsFatalException(ex) Then Throw
+                        End Try
+                    End If
                 End If
-            End If
-            Me.SetBusy(False)
+            Finally
+                Me.SetBusy(False)
+            End Try
         End If
     End Sub
 
@@ -128,22 +132,25 @@ Friend MustInherit Class AssistantUserControlBase
     Protected Sub SelectComponent(ByVal aComponent As ControlWrapper, ByVal ctrl As Control)
         If Not m_Busy Then
             Me.SetBusy(True)
-            If m_DesignerContext IsNot Nothing Then
-                ' Nothing clears the selection and does not move the focus.
-                If aComponent Is Nothing Then
-                    m_DesignerContext.ClearSelection()
-                Else
-                    m_DesignerContext.SelectComponent(aComponent)
-                    If ctrl IsNot Nothing Then
-                        Try
-                            ctrl.Focus()
-                        Catch ex As System.Exception
-                            If FilterHelper.IsFatalException(ex) Then Throw
-                        End Try
+            Try
+                If m_DesignerContext IsNot Nothing Then
+                    ' Nothing clears the selection and does not move the focus.
+                    If aComponent Is Nothing Then
+                        m_DesignerContext.ClearSelection()
+                    Else
+                        m_DesignerContext.SelectComponent(aComponent)
+                        If ctrl IsNot Nothing Then
+                            Try
+                                ctrl.Focus()
+                            Catch ex As System.Exception
+                                If FilterHelper.IsFatalException(ex) Then Throw
+                            End Try
+                        End If
                     End If
                 End If
-            End If
-            Me.SetBusy(False)
+            Finally
+                Me.SetBusy(False)
+            End Try
         End If
     End Sub
 

@@ -741,6 +741,8 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             Try
 
                 selected = Me.GetSelectedComponents()
+                ' An empty selection comes back as Nothing and clears the grid as a count of 0.
+                If selected Is Nothing Then selected = New NamedItemList
 
                 If selected IsNot Nothing Then
 

@@ -768,6 +768,7 @@ Partial Friend Class LanguageSyntax
         Dim result As String = ""
 
         If element IsNot Nothing Then
+            kind = element.GetKind()
             startPoint = element.GetEditPoint(Definitions.BoundaryKind.StartPoint, AddInSupport.ElementPart.Header)
             endPoint = element.GetEditPoint(Definitions.BoundaryKind.EndPoint, AddInSupport.ElementPart.Header)
             If startPoint IsNot Nothing And endPoint IsNot Nothing Then

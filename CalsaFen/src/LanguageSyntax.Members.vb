@@ -455,8 +455,9 @@ Partial Friend Class LanguageSyntax
                 keyword = typeName
                 ' An indexer's accessors have to reach one element, so the field is indexed by the
                 ' parameter name. The name is the text after the first space of parameters: "int
-                ' index" with field "_items" gives "_items[index]".
-                If name = "this" Then
+                ' index" with field "_items" gives "_items[index]". With no field the accessors
+                ' stay empty.
+                If name = "this" AndAlso fieldName <> "" Then
                     indexName = StringHelpers.TextAfterFirst(parameters, " ", Definitions.NotFoundBehavior.ReturnEmpty, StringComparison.InvariantCulture).Trim()
                     fieldName = fieldName & "[" & indexName & "]"
                 End If

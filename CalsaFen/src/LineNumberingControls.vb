@@ -617,8 +617,10 @@ Friend MustInherit Class LineJoiningCommandBase
 
                 textLine = EditHelper.GetLines(currentPoint, 1)
 
-                ' A comment line breaks any run. The next run starts on the following line.
+                ' A comment line breaks any run and drops its text. The next run starts on the
+                ' following line.
                 If LanguageSyntax.IsCommentLine(language, textLine) Then
+                    processedText = ""
 
                     If Not EditHelper.MoveCursor(Me.Host, currentPoint, AddInSupport.EditAction.NextLineStart) Then
                         Exit Do

@@ -733,7 +733,7 @@ Friend NotInheritable Class MethodCallersCommand
                     kind = AddInSupport.DeclarationKind.Method
                 End If
 
-                member = CodeModelItem.FindByNameAndKind(typeElement.GetChildren(AddInSupport.SearchScope.All, Definitions.ChildQuery.Inherited), _
+                member = CodeModelItem.FindByNameAndKind(typeElement.GetChildren(AddInSupport.SearchScope.All, Definitions.ChildQuery.All), _
                     memberName, New AddInSupport.DeclarationKind() {kind})
 
                 If member IsNot Nothing Then

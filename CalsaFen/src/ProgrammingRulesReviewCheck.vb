@@ -246,7 +246,7 @@ Friend Class ProgrammingRulesReviewCheck
     End Sub
 
     Protected Overrides Sub CheckItemCondition(ByVal objects As OptionsPageBase, ByVal targetProject As ProjectInfo, ByVal reference As ReferenceInfo, ByRef cancel As Boolean)
-        CheckProgRule(RuleKind.s, RuleKind.t, "", _
+        cancel = Not CheckProgRule(RuleKind.s, RuleKind.t, "", _
             "", targetProject, Nothing, "", "", reference, Nothing, ScopeFlags.Scope1, Nothing, Nothing, Nothing)
     End Sub
 

@@ -75,12 +75,17 @@ Public Class CallersAndFindTextTests
             "        Dim sum As Integer = Program.Total(values)" & vbCrLf &
             "        sum = Unknown.Total(values)" & vbCrLf &
             "    End Sub" & vbCrLf &
-            "End Class" & vbCrLf)
+            "End Class" & vbCrLf &
+            "Public Class Shape" & vbCrLf & "    Public Sub Ping()" & vbCrLf & "    End Sub" & vbCrLf & "End Class" & vbCrLf &
+            "Public Class Square" & vbCrLf & "    Inherits Shape" & vbCrLf & "    Public Sub Draw()" & vbCrLf & "        Ping()" & vbCrLf & "    End Sub" & vbCrLf & "End Class" & vbCrLf)
 
         Dim callers As String = Section(start.Run("/edit", "VbSample/Program.vb", "/goto", "18,9", "/command", "MethodCallers"), "Show Method callers")
         Assert.Contains("[Sample] Dim sum As Integer = Program.Total(values)", callers)
         Assert.Contains("[Sample] Unable to resolve Unknown.Total in VbSample.Program.Total.", callers)
         Assert.Equal(2, Text.RegularExpressions.Regex.Matches(callers, "\[Sample\]").Count)
+        ' A derived class calls its base class's method by its bare name.
+        callers = Section(start.Run("/edit", "VbSample/Ledger.vb", "/goto", "10,16", "/command", "MethodCallers"), "Show Method callers")
+        Assert.Contains("[Sample] Ping()", callers)
 
         Dim output As String = start.Run("/edit", "VbSample/Customer.vb", "/goto", "10,9", "/command", "MethodCallers",
             "/command", "ViewTextFindResults", "/command", "ViewStatisticsResults")

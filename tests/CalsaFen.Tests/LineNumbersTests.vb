@@ -14,6 +14,11 @@ Public Class LineNumbersTests
         "            third" & vbCrLf &
         "        Console.WriteLine(""A rather long line of text that goes past the limit: "" & first & second & third & first) ' says all" & vbCrLf &
         "    End Sub" & vbCrLf & vbCrLf &
+        "    Sub Note(ByVal first As String)" & vbCrLf &
+        "        Dim other As String = first & _" & vbCrLf &
+        "        ' a comment ends the run" & vbCrLf &
+        "            first" & vbCrLf &
+        "    End Sub" & vbCrLf & vbCrLf &
         "End Module" & vbCrLf
 
     <Fact>
@@ -29,6 +34,8 @@ Public Class LineNumbersTests
         Assert.Contains("CalsaFen 7.0: Line does not belong to method.", output)
         Dim text As String = start.ReadFile("VbSample/Lines.vb")
         Assert.Matches("(?m)^\d+:        Dim message As String = first & "" and "" & second & "" and "" & third\r$", text)
+        ' A comment line ends a run: the lines before it stay as they are.
+        Assert.Matches("(?m)^\d+:        Dim other As String = first & _\r\n        ' a comment ends the run\r\n(\d+:)?            first\r$", text)
         Assert.Matches("(?m)^\d+:        Console.WriteLine\(""A rather long line of text that goes past the limit: "" _\r\n            & first & second & third & first\) ' says all\r$", text)
         ' Longer than the options' 80 characters: cut before 80 at a space or comma, never in a string.
         Assert.Contains("    Sub Report(ByVal first As String, ByVal second As String, ByVal third As _" & vbCrLf & "        String)" & vbCrLf, text)
