@@ -741,33 +741,27 @@ Partial Friend NotInheritable Class ControlExplorerPanel
             Try
 
                 selected = Me.GetSelectedComponents()
-                ' An empty selection comes back as Nothing and clears the grid as a count of 0.
-                If selected Is Nothing Then selected = New NamedItemList
+                ' An empty selection comes back as Nothing, which counts as 0 and clears the grid.
+                Dim count As Integer = If(selected Is Nothing, 0, selected.Count)
 
-                If selected IsNot Nothing Then
+                Select Case count
 
-                    Dim count As Integer = selected.Count
+                    Case 0
+                        m_propertyGrid.SelectedObject = Nothing
 
-                    Select Case count
+                    Case Else
+                        ReDim componentArray(selected.Count - 1)
+                        For index As Integer = 0 To selected.Count - 1
+                            wrapper = selected.ItemAt(index)
+                            componentArray(index) = wrapper.AsComponent
+                            ' Each pass overwrites the grid's Site, so the site of the last
+                            ' selected component is the one kept.
+                            m_propertyGrid.Site = wrapper.Site
+                        Next index
 
-                        Case 0
-                            m_propertyGrid.SelectedObject = Nothing
+                        m_propertyGrid.SelectedObjects = componentArray
 
-                        Case Else
-                            ReDim componentArray(selected.Count - 1)
-                            For index As Integer = 0 To selected.Count - 1
-                                wrapper = selected.ItemAt(index)
-                                componentArray(index) = wrapper.AsComponent
-                                ' Each pass overwrites the grid's Site, so the site of the last
-                                ' selected component is the one kept.
-                                m_propertyGrid.Site = wrapper.Site
-                            Next index
-
-                            m_propertyGrid.SelectedObjects = componentArray
-
-                    End Select
-
-                End If
+                End Select
 
             Catch ex As Exception
                 If FilterHelper.IsFatalException(ex) Then
