@@ -97,7 +97,7 @@ Friend Class CollectionEditorControl
             ' Fill the list
             FillCollectionTreeview(items)
 
-            Me.m_Grid.SetEditable(True)
+            Me.m_Grid.SetEditable(Me.m_IsEditable)
         Catch ex As Exception
             m_Host.ShowException(ex, "")
         End Try
@@ -299,7 +299,7 @@ Friend Class CollectionEditorControl
                 End Select
 
                 ' Add the current item to the list
-                Me.AddNewItem(parent, insertLocation, item)
+                Me.m_Grid.AddItem(item, parent, -1, insertLocation, Definitions.ItemOrigin.Loaded, Definitions.ItemSelection.None)
             Next
         End If
     End Sub

@@ -886,7 +886,8 @@ Friend Class EditHelper
             End If
             oSelection = oFile.GetTextSelection()
             ' InsertPlacement.b keeps the top of the selection as captured before the insert;
-            ' otherwise the cursor goes to the first non-blank line from oEp downwards.
+            ' otherwise the cursor goes to the first non-blank line from oEp downwards, or stays on
+            ' the last line when every line below is blank.
             If oSelection IsNot Nothing AndAlso ePlacement = AddInSupport.InsertPlacement.b Then
                 oCursor = CreateEditPoint(fm, oSelection.TopPoint)
             End If
@@ -921,7 +922,7 @@ Friend Class EditHelper
                     If ePlacement <> AddInSupport.InsertPlacement.b Then
                         oCursor = CreateEditPoint(fm, oEp)
                         Do While GetLineText(fm, oFile, oCursor.Line) = ""
-                            MoveCursor(fm, oCursor, AddInSupport.EditAction.NextLineStart)
+                            If Not MoveCursor(fm, oCursor, AddInSupport.EditAction.NextLineStart) Then Exit Do
                         Loop
                     End If
                     oEp.SmartFormat(oInsertPoint)

@@ -286,10 +286,10 @@ Partial Friend Class LanguageSyntax
 
     ''' <summary>
     ''' Builds one get or set accessor in C# syntax. An abstract accessor is just "get;" followed by
-    ''' CRLF for MultiLine or a space for SingleLine. A non-abstract SingleLine getter with field
-    ''' "_x" and a four-space indent gives "    get { return _x; }" plus CRLF. AutoImplemented gives
-    ''' "get; " with any access modifier in front, e.g. "private set; ", so the accessors share one
-    ''' line inside the braces written by BuildCsPropertyHeader.
+    ''' CRLF for MultiLine or a space for SingleLine and AutoImplemented. A non-abstract SingleLine
+    ''' getter with field "_x" and a four-space indent gives "    get { return _x; }" plus CRLF.
+    ''' AutoImplemented gives "get; " with any access modifier in front, e.g. "private set; ", so
+    ''' the accessors share one line inside the braces written by BuildCsPropertyHeader.
     ''' </summary>
     Private Shared Function BuildCsPropertyAccessor(ByVal host As AddInHost, ByVal settings As CSharpEditorSettings, ByVal kind As AccessorKind, ByVal access As AddInSupport.AccessLevel, ByVal fieldName As String, ByVal typeName As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal valueName As String) As String
         Dim keyword As String, indent As String, separator As String
@@ -330,7 +330,7 @@ Partial Friend Class LanguageSyntax
             Select Case style
                 Case Definitions.BodyStyle.MultiLine
                     builder.Append(vbCrLf)
-                Case Definitions.BodyStyle.SingleLine
+                Case Definitions.BodyStyle.SingleLine, Definitions.BodyStyle.AutoImplemented
                     builder.Append(" ")
             End Select
         Else
@@ -578,9 +578,9 @@ Partial Friend Class LanguageSyntax
 
     ''' <summary>
     ''' Writes the C# form. A parameter list is written only when parameters are given, and in
-    ''' square brackets for "this", so an ordinary property has none. A non-abstract AutoImplemented
-    ''' property keeps the braces on the header line: "public int Count { get; set; }" plus CRLF.
-    ''' The closing "}" and its CRLF are always written.
+    ''' square brackets for "this", so an ordinary property has none. An AutoImplemented property,
+    ''' abstract or not, keeps the braces on the header line: "public int Count { get; set; }" plus
+    ''' CRLF. The closing "}" and its CRLF are always written.
     ''' </summary>
     Private Shared Function BuildCsPropertyHeader(ByVal host As AddInHost, ByVal access As AddInSupport.AccessLevel, ByVal modifiers As String, ByVal isAbstract As Boolean, ByVal style As Definitions.BodyStyle, ByVal keyword As String, ByVal name As String, ByVal parameters As String, ByVal typeClause As String, ByVal getter As String, ByVal setter As String) As String
         Dim builder As New StringBuilder(2000)
@@ -616,7 +616,7 @@ Partial Friend Class LanguageSyntax
                     builder.Append(vbCrLf)
                     builder.Append("{")
                     builder.Append(vbCrLf)
-                Case Definitions.BodyStyle.SingleLine
+                Case Definitions.BodyStyle.SingleLine, Definitions.BodyStyle.AutoImplemented
                     builder.Append(" ")
                     builder.Append("{")
                     builder.Append(" ")

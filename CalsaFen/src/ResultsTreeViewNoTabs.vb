@@ -747,9 +747,8 @@ Partial Friend MustInherit Class ResultsTreeViewNoTabs
         Dim treeView As ResultTreeView = GetTreeView()
 
         If Not treeView Is Nothing Then
-            ' Activating removes the selected result and moves the selection to the
-            ' neighbouring result.
-            RemoveSelectedResult(treeView)
+            ' Activating locates the selected result, as Ctrl+Enter does.
+            LocateResult(treeView.SelectedNode, NodeAction.Activate)
         End If
 
     End Sub

@@ -102,7 +102,7 @@ Friend NotInheritable Class StatisticsCommand
 
                 ep = EditHelper.CreateEditPoint(Me.Host, startPoint)
                 If ep IsNot Nothing Then
-                    For i = 1 To endLine
+                    For i = startPoint.Line To endLine
                         Dim localLine As String
                         'Get the line of code
                         localLine = StringHelpers.TrimSpacesAndTabs(ep.GetLines(i, i + 1))

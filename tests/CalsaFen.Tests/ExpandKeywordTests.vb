@@ -9,6 +9,7 @@ Public Class ExpandKeywordTests
         "<CodeTemplatesAdminOptions><CodeTemplates>" &
         "<CodeTemplate><Description>Done VB</Description><Language>2</Language><Text>MessageBox.Show(""Done"")</Text><ExpansionKeyword>done</ExpansionKeyword></CodeTemplate>" &
         "<CodeTemplate><Description>Done C#</Description><Language>4</Language><Text>MessageBox.Show(""Done"");</Text><ExpansionKeyword>done</ExpansionKeyword></CodeTemplate>" &
+        "<CodeTemplate><Description>Gap</Description><Language>2</Language><Text>$P[Cursor]" & vbLf & "</Text><ExpansionKeyword>gap</ExpansionKeyword></CodeTemplate>" &
         "<CodeTemplate><Description>VB only</Description><Language>2</Language><Text>Stop</Text><ExpansionKeyword>halt</ExpansionKeyword></CodeTemplate>" &
         "<CodeTemplate><Description>Say</Description><Language>4</Language><Text>Console.WriteLine(""$U[what]"");</Text><ExpansionKeyword>say</ExpansionKeyword></CodeTemplate>" &
         "</CodeTemplates></CodeTemplatesAdminOptions>" &
@@ -39,6 +40,10 @@ Public Class ExpandKeywordTests
         Assert.Contains("        _startCount += 1" & vbCrLf & "        MessageBox.Show(""Done"")" & vbCrLf & "        Application.Run", start.ReadFile("VbSample/Program.vb"))
         start.Run("/edit", "CsSample/Account.cs", "/goto", "47,17", "/command", "ExpandKeyword", "/saveall")
         Assert.Contains("            MessageBox.Show(""Done"");" & vbCrLf & "            _movements.Add(amount);", start.ReadFile("CsSample/Account.cs"))
+        ' A template that leaves only blank lines down to the end of the file.
+        File.AppendAllText(Path.Combine(start.Folder, "VbSample", "Program.vb"), "gap" & vbCrLf)
+        start.Run("/edit", "VbSample/Program.vb", "/goto", "38,4", "/command", "ExpandKeyword", "/saveall")
+        Assert.EndsWith("End Module" & vbCrLf & vbCrLf & vbCrLf, start.ReadFile("VbSample/Program.vb"))
     End Sub
 
     <Fact>
